@@ -1,0 +1,44 @@
+Imports System.ComponentModel
+''' <summary>
+''' Matches items whose Int16 property equals the parsed filter value. Null or empty text is
+''' rejected.
+''' </summary>
+Class Int16ComparerPredicate
+    Public Sub New(ByVal [property] As PropertyDescriptor, ByVal value As String)
+        If [property] Is Nothing Then
+            Throw New ArgumentNullException("property")
+        End If
+        If Not ([property].PropertyType Is GetType(Int16)) Then
+            Throw New ArgumentException("property")
+        End If
+        If String.IsNullOrEmpty(value) Then
+            Throw New ArgumentNullException("value")
+        End If
+        m_property = [property]
+        ' Text outside -32768..32767 throws OverflowException. Parsing uses the current culture.
+        m_value = Int16.Parse(value)
+    End Sub
+
+#Region "IPredicate Implementation"
+
+    Public Function Matches(ByVal item As Object) As Boolean
+        If item Is Nothing Then
+            Throw New ArgumentNullException("item")
+        End If
+        If Not (m_property.ComponentType Is item.GetType()) Then
+            Throw New ArgumentException("item")
+        End If
+        ' The boxed property value must be an Int16, or CompareTo throws.
+        Return (m_value.CompareTo(m_property.GetValue(item)) = 0)
+    End Function
+
+#End Region
+
+#Region "Private"
+
+    Private m_value As Int16
+    Private m_property As PropertyDescriptor
+
+#End Region
+
+End Class

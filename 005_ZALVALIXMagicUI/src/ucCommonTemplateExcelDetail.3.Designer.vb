@@ -1,0 +1,4 @@
+Partial Class ucCommonTemplateExcelDetail
+    Inherits ucCommonTemplateExcelBase
+
+End Class

@@ -1,0 +1,57 @@
+Partial Class ucCommonTemplateTextDetail
+    Inherits ZALVALIX.Magic.UI.ucCommonTemplateTextBase
+
+    Friend WithEvents btnLookupRowUp As System.Windows.Forms.Button
+    Friend WithEvents btnTranslatorSettingRowUp As System.Windows.Forms.Button
+    Friend WithEvents btnTranslatorSettingRowDown As System.Windows.Forms.Button
+    Friend WithEvents btnEditableSettingRowDown As System.Windows.Forms.Button
+    Friend WithEvents btnEditableSettingRowUp As System.Windows.Forms.Button
+    Friend WithEvents gbxLookup As System.Windows.Forms.GroupBox
+    Friend WithEvents dgvLookup As System.Windows.Forms.DataGridView
+    Friend WithEvents gbxCalculatedValues As System.Windows.Forms.GroupBox
+    Friend WithEvents btnCalculatedFieldsRowDown As System.Windows.Forms.Button
+    Friend WithEvents btnCalculatedFieldsRowUp As System.Windows.Forms.Button
+    Friend WithEvents dgvCalculated As System.Windows.Forms.DataGridView
+    Friend WithEvents gbxStringManipulation As System.Windows.Forms.GroupBox
+    Friend WithEvents btnStringManipulationRowDown As System.Windows.Forms.Button
+    Friend WithEvents btnStringManipulationRowUp As System.Windows.Forms.Button
+    Friend WithEvents dgvStringManipulation As System.Windows.Forms.DataGridView
+    Friend WithEvents txtTransactionStartRow As ZALVALIX.Magic.UI.NumberBox
+    Friend WithEvents txtHeaderRowNo As ZALVALIX.Magic.UI.NumberBox
+    Friend WithEvents gbxSampleRowData As System.Windows.Forms.GroupBox
+    Friend WithEvents txtSampleRowData As System.Windows.Forms.TextBox
+    Friend WithEvents btnRetrieve As System.Windows.Forms.Button
+    Friend WithEvents gbxCarriageReturnSettings As System.Windows.Forms.GroupBox
+    Friend WithEvents txtSampleRow As ZALVALIX.Magic.UI.NumberBox
+    Friend WithEvents lblSampleRow As System.Windows.Forms.Label
+    Friend WithEvents rdoDelimited As System.Windows.Forms.RadioButton
+    Friend WithEvents gbxDelimiterSettings As System.Windows.Forms.GroupBox
+    Friend WithEvents txtLenOfChar As ZALVALIX.Magic.UI.NumberBox
+    Friend WithEvents txtStartingChar As ZALVALIX.Magic.UI.NumberBox
+    Friend WithEvents lblLenOfChar As System.Windows.Forms.Label
+    Friend WithEvents lblStartingCharacter As System.Windows.Forms.Label
+    Friend WithEvents rdoCarriageReturn As System.Windows.Forms.RadioButton
+    Friend WithEvents chkFixedWidth As System.Windows.Forms.CheckBox
+    Friend WithEvents lblFileType As System.Windows.Forms.Label
+    Friend WithEvents lblSourceFileName As System.Windows.Forms.Label
+    Friend WithEvents btnBrowseSourceFile As System.Windows.Forms.Button
+    Friend WithEvents txtSourceFileName As System.Windows.Forms.TextBox
+    Friend WithEvents gbxFilterSetting As System.Windows.Forms.GroupBox
+    Friend WithEvents btnFilterSettingsUp As System.Windows.Forms.Button
+    Friend WithEvents btnFilterSettingsDown As System.Windows.Forms.Button
+    Friend WithEvents rdoFilterSettingOR As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoFilterSettingAND As System.Windows.Forms.RadioButton
+    Friend WithEvents dgvFilterSettings As System.Windows.Forms.DataGridView
+    Friend WithEvents gbxRemittanceAmtSettings As System.Windows.Forms.GroupBox
+    Friend WithEvents rdoCents As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoDollars As System.Windows.Forms.RadioButton
+    Friend WithEvents gbxDetailAdviceSettings As System.Windows.Forms.GroupBox
+    Friend WithEvents txtAdviseRecordDelimiter As System.Windows.Forms.TextBox
+    Friend WithEvents Label23 As System.Windows.Forms.Label
+    Friend WithEvents Label22 As System.Windows.Forms.Label
+    Friend WithEvents rdoIRTMSDelimiter As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoIRTMSCharPos As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoIRTMSEveryRow As System.Windows.Forms.RadioButton
+    Friend WithEvents gbxDuplicateTxnRef As System.Windows.Forms.GroupBox
+    Friend WithEvents cboDuplicateTxnRefField3 As System.Windows.Forms.ComboBox
+End Class
