@@ -56,6 +56,69 @@ Namespace My.Resources
         End Property
         
         '''<summary>
+        '''  Looks up a localized string similar to Invalid user name or password. Please try again..
+        '''</summary>
+        Friend ReadOnly Property E00060010() As String
+            Get
+                Return ResourceManager.GetString("E00060010", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to The old password is incorrect..
+        '''</summary>
+        Friend ReadOnly Property E00060020() As String
+            Get
+                Return ResourceManager.GetString("E00060020", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to The new password must not be empty..
+        '''</summary>
+        Friend ReadOnly Property E00060030() As String
+            Get
+                Return ResourceManager.GetString("E00060030", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to The new password and its confirmation do not match..
+        '''</summary>
+        Friend ReadOnly Property E00060040() As String
+            Get
+                Return ResourceManager.GetString("E00060040", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to The password of {0} has been changed..
+        '''</summary>
+        Friend ReadOnly Property E00060050() As String
+            Get
+                Return ResourceManager.GetString("E00060050", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to Please select a user..
+        '''</summary>
+        Friend ReadOnly Property E00060060() As String
+            Get
+                Return ResourceManager.GetString("E00060060", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to The password of {0} has been set back to its initial password..
+        '''</summary>
+        Friend ReadOnly Property E00060070() As String
+            Get
+                Return ResourceManager.GetString("E00060070", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
         '''  Looks up a localized string.
         '''</summary>
         Friend ReadOnly Property E02000010() As String
