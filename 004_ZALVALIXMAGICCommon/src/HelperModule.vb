@@ -95,7 +95,7 @@ Public Module HelperModule
         Dim archiveLogFolder As String = GetLogFolder() & GetArchieveLogFolder()
         Dim fileNameList As String() = Directory.GetFiles(logFolder, "*.log")
         Dim NameList As List(Of String) = New List(Of String)(fileNameList)
-        Dim delem As String = Path.DirectorySeparatorChar
+        Dim delem As String = "\"
         Dim curFile As String
         Dim prevYearAgo As DateTime
         prevYearAgo = DateTime.Now
@@ -105,7 +105,7 @@ Public Module HelperModule
         For Each Str As String In NameList
             If Str < curFile Then
                 Dim fi As FileInfo = New FileInfo(Str)
-                File.Move(Str, Path.Combine(archiveLogFolder, fi.Name))
+                File.Move(Str, archiveLogFolder + "\" + fi.Name)
             End If
         Next
     End Sub
@@ -113,7 +113,7 @@ Public Module HelperModule
         Dim archiveLogFolder As String = GetLogFolder() & GetArchieveLogFolder()
         Dim fileNameList As String() = Directory.GetFiles(archiveLogFolder, "*.log")
         Dim NameList As List(Of String) = New List(Of String)(fileNameList)
-        Dim delem As String = Path.DirectorySeparatorChar
+        Dim delem As String = "\"
         Dim curFile As String
         Dim prevYears2Ago As DateTime
         prevYears2Ago = DateTime.Now
@@ -814,10 +814,10 @@ Public Module HelperModule
 
 #Region " Log "
     Private Function GetLogFolder() As String
-        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Log")
+        Return AppDomain.CurrentDomain.BaseDirectory + "\Log"
     End Function
     Private Function GetArchieveLogFolder() As String
-        Return Path.DirectorySeparatorChar & "Archive"
+        Return "\Archive"
     End Function
     Private Function GetActivityName() As String
         Return "Activity Name" & ControlChars.Tab & ControlChars.Tab & ": "
@@ -845,14 +845,14 @@ Public Module HelperModule
         If Not di.Exists = True Then
             di.Create()
         End If
-        di = New DirectoryInfo(GetLogFolder() + GetArchieveLogFolder())
+        di = New DirectoryInfo(GetLogFolder() + "\" + GetArchieveLogFolder())
         If Not di.Exists = True Then
             di.Create()
         End If
-        If File.Exists(Path.Combine(GetLogFolder(), GetCurrentFileName())) Then
-            fs = File.Open(Path.Combine(GetLogFolder(), GetCurrentFileName()), FileMode.Append)
+        If File.Exists(GetLogFolder() & "\" & GetCurrentFileName()) Then
+            fs = File.Open(GetLogFolder() & "\" & GetCurrentFileName(), FileMode.Append)
         Else
-            fs = File.Create(Path.Combine(GetLogFolder(), GetCurrentFileName()))
+            fs = File.Create(GetLogFolder() & "\" & GetCurrentFileName())
         End If
         _message = _userid + "|" + _message 'append user id before log
         info = System.Text.Encoding.ASCII.GetBytes(AESEncrypt(_message) + vbCrLf)
@@ -881,15 +881,15 @@ Public Module HelperModule
         If Not di.Exists = True Then
             di.Create()
         End If
-        di = New DirectoryInfo(GetLogFolder() + GetArchieveLogFolder())
+        di = New DirectoryInfo(GetLogFolder() + "\" + GetArchieveLogFolder())
         If Not di.Exists = True Then
             di.Create()
         End If
         Try
             If _isArchive Then
-                sr = File.OpenText(Path.Combine(GetLogFolder() + GetArchieveLogFolder(), _fileName))
+                sr = File.OpenText(GetLogFolder() + "\" + GetArchieveLogFolder() + "\" + _fileName)
             Else
-                sr = File.OpenText(Path.Combine(GetLogFolder(), _fileName))
+                sr = File.OpenText(GetLogFolder() + "\" + _fileName)
             End If
             str = sr.ReadLine
             While Not (str Is Nothing)
@@ -1204,19 +1204,19 @@ Public Module HelperModule
 
 #Region " File Preferences File Path Function"
     Public Function GetFilePasswordAdmin() As String
-        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "default", "pAdm.dat")
+        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "default\pAdm.dat")
     End Function
     Public Function GetFilePasswordSuperUser() As String
-        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "default", "pSuper.dat")
+        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "default\pSuper.dat")
     End Function
     Public Function GetFilePasswordCommonUser() As String
-        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "default", "pCommon.dat")
+        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "default\pCommon.dat")
     End Function
     Public Function GetFilePasswordCommon2User() As String
-        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "default", "pCommon2.dat")
+        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "default\pCommon2.dat")
     End Function
     Public Function GetHelpFile() As String
-        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "help", "zalvalix-magic-help.chm")
+        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "help\zalvalix-magic-help.chm")
     End Function
     Public Function GetMasterTemplateFileExtension() As String
         Return ".mmt"
