@@ -899,6 +899,12 @@ Public MustInherit Class BaseFileFormat
             Case VPSFormat.OutputFormatString
                 Return New VPSFormat
 
+            Case iFTSFormat.OutputFormatString
+                Return New iFTSFormat
+
+            Case iFTS2MultiLineFormat.OutputFormatString
+                Return New iFTS2MultiLineFormat
+
             Case MTSFormat.OutputFormatString
                 Return New MTSFormat
 

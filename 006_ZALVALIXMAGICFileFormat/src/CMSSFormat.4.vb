@@ -313,9 +313,8 @@ Partial Public Class CMSSFormat
     End Sub
 
     Private Sub EncryptNormalOutput(ByVal GiroGPG As String, ByVal argInputFile As String, ByVal argOutputFile As String)
-        ' The keyring home is the folder holding gpg.exe. GiroGPG must end in "\gpg.exe" exactly.
-        ' If it does not, the full path is used as the home directory.
-        Dim gpgHomeDirectory As String = GiroGPG.Replace("\gpg.exe", "")
+        ' The keyring home is the folder holding the gpg program that GiroGPG names.
+        Dim gpgHomeDirectory As String = System.IO.Path.GetDirectoryName(GiroGPG)
         ' Paths are wrapped in quotes so spaces survive. The recipient key "mygiro_normal" must
         ' exist in that keyring. --armor writes ASCII-armoured output.
         Dim arguments As String = " --output " & Chr(34) & argOutputFile & Chr(34) & " -er mygiro_normal  --armor " & Chr(34) & argInputFile & Chr(34)

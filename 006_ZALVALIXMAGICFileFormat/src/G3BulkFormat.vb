@@ -1014,9 +1014,8 @@ Public Class G3BulkFormat
         Validate()
     End Sub
     Private Sub EncryptNormalOutput(GiroGPG As String, argInputFile As String, ByVal argOutputFile As String)
-        ' The home directory is the folder holding gpg.exe. The replace is case-sensitive, so the
-        ' path must contain "\gpg.exe" exactly as written.
-        Dim GiroFolder As String = GiroGPG.Replace("\gpg.exe", "")
+        ' The home directory is the folder holding the gpg program.
+        Dim GiroFolder As String = System.IO.Path.GetDirectoryName(GiroGPG)
 
 
         ' GnuPG encrypts to the key "mygiro" with ASCII-armored output. The paths are quoted so

@@ -976,7 +976,7 @@ Public Class G3RealtimeFormat
     Private Sub EncryptNormalOutput(ByVal GiroGPG As String, ByVal argInputFile As String, ByVal argOutputFile As String)
         ' The GnuPG home directory is the folder holding gpg.exe. For example,
         ' "C:\gnupg\gpg.exe" gives "C:\gnupg".
-        Dim homepath As String = GiroGPG.Replace("\gpg.exe", "")
+        Dim homepath As String = System.IO.Path.GetDirectoryName(GiroGPG)
         ' Paths are quoted so spaces survive. --armor produces ASCII-armoured output encrypted
         ' for the named recipient key.
         Dim strNormalComm As String = " --output """ & argOutputFile & """ -er mygiro_normal  --armor """ & argInputFile & """"

@@ -1127,7 +1127,7 @@ Partial Public Class GCMSPlusFormat
                     If ((dtRow.Item("Option 9").ToString().Split(";")).Length > 1) Or ((dtRow.Item("Option 9").ToString().Split(",")).Length > 1) Then
                         aryEmail = dtRow.Item("Option 9").ToString().Split(";")
                         For i As Integer = 0 To aryEmail.Length - 1
-                            If (HelperModule.GCMSPLUSCOUNTRY = "MYANAMAR") Then
+                            If (HelperModule.GCMSPLUSCOUNTRY = "MYANMAR") Then
                                 'Validate for multiple email with validation
                                 If (reEmailAddress.IsMatch(aryEmail(i)) = True AndAlso aryEmail(i).IndexOf("@@") <= 0) Then
 

@@ -404,9 +404,8 @@ Partial Public Class GCMSPlusFormat
     ' ''' <param name="argOutputFile">encrypted GICM file</param>
     ' ''' <remarks></remarks>
     Private Sub EncryptNormalOutput(ByVal GiroGPG As String, ByVal argInputFile As String, ByVal argOutputFile As String)
-        ' The GnuPG home directory is the folder holding gpg.exe. The replace is
-        ' case-sensitive, so the path must end in exactly "\gpg.exe".
-        Dim sDir As String = GiroGPG.Replace("\gpg.exe", "")
+        ' The GnuPG home directory is the folder holding the gpg program.
+        Dim sDir As String = System.IO.Path.GetDirectoryName(GiroGPG)
         Dim cmdline As String = (" --output ""{0}"" -er mygiro_normal " & " --armor ""{1}""")
         cmdline = String.Format(cmdline, argOutputFile, argInputFile)
         ' Arguments become --homedir "dir" --output "out" -er mygiro_normal --armor "in":

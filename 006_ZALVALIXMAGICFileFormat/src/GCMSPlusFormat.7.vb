@@ -149,7 +149,7 @@ Partial Public Class GCMSPlusFormat
                 If isAccept Then
                     If dr("Bene Bank Name").ToString <> "" Or dr("Bene Bank Address").ToString <> "" Or dr("Bene Bank Country").ToString <> "" Then
                         Dim strSeparator As Object
-                        Dim _tblEntry As TemplateEntry
+                        Dim _tblEntry As MapBankField
                         _tblEntry = TblBankFields.Item("Beneficiary Bank/Branch/Address")
 
                         strSeparator = _tblEntry.MapSeparator
@@ -256,7 +256,7 @@ Partial Public Class GCMSPlusFormat
                         End If
 
                         Dim strSeparator As Object
-                        Dim _tblEntry As TemplateEntry
+                        Dim _tblEntry As MapBankField
                         _tblEntry = TblBankFields.Item("Beneficiary Name/Address")
 
                         strSeparator = _tblEntry.MapSeparator

@@ -1141,7 +1141,7 @@ Partial Public Class GCMSPlusISOFormat
                     If (row.Item("Email Address").ToString.Split(";").Length > 1 Or row.Item("Email Address").ToString.Split(",").Length > 1) Then
                         strEmailArray = row.Item("Email Address").ToString.Split(";")
                         For i = 0 To strEmailArray.Length - 1
-                            If GCMSPLUSISOCOUNTRY = "MYANAMAR" Then
+                            If GCMSPLUSISOCOUNTRY = "MYANMAR" Then
                                 If Not objRegWellformedAddress.IsMatch(strEmailArray(i)) OrElse strEmailArray(i).IndexOf("@@") > 0 Then
                                     AddValidationError("Email Address", _PreviewTable.Columns("Email Address").Ordinal + 1, String.Format(MsgReader.GetString("E09030022"), "Record", intMappedRowNum + 1, "Email Address"), intMappedRowNum + 1, True)
                                     Exit For
@@ -1202,7 +1202,7 @@ Partial Public Class GCMSPlusISOFormat
                     If (row.Item("Option 9").ToString.Split(";").Length > 1 Or row.Item("Option 9").ToString.Split(",").Length > 1) Then
                         strEmailArray = row.Item("Option 9").ToString.Split(";")
                         For i = 0 To strEmailArray.Length - 1
-                            If GCMSPLUSISOCOUNTRY = "MYANAMAR" Then
+                            If GCMSPLUSISOCOUNTRY = "MYANMAR" Then
                                 If Not objRegWellformedAddress.IsMatch(strEmailArray(i)) OrElse strEmailArray(i).IndexOf("@@") > 0 Then
                                     AddValidationError("Option 9", _PreviewTable.Columns("Option 9").Ordinal + 1, String.Format(MsgReader.GetString("E09030022"), "Record", intMappedRowNum + 1, "Option 9"), intMappedRowNum + 1, True)
                                     Exit For

@@ -337,9 +337,9 @@ Partial Public Class GCMSPlusISOFormat
     Private Sub EncryptNormalOutput(ByVal GiroGPG As String, _
                                     ByVal argInputFile As String, ByVal argOutputFile As String)
 
-        ' The GnuPG home directory is the folder holding gpg.exe, so GiroGPG must end in
-        ' "\gpg.exe", and that folder's keyring must hold the mygiro_normal recipient key.
-        Dim GPGEXEPath As String = GiroGPG.Replace("\gpg.exe", "")
+        ' The GnuPG home directory is the folder holding the gpg program, and that folder's
+        ' keyring must hold the mygiro_normal recipient key.
+        Dim GPGEXEPath As String = System.IO.Path.GetDirectoryName(GiroGPG)
         Dim arg As String = " --output """ & argOutputFile & """ -er mygiro_normal  --armor """ & argInputFile & """"
         arg = "--homedir """ & GPGEXEPath & """" & arg
         Dim proc As Process = Process.Start(GiroGPG, arg)

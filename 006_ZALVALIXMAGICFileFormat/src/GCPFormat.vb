@@ -2091,7 +2091,7 @@ Public Class GCPFormat
         ' The gpg home directory is the executable's folder: "...\keys\gpg.exe" becomes
         ' "...\keys". Callers pass GnuPG147 for India and GIROENGnu147 otherwise, so the home
         ' directory is the folder of the executable that runs.
-        Dim strPassPhraseAndKeyOption As String = GiroGPG.Replace("\gpg.exe", "")
+        Dim strPassPhraseAndKeyOption As String = System.IO.Path.GetDirectoryName(GiroGPG)
         Dim strGPGCommandLine As String = ""
         If keyType.Equals("INDIA", StringComparison.CurrentCultureIgnoreCase) Then
             ' India encrypts to its own recipient key and adds --always-trust, so gpg does not

@@ -8,23 +8,18 @@ Partial Public Class GCPInvoiceFormat
     Inherits BaseFileFormat
 
     ''' <summary>
-    ''' This is Shared, so the setting applies to every instance in the process.
-    ''' </summary>
-    Public Shared Property SplitFile As Boolean
-
-    ''' <summary>
     ''' Encrypts one plain file for the customer's country with GnuPG. The output path and the input
     ''' path are quoted so they can contain spaces.
     ''' </summary>
     Private Sub EncryptNormalOutput(ByVal GiroGPG As String, ByVal argInputFile As String, ByVal argOutputFile As String, ByVal keyType As String)
         'pgp encryption
-        Dim KeyGenDir = GiroGPG.Replace("\gpg.exe", "")
+        Dim KeyGenDir = System.IO.Path.GetDirectoryName(GiroGPG)
         Dim argRcp = ""
-        ' INDIA encrypts to its key with --always-trust and MALAYSIA to its own key. Any other
-        ' country leaves --homedir as the only argument.
+        ' INDIA encrypts to its key with --always-trust; every other country, as in GCPFormat,
+        ' to the mygiro_normal key.
         If keyType.Equals("INDIA", StringComparison.CurrentCultureIgnoreCase) Then
             argRcp = " --output " + """" + argOutputFile + """" + " -er OmakaseIndiaNew --always-trust --armor " + """" + argInputFile + """"
-        ElseIf keyType.Equals("MALAYSIA", StringComparison.CurrentCultureIgnoreCase) Then
+        Else
             argRcp = " --output " + """" + argOutputFile + """" + " -er mygiro_normal  --armor " + """" + argInputFile + """"
         End If
         argRcp = "--homedir " + """" + KeyGenDir + """" + argRcp

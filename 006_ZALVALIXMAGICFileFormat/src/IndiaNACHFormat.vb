@@ -1209,9 +1209,8 @@ Public Class IndiaNACHFormat
     ''' </summary>
     Private Sub EncryptConfOutput(GiroGPG As String, argInputFile As String, argOutputFile As String)
 
-        ' The key directory is the folder of the given gpg path: "X\gpg.exe" gives "X". The
-        ' match is case-sensitive.
-        Dim strHomeDir = GiroGPG.Replace("\gpg.exe", "")
+        ' The key directory is the folder of the given gpg path: "X\gpg.exe" gives "X".
+        Dim strHomeDir = System.IO.Path.GetDirectoryName(GiroGPG)
 
         ' -e with -r encrypts to the named recipient key. --armor writes ASCII output, and
         ' --always-trust skips the key-trust check.
@@ -1236,7 +1235,7 @@ Public Class IndiaNACHFormat
     ''' </summary>
     Private Sub EncryptNormalOutput(GiroGPG As String, argInputFile As String, argOutputFile As String)
 
-        Dim strHomeDir = GiroGPG.Replace("\gpg.exe", "")
+        Dim strHomeDir = System.IO.Path.GetDirectoryName(GiroGPG)
 
         Dim strArguments As String = " --output """ & ((argOutputFile)) & """ -er OmakaseIndiaNew --always-trust --armor """ & argInputFile & """"
         strArguments = "--homedir """ & strHomeDir & """" & strArguments
@@ -1773,8 +1772,12 @@ Public Class IndiaNACHFormat
             For liCntHdr As Integer = 0 To lovHdr.Rows.Count - 1
                 lsGroup_Index = CStr(lovHdr.Rows(liCntHdr)("GROUP_INDEX")).Trim()
 
-                ' A blank group index takes every row of the table.
-                If lsGroup_Index = "" Then drdtl = _PreviewTable.Select("", "")
+                ' A blank group index takes every row of the table; a group takes its own rows.
+                If lsGroup_Index = "" Then
+                    drdtl = _PreviewTable.Select("", "")
+                Else
+                    drdtl = _PreviewTable.Select("GROUP_INDEX = '" & lsGroup_Index & "'")
+                End If
 
                 lsDtlRecord = ""
                 lldTotalTransAmt = 0

@@ -2556,9 +2556,8 @@ Public Class MYGIROEmail
     ''' and throws on a non-zero exit code.
     ''' </summary>
     Private Sub EncryptNormalOutput(ByVal GiroGPG As String, ByVal argInputFile As String, ByVal argOutputFile As String)
-        ' The home directory is the path with "\gpg.exe" removed, which is the executable's
-        ' folder when GiroGPG ends with that name.
-        Dim removeEXE As String = GiroGPG.Replace("\gpg.exe", "")
+        ' The home directory is the executable's folder.
+        Dim removeEXE As String = System.IO.Path.GetDirectoryName(GiroGPG)
         Dim argString As String = " --output """ & argOutputFile & """ -er mygiro_normal  --armor """ & argInputFile & """"
         argString = "--homedir """ & removeEXE & """" & argString
         Dim GIROENCgpg As Process = Process.Start(GiroGPG, argString)
@@ -2576,7 +2575,7 @@ Public Class MYGIROEmail
     ''' Same as EncryptNormalOutput but for the mygiro_confidential recipient.
     ''' </summary>
     Private Sub EncryptConfOutput(ByVal GiroGPG As String, ByVal argInputFile As String, ByVal argOutputFile As String)
-        Dim removeEXE As String = GiroGPG.Replace("\gpg.exe", "")
+        Dim removeEXE As String = System.IO.Path.GetDirectoryName(GiroGPG)
         Dim argString As String = " --output """ & argOutputFile & """ -er mygiro_confidential  --armor """ & argInputFile & """"
         argString = "--homedir """ & removeEXE & """" & argString
         Dim GIROENCgpg As Process = Process.Start(GiroGPG, argString)

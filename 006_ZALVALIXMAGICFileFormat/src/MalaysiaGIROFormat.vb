@@ -1598,7 +1598,7 @@ Public Class MalaysiaGIROFormat
     Private Sub EncryptNormalOutput(ByVal GiroGPG As String, ByVal argInputFile As String, ByVal argOutputFile As String)
 
         ' --homedir points at the folder that holds gpg.exe, so the keyring is read from there.
-        Dim sGnuLoc As String = GiroGPG.Replace("\gpg.exe", "")
+        Dim sGnuLoc As String = System.IO.Path.GetDirectoryName(GiroGPG)
         'The command that to be passed to gpg.exe
         'gpg --output <output file> -r <Recipient ID> --armor <input file>
         Dim argCmd As String = " --output """ & argOutputFile & """ -er " & _
@@ -1622,7 +1622,7 @@ Public Class MalaysiaGIROFormat
     End Sub
 
     Private Sub EncryptConfOutput(ByVal GiroGPG As String, ByVal argInputFile As String, ByVal argOutputFile As String)
-        Dim sGnuLoc As String = GiroGPG.Replace("\gpg.exe", "")
+        Dim sGnuLoc As String = System.IO.Path.GetDirectoryName(GiroGPG)
         'The command that to be passed to gpg.exe
         'gpg --output <output file> -r <Recipient ID> --armor <input file>
         Dim argCmd As String = " --output """ & argOutputFile & """ -er " & _

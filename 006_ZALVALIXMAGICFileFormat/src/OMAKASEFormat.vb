@@ -1636,7 +1636,7 @@ Public Class OMAKASEFormat
                         ByVal argInputFile As String, ByVal argOutputFile As String)
         ' The GnuPG home directory is the folder holding gpg.exe, so the key for recipient
         ' OmakaseIndia must be in the keyring there.
-        Dim GnuPGpath As String = GnuPg147.Replace("\gpg.exe", "")
+        Dim GnuPGpath As String = System.IO.Path.GetDirectoryName(GnuPg147)
         ' Paths are quoted so that spaces in them survive as single arguments.
         Dim argument As String = " --output """ & argOutputFile & """ -er OmakaseIndia  """ & argInputFile & """"
         argument = "--homedir """ & GnuPGpath & """" + argument

@@ -1633,7 +1633,7 @@ Public Class OMAKASEFormatII
 
         ' The gpg home directory is the folder holding gpg.exe, so the keyring must sit beside the
         ' executable.
-        Dim gnupgloc As String = GnuPg147.Replace("\gpg.exe", "")
+        Dim gnupgloc As String = System.IO.Path.GetDirectoryName(GnuPg147)
         ' The input file is encrypted for the key "OmakaseIndia" as ASCII-armored text. Both paths
         ' are quoted so spaces in them survive.
         Dim strCommand As String = " --output " & """" & argOutputFile & """" & " -er OmakaseIndia " & " --armor " & """" & argInputFile & """"

@@ -1779,7 +1779,7 @@ Public Class OmakaseCheque
     ''' <summary>
     ''' Runs GnuPG to encrypt argInputFile into argOutputFile as ASCII-armored text for the
     ''' recipient "OmakaseIndiaNew", and waits for it to finish. The executable is always
-    ''' BaseFileFormat.GnuPG147; GiroGPG, with "\gpg.exe" removed, only supplies the home
+    ''' BaseFileFormat.GnuPG147; GiroGPG's folder only supplies the home
     ''' directory. --always-trust uses the key without checking its trust level. A non-zero exit
     ''' code throws.
     ''' </summary>
@@ -1789,7 +1789,7 @@ Public Class OmakaseCheque
         Dim argCommandLine As String
         Dim objProcess As Process
 
-        argGpgPath = GiroGPG.Replace("\gpg.exe", "")
+        argGpgPath = System.IO.Path.GetDirectoryName(GiroGPG)
 
         argCommandLine = " --output """ + argOutputFile + """ -er OmakaseIndiaNew --always-trust --armor """ + argInputFile + """"
         argCommandLine = "--homedir """ + argGpgPath + """" + argCommandLine

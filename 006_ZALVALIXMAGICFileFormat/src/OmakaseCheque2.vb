@@ -2065,7 +2065,7 @@ Public Class OmakaseCheque2
     Private Sub EncryptNormalOutput(ByVal GiroGPG As String, ByVal argInputFile As String, ByVal argOutputFile As String)
 
         ' Create the process
-        Dim strWorkingDir As String = GiroGPG.Replace("\gpg.exe", "")
+        Dim strWorkingDir As String = System.IO.Path.GetDirectoryName(GiroGPG)
         ' Paths are quoted so that spaces in them survive. --armor writes ASCII text output,
         ' and --always-trust uses the recipient key without checking its trust level.
         Dim strCmnd As String = " --output """ & argOutputFile & """ -er OmakaseIndiaNew --always-trust --armor """ & argInputFile & """"

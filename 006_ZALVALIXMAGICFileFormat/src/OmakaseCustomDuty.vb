@@ -1429,7 +1429,7 @@ Public Class OmakaseCustomDuty
     ''' </summary>
     Private Sub EncryptConfOutput(ByVal GiroGPG As String, ByVal argInputFile As String, ByVal argOutputFile As String)
 
-        Dim HomeDir As String = GiroGPG.Replace("\gpg.exe", "")
+        Dim HomeDir As String = System.IO.Path.GetDirectoryName(GiroGPG)
         Dim encryptargs As String = " --output """ & argOutputFile & """ -er OmakaseIndiaConfidentialNew --always-trust --armor """ & argInputFile & """"
 
         encryptargs = "--homedir """ & HomeDir & """" & encryptargs
@@ -1451,7 +1451,7 @@ Public Class OmakaseCustomDuty
     ''' </summary>
     Private Sub EncryptNormalOutput(ByVal GiroGPG As String, ByVal argInputFile As String, ByVal argOutputFile As String)
 
-        Dim HomeDir As String = GiroGPG.Replace("\gpg.exe", "")
+        Dim HomeDir As String = System.IO.Path.GetDirectoryName(GiroGPG)
         Dim encryptargs As String = " --output """ & argOutputFile & """ -er OmakaseIndiaNew --always-trust --armor """ & argInputFile & """"
 
         encryptargs = "--homedir """ & HomeDir & """" & encryptargs

@@ -1538,9 +1538,9 @@ Public Class OmakaseFundsTransferFormat
 
     End Function
     Private Sub EncryptConfOutput(ByVal GiroGPG As String, ByVal argInputFile As String, ByVal argOutputFile As String)
-        ' The GnuPG home directory is the folder of the path passed in, with the trailing
-        ' "\gpg.exe" removed. The process itself is started from GnuPG147.
-        Dim gpgPath As String = GiroGPG.Replace("\gpg.exe", "")
+        ' The GnuPG home directory is the folder of the path passed in. The process itself is
+        ' started from GnuPG147.
+        Dim gpgPath As String = System.IO.Path.GetDirectoryName(GiroGPG)
         ' --armor makes GnuPG write ASCII-armored output and --always-trust skips the key trust
         ' check. -er encrypts for the confidential recipient key.
         Dim _parametersnormal As String = " --output """ & argOutputFile & """ -er OmakaseIndiaConfidentialNew --always-trust --armor """ & argInputFile & """"
@@ -1558,7 +1558,7 @@ Public Class OmakaseFundsTransferFormat
         p.Dispose()
     End Sub
     Private Sub EncryptNormalOutput(ByVal GiroGPG As String, ByVal argInputFile As String, ByVal argOutputFile As String)
-        Dim gpgPath As String = GiroGPG.Replace("\gpg.exe", "")
+        Dim gpgPath As String = System.IO.Path.GetDirectoryName(GiroGPG)
         ' Same command as EncryptConfOutput, but encrypts for the normal recipient key.
         Dim _parametersnormal As String = " --output """ & argOutputFile & """ -er OmakaseIndiaNew --always-trust --armor """ & argInputFile & """"
         Dim parameters As String = "--homedir """ & gpgPath & """" & _parametersnormal

@@ -1311,7 +1311,7 @@ Public Class OmakaseFundsTransferInvFormat
 
     Private Sub EncryptConfOutput(ByVal GiroGPG As String, ByVal argInputFile As String, ByVal argOutputFile As String)
         ' The key directory is the folder of the path passed in. The process started is GnuPG147.
-        Dim Temp_GiroGPG As String = GiroGPG.Replace("\gpg.exe", "")
+        Dim Temp_GiroGPG As String = System.IO.Path.GetDirectoryName(GiroGPG)
 
         Dim Temp_argOutputFile As String = argOutputFile
         Dim Temp_argInputFile As String = argInputFile
@@ -1340,7 +1340,7 @@ Public Class OmakaseFundsTransferInvFormat
     End Sub
 
     Private Sub EncryptNormalOutput(ByVal GiroGPG As String, ByVal argInputFile As String, ByVal argOutputFile As String)
-        Dim Temp_GiroGPG As String = GiroGPG.Replace("\gpg.exe", "")
+        Dim Temp_GiroGPG As String = System.IO.Path.GetDirectoryName(GiroGPG)
 
         Dim Temp_argOutputFile As String = argOutputFile
         Dim Temp_argInputFile As String = argInputFile

@@ -580,7 +580,7 @@ Public MustInherit Class iRTMSFormat
     ''' </summary>
     Private Sub EncryptNormalOutput(ByVal GiroGPG As String, ByVal argInputFile As String, ByVal argOutputFile As String)
 
-        Dim keysFolder As String = GiroGPG.Replace("\gpg.exe", "")
+        Dim keysFolder As String = System.IO.Path.GetDirectoryName(GiroGPG)
 
         Dim strParams As String = " --output """ & argOutputFile & """ -er mygiro_normal " _
                           & " --armor """ & argInputFile & """"
