@@ -36,7 +36,7 @@ Friend Class DefaultFilterEngine(Of T)
         Return True
     End Function
 
-    Public Property FilterString() As String
+    Public Property FilterString() As String Implements IFilterEngine(Of T).FilterString
         Get
             Return m_filterString
         End Get

@@ -57,12 +57,12 @@ Public Class ExcelReaderInterop
                 ' The workbook is closed without saving, then released before the application
                 ' object.
                 wkBook.Close(False, fileName)
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(wkBook)
+                If System.Runtime.InteropServices.Marshal.IsComObject(wkBook) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(wkBook)
             End If
 
             If Not appExcel Is Nothing Then
 
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(appExcel)
+                If System.Runtime.InteropServices.Marshal.IsComObject(appExcel) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(appExcel)
                 appExcel = Nothing
 
                 ' Collect and wait for finalizers so the released wrappers are finalized now

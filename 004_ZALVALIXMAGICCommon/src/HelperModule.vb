@@ -92,10 +92,10 @@ Public Module HelperModule
 #Region " Archive Log File Sub "
     Public Sub ArchiveLogFile()
         Dim logFolder As String = GetLogFolder()
-        Dim archiveLogFolder As String = GetLogFolder() & GetArchieveLogFolder()
+        Dim archiveLogFolder As String = Path.Combine(GetLogFolder(), GetArchieveLogFolder())
         Dim fileNameList As String() = Directory.GetFiles(logFolder, "*.log")
         Dim NameList As List(Of String) = New List(Of String)(fileNameList)
-        Dim delem As String = "\"
+        Dim delem As String = Path.DirectorySeparatorChar
         Dim curFile As String
         Dim prevYearAgo As DateTime
         prevYearAgo = DateTime.Now
@@ -105,15 +105,15 @@ Public Module HelperModule
         For Each Str As String In NameList
             If Str < curFile Then
                 Dim fi As FileInfo = New FileInfo(Str)
-                File.Move(Str, archiveLogFolder + "\" + fi.Name)
+                File.Move(Str, Path.Combine(archiveLogFolder, fi.Name))
             End If
         Next
     End Sub
     Public Sub DeleteArchiveLogFile()
-        Dim archiveLogFolder As String = GetLogFolder() & GetArchieveLogFolder()
+        Dim archiveLogFolder As String = Path.Combine(GetLogFolder(), GetArchieveLogFolder())
         Dim fileNameList As String() = Directory.GetFiles(archiveLogFolder, "*.log")
         Dim NameList As List(Of String) = New List(Of String)(fileNameList)
-        Dim delem As String = "\"
+        Dim delem As String = Path.DirectorySeparatorChar
         Dim curFile As String
         Dim prevYears2Ago As DateTime
         prevYears2Ago = DateTime.Now
@@ -312,7 +312,7 @@ Public Module HelperModule
 #End Region
 
 #Region " Data type validation "
-    Public Function IsDateDataType(ByVal value As String, ByVal dateFormat As String, ByVal isLeadingZero As Boolean) As Boolean
+    Public Function IsDateDataType(ByVal value As String, ByVal dateFormat As String, Optional ByVal isLeadingZero As Boolean = False) As Boolean
         Dim enUSCulture As CultureInfo = CultureInfo.InvariantCulture
         Try
             'Change date format depend on INI file format
@@ -332,7 +332,7 @@ Public Module HelperModule
         Return IsDateDataType(value, dateSeparator, dateFormat, output, isLeadingZero)
     End Function
 
-    Public Function IsDateDataType(ByVal value As Object, ByVal dateSeparator As String, ByVal dateFormat As String, ByRef output As DateTime, ByVal isLeadingZero As Boolean) As Boolean
+    Public Function IsDateDataType(ByVal value As Object, ByVal dateSeparator As String, ByVal dateFormat As String, ByRef output As DateTime, Optional ByVal isLeadingZero As Boolean = True) As Boolean
         Dim enUSCulture As CultureInfo = CultureInfo.InvariantCulture
 
         If dateSeparator = "<Space>" Then
@@ -814,10 +814,10 @@ Public Module HelperModule
 
 #Region " Log "
     Private Function GetLogFolder() As String
-        Return AppDomain.CurrentDomain.BaseDirectory + "\Log"
+        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Log")
     End Function
     Private Function GetArchieveLogFolder() As String
-        Return "\Archive"
+        Return "Archive"
     End Function
     Private Function GetActivityName() As String
         Return "Activity Name" & ControlChars.Tab & ControlChars.Tab & ": "
@@ -845,14 +845,14 @@ Public Module HelperModule
         If Not di.Exists = True Then
             di.Create()
         End If
-        di = New DirectoryInfo(GetLogFolder() + "\" + GetArchieveLogFolder())
+        di = New DirectoryInfo(Path.Combine(GetLogFolder(), GetArchieveLogFolder()))
         If Not di.Exists = True Then
             di.Create()
         End If
-        If File.Exists(GetLogFolder() & "\" & GetCurrentFileName()) Then
-            fs = File.Open(GetLogFolder() & "\" & GetCurrentFileName(), FileMode.Append)
+        If File.Exists(Path.Combine(GetLogFolder(), GetCurrentFileName())) Then
+            fs = File.Open(Path.Combine(GetLogFolder(), GetCurrentFileName()), FileMode.Append)
         Else
-            fs = File.Create(GetLogFolder() & "\" & GetCurrentFileName())
+            fs = File.Create(Path.Combine(GetLogFolder(), GetCurrentFileName()))
         End If
         _message = _userid + "|" + _message 'append user id before log
         info = System.Text.Encoding.ASCII.GetBytes(AESEncrypt(_message) + vbCrLf)
@@ -881,15 +881,15 @@ Public Module HelperModule
         If Not di.Exists = True Then
             di.Create()
         End If
-        di = New DirectoryInfo(GetLogFolder() + "\" + GetArchieveLogFolder())
+        di = New DirectoryInfo(Path.Combine(GetLogFolder(), GetArchieveLogFolder()))
         If Not di.Exists = True Then
             di.Create()
         End If
         Try
             If _isArchive Then
-                sr = File.OpenText(GetLogFolder() + "\" + GetArchieveLogFolder() + "\" + _fileName)
+                sr = File.OpenText(Path.Combine(GetLogFolder(), GetArchieveLogFolder(), _fileName))
             Else
-                sr = File.OpenText(GetLogFolder() + "\" + _fileName)
+                sr = File.OpenText(Path.Combine(GetLogFolder(), _fileName))
             End If
             str = sr.ReadLine
             While Not (str Is Nothing)
@@ -1204,19 +1204,19 @@ Public Module HelperModule
 
 #Region " File Preferences File Path Function"
     Public Function GetFilePasswordAdmin() As String
-        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "default\pAdm.dat")
+        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "default", "pAdm.dat")
     End Function
     Public Function GetFilePasswordSuperUser() As String
-        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "default\pSuper.dat")
+        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "default", "pSuper.dat")
     End Function
     Public Function GetFilePasswordCommonUser() As String
-        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "default\pCommon.dat")
+        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "default", "pCommon.dat")
     End Function
     Public Function GetFilePasswordCommon2User() As String
-        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "default\pCommon2.dat")
+        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "default", "pCommon2.dat")
     End Function
     Public Function GetHelpFile() As String
-        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "help\zalvalix-magic-help.chm")
+        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "help", "zalvalix-magic-help.chm")
     End Function
     Public Function GetMasterTemplateFileExtension() As String
         Return ".mmt"

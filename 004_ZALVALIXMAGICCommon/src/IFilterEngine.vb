@@ -5,4 +5,6 @@ Public Interface IFilterEngine(Of T)
 
     Function Evaluate(ByVal item As Object) As Boolean
 
+    Property FilterString() As String
+
 End Interface
