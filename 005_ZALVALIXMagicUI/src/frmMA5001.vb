@@ -1,10 +1,10 @@
-Imports ZALVALIX.MAGIC.UnstructuredFileConverter.UnstructuredFileConverter
+Imports ZALVALIX.MAGIC.UnstructuredFileConverter
 Imports System.IO
 
 
 Public Class frmMA5001
 
-    Private _unstructuredFileConverter As New UnstructuredFileConverter
+    Private _unstructuredFileConverter As New UnstructuredFileConverter.UnstructuredFileConverter
     Private _UserID As String
 
 #Region "Drap Drop File"
@@ -79,7 +79,7 @@ Public Class frmMA5001
 
         ' A fresh converter is built on each Next, and the caller reads it through the
         ' unstructuredFileConverter property.
-        unstructuredFileConverter = New UnstructuredFileConverter
+        unstructuredFileConverter = New UnstructuredFileConverter.UnstructuredFileConverter
 
         With unstructuredFileConverter
             ' These strings and the E/D/F codes must match the combo box items set in the
@@ -128,11 +128,11 @@ Public Class frmMA5001
 #End Region
 
 
-    Property unstructuredFileConverter() As UnstructuredFileConverter
+    Property unstructuredFileConverter() As UnstructuredFileConverter.UnstructuredFileConverter
         Get
             Return _unstructuredFileConverter
         End Get
-        Set(ByVal value As UnstructuredFileConverter)
+        Set(ByVal value As UnstructuredFileConverter.UnstructuredFileConverter)
             _unstructuredFileConverter = value
         End Set
     End Property
