@@ -281,11 +281,11 @@ Public Class frmGCMSMTBase
             msgReader = New ResourceManager("ZALVALIX.MAGIC.Common.Resources", GetType(ZALVALIXExceptionManager).Assembly)
 
             ' Paths end with a backslash because file names are appended to them directly.
-            Me.PINIFilePath = Application.StartupPath & "\default\"         'Set file paths
-            Me.PMasterFilePath = Application.StartupPath & "\GCMS-MT\Master\"
-            Me.PSavedFilePath = Application.StartupPath & "\GCMS-MT\Save\"
-            Me.PUploadFilePath = Application.StartupPath & "\GCMS-MT\Upload\"
-            Me.PArchiveFilePath = Application.StartupPath & "\GCMS-MT\Archive\"
+            Me.PINIFilePath = IO.Path.Combine(Application.StartupPath, "default") & IO.Path.DirectorySeparatorChar         'Set file paths
+            Me.PMasterFilePath = IO.Path.Combine(Application.StartupPath, "GCMS-MT", "Master") & IO.Path.DirectorySeparatorChar
+            Me.PSavedFilePath = IO.Path.Combine(Application.StartupPath, "GCMS-MT", "Save") & IO.Path.DirectorySeparatorChar
+            Me.PUploadFilePath = IO.Path.Combine(Application.StartupPath, "GCMS-MT", "Upload") & IO.Path.DirectorySeparatorChar
+            Me.PArchiveFilePath = IO.Path.Combine(Application.StartupPath, "GCMS-MT", "Archive") & IO.Path.DirectorySeparatorChar
 
             ' The INI file must be read before the master files, because GCMSMTMaster is built
             ' with the charges type taken from it.
