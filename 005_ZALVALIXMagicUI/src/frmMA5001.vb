@@ -100,7 +100,7 @@ Public Class frmMA5001
             FileInfo = New FileInfo(SourceFileTextBox.Text)
             ' Only the extension is replaced, so "data.csv" becomes "data.mdt.new" in the same
             ' folder.
-            DefinitionFile = FileInfo.DirectoryName & "\" & FileInfo.Name.Replace(FileInfo.Extension, ".mdt.new")
+            DefinitionFile = Path.Combine(FileInfo.DirectoryName, FileInfo.Name.Replace(FileInfo.Extension, ".mdt.new"))
             Try
                 ' Any earlier draft is removed first because the saved draft is made hidden below;
                 ' delete errors are ignored.
