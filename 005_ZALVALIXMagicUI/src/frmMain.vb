@@ -317,6 +317,7 @@ Public Class frmMain
         MAGIC.FileFormat.BaseFileFormat.GIROENGnu147 = My.Settings.GIROENGnu147
         MAGIC.FileFormat.BaseFileFormat.GIRONormPubKey = My.Settings.GIRONormPubKey
         MAGIC.FileFormat.BaseFileFormat.GIROConfPubKey = My.Settings.GIROConfPubKey
+        ZALVALIXExceptionManager.EnableExceptionLog = My.Settings.EnableExceptionLog
 
     End Sub
     Private Sub MenuStrip1_ItemAdded(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ToolStripItemEventArgs) Handles MenuStrip1.ItemAdded
