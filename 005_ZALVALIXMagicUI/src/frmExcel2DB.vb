@@ -423,7 +423,7 @@ Public Class frmExcel2DB
             Directory.CreateDirectory(My.Settings.MagicDB)
         End If
 
-        Dim strMagicDBPath As String = My.Settings.MagicDB & "Excel2DB.sdf"
+        Dim strMagicDBPath As String = Path.Combine(My.Settings.MagicDB, "Excel2DB.sdf")
 
         Dim engine As New SqlCeEngine(strDatabaseConString)
 

@@ -8,7 +8,7 @@ Public Class ucModifyDBTable
     Inherits ucViewDBBase
 
     Public isDirty As Boolean = False
-    Private Shared MsgReader As ResourceManager
+    Private Shared MsgReader As ResourceManager = New ResourceManager("ZALVALIX.MAGIC.Common.Resources", GetType(ZALVALIXExceptionManager).Assembly)
     Dim dbCEConnectionString As String = String.Empty
     Dim dbCEConnection As SqlCeConnection = Nothing
     Dim dbCECommand As SqlCeCommand = Nothing
