@@ -8,7 +8,6 @@ Imports System.Text.RegularExpressions
 Imports System.Text
 Imports System.Resources
 Imports System.Xml
-Imports Cryptography = Cryptography.GnuPG
 Imports System.Globalization.NumberFormatInfo
 Imports System.Globalization.NumberStyles
 
@@ -57,12 +56,12 @@ Public Module HelperModule
             Dim sOutputString As String = ""
 
 
-            Dim iGnupg As New Cryptography.GnuPGWrapper
+            Dim iGnupg As New Cryptography.GnuPG.GnuPGWrapper
             iGnupg.homedirectory = shomeDirectory
             iGnupg.passphrase = "<GNUPG_PASSPHRASE>"
             iGnupg.originator = "EPS_Client"
             iGnupg.recipient = "EPS_Centre"
-            iGnupg.command = Cryptography.Commands.SignAndEncrypt
+            iGnupg.command = Cryptography.GnuPG.Commands.SignAndEncrypt
 
             iGnupg.ExecuteCommand(sInputString, sOutputString)
 
