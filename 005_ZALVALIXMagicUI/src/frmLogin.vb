@@ -17,7 +17,9 @@ Public Class frmLogin
         ' The Quick Conversion editor stores its auto-login choice in magic.xml as LoginMode,
         ' where False means auto-login on: the common user is then signed in without the form.
         If IsAutoLogin() Then
-            SignIn("COMMON")
+            GsUserName = "COMMON"
+            Log_Login(GsUserName)
+            ShowMainForm()
         End If
     End Sub
 
@@ -32,23 +34,30 @@ Public Class frmLogin
     End Function
 
     Private Sub OKButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OKButton.Click
-        Dim userName As String = UCase(UsernameTextBox.Text.Trim())
-
         ' An unknown user and a wrong password get the same message.
-        If Not IsValidPassword(userName, PasswordTextBox.Text) Then
+        If Not SignIn(UsernameTextBox.Text.Trim(), PasswordTextBox.Text) Then
             MessageBox.Show(My.Resources.E00060010, "Login", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             PasswordTextBox.Clear()
             PasswordTextBox.Focus()
             Exit Sub
         End If
 
-        SignIn(userName)
+        ShowMainForm()
     End Sub
 
-    Private Sub SignIn(ByVal userName As String)
-        GsUserName = userName
-        Log_Login(GsUserName)
+    ''' <summary>
+    ''' Checks the password against the user's password file; on success the user is signed in
+    ''' and the login is logged.
+    ''' </summary>
+    Private Function SignIn(ByVal userName As String, ByVal password As String) As Boolean
+        If Not IsValidPassword(UCase(userName), password) Then Return False
 
+        GsUserName = UCase(userName)
+        Log_Login(GsUserName)
+        Return True
+    End Function
+
+    Private Sub ShowMainForm()
         Me.Hide()
         ' frmMain stays open, hidden, after a logout; a later login trims its menu for the new
         ' user again. The first login creates it, and its constructor trims the menu.
