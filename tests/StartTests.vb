@@ -1,0 +1,429 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Xunit
+Imports ZALVALIX.MAGIC.Common
+Imports ZALVALIX.Magic.UI
+
+''' <summary>
+''' The program's start: sign-in, the Function and Help menus of frmMain. The tests begin behind
+''' the licence check: frmMain is created through its default instance as frmLogin does, never
+''' shown, so its Load (VerifyLicense) does not run.
+''' </summary>
+<Collection("UiStart")>
+Public Class StartTests
+
+    Private Shared ReadOnly LogFolder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Log")
+
+    Private Shared Function Login() As frmLogin
+        Return UiStart.DefaultForm(Of frmLogin)("frmLogin")
+    End Function
+
+    Private Shared Function SignIn(ByVal user As String, ByVal password As String) As Boolean
+        Return CBool(UiStart.Run(Login(), "SignIn", user, password))
+    End Function
+
+    Private Shared Function TodayLog(ByVal user As String) As String
+        Return HelperModule.ReadActivityLog(DateTime.Now.ToString("yyyyMMdd") & ".log", False, user)
+    End Function
+
+    Private Shared Function MenuItem(ByVal main As frmMain, ByVal name As String) As ToolStripItem
+        Return UiStart.Find(Of MenuStrip)(main, "MenuStrip1").Items.Find(name, True)(0)
+    End Function
+
+    <Fact>
+    Public Sub SignInAsEachUserTrimsTheMenuByRole()
+        ' Initial passwords are the lower-case user names.
+        ' Reset Password, Template, Generate Master Template, Data Entry, Utility.
+        Dim expected As New Dictionary(Of String, Boolean()) From {
+            {"bkmaster", {True, True, True, False, True}},
+            {"super", {True, True, False, True, True}},
+            {"common", {False, False, True, True, True}},
+            {"common2", {False, False, True, True, False}}}
+        For Each user As String In expected.Keys
+            Using box As New UiStartModalAnswerer("OK")
+                Assert.True(SignIn(user, user), user)
+                Assert.Equal(UCase(user), Login().GsUserName)
+                Dim main As frmMain = UiStart.DefaultForm(Of frmMain)("frmMain")
+                Try
+                    Assert.Equal(expected(user)(0), MenuItem(main, "ResetPasswordToolStripMenuItem").Available)
+                    Assert.Equal(expected(user)(1), MenuItem(main, "TemplateToolStripMenuItem").Available)
+                    Assert.Equal(expected(user)(2), MenuItem(main, "GenerateMasterTemplateToolStripMenuItem").Available)
+                    Assert.Equal(expected(user)(3), MenuItem(main, "DataEntryToolStripMenuItem").Available)
+                    Assert.Equal(expected(user)(4), MenuItem(main, "UtilityToolStripMenuItem").Available)
+                    ' Common users get Quick Conversion opened inside the main window.
+                    Dim quick As Form = UiStart.DefaultForm(Of Form)("frmQuickConversion")
+                    Assert.Equal(user.StartsWith("common"), quick.MdiParent Is main)
+                    quick.Close()
+                Finally
+                    main.Dispose()
+                End Try
+            End Using
+            Assert.Contains("Login by " & GetUserName(user), TodayLog(user))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub WrongUserOrPasswordIsRefusedWithAMessage()
+        Assert.False(SignIn("bkmaster", "wrong"))
+        Assert.False(SignIn("nobody", "nobody"))
+
+        Dim login As frmLogin = Login()
+        UiStart.Find(Of TextBox)(login, "UsernameTextBox").Text = "super"
+        UiStart.Find(Of TextBox)(login, "PasswordTextBox").Text = "wrong"
+        Using box As New UiStartModalAnswerer("OK")
+            UiStart.Run(login, "OKButton_Click", Nothing, EventArgs.Empty)
+            Assert.Equal({"Invalid user name or password. Please try again."}, box.Messages)
+        End Using
+        Assert.Equal("", UiStart.Find(Of TextBox)(login, "PasswordTextBox").Text)
+        Assert.False(login.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub ChangePasswordThenSignInWithTheNewOne()
+        Dim passwordFile As String = HelperModule.GetFilePasswordCommon2User()
+        Dim original As String = File.ReadAllText(passwordFile)
+        Try
+            Assert.True(SignIn("common2", "common2"))
+            Dim refused As String = ChangePassword("wrong", "n3w", "n3w")
+            Assert.Equal("The old password is incorrect.", refused)
+            Assert.Equal("The new password and its confirmation do not match.", ChangePassword("common2", "n3w", "other"))
+            Assert.Equal("The password of Common User 2 has been changed.", ChangePassword("common2", "n3w", "n3w"))
+
+            Assert.False(SignIn("common2", "common2"))
+            Assert.True(SignIn("COMMON2", "n3w"))
+            Assert.Contains("Change Password by Common User 2", TodayLog("COMMON2"))
+        Finally
+            File.WriteAllText(passwordFile, original)
+        End Try
+    End Sub
+
+    Private Shared Function ChangePassword(ByVal oldPassword As String, ByVal newPassword As String, ByVal confirm As String) As String
+        Using form As New frmChangePassword, box As New UiStartModalAnswerer("OK")
+            UiStart.Find(Of TextBox)(form, "OldPasswordTextBox").Text = oldPassword
+            UiStart.Find(Of TextBox)(form, "NewPasswordTextBox").Text = newPassword
+            UiStart.Find(Of TextBox)(form, "ConfirmPasswordTextBox").Text = confirm
+            UiStart.Run(form, "OKButton_Click", Nothing, EventArgs.Empty)
+            Return box.Messages.Single()
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub ResetPasswordSetsAnotherUserBackToTheInitialPassword()
+        Dim passwordFile As String = HelperModule.GetFilePasswordCommonUser()
+        Dim original As String = File.ReadAllText(passwordFile)
+        Try
+            File.WriteAllText(passwordFile, HelperModule.ComputeHash("forgotten", "SHA256", Nothing))
+            Assert.False(SignIn("common", "common"))
+
+            Assert.True(SignIn("bkmaster", "bkmaster"))
+            Using form As New frmResetPassword
+                UiStart.Run(form, "frmResetPassword_Load", Nothing, EventArgs.Empty)
+                Assert.Equal({"SUPER", "COMMON", "COMMON2"}, UiStart.Find(Of ComboBox)(form, "UserComboBox").Items.Cast(Of String)())
+            End Using
+
+            Assert.True(SignIn("super", "super"))
+            Using form As New frmResetPassword, box As New UiStartModalAnswerer("OK")
+                UiStart.Run(form, "frmResetPassword_Load", Nothing, EventArgs.Empty)
+                Dim users As ComboBox = UiStart.Find(Of ComboBox)(form, "UserComboBox")
+                Assert.Equal({"COMMON", "COMMON2"}, users.Items.Cast(Of String)())
+                UiStart.Run(form, "OKButton_Click", Nothing, EventArgs.Empty)
+                users.SelectedItem = "COMMON"
+                UiStart.Run(form, "OKButton_Click", Nothing, EventArgs.Empty)
+                Assert.Equal({"Please select a user.", "The password of Common User has been set back to its initial password."}, box.Messages)
+            End Using
+
+            Assert.True(SignIn("common", "common"))
+            Assert.Contains("Reset Password by Common Admin", TodayLog("SUPER"))
+        Finally
+            File.WriteAllText(passwordFile, original)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ActivityLogViewsAreFilteredByRole()
+        Assert.True(SignIn("common", "common"))
+        Assert.True(SignIn("bkmaster", "bkmaster"))
+
+        ' The menu opens the administrator's view for BKMASTER and the supervisor's view for
+        ' the others, each reading the log for the signed-in user.
+        Dim main As frmMain = UiStart.DefaultForm(Of frmMain)("frmMain")
+        Try
+            UiStart.Run(main, "ViewActivityLogToolStripMenuItem_Click", Nothing, EventArgs.Empty)
+            Dim admin As Form = UiStart.DefaultForm(Of Form)("frmLogActivityAdmin")
+            Assert.Same(main, admin.MdiParent)
+            UiStart.Run(admin, "DisplayButton_Click", Nothing, EventArgs.Empty)
+            Dim adminText As String = UiStart.Find(Of RichTextBox)(admin, "ActivityTextBox").Text
+            Assert.Contains("Login by Administrator", adminText)
+            Assert.Contains("Login by Common User", adminText)
+            admin.Close()
+        Finally
+            main.Dispose()
+        End Try
+
+        For Each user As String In {"super", "common"}
+            Assert.True(SignIn(user, user))
+            Using super As New frmLogActivitySuper
+                UiStart.Run(super, "frmLogActivitySuper_Load", Nothing, EventArgs.Empty)
+                UiStart.Run(super, "DisplayButton_Click", Nothing, EventArgs.Empty)
+                Dim text As String = UiStart.Find(Of RichTextBox)(super, "ActivityTextBox").Text
+                Assert.Contains("Login by Common User", text)
+                Assert.DoesNotContain("Login by Administrator", text)
+                Assert.Equal(user = "super", text.Contains("Login by Common Admin"))
+            End Using
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub OldLogsAreArchivedAndTheAdministratorReadsThem()
+        Assert.True(SignIn("bkmaster", "bkmaster"))
+        Dim archiveFolder As String = Path.Combine(LogFolder, "Archive")
+        Dim oldDay As Date = Date.Today.AddDays(-400)
+        Dim oldLog As String = oldDay.ToString("yyyyMMdd") & ".log"
+        Dim expiredLog As String = Path.Combine(archiveFolder, Date.Today.AddDays(-800).ToString("yyyyMMdd") & ".log")
+        File.Copy(Path.Combine(LogFolder, Date.Today.ToString("yyyyMMdd") & ".log"), Path.Combine(LogFolder, oldLog), True)
+        File.WriteAllText(expiredLog, "")
+
+        ' What frmMain's Load does after the licence check.
+        HelperModule.ArchiveLogFile()
+        HelperModule.DeleteArchiveLogFile()
+
+        Assert.False(File.Exists(Path.Combine(LogFolder, oldLog)))
+        Assert.True(File.Exists(Path.Combine(archiveFolder, oldLog)))
+        Assert.True(File.Exists(Path.Combine(LogFolder, Date.Today.ToString("yyyyMMdd") & ".log")))
+        Assert.False(File.Exists(expiredLog))
+
+        Using admin As New frmLogActivityAdmin
+            UiStart.Run(admin, "frmLogActivitySuper_Load", Nothing, EventArgs.Empty)
+            UiStart.Find(Of ComboBox)(admin, "FolderComboBox").SelectedIndex = 1
+            UiStart.Find(Of DateTimePicker)(admin, "DatePicker").Value = oldDay
+            UiStart.Run(admin, "DisplayButton_Click", Nothing, EventArgs.Empty)
+            Dim text As String = UiStart.Find(Of RichTextBox)(admin, "ActivityTextBox").Text
+            Assert.Contains("File Name: " & oldLog, text)
+            Assert.Contains("Login by Administrator", text)
+        End Using
+        File.Delete(Path.Combine(archiveFolder, oldLog))
+    End Sub
+
+    <Fact>
+    Public Sub ActivityLogPrintsPageByPage()
+        Using super As New frmLogActivitySuper, page As New Drawing.Bitmap(300, 300), g As Drawing.Graphics = Drawing.Graphics.FromImage(page)
+            Dim text As String = String.Join(vbCrLf, Enumerable.Range(1, 200).Select(Function(i) "Activity line " & i))
+            super.GetType().GetField("StringToPrint", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(super, text)
+            Dim e As New Drawing.Printing.PrintPageEventArgs(g, New Drawing.Rectangle(10, 10, 280, 280), New Drawing.Rectangle(0, 0, 300, 300), Nothing)
+            UiStart.Run(super, "PrintDocument1_PrintPage", Nothing, e)
+            Assert.True(e.HasMorePages)
+            Dim rest As String = CStr(super.GetType().GetField("StringToPrint", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(super))
+            Assert.True(rest.Length < text.Length AndAlso text.EndsWith(rest))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LogoutHidesTheMainWindowAndShowsTheLoginAgain()
+        Assert.True(SignIn("super", "super"))
+        Dim login As frmLogin = Login()
+        UiStart.Find(Of TextBox)(login, "UsernameTextBox").Text = "super"
+        Dim main As frmMain = UiStart.DefaultForm(Of frmMain)("frmMain")
+        Try
+            Using box As New UiStartModalAnswerer("Cancel")
+                UiStart.Run(main, "LogoutToolStripMenuItem_Click", Nothing, EventArgs.Empty)
+            End Using
+            Assert.False(login.Visible)
+            Using box As New UiStartModalAnswerer("OK")
+                UiStart.Run(main, "LogoutToolStripMenuItem_Click", Nothing, EventArgs.Empty)
+                Assert.Equal({"Are you sure you want to log out?"}, box.Messages)
+            End Using
+            Assert.True(login.Visible)
+            Assert.False(main.Visible)
+            Assert.Equal("", UiStart.Find(Of TextBox)(login, "UsernameTextBox").Text)
+            Assert.Contains("Logout by Common Admin", TodayLog("SUPER"))
+        Finally
+            login.Hide()
+            main.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ExitAsksAndLogsTheLogout()
+        Assert.True(SignIn("common2", "common2"))
+        Dim main As frmMain = UiStart.DefaultForm(Of frmMain)("frmMain")
+        Try
+            Dim before As String = TodayLog("COMMON2")
+            Using box As New UiStartModalAnswerer("Cancel", "OK")
+                UiStart.Run(main, "ExitToolStripMenuItem_Click", Nothing, EventArgs.Empty)
+                Assert.Equal(before, TodayLog("COMMON2"))
+                UiStart.Run(main, "ExitToolStripMenuItem_Click", Nothing, EventArgs.Empty)
+                Assert.Equal({"Are you sure you want to exit?", "Are you sure you want to exit?"}, box.Messages)
+            End Using
+            Assert.Contains("Logout by Common User 2", TodayLog("COMMON2").Substring(before.Length))
+        Finally
+            main.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub HelpContentsReportsAMissingHelpFile()
+        Assert.False(File.Exists(HelperModule.GetHelpFile()))
+        Assert.True(SignIn("common", "common"))
+        Dim main As frmMain = UiStart.DefaultForm(Of frmMain)("frmMain")
+        Try
+            Using box As New UiStartModalAnswerer("OK")
+                UiStart.Run(main, "ContentToolStripMenuItem_Click", Nothing, EventArgs.Empty)
+                ' The quick conversion window a common user gets may report its own load first.
+                Assert.Equal("File not found", box.Messages.Last())
+            End Using
+        Finally
+            main.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub HelpAboutShowsTheVersion()
+        Assert.True(SignIn("bkmaster", "bkmaster"))
+        Dim main As frmMain = UiStart.DefaultForm(Of frmMain)("frmMain")
+        Try
+            Using box As New UiStartModalAnswerer("OK")
+                UiStart.Run(main, "AboutToolStripMenuItem_Click", Nothing, EventArgs.Empty)
+                Assert.Equal({"frmAbout"}, box.FormNames)
+            End Using
+        Finally
+            main.Dispose()
+        End Try
+        Using about As New frmAbout
+            UiStart.Run(about, "frmAbout_Load", Nothing, EventArgs.Empty)
+            Assert.Equal("Version " & Application.ProductVersion, UiStart.Find(Of Label)(about, "MagicVersionLabel").Text)
+            Assert.NotNull(UiStart.Find(Of PictureBox)(about, "AboutPictureBox").Image)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FormsWithAnIconConstructFromTheirResources()
+        For Each name As String In {"frmLogin", "frmAbout", "frmLogActivityAdmin", "frmLogActivitySuper", "frmExcel2DB", "frmLookupDataReport",
+                                    "frmQuickConversion", "frmQuickConversionConfigurationEditor", "frmConvertCommonTransactionExcel",
+                                    "frmConvertCommonTransactionText", "frmConvertCommonTransactionSWIFT", "frmGCMSMTBase", "frmMigrateGCMStoGCMSPlus",
+                                    "frmCommonTemplateText", "frmCommonTemplateExcel", "frmCommonTemplateUnstructuredText",
+                                    "frmMasterTemplateFixedBase", "frmMasterTemplateNonFixedBase"}
+            Using form As Form = CType(Activator.CreateInstance(GetType(frmMain).Assembly.GetTypes().Single(Function(t) t.Name = name)), Form)
+                Assert.NotNull(form.Icon)
+            End Using
+        Next
+    End Sub
+
+End Class
+
+<CollectionDefinition("UiStart", DisableParallelization:=True)>
+Public Class UiStartCollection
+End Class
+
+''' <summary>
+''' Helpers of the UI tests: default form instances, controls by name, private handlers.
+''' </summary>
+Friend Module UiStart
+
+    Private Const AnyMember As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static
+
+    ''' <summary>
+    ''' The default instance (My.Forms) of the UI's form with that name, on this thread.
+    ''' </summary>
+    Public Function DefaultForm(Of T As Form)(ByVal name As String) As T
+        Dim myProject As Type = GetType(frmMain).Assembly.GetType("ZALVALIX.Magic.UI.My.MyProject")
+        Dim forms As Object = myProject.GetProperty("Forms", AnyMember).GetValue(Nothing)
+        Return CType(forms.GetType().GetProperty(name, AnyMember).GetValue(forms), T)
+    End Function
+
+    Public Function Find(Of T As Control)(ByVal parent As Control, ByVal name As String) As T
+        Return CType(parent.Controls.Find(name, True).Single(), T)
+    End Function
+
+    ''' <summary>
+    ''' Calls a method of the object by name, as its event or caller would.
+    ''' </summary>
+    Public Function Run(ByVal target As Object, ByVal method As String, ParamArray args As Object()) As Object
+        Try
+            Return target.GetType().GetMethod(method, AnyMember).Invoke(target, args)
+        Catch ex As TargetInvocationException
+            Throw ex.InnerException
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Reads a property or field of the object by name.
+    ''' </summary>
+    Public Function Member(ByVal target As Object, ByVal name As String) As Object
+        Dim prop As PropertyInfo = target.GetType().GetProperty(name, AnyMember)
+        If prop IsNot Nothing Then Return prop.GetValue(target)
+        Return target.GetType().GetField(name, AnyMember).GetValue(target)
+    End Function
+
+    ''' <summary>
+    ''' Sets a My.Settings value of the UI for this run.
+    ''' </summary>
+    Public Sub SetSetting(ByVal name As String, ByVal value As Object)
+        Dim settingsType As Type = GetType(frmMain).Assembly.GetType("ZALVALIX.Magic.UI.My.MySettings")
+        Dim settings As Configuration.SettingsBase = CType(settingsType.GetProperty("Default", AnyMember).GetValue(Nothing), Configuration.SettingsBase)
+        settings(name) = value
+    End Sub
+
+End Module
+
+''' <summary>
+''' Answers the modal windows (message boxes, error windows, dialogs) that the code opens on
+''' this thread while it is in use: it notes each one's message and presses the next button of
+''' the given answers (the last one repeats), or closes the window when it has no such button.
+''' </summary>
+Friend Class UiStartModalAnswerer
+    Implements IDisposable
+
+    Private ReadOnly _timer As New Timer With {.Interval = 25}
+    Private ReadOnly _answers As String()
+    Private _answered As Integer = 0
+    Public ReadOnly Messages As New List(Of String)
+    Public ReadOnly FormNames As New List(Of String)
+
+    Public Sub New(ParamArray answers As String())
+        _answers = answers
+        AddHandler _timer.Tick, AddressOf Answer
+        _timer.Start()
+    End Sub
+
+    Private Sub Answer(ByVal sender As Object, ByVal e As EventArgs)
+        For Each form As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+            If Not form.Modal OrElse form.InvokeRequired OrElse Not form.Visible Then Continue For
+            FormNames.Add(form.GetType().Name)
+            Dim text As Object = Nothing
+            Dim field As FieldInfo = form.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+            Dim brief As PropertyInfo = form.GetType().GetProperty("BriefErrorMessage")
+            If field IsNot Nothing Then
+                text = field.GetValue(form)
+            ElseIf brief IsNot Nothing Then
+                text = brief.GetValue(form)
+            Else
+                text = form.Text
+            End If
+            Messages.Add(CStr(text))
+            Dim answer As String = _answers(Math.Min(_answered, _answers.Length - 1))
+            _answered += 1
+            Dim button As Button = AllButtons(form).FirstOrDefault(Function(b) b.Text.Replace("&", "") = answer)
+            If button IsNot Nothing Then
+                button.PerformClick()
+            Else
+                form.Close()
+            End If
+        Next
+    End Sub
+
+    Private Shared Function AllButtons(ByVal parent As Control) As IEnumerable(Of Button)
+        Dim found As New List(Of Button)
+        For Each child As Control In parent.Controls
+            If TypeOf child Is Button Then found.Add(CType(child, Button))
+            found.AddRange(AllButtons(child))
+        Next
+        Return found
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _timer.Stop()
+        _timer.Dispose()
+    End Sub
+
+End Class
