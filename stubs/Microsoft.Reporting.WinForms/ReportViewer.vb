@@ -25,18 +25,9 @@ Namespace Microsoft.Reporting.WinForms
         End Sub
 
         ''' <summary>
-        ''' Shows the kept report name and the number of rows handed to it.
+        ''' Nothing is rendered here: the report, its data sources and parameters stay as given.
         ''' </summary>
         Public Sub RefreshReport()
-            Dim rows As Integer = 0
-            For Each source As ReportDataSource In _localReport.DataSources
-                If TypeOf source.Value Is Collections.ICollection Then
-                    rows += DirectCast(source.Value, Collections.ICollection).Count
-                ElseIf TypeOf source.Value Is BindingSource Then
-                    rows += DirectCast(source.Value, BindingSource).Count
-                End If
-            Next
-            Me.Text = String.Format("{0} ({1} rows)", _localReport.ReportEmbeddedResource, rows)
             Me.Invalidate()
         End Sub
 
