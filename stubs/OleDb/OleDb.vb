@@ -19,16 +19,15 @@ Namespace Global.System.Data.OleDb
     End Class
 
     Friend Class OleDbConnection
-        Implements IDisposable
 
         Private _state As ConnectionState = ConnectionState.Closed
         Private ReadOnly _sheetNames As New List(Of String)
 
+        Private ReadOnly ConnectionString As String
+
         Public Sub New(ByVal connectionString As String)
             Me.ConnectionString = connectionString
         End Sub
-
-        Public Property ConnectionString As String
 
         Public ReadOnly Property State As ConnectionState
             Get
@@ -39,7 +38,7 @@ Namespace Global.System.Data.OleDb
         ''' <summary>
         ''' The workbook file named by "Data Source".
         ''' </summary>
-        Public ReadOnly Property DataSource As String
+        Private ReadOnly Property DataSource As String
             Get
                 Dim builder As New DbConnectionStringBuilder()
                 builder.ConnectionString = ConnectionString
@@ -122,10 +121,6 @@ Namespace Global.System.Data.OleDb
             If plain Then Return sheetName & "$"
             Return "'" & sheetName.Replace("'", "''") & "$'"
         End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Close()
-        End Sub
 
     End Class
 

@@ -51,11 +51,11 @@ Namespace System.Data.SqlServerCe
     Public Class SqlCeEngine
         Implements IDisposable
 
-        Public Sub New(ByVal connectionString As String)
-            Me.LocalConnectionString = connectionString
-        End Sub
+        Private ReadOnly LocalConnectionString As String
 
-        Public Property LocalConnectionString As String
+        Public Sub New(ByVal connectionString As String)
+            LocalConnectionString = connectionString
+        End Sub
 
         ''' <summary>
         ''' Creates the empty database file; it must not exist yet.
@@ -102,12 +102,12 @@ Namespace System.Data.SqlServerCe
 
         Friend ReadOnly Inner As SqliteConnection
 
+        Private ReadOnly ConnectionString As String
+
         Public Sub New(ByVal connectionString As String)
             Me.ConnectionString = connectionString
             Inner = New SqliteConnection(ForSqlite(connectionString))
         End Sub
-
-        Public ReadOnly Property ConnectionString As String
 
         Public ReadOnly Property State As ConnectionState
             Get
@@ -153,7 +153,6 @@ Namespace System.Data.SqlServerCe
     End Class
 
     Public Class SqlCeTransaction
-        Implements IDisposable
 
         Friend ReadOnly Inner As SqliteTransaction
         Private ReadOnly _connection As SqlCeConnection
@@ -183,10 +182,6 @@ Namespace System.Data.SqlServerCe
             Catch ex As SqliteException
                 Throw New SqlCeException(ex.Message, ex)
             End Try
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Inner.Dispose()
         End Sub
 
     End Class
@@ -294,12 +289,6 @@ Namespace System.Data.SqlServerCe
             Me.Inner = inner
         End Sub
 
-        Public ReadOnly Property ParameterName As String
-            Get
-                Return Inner.ParameterName
-            End Get
-        End Property
-
         Public Property Value As Object
             Get
                 Return Inner.Value
@@ -334,12 +323,6 @@ Namespace System.Data.SqlServerCe
             Return Add(parameterName, value)
         End Function
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _list.Count
-            End Get
-        End Property
-
         Default Public ReadOnly Property Item(ByVal index As Integer) As SqlCeParameter
             Get
                 Return _list(index)
@@ -349,7 +332,6 @@ Namespace System.Data.SqlServerCe
     End Class
 
     Public Class SqlCeDataAdapter
-        Implements IDisposable
 
         Public Sub New(ByVal selectCommandText As String, ByVal selectConnection As SqlCeConnection)
             Me.SelectCommand = New SqlCeCommand(selectCommandText, selectConnection)
@@ -369,10 +351,6 @@ Namespace System.Data.SqlServerCe
                 Throw New SqlCeException(ex.Message, ex)
             End Try
         End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            SelectCommand.Dispose()
-        End Sub
 
     End Class
 
