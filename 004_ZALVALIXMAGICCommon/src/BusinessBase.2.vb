@@ -236,7 +236,9 @@ Public MustInherit Class BusinessBase
     End Sub
 
     Private Sub System_ComponentModel_IEditableObject_CancelEdit() Implements IEditableObject.CancelEdit
-        If Not _bindingEdit Then
+        ' Only an edit started through binding is cancelled; the flag then clears for the next edit.
+        If _bindingEdit Then
+            _bindingEdit = False
             CancelEdit()
             ' A new row that is cancelled is taken out of its parent, so an abandoned grid row
             ' disappears.
@@ -251,6 +253,7 @@ Public MustInherit Class BusinessBase
     Private Sub System_ComponentModel_IEditableObject_EndEdit() Implements IEditableObject.EndEdit
         ' ApplyEdit runs only for an edit that was started through binding.
         If _bindingEdit Then
+            _bindingEdit = False
             ApplyEdit()
         End If
     End Sub
