@@ -2017,7 +2017,7 @@ Imports System.Data.OleDb
                             ' Drops the five-character prefix and the final character, so
                             ' "<LINE3,2>" leaves "3,2".
                             startidstring1 = Mid(startidstring1, 6, (startidstring1.Length - 6))
-                            idLineArr = Split(startidstring1, ",")
+                            idLineArr = Strings.Split(startidstring1, ",")
 
                             If i = 0 Then
                                 Try
@@ -2480,7 +2480,7 @@ Imports System.Data.OleDb
                 ' Otherwise, MultiLineEnd from its 12th character on is a comma-separated list of
                 ' IDNo values that end the block. Lines matching other identifiers that are not in
                 ' the list are still appended.
-                multilineEndarr = Split(Mid(multilineEnd, 12, (multilineEnd.Length - 10)), ",")
+                multilineEndarr = Strings.Split(Mid(multilineEnd, 12, (multilineEnd.Length - 10)), ",")
 
                 If multilineEndarr.Length = 0 Then
                     multilineEndarr(0) = Mid(multilineEnd, 12, (multilineEnd.Length - 10))
