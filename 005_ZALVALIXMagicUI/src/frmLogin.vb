@@ -64,7 +64,12 @@ Public Class frmLogin
         If Application.OpenForms("frmMain") IsNot Nothing Then
             frmMain.UserPriviledge(GsUserName)
         End If
-        frmMain.Show()
+        Try
+            frmMain.Show()
+        Catch ex As ObjectDisposedException
+            ' frmMain's Load closed it (no valid licence), which ends the application; Mono then
+            ' fails to finish showing the disposed form.
+        End Try
     End Sub
 
     Private Sub CancelButton1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CancelButton1.Click
