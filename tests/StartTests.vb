@@ -15,12 +15,12 @@ Public Class StartTests
 
     Private Shared ReadOnly LogFolder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Log")
 
-    Private Shared Function Login() As frmLogin
+    Private Shared Function LoginForm() As frmLogin
         Return UiStart.DefaultForm(Of frmLogin)("frmLogin")
     End Function
 
     Private Shared Function SignIn(ByVal user As String, ByVal password As String) As Boolean
-        Return CBool(UiStart.Run(Login(), "SignIn", user, password))
+        Return CBool(UiStart.Run(LoginForm(), "SignIn", user, password))
     End Function
 
     Private Shared Function TodayLog(ByVal user As String) As String
@@ -28,7 +28,16 @@ Public Class StartTests
     End Function
 
     Private Shared Function MenuItem(ByVal main As frmMain, ByVal name As String) As ToolStripItem
-        Return UiStart.Find(Of MenuStrip)(main, "MenuStrip1").Items.Find(name, True)(0)
+        Return MenuItems(UiStart.Find(Of MenuStrip)(main, "MenuStrip1").Items).Single(Function(i) i.Name = name)
+    End Function
+
+    Private Shared Function MenuItems(ByVal items As ToolStripItemCollection) As List(Of ToolStripItem)
+        Dim found As New List(Of ToolStripItem)
+        For Each item As ToolStripItem In items
+            found.Add(item)
+            If TypeOf item Is ToolStripMenuItem Then found.AddRange(MenuItems(CType(item, ToolStripMenuItem).DropDownItems))
+        Next
+        Return found
     End Function
 
     <Fact>
@@ -43,7 +52,7 @@ Public Class StartTests
         For Each user As String In expected.Keys
             Using box As New UiStartModalAnswerer("OK")
                 Assert.True(SignIn(user, user), user)
-                Assert.Equal(UCase(user), Login().GsUserName)
+                Assert.Equal(UCase(user), LoginForm().GsUserName)
                 Dim main As frmMain = UiStart.DefaultForm(Of frmMain)("frmMain")
                 Try
                     Assert.Equal(expected(user)(0), MenuItem(main, "ResetPasswordToolStripMenuItem").Available)
@@ -68,7 +77,7 @@ Public Class StartTests
         Assert.False(SignIn("bkmaster", "wrong"))
         Assert.False(SignIn("nobody", "nobody"))
 
-        Dim login As frmLogin = Login()
+        Dim login As frmLogin = LoginForm()
         UiStart.Find(Of TextBox)(login, "UsernameTextBox").Text = "super"
         UiStart.Find(Of TextBox)(login, "PasswordTextBox").Text = "wrong"
         Using box As New UiStartModalAnswerer("OK")
@@ -152,6 +161,7 @@ Public Class StartTests
             UiStart.Run(main, "ViewActivityLogToolStripMenuItem_Click", Nothing, EventArgs.Empty)
             Dim admin As Form = UiStart.DefaultForm(Of Form)("frmLogActivityAdmin")
             Assert.Same(main, admin.MdiParent)
+            UiStart.Run(admin, "frmLogActivitySuper_Load", Nothing, EventArgs.Empty)
             UiStart.Run(admin, "DisplayButton_Click", Nothing, EventArgs.Empty)
             Dim adminText As String = UiStart.Find(Of RichTextBox)(admin, "ActivityTextBox").Text
             Assert.Contains("Login by Administrator", adminText)
@@ -221,7 +231,7 @@ Public Class StartTests
     <Fact>
     Public Sub LogoutHidesTheMainWindowAndShowsTheLoginAgain()
         Assert.True(SignIn("super", "super"))
-        Dim login As frmLogin = Login()
+        Dim login As frmLogin = LoginForm()
         UiStart.Find(Of TextBox)(login, "UsernameTextBox").Text = "super"
         Dim main As frmMain = UiStart.DefaultForm(Of frmMain)("frmMain")
         Try
@@ -313,6 +323,19 @@ End Class
 
 <CollectionDefinition("UiStart", DisableParallelization:=True)>
 Public Class UiStartCollection
+    Implements ICollectionFixture(Of UiStartFixture)
+End Class
+
+''' <summary>
+''' Before the first test of the collection: the database folder (MagicDB) of this run, which
+''' each screen reads once.
+''' </summary>
+Public Class UiStartFixture
+    Public Sub New()
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "uistart-magicdb-" & Process.GetCurrentProcess().Id.ToString())
+        Directory.CreateDirectory(folder)
+        UiStart.SetSetting("MagicDB", folder)
+    End Sub
 End Class
 
 ''' <summary>

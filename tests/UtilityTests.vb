@@ -15,10 +15,8 @@ Public Class UtilityTests
     Private Shared ReadOnly Workbook As String
 
     Shared Sub New()
-        Dim folder As String = Path.Combine(Path.GetTempPath(), "uistart-magicdb-" & Process.GetCurrentProcess().Id.ToString())
-        Directory.CreateDirectory(folder)
-        ' Read once by each screen, so it is set before any of them is used.
-        UiStart.SetSetting("MagicDB", folder)
+        ' The MagicDB folder is set by the collection's fixture; the screens create the database.
+        Directory.CreateDirectory(Path.GetDirectoryName(frmExcel2DB.DatabasePath))
         Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
         Do Until File.Exists(Path.Combine(dir.FullName, "data", "utility", "lookup.xlsx"))
             dir = dir.Parent
@@ -109,11 +107,14 @@ Public Class UtilityTests
     <Fact>
     Public Sub PrintReportReceivesTheRowsAndParametersOfTheChosenColumns()
         ImportTwoWorksheets()
-        Dim saved As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "LookupReportData.xml")
+        ' Named as the form names it (under xunit the base directory has no closing separator).
+        Dim saved As String = AppDomain.CurrentDomain.BaseDirectory & "LookupReportData.xml"
         Dim original As String = If(File.Exists(saved), File.ReadAllText(saved), Nothing)
         Try
             Using report As New frmLookupDataReport, box As New UiStartModalAnswerer("OK")
                 report.Show()
+                ' The choice kept from an earlier session is replaced by a new one.
+                UiStart.Find(Of ComboBox)(report, "cbTables").SelectedItem = ""
                 UiStart.Find(Of ComboBox)(report, "cbTables").SelectedItem = "Table2"
                 Dim tableColumns As ListBox = UiStart.Find(Of ListBox)(report, "lbTableColumns")
                 Dim reportColumns As ListBox = UiStart.Find(Of ListBox)(report, "lbReportColumns")
@@ -152,7 +153,7 @@ Public Class UtilityTests
             Assert.Contains("<Column1>Column01</Column1>", kept)
             Assert.DoesNotContain("Column02", kept)
         Finally
-            If original IsNot Nothing Then File.WriteAllText(saved, original)
+            If original IsNot Nothing Then File.WriteAllText(saved, original) Else File.Delete(saved)
         End Try
     End Sub
 

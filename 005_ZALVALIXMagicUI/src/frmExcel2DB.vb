@@ -547,9 +547,8 @@ Public Class frmExcel2DB
             If Not proceedTransfer Then
                 Return
             Else
-                ' Delete data records in the database table (if any)
-                Call DeleteTableData()
-
+                ' Delete data records in the database table (if any), inside the transaction: a
+                ' second connection (DeleteTableData) would wait on this one's lock.
                 sqlceCmd.Transaction = sqlceTrans
 
                 sqlceCmd.CommandText = "DELETE from " & strTableName
@@ -677,7 +676,9 @@ Public Class frmExcel2DB
     Private Sub ValidateAllControl(ByVal ctl As System.Windows.Forms.Control)
 
         Dim ctlControl As Control
-        For Each ctlControl In ctl.Controls
+        ' A copy of the list: on Mono the ErrorProvider adds its icon controls to the same
+        ' collection while it is walked, which would never end.
+        For Each ctlControl In New ArrayList(ctl.Controls)
             If (ctlControl.Controls.Count > 0) Then
                 ValidateAllControl(ctlControl)
             Else
@@ -1081,7 +1082,7 @@ Public Class frmExcel2DB
     ''' </summary>
     Public Sub GetDetailError(ByVal groupCtl As GroupBox, ByRef fistError As Text.StringBuilder, ByRef detailError As Text.StringBuilder)
         Dim strErrMessage As String
-        For Each ctlControl As Control In groupCtl.Controls 'Panel Controls
+        For Each ctlControl As Control In New ArrayList(groupCtl.Controls) 'Panel Controls (a copy, as in ValidateAllControl)
             strErrMessage = ErrorProvider1.GetError(ctlControl).Trim()
             If strErrMessage <> String.Empty Then
                 If fistError.Length > 0 Then

@@ -130,8 +130,9 @@ Public Class ucModifyDBTable
 
                     If objDialogResult = Windows.Forms.DialogResult.Yes Then
                         ' Only removes the row from the bound DataTable. Nothing is written to the
-                        ' database until Save.
-                        MAGICDBTableGridView.Rows.Remove(MAGICDBTableGridView.Rows(e.RowIndex))
+                        ' database until Save. The row is deleted through its DataRowView: on Mono,
+                        ' removing the grid row leaves the DataRow in the table.
+                        CType(MAGICDBTableGridView.Rows(e.RowIndex).DataBoundItem, DataRowView).Delete()
                         MAGICDBTableGridView.Refresh()
                     End If
                 End If
