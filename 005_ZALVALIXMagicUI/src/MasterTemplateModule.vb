@@ -9,14 +9,22 @@ Module MasterTemplateModule
         VIEW = 1
         EDIT = 2
     End Enum
+    ''' <summary>
+    ''' The states a master template editor is in, held as text in its RecordState property.
+    ''' </summary>
+    Public Class RecordState
+        Public Const Add As String = "ADD"
+        Public Const Modify As String = "MODIFY"
+        Public Const View As String = "VIEW"
+    End Class
     Public Enum mode
         top
         up
         down
         bottom
     End Enum
-    Public MasterTemplateViewFolder As String = My.Settings("MasterTemplateViewFolder") & "\"
-    Public MasterTemplateViewDraftFolder As String = My.Settings("MasterTemplateViewDraftFolder") & "\"
+    Public MasterTemplateViewFolder As String = My.Settings("MasterTemplateViewFolder") & System.IO.Path.DirectorySeparatorChar
+    Public MasterTemplateViewDraftFolder As String = My.Settings("MasterTemplateViewDraftFolder") & System.IO.Path.DirectorySeparatorChar
     Public MasterTemplateFileExtension As String = HelperModule.GetMasterTemplateFileExtension
 
     ''' <summary>
