@@ -233,7 +233,7 @@ Public Class frmCommonTemplateUnstructuredText
         ' All three checks run before this test so every bad field shows its error icon at once.
         If IsValid = True Then
 
-            Dim oUnstructuredFileConverter As New UnstructuredFileConverter
+            Dim oUnstructuredFileConverter As New UnstructuredFileConverter.UnstructuredFileConverter
             oUnstructuredFileConverter.DefinitionFile = textDefinitionFile.Text.Trim()
             Try
                 Dim interFile As String

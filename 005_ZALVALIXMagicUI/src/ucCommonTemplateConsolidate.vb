@@ -36,7 +36,7 @@ Public Class ucCommonTemplateConsolidate
         End If
 
         If _outputFormatString = "INDIANACH" Or _outputFormatString = "GCP_INV" Or _outputFormatString = "OMAFUNDSTRANSFERINV" Or _
-            _outputFormatString = "OMAFUNDSTRANSFERINV" Then
+            _outputFormatString = "OMACHEQUE2" Then
             frmPreview.UcCommonTemplatePreview1._previewDataBindingSource.RaiseListChangedEvents = True
             frmPreview.UcCommonTemplatePreview1._previewDataBindingSource.ResetBindings(False)
         End If

@@ -401,9 +401,6 @@ Partial Public Class ucCommonTemplateExcelDetail
 
         Dim bValid As Boolean = True
 
-        Dim createFlow As ZALVALIX.MAGIC.CommonTemplate.CommonTemplateExcelCreateDataFlow
-
-        Dim scenario As ScenarioInfo
 
         Try
 

@@ -19,7 +19,7 @@ Partial Public Class ucCommonTemplateExcelDetail
     ''' in one dialog. Returns True only when no message was produced.
     ''' </summary>
     Private Function ShowValidationError() As Boolean
-        Dim iError As IDataErrorInfo
+        Dim iError As ComponentModel.IDataErrorInfo
         Dim msg As String
         Dim msgInfo As New Text.StringBuilder
         Dim msgError As New Text.StringBuilder

@@ -210,13 +210,13 @@ Partial Public Class ucCommonTemplateTextDetail
                 End If
 
                 _dataModel.IsDraft = False
-                _isNew = False
                 _dataModel.SaveToFile2(Path.Combine(CommonTemplateTextFolder, txtCommonTemplateName.Text) & CommonTemplateFileExtension, OldFilePath)
                 If _isNew = True Then
                     Log_CreateCommonTemplate(frmLogin.GsUserName, Path.Combine(CommonTemplateTextFolder, txtCommonTemplateName.Text) & CommonTemplateFileExtension)
                 Else
                     Log_ModifyCommonTemplate(frmLogin.GsUserName, Path.Combine(CommonTemplateTextFolder, txtCommonTemplateName.Text) & CommonTemplateFileExtension)
                 End If
+                _isNew = False
 
                 MessageBox.Show(MsgReader.GetString("E10000074"), "Success", MessageBoxButtons.OK, MessageBoxIcon.Information)
 

@@ -12,7 +12,7 @@ Partial Public Class ucCommonTemplateTextDetail
             ' Passes the current item and the item one below it. On the last row the index + 1
             ' lookup throws, and so does a missing current row. The empty Catch swallows both, so
             ' the click then does nothing.
-            SelectGridRow(GridRow.DownRow, Me.dgvStringManipulation, Me._dataModel.StringManipulations(Me.dgvStringManipulation.CurrentRow.Index), Me._dataModel.StringManipulations(Me.dgvStringManipulation.CurrentRow.Index + 1))
+            SelectGridRow(GridRow.Down, Me.dgvStringManipulation, Me._dataModel.StringManipulations(Me.dgvStringManipulation.CurrentRow.Index), Me._dataModel.StringManipulations(Me.dgvStringManipulation.CurrentRow.Index + 1))
         Catch ex As System.Exception
 
         End Try

@@ -186,7 +186,7 @@ Public Class ucMasterTemplateFixedView
 
                 ' The decrypted text is turned into UTF-8 bytes because XmlSerializer reads from a
                 ' stream here.
-                Dim byteArray As Byte() = Text.Encoding.UTF8.GetBytes(HelperModule.AESDecrypt(strXML))
+                Dim byteArray As Byte() = System.Text.Encoding.UTF8.GetBytes(HelperModule.AESDecrypt(strXML))
                 stream = New MemoryStream(byteArray)
 
 
@@ -239,7 +239,7 @@ Public Class ucMasterTemplateFixedView
 
                 strXML = xmlNodes.Current.Value
 
-                Dim byteArray As Byte() = Text.Encoding.UTF8.GetBytes(HelperModule.AESDecrypt(strXML))
+                Dim byteArray As Byte() = System.Text.Encoding.UTF8.GetBytes(HelperModule.AESDecrypt(strXML))
                 stream = New MemoryStream(byteArray)
 
 

@@ -390,7 +390,7 @@ Partial Class ucSwiftTemplate
         '
         'CommonTemplateHelperBindingSource
         '
-        Me.CommonTemplateHelperBindingSource.DataSource = GetType(ZALVALIX.Magic.UI.CommonTemplateModule)
+        Me.CommonTemplateHelperBindingSource.DataSource = GetType(CommonTemplateModule)
         '
         'GroupBox14
         '
@@ -797,11 +797,11 @@ Partial Class ucSwiftTemplate
         '
         'CommonTemplateHelperBindingSource1
         '
-        Me.CommonTemplateHelperBindingSource1.DataSource = GetType(ZALVALIX.Magic.UI.CommonTemplateModule)
+        Me.CommonTemplateHelperBindingSource1.DataSource = GetType(CommonTemplateModule)
         '
         'CommonTemplateHelperBindingSource2
         '
-        Me.CommonTemplateHelperBindingSource2.DataSource = GetType(ZALVALIX.Magic.UI.CommonTemplateModule)
+        Me.CommonTemplateHelperBindingSource2.DataSource = GetType(CommonTemplateModule)
         '
         'pnlTop
         '
