@@ -34,6 +34,15 @@ Namespace Global.ZALVALIX.MAGIC.CommonTemplate
             End Get
         End Property
 
+        ''' <summary>
+        ''' The date types with a two-digit year, as SWIFT messages write dates.
+        ''' </summary>
+        Public ReadOnly Property ShortDateType() As String()
+            Get
+                Return New String() {"DDMMYY", "DDMMMYY", "MMDDYY", "MMMDDYY", "YYMMDD"}
+            End Get
+        End Property
+
         Public ReadOnly Property DecimalSeparator() As String()
             Get
                 Return New String() {".", ",", "No Separator"}
@@ -188,6 +197,10 @@ Namespace Global.ZALVALIX.MAGIC.CommonTemplate
 
         Public Function LoadExcelCommonTemplate(ByVal commonTemplateName As String) As CommonTemplateExcelDetail
             Return New CommonTemplateExcelDetail().LoadFromFile2(Path.Combine(CommonTemplateExcelFolder, commonTemplateName) & CommonTemplateFileExtension)
+        End Function
+
+        Public Function LoadSWIFTCommonTemplate(ByVal swiftTemplateName As String) As SwiftTemplate
+            Return SwiftTemplate.LoadFromFile2(Path.Combine(SwiftFolder, swiftTemplateName) & CommonTemplateFileExtension)
         End Function
 
 #End Region
