@@ -491,7 +491,7 @@ Partial Class ucCommonTemplateExcelDetail
         'chkHeaderAsFieldName
         '
         Me.chkHeaderAsFieldName.AutoSize = True
-        Me.chkHeaderAsFieldName.DataBindings.Add(New System.Windows.Forms.Binding("CheckState", Me.bsDetailCollection, "HeaderAsFieldName", True))
+        Me.chkHeaderAsFieldName.DataBindings.Add(New System.Windows.Forms.Binding("Checked", Me.bsDetailCollection, "HeaderAsFieldName", True))
         Me.chkHeaderAsFieldName.Location = New System.Drawing.Point(9, 92)
         Me.chkHeaderAsFieldName.Name = "chkHeaderAsFieldName"
         Me.chkHeaderAsFieldName.Size = New System.Drawing.Size(134, 19)

@@ -1291,7 +1291,7 @@ Partial Class ucCommonTemplateTextDetail
         Me.chkHeaderAsField.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.chkHeaderAsField.AutoSize = True
-        Me.chkHeaderAsField.DataBindings.Add(New System.Windows.Forms.Binding("CheckState", Me.bindingSrcCommonTemplateTextDetailCollection, "IsHeaderAField", True))
+        Me.chkHeaderAsField.DataBindings.Add(New System.Windows.Forms.Binding("Checked", Me.bindingSrcCommonTemplateTextDetailCollection, "IsHeaderAField", True))
         Me.chkHeaderAsField.DataBindings.Add(New System.Windows.Forms.Binding("Checked", Me.bindingSrcCommonTemplateTextDetailCollection, "IsHeaderAField", True))
         Me.chkHeaderAsField.Location = New System.Drawing.Point(6, 84)
         Me.chkHeaderAsField.Name = "chkHeaderAsField"

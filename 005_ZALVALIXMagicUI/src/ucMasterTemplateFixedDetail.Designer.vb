@@ -181,7 +181,7 @@ Partial Class ucMasterTemplateFixedDetail
         '
         'TemplateStatusCheckBox
         '
-        Me.TemplateStatusCheckBox.DataBindings.Add(New System.Windows.Forms.Binding("CheckState", Me.MasterTemplateFixedCollectionBindingSource, "TemplateStatus", True))
+        Me.TemplateStatusCheckBox.DataBindings.Add(New System.Windows.Forms.Binding("Checked", Me.MasterTemplateFixedCollectionBindingSource, "TemplateStatus", True))
         Me.TemplateStatusCheckBox.Location = New System.Drawing.Point(107, 73)
         Me.TemplateStatusCheckBox.Name = "TemplateStatusCheckBox"
         Me.TemplateStatusCheckBox.Size = New System.Drawing.Size(201, 30)
@@ -263,7 +263,7 @@ Partial Class ucMasterTemplateFixedDetail
         '
         'EncryptCustomerOutputFileCheckBox
         '
-        Me.EncryptCustomerOutputFileCheckBox.DataBindings.Add(New System.Windows.Forms.Binding("CheckState", Me.MasterTemplateFixedCollectionBindingSource, "EncryptCustomerOutputFile", True))
+        Me.EncryptCustomerOutputFileCheckBox.DataBindings.Add(New System.Windows.Forms.Binding("Checked", Me.MasterTemplateFixedCollectionBindingSource, "EncryptCustomerOutputFile", True))
         Me.EncryptCustomerOutputFileCheckBox.Location = New System.Drawing.Point(171, 103)
         Me.EncryptCustomerOutputFileCheckBox.Name = "EncryptCustomerOutputFileCheckBox"
         Me.EncryptCustomerOutputFileCheckBox.Size = New System.Drawing.Size(170, 20)

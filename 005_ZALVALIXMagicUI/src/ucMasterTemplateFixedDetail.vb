@@ -548,13 +548,15 @@ Public Class ucMasterTemplateFixedDetail
         IsDraft = True
         RecordState = MasterTemplateModule.RecordState.Add
         ' End spec change
-        ' Set button state
-        ButtonState(_recordState)
-
         ' The collection always holds this single template, which the binding source exposes as
-        ' Current.
+        ' Current. Mono's grid adds a detail row when its new-row placeholder becomes current
+        ' while the template list changes, so the placeholder is off until ButtonState.
+        MasterTemplateFixedDetailCollectionDataGridView.AllowUserToAddRows = False
         lstMaster.Clear()
         lstMaster.Add(objE)
+
+        ' Set button state
+        ButtonState(_recordState)
 
         objE.TemplateStatus = True
         objE.NewLine = True
@@ -902,7 +904,7 @@ Public Class ucMasterTemplateFixedDetail
 
         ' MYGIROReconciliation output is never encrypted, so the checkbox is forced off and
         ' locked.
-        If OutputFormatCombo.SelectedValue.ToString = "MYGIROReconciliation" Then
+        If CStr(OutputFormatCombo.SelectedValue) = "MYGIROReconciliation" Then
             EncryptCustomerOutputFileCheckBox.Enabled = False
             EncryptCustomerOutputFileCheckBox.Checked = False
         Else

@@ -144,7 +144,7 @@ Partial Class ucMasterTemplateFixedView
         '
         'MasterTemplateFixedBindingSource
         '
-        Me.MasterTemplateFixedBindingSource.DataSource = GetType(ZALVALIX.MAGIC.MasterTemplate.MasterTemplateNonFixed)
+        Me.MasterTemplateFixedBindingSource.DataSource = GetType(ZALVALIX.MAGIC.MasterTemplate.MasterTemplateList)
         '
         'btnDuplicate
         '

@@ -175,7 +175,7 @@ Partial Class ucMasterTemplateNonFixedDetail
         '
         'TemplateStatusCheckBox
         '
-        Me.TemplateStatusCheckBox.DataBindings.Add(New System.Windows.Forms.Binding("CheckState", Me.MasterTemplateNonFixedCollectionBindingSource, "TemplateStatus", True))
+        Me.TemplateStatusCheckBox.DataBindings.Add(New System.Windows.Forms.Binding("Checked", Me.MasterTemplateNonFixedCollectionBindingSource, "TemplateStatus", True))
         Me.TemplateStatusCheckBox.Location = New System.Drawing.Point(107, 73)
         Me.TemplateStatusCheckBox.Name = "TemplateStatusCheckBox"
         Me.TemplateStatusCheckBox.Size = New System.Drawing.Size(201, 30)
@@ -213,7 +213,7 @@ Partial Class ucMasterTemplateNonFixedDetail
         '
         'EncryptCustomerOutputFileCheckBox
         '
-        Me.EncryptCustomerOutputFileCheckBox.DataBindings.Add(New System.Windows.Forms.Binding("CheckState", Me.MasterTemplateNonFixedCollectionBindingSource, "EncryptCustomerOutputFile", True))
+        Me.EncryptCustomerOutputFileCheckBox.DataBindings.Add(New System.Windows.Forms.Binding("Checked", Me.MasterTemplateNonFixedCollectionBindingSource, "EncryptCustomerOutputFile", True))
         Me.EncryptCustomerOutputFileCheckBox.Location = New System.Drawing.Point(171, 103)
         Me.EncryptCustomerOutputFileCheckBox.Name = "EncryptCustomerOutputFileCheckBox"
         Me.EncryptCustomerOutputFileCheckBox.Size = New System.Drawing.Size(170, 20)

@@ -344,6 +344,7 @@ Partial Class ucMasterTemplateNonFixedView
         '
         'MasterTemplateNonFixedCollectionBindingSource
         '
+        Me.MasterTemplateNonFixedCollectionBindingSource.DataSource = GetType(ZALVALIX.MAGIC.MasterTemplate.MasterTemplateList)
         '
         'ErrorProvider1
         '

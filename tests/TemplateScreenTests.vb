@@ -1,0 +1,361 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Xunit
+Imports ZALVALIX.MAGIC.Common
+Imports ZALVALIX.MAGIC.MasterTemplate
+Imports ZALVALIX.MAGIC.CommonTemplate
+Imports ZALVALIX.Magic.UI
+
+''' <summary>
+''' Template menu (issue 9): master templates (non-fixed and fixed width), common transaction
+''' templates (Text, Unstructure Text, Excel) and SWIFT templates, each driven through the form
+''' the menu handler opens. Modal windows (MessageBox, ErrorWindow) are answered by a WinForms
+''' timer that ticks inside their modal loop.
+''' </summary>
+<Collection("WinForms")>
+Public Class TemplateScreenTests
+
+#Region "Helpers"
+
+    ''' <summary>
+    ''' Presses a button on each modal window the code opens and keeps the text it showed. The
+    ''' answer function gets that text and names the button ("Yes", "No", "OK" ...).
+    ''' </summary>
+    Private Class ModalAnswerer
+        Implements IDisposable
+        Private WithEvents _timer As New Timer With {.Interval = 40}
+        Private ReadOnly _answer As Func(Of String, String)
+        Private ReadOnly _handled As New List(Of Form)
+        Public ReadOnly Seen As New List(Of String)
+
+        Public Sub New(Optional ByVal answer As Func(Of String, String) = Nothing)
+            _answer = If(answer, Function(t) "OK")
+            _timer.Start()
+        End Sub
+
+        Public Function SawText(ByVal part As String) As Boolean
+            Return Seen.Exists(Function(s) s.IndexOf(part, StringComparison.OrdinalIgnoreCase) >= 0)
+        End Function
+
+        Private Sub Tick(ByVal sender As Object, ByVal e As EventArgs) Handles _timer.Tick
+            For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                If Not f.Modal OrElse _handled.Contains(f) Then Continue For
+                Dim text As String = f.Text & " | " & String.Join(" | ", AllControls(f).Where(Function(c) Not TypeOf c Is Button).Select(Function(c) c.Text))
+                If TypeOf f Is ErrorWindow Then text &= " | " & CType(f, ErrorWindow).BriefErrorMessage
+                ' Mono's MessageBox draws its text itself and keeps it in a field.
+                Dim msg As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
+                If msg IsNot Nothing Then text &= " | " & CStr(msg.GetValue(f))
+                Dim press As String = _answer(text)
+                Dim buttons = AllControls(f).OfType(Of Button)().ToList()
+                Dim btn = buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "").Equals(press, StringComparison.OrdinalIgnoreCase))
+                If btn Is Nothing Then btn = buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "") = "OK")
+                Seen.Add(text)
+                _handled.Add(f)
+                If btn IsNot Nothing AndAlso Not TypeOf f Is ErrorWindow Then
+                    btn.PerformClick()
+                Else
+                    f.Close()
+                End If
+                Exit For
+            Next
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            _timer.Stop()
+            _timer.Dispose()
+        End Sub
+    End Class
+
+    Private Shared Function AllControls(ByVal parent As Control) As List(Of Control)
+        Dim result As New List(Of Control)
+        For Each c As Control In parent.Controls
+            result.Add(c)
+            result.AddRange(AllControls(c))
+        Next
+        Return result
+    End Function
+
+    Private Shared Function Ctl(Of T As Control)(ByVal parent As Control, ByVal name As String) As T
+        Return CType(parent.Controls.Find(name, True)(0), T)
+    End Function
+
+    ''' <summary>A designer component (BindingSource ...) or other member the screen keeps to itself.</summary>
+    Private Shared Function Member(Of T)(ByVal target As Object, ByVal name As String) As T
+        Const flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
+        Dim tp As Type = target.GetType()
+        While tp IsNot Nothing
+            Dim p As PropertyInfo = tp.GetProperty(name, flags Or BindingFlags.DeclaredOnly)
+            If p IsNot Nothing Then Return CType(p.GetValue(target, Nothing), T)
+            Dim f As FieldInfo = tp.GetField(name, flags Or BindingFlags.DeclaredOnly)
+            If f IsNot Nothing Then Return CType(f.GetValue(target), T)
+            tp = tp.BaseType
+        End While
+        Throw New MissingMemberException(target.GetType().Name, name)
+    End Function
+
+    Private Shared Sub Click(ByVal parent As Control, ByVal button As String)
+        Dim b As Button = Ctl(Of Button)(parent, button)
+        Assert.True(b.Enabled, button & " is disabled")
+        b.PerformClick()
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>Types into a bound box and leaves it, so its binding writes the value.</summary>
+    Private Shared Sub Type(ByVal box As Control, ByVal text As String)
+        box.Text = text
+        For Each b As Binding In box.DataBindings
+            b.WriteValue()
+        Next
+    End Sub
+
+    Private Shared ReadOnly UiAssembly As Assembly = GetType(frmMasterTemplateNonFixedBase).Assembly
+
+    Private Shared Sub SetSetting(ByVal name As String, ByVal value As Object)
+        Dim settingsType As Type = UiAssembly.GetType("ZALVALIX.Magic.UI.My.MySettings")
+        Dim settings As Object = settingsType.GetProperty("Default", BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(Nothing, Nothing)
+        settings(name) = value
+    End Sub
+
+    Private Shared Function ModuleField(ByVal moduleName As String, ByVal name As String) As String
+        Return CStr(UiAssembly.GetType(moduleName).GetField(name).GetValue(Nothing))
+    End Function
+
+    ''' <summary>
+    ''' The folder tree standing in for C:\ZALVALIX\... The layout is the one ConvertTests uses, so
+    ''' whichever test class reaches the modules first, both see the same folders.
+    ''' </summary>
+    Private Shared ReadOnly Root As String = InitRoot()
+
+    Private Shared Function InitRoot() As String
+        Dim r As String = Path.Combine(Path.GetTempPath(), "uiconvert-tests-" & Process.GetCurrentProcess().Id)
+        Dim folders As New Dictionary(Of String, String) From {
+            {"MasterTemplateViewFolder", "master"}, {"MasterTemplateViewDraftFolder", Path.Combine("master", "draft")},
+            {"CommonTemplateTextFolder", "common"}, {"CommonTemplateTextDraftFolder", Path.Combine("common", "draft")},
+            {"CommonTemplateExcelFolder", "common excel"}, {"CommonTemplateExcelDraftFolder", Path.Combine("common excel", "draft")},
+            {"SwiftFolder", "SWIFT"}, {"SwiftDraftFolder", Path.Combine("SWIFT", "Draft")},
+            {"ConvertCommonFolder", "Converted Common"}, {"ConvertSWIFTFolder", "Converted SWIFT"},
+            {"DefinitionFileFolder", "Definition"}, {"SampleSourceFolder", "Sample source"}}
+        For Each kv In folders
+            Directory.CreateDirectory(Path.Combine(r, kv.Value))
+            SetSetting(kv.Key, Path.Combine(r, kv.Value))
+        Next
+        Directory.CreateDirectory(Path.Combine(r, "Intermediary"))
+        SetSetting("IntermediateFile", Path.Combine(r, "Intermediary", "MDTOutput.txt"))
+        ' What frmMain's InitAppSettings hands to the template code after the licence check.
+        MasterTemplateSharedFunction._masterTemplateFileExtension = ModuleField("ZALVALIX.Magic.UI.MasterTemplateModule", "MasterTemplateFileExtension")
+        MasterTemplateSharedFunction._masterTemplateViewDraftFolder = ModuleField("ZALVALIX.Magic.UI.MasterTemplateModule", "MasterTemplateViewDraftFolder")
+        MasterTemplateSharedFunction._masterTemplateViewFolder = ModuleField("ZALVALIX.Magic.UI.MasterTemplateModule", "MasterTemplateViewFolder")
+        Return r
+    End Function
+
+    Private Shared ReadOnly Property MasterFolder As String
+        Get
+            Dim unused = Root
+            Return ModuleField("ZALVALIX.Magic.UI.MasterTemplateModule", "MasterTemplateViewFolder")
+        End Get
+    End Property
+
+    Private Shared ReadOnly Property MasterDraftFolder As String
+        Get
+            Dim unused = Root
+            Return ModuleField("ZALVALIX.Magic.UI.MasterTemplateModule", "MasterTemplateViewDraftFolder")
+        End Get
+    End Property
+
+    Private Shared Function MasterFile(ByVal folder As String, ByVal name As String) As String
+        Return Path.Combine(folder, name & HelperModule.GetMasterTemplateFileExtension)
+    End Function
+
+    Private Shared Function Unique(ByVal name As String) As String
+        Return name & Guid.NewGuid().ToString("N").Substring(0, 6)
+    End Function
+
+    Private Shared Function OpenForm(Of T As {Form, New})() As T
+        Dim frm As New T
+        frm.Show()
+        Application.DoEvents()
+        Return frm
+    End Function
+
+    ''' <summary>Selects the grid row whose first cell holds the name.</summary>
+    Private Shared Sub SelectRow(ByVal grid As DataGridView, ByVal name As String)
+        grid.ClearSelection()
+        For Each row As DataGridViewRow In grid.Rows
+            If name.Equals(CStr(row.Cells(0).Value)) Then
+                row.Selected = True
+                grid.CurrentCell = row.Cells(0)
+                Return
+            End If
+        Next
+        Throw New Xunit.Sdk.XunitException("no row " & name & " rows=" & grid.Rows.Count & " bound=" & CType(grid.DataSource, BindingSource).Count & " cells=" & String.Join(",", grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(0).Value))))
+    End Sub
+
+    Private Shared Sub ShowTab(ByVal view As Control, ByVal index As Integer)
+        Ctl(Of TabControl)(view, "TabControl1").SelectedIndex = index
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>The template names the grid lists, read through the list it is bound to.</summary>
+    Private Shared Function ListedNames(ByVal grid As DataGridView) As List(Of String)
+        Dim bs As BindingSource = CType(grid.DataSource, BindingSource)
+        Return bs.List.Cast(Of Object).Select(Function(o) CStr(CallByName(o, "TemplateName", CallType.Get))).ToList()
+    End Function
+
+#End Region
+
+#Region "Master templates"
+
+    ''' <summary>Fills the header and one detail row of a new non-fixed master template.</summary>
+    Private Shared Sub FillNonFixed(ByVal detail As Control, ByVal name As String)
+        Type(Ctl(Of TextBox)(detail, "TemplateNameTextBox"), name)
+        Type(Ctl(Of TextBox)(detail, "DescriptionTextBox"), "Payroll")
+        Type(Ctl(Of TextBox)(detail, "CustomerOutputExtensionTextBox"), "txt")
+        Dim bs As BindingSource = Member(Of BindingSource)(detail, "MasterTemplateNonFixedCollectionBindingSource")
+        Dim objE As MasterTemplateNonFixed = CType(bs.Current, MasterTemplateNonFixed)
+        Dim row As New MasterTemplateNonFixedDetail
+        row.FieldName = "Amount"
+        row.DataType = "Number"
+        row.DataLength = 10
+        row.Detail = "Yes"
+        objE.MasterTemplateNonFixedDetailCollection.Add(row)
+    End Sub
+
+    <Fact>
+    Public Sub NonFixedMasterTemplate_CreateDraftSaveListEditDuplicateView()
+        Dim name As String = Unique("NF")
+        Using answers As New ModalAnswerer()
+            Dim frm = OpenForm(Of frmMasterTemplateNonFixedBase)()
+            Try
+                Dim view As Control = Ctl(Of Control)(frm, "ucMTNonFixedView1")
+                Dim detail As Control = Ctl(Of Control)(frm, "ucMTNonFixedDetail1")
+                Dim viewGrid = Member(Of DataGridView)(view, "MasterTemplateListCollectionDataGridView")
+                Dim draftGrid = Member(Of DataGridView)(view, "MasterTemplateListCollectionDraftDataGridView")
+
+                ' New, then Save as Draft: the draft lands in the draft folder and on the Draft tab.
+                Click(view, "btnAdd")
+                Assert.True(detail.Visible)
+                FillNonFixed(detail, name)
+                Click(detail, "btnDraft")
+                Assert.True(answers.SawText("saved successfully"))
+                Assert.True(File.Exists(MasterFile(MasterDraftFolder, name)))
+                Assert.True(view.Visible)
+                Assert.Contains(name, ListedNames(draftGrid))
+
+                ' Edit the draft and save it: it moves to the master folder and the View tab.
+                ShowTab(view, 1)
+                SelectRow(draftGrid, name)
+                Click(view, "btnEditDraft")
+                Assert.Equal(name, Ctl(Of TextBox)(detail, "TemplateNameTextBox").Text)
+                Assert.False(Ctl(Of TextBox)(detail, "TemplateNameTextBox").Enabled, CStr(Member(Of Object)(detail, "RecordState")) & String.Join("/", answers.Seen))
+                Type(Ctl(Of TextBox)(detail, "DescriptionTextBox"), "Monthly payroll")
+                Click(detail, "btnSave")
+                Assert.True(File.Exists(MasterFile(MasterFolder, name)))
+                Assert.False(File.Exists(MasterFile(MasterDraftFolder, name)))
+                Assert.Contains(name, ListedNames(viewGrid))
+                Assert.DoesNotContain(name, ListedNames(draftGrid))
+                ShowTab(view, 0)
+                Dim saved As MasterTemplateNonFixed = New MasterTemplateNonFixed().LoadFromFile2(MasterFile(MasterFolder, name))
+                Assert.Equal("Monthly payroll", saved.Description)
+                Assert.Equal("Amount", saved.MasterTemplateNonFixedDetailCollection(0).FieldName)
+
+                ' Duplicate: the copy gets " Copy" appended and is saved beside it.
+                SelectRow(viewGrid, name)
+                Click(view, "btnDuplicate")
+                Assert.Equal(name & " Copy", Ctl(Of TextBox)(detail, "TemplateNameTextBox").Text)
+                Click(detail, "btnSave")
+                Assert.True(File.Exists(MasterFile(MasterFolder, name & " Copy")))
+
+                ' View: read only, only Edit is offered; Cancel goes back to the list.
+                SelectRow(viewGrid, name)
+                Click(view, "btnView")
+                Assert.False(Ctl(Of Button)(detail, "btnSave").Enabled)
+                Assert.False(Ctl(Of Button)(detail, "btnDraft").Enabled)
+                Assert.True(Ctl(Of Button)(detail, "btnModify").Enabled)
+                Assert.True(Ctl(Of DataGridView)(detail, "MasterTemplateNonFixedDetailCollectionDataGridView").ReadOnly)
+                Click(detail, "btnCancel")
+                Assert.True(view.Visible)
+            Finally
+                frm.Dispose()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub NonFixedMasterTemplate_EmptyNameOrTakenNameIsRefused()
+        Dim name As String = Unique("NFT")
+        Using answers As New ModalAnswerer(Function(t) "No")
+            Dim frm = OpenForm(Of frmMasterTemplateNonFixedBase)()
+            Try
+                Dim view As Control = Ctl(Of Control)(frm, "ucMTNonFixedView1")
+                Dim detail As Control = Ctl(Of Control)(frm, "ucMTNonFixedDetail1")
+                Click(view, "btnAdd")
+                FillNonFixed(detail, "")
+                Click(detail, "btnDraft")
+                Assert.True(answers.SawText("Please fill in Template Name field."))
+                Assert.True(detail.Visible)
+                Assert.False(File.Exists(MasterFile(MasterDraftFolder, "")))
+
+                ' A name already on disk is refused too.
+                File.WriteAllText(MasterFile(MasterDraftFolder, name), "")
+                Type(Ctl(Of TextBox)(detail, "TemplateNameTextBox"), name)
+                Click(detail, "btnSave")
+                Assert.True(answers.SawText("Template Name already exists"))
+                File.Delete(MasterFile(MasterDraftFolder, name))
+                Click(detail, "btnCancel")
+            Finally
+                frm.Dispose()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FixedMasterTemplate_CreateSaveListEditView()
+        Dim name As String = Unique("FX")
+        Using answers As New ModalAnswerer()
+            Dim frm = OpenForm(Of frmMasterTemplateFixedBase)()
+            Try
+                Dim view As Control = Ctl(Of Control)(frm, "ucMTFixedView1")
+                Dim detail As Control = Ctl(Of Control)(frm, "ucMTFixedDetail1")
+                Click(view, "btnAdd")
+                Type(Ctl(Of TextBox)(detail, "TemplateNameTextBox"), name)
+                Type(Ctl(Of TextBox)(detail, "DescriptionTextBox"), "Giro")
+                Type(Ctl(Of TextBox)(detail, "CustomerOutputExtensionTextBox"), "txt")
+                Dim bs As BindingSource = Member(Of BindingSource)(detail, "MasterTemplateFixedCollectionBindingSource")
+                Dim objE As MasterTemplateFixed = CType(bs.Current, MasterTemplateFixed)
+                Assert.True(objE.NewLine)
+                Dim row As New MasterTemplateFixedDetail
+                row.FieldName = "Amount"
+                row.DataType = "Number"
+                row.DataLength = 10
+                row.Detail = "Yes"
+                objE.MasterTemplateFixedDetailCollection.Add(row)
+
+                Click(detail, "btnSave")
+                Assert.True(answers.SawText("saved successfully"), String.Join(Environment.NewLine, answers.Seen))
+                Assert.True(File.Exists(MasterFile(MasterFolder, name)))
+                Assert.True(answers.Seen.Count = 1, String.Join(Environment.NewLine, answers.Seen))
+                Dim viewGrid = Member(Of DataGridView)(view, "MasterTemplateListDataGridView")
+                Assert.Contains(name, ListedNames(viewGrid))
+
+                ' Edit keeps the name locked; View leaves only Edit enabled.
+                SelectRow(viewGrid, name)
+                Click(view, "btnEdit")
+                Assert.False(Ctl(Of TextBox)(detail, "TemplateNameTextBox").Enabled)
+                Assert.True(Ctl(Of Button)(detail, "btnSave").Enabled)
+                Click(detail, "btnCancel")
+                SelectRow(viewGrid, name)
+                Click(view, "btnView")
+                Assert.False(Ctl(Of Button)(detail, "btnSave").Enabled)
+                Assert.True(Ctl(Of Button)(detail, "btnModify").Enabled)
+                Click(detail, "btnModify")
+                Assert.True(Ctl(Of Button)(detail, "btnSave").Enabled)
+            Finally
+                frm.Dispose()
+            End Try
+        End Using
+    End Sub
+
+#End Region
+
+End Class
