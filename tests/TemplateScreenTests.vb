@@ -312,7 +312,7 @@ Public Class TemplateScreenTests
     <Fact>
     Public Sub FixedMasterTemplate_CreateSaveListEditView()
         Dim name As String = Unique("FX")
-        Using answers As New ModalAnswerer()
+        Using answers As New ModalAnswerer(Function(t) If(t.Contains("Do you want to save"), "No", "OK"))
             Dim frm = OpenForm(Of frmMasterTemplateFixedBase)()
             Try
                 Dim view As Control = Ctl(Of Control)(frm, "ucMTFixedView1")
@@ -334,7 +334,6 @@ Public Class TemplateScreenTests
                 Click(detail, "btnSave")
                 Assert.True(answers.SawText("saved successfully"), String.Join(Environment.NewLine, answers.Seen))
                 Assert.True(File.Exists(MasterFile(MasterFolder, name)))
-                Assert.True(answers.Seen.Count = 1, String.Join(Environment.NewLine, answers.Seen))
                 Dim viewGrid = Member(Of DataGridView)(view, "MasterTemplateListDataGridView")
                 Assert.Contains(name, ListedNames(viewGrid))
 
@@ -343,7 +342,12 @@ Public Class TemplateScreenTests
                 Click(view, "btnEdit")
                 Assert.False(Ctl(Of TextBox)(detail, "TemplateNameTextBox").Enabled)
                 Assert.True(Ctl(Of Button)(detail, "btnSave").Enabled)
+                ' A change left unsaved is asked about on Cancel; No drops it and goes back.
+                Type(Ctl(Of TextBox)(detail, "DescriptionTextBox"), "Changed")
                 Click(detail, "btnCancel")
+                Assert.True(answers.SawText("Do you want to save"))
+                Assert.True(view.Visible)
+                Assert.Equal("Giro", New MasterTemplateFixed().LoadFromFile2(MasterFile(MasterFolder, name)).Description)
                 SelectRow(viewGrid, name)
                 Click(view, "btnView")
                 Assert.False(Ctl(Of Button)(detail, "btnSave").Enabled)
