@@ -251,7 +251,7 @@ Public Class CommonTemplateExcelDetail
         End Set
     End Property
 
-    Public Property OutputTemplateName() As String Implements ICommonTemplate.OutputTemplateName
+    Public Property OutputTemplate() As String Implements ICommonTemplate.OutputTemplateName
         Get
             Return _curOutputTemplate
         End Get
@@ -518,7 +518,7 @@ Public Class CommonTemplateExcelDetail
         End Set
     End Property
 
-    Public Property TransactionReferenceField1() As String Implements ICommonTemplate.TransactionReferenceField1
+    Public Property ReferenceField1() As String Implements ICommonTemplate.TransactionReferenceField1
         Get
             Return _curReferenceField1
         End Get
@@ -534,7 +534,7 @@ Public Class CommonTemplateExcelDetail
         End Set
     End Property
 
-    Public Property TransactionReferenceField2() As String Implements ICommonTemplate.TransactionReferenceField2
+    Public Property ReferenceField2() As String Implements ICommonTemplate.TransactionReferenceField2
         Get
             Return _curReferenceField2
         End Get
@@ -550,7 +550,7 @@ Public Class CommonTemplateExcelDetail
         End Set
     End Property
 
-    Public Property TransactionReferenceField3() As String Implements ICommonTemplate.TransactionReferenceField3
+    Public Property ReferenceField3() As String Implements ICommonTemplate.TransactionReferenceField3
         Get
             Return _curReferenceField3
         End Get
@@ -672,14 +672,14 @@ Public Class CommonTemplateExcelDetail
         Set(ByVal Value As Boolean)
             If _curIsAdviceRecForEveryRow <> Value Then
                 _curIsAdviceRecForEveryRow = Value
-                OnPropertyChanged("IsAdviceRecForEveryRow")
+                OnPropertyChanged("IsAdviceRecordForEveryRow")
 
                 ' Every-row mode clears both the character count and the delimiter.
                 If IsAdviceRecordForEveryRow Then
                     IsAdviceRecordAfterChar = False
                     IsAdviceRecordDelimited = False
-                    AdviceRecordChar = String.Empty
-                    AdviceRecordDelimiter = String.Empty
+                    AdviceRecChar = String.Empty
+                    AdviceRecDelimiter = String.Empty
                 End If
             End If
         End Set
@@ -692,14 +692,14 @@ Public Class CommonTemplateExcelDetail
         Set(ByVal Value As Boolean)
             If _curIsAdviceRecAfterEveryChar <> Value Then
                 _curIsAdviceRecAfterEveryChar = Value
-                OnPropertyChanged("IsAdviceRecAfterEveryChar")
+                OnPropertyChanged("IsAdviceRecordAfterChar")
 
-                ' After-char mode keeps AdviceRecordChar, which it needs, and clears only the
+                ' After-char mode keeps AdviceRecChar, which it needs, and clears only the
                 ' delimiter.
                 If IsAdviceRecordAfterChar Then
                     IsAdviceRecordForEveryRow = False
                     IsAdviceRecordDelimited = False
-                    AdviceRecordDelimiter = String.Empty
+                    AdviceRecDelimiter = String.Empty
                 End If
             End If
         End Set
@@ -712,19 +712,19 @@ Public Class CommonTemplateExcelDetail
         Set(ByVal Value As Boolean)
             If _curIsAdviceRecDelimiter <> Value Then
                 _curIsAdviceRecDelimiter = Value
-                OnPropertyChanged("IsAdviceRecDelimiter")
+                OnPropertyChanged("IsAdviceRecordDelimited")
 
                 ' Delimited mode keeps the delimiter and clears the character count.
                 If IsAdviceRecordDelimited Then
                     IsAdviceRecordForEveryRow = False
                     IsAdviceRecordAfterChar = False
-                    AdviceRecordChar = String.Empty
+                    AdviceRecChar = String.Empty
                 End If
             End If
         End Set
     End Property
 
-    Public Property AdviceRecordChar() As String Implements ICommonTemplate.AdviceRecordChar
+    Public Property AdviceRecChar() As String Implements ICommonTemplate.AdviceRecordChar
         Get
             Return _curAdviceRecChar
         End Get
@@ -740,7 +740,7 @@ Public Class CommonTemplateExcelDetail
         End Set
     End Property
 
-    Public Property AdviceRecordDelimiter() As String Implements ICommonTemplate.AdviceRecordDelimiter
+    Public Property AdviceRecDelimiter() As String Implements ICommonTemplate.AdviceRecordDelimiter
         Get
             Return _curAdviceRecDelimiter
         End Get
@@ -1837,7 +1837,7 @@ Public Class CommonTemplateExcelDetail
         ' Only these six values go into the list summary; everything else is carried in
         ' DetailValue.
         objCommonList.CommonTemplate = CommonTemplateName
-        objCommonList.OutputTemplate = OutputTemplateName
+        objCommonList.OutputTemplate = OutputTemplate
         objCommonList.SourceFile = SampleSourceFile
         objCommonList.WorksheetName = WorksheetName
         objCommonList.IsEnabled = IsEnabled
@@ -1932,7 +1932,7 @@ Public Class CommonTemplateExcelDetail
     ''' </summary>
     ''' <param name="objtemplate"></param>
     ''' <remarks></remarks>
-    Private Shared Sub RefreshBankFields(ByVal objtemplate As ICommonTemplate)
+    Friend Shared Sub RefreshBankFields(ByVal objtemplate As ICommonTemplate)
 
         Dim objMaster As New ZALVALIX.MAGIC.MasterTemplate.MasterTemplateSharedFunction
 
@@ -2068,7 +2068,7 @@ Public Class CommonTemplateExcelDetail
 
         ' Matching ignores case. "INDIA" and "INDONESIA" do not contain each other, so each
         ' check matches only its own name.
-        If ObjectX.OutputTemplateName.ToUpper.Contains("INDIA") Then
+        If ObjectX.OutputTemplate.ToUpper.Contains("INDIA") Then
             addend = 47
         End If
 
@@ -2089,7 +2089,7 @@ Public Class CommonTemplateExcelDetail
         ' Requires a Consolidate Field in the list. The block below then appends a fresh
         ' Consolidate Field after Local Country, so for these templates that field ends up
         ' last.
-        If ObjectX.OutputTemplateName.ToUpper.Contains("INDONESIA") Then
+        If ObjectX.OutputTemplate.ToUpper.Contains("INDONESIA") Then
             ObjectX._curMapBankFields.RemoveAt(ObjectX._curMapBankFields.IndexOf("Consolidate Field"))
             Dim copy As New MapBankField
             copy.BankField = "Local Country"
@@ -2658,7 +2658,7 @@ Public Class CommonTemplateExcelDetail
     End Sub
 
     ''' <summary>
-    ''' Raises the same notification as a change of OutputTemplateName without changing the
+    ''' Raises the same notification as a change of OutputTemplate without changing the
     ''' value, so listeners rerun their output-template handling.
     ''' </summary>
     Public Sub SetDefaultTranslation()
@@ -2848,7 +2848,7 @@ Public Class CommonTemplateExcelDetail
             ' Empty names leave extra commas, which Trim removes. Example: with only field 2
             ' set to "Ref", the string is ",Ref," and then becomes "Ref". With all three empty
             ' it becomes "", and the method returns.
-            referencefiledstring = String.Format("{0},{1},{2}", Me.TransactionReferenceField1, Me.TransactionReferenceField2, Me.TransactionReferenceField3).Trim(","c)
+            referencefiledstring = String.Format("{0},{1},{2}", Me.ReferenceField1, Me.ReferenceField2, Me.ReferenceField3).Trim(","c)
 
             Dim recordCount As Integer = _SourceData.Rows.Count
             Dim strFilter As String
@@ -2866,9 +2866,9 @@ Public Class CommonTemplateExcelDetail
                 ' 3 set: "1=1 AND <field1>='<value>' AND <field3>='<value>'", using this row's
                 ' values with single quotes escaped.
                 strFilter = "1=1"
-                If Me.TransactionReferenceField1 <> "" Then strFilter = String.Format(" {0} AND {1}='{2}'", strFilter, Common.HelperModule.EscapeSpecialCharsForColumnName(Me.TransactionReferenceField1), Common.HelperModule.EscapeSingleQuote(_SourceData.Rows(rowIdx).Item(Me.TransactionReferenceField1)))
-                If Me.TransactionReferenceField2 <> "" Then strFilter = String.Format(" {0} AND {1}='{2}'", strFilter, Common.HelperModule.EscapeSpecialCharsForColumnName(Me.TransactionReferenceField2), Common.HelperModule.EscapeSingleQuote(_SourceData.Rows(rowIdx).Item(Me.TransactionReferenceField2)))
-                If Me.TransactionReferenceField3 <> "" Then strFilter = String.Format(" {0} AND {1}='{2}'", strFilter, Common.HelperModule.EscapeSpecialCharsForColumnName(Me.TransactionReferenceField3), Common.HelperModule.EscapeSingleQuote(_SourceData.Rows(rowIdx).Item(Me.TransactionReferenceField3)))
+                If Me.ReferenceField1 <> "" Then strFilter = String.Format(" {0} AND {1}='{2}'", strFilter, Common.HelperModule.EscapeSpecialCharsForColumnName(Me.ReferenceField1), Common.HelperModule.EscapeSingleQuote(_SourceData.Rows(rowIdx).Item(Me.ReferenceField1)))
+                If Me.ReferenceField2 <> "" Then strFilter = String.Format(" {0} AND {1}='{2}'", strFilter, Common.HelperModule.EscapeSpecialCharsForColumnName(Me.ReferenceField2), Common.HelperModule.EscapeSingleQuote(_SourceData.Rows(rowIdx).Item(Me.ReferenceField2)))
+                If Me.ReferenceField3 <> "" Then strFilter = String.Format(" {0} AND {1}='{2}'", strFilter, Common.HelperModule.EscapeSpecialCharsForColumnName(Me.ReferenceField3), Common.HelperModule.EscapeSingleQuote(_SourceData.Rows(rowIdx).Item(Me.ReferenceField3)))
 
                 nvSource = _SourceData.DefaultView
                 ' DataView string comparisons follow DataTable.CaseSensitive, which is False
@@ -2895,20 +2895,20 @@ Public Class CommonTemplateExcelDetail
 
                         ' Which message code is used depends on which of the three fields are
                         ' set. Each of the seven combinations has its own code.
-                        If Not Me.TransactionReferenceField1 = "" And Not Me.TransactionReferenceField2 = "" And Not Me.TransactionReferenceField3 = "" Then
-                            errmessage.AppendLine(String.Format(MsgReader.GetString("E0005020"), ctr, Me.TransactionReferenceField1, Me.TransactionReferenceField2, Me.TransactionReferenceField3, RecordTName))
-                        ElseIf Not Me.TransactionReferenceField1 = "" And Not Me.TransactionReferenceField2 = "" And Me.TransactionReferenceField3 = "" Then
-                            errmessage.AppendLine(String.Format(MsgReader.GetString("E0005030"), ctr, Me.TransactionReferenceField1, Me.TransactionReferenceField2, RecordTName))
-                        ElseIf Not Me.TransactionReferenceField1 = "" And Me.TransactionReferenceField2 = "" And Not Me.TransactionReferenceField3 = "" Then
-                            errmessage.AppendLine(String.Format(MsgReader.GetString("E0005040"), ctr, Me.TransactionReferenceField1, Me.TransactionReferenceField3, RecordTName))
-                        ElseIf Me.TransactionReferenceField1 = "" And Not Me.TransactionReferenceField2 = "" And Not Me.TransactionReferenceField3 = "" Then
-                            errmessage.AppendLine(String.Format(MsgReader.GetString("E0005050"), ctr, Me.TransactionReferenceField2, Me.TransactionReferenceField3, RecordTName))
-                        ElseIf Not Me.TransactionReferenceField1 = "" And Me.TransactionReferenceField2 = "" And Me.TransactionReferenceField3 = "" Then
-                            errmessage.AppendLine(String.Format(MsgReader.GetString("E0005060"), ctr, Me.TransactionReferenceField1, RecordTName))
-                        ElseIf Me.TransactionReferenceField1 = "" And Not Me.TransactionReferenceField2 = "" And Me.TransactionReferenceField3 = "" Then
-                            errmessage.AppendLine(String.Format(MsgReader.GetString("E0005070"), ctr, Me.TransactionReferenceField2, RecordTName))
-                        ElseIf Me.TransactionReferenceField1 = "" And Me.TransactionReferenceField2 = "" And Not Me.TransactionReferenceField3 = "" Then
-                            errmessage.AppendLine(String.Format(MsgReader.GetString("E0005080"), ctr, Me.TransactionReferenceField3, RecordTName))
+                        If Not Me.ReferenceField1 = "" And Not Me.ReferenceField2 = "" And Not Me.ReferenceField3 = "" Then
+                            errmessage.AppendLine(String.Format(MsgReader.GetString("E0005020"), ctr, Me.ReferenceField1, Me.ReferenceField2, Me.ReferenceField3, RecordTName))
+                        ElseIf Not Me.ReferenceField1 = "" And Not Me.ReferenceField2 = "" And Me.ReferenceField3 = "" Then
+                            errmessage.AppendLine(String.Format(MsgReader.GetString("E0005030"), ctr, Me.ReferenceField1, Me.ReferenceField2, RecordTName))
+                        ElseIf Not Me.ReferenceField1 = "" And Me.ReferenceField2 = "" And Not Me.ReferenceField3 = "" Then
+                            errmessage.AppendLine(String.Format(MsgReader.GetString("E0005040"), ctr, Me.ReferenceField1, Me.ReferenceField3, RecordTName))
+                        ElseIf Me.ReferenceField1 = "" And Not Me.ReferenceField2 = "" And Not Me.ReferenceField3 = "" Then
+                            errmessage.AppendLine(String.Format(MsgReader.GetString("E0005050"), ctr, Me.ReferenceField2, Me.ReferenceField3, RecordTName))
+                        ElseIf Not Me.ReferenceField1 = "" And Me.ReferenceField2 = "" And Me.ReferenceField3 = "" Then
+                            errmessage.AppendLine(String.Format(MsgReader.GetString("E0005060"), ctr, Me.ReferenceField1, RecordTName))
+                        ElseIf Me.ReferenceField1 = "" And Not Me.ReferenceField2 = "" And Me.ReferenceField3 = "" Then
+                            errmessage.AppendLine(String.Format(MsgReader.GetString("E0005070"), ctr, Me.ReferenceField2, RecordTName))
+                        ElseIf Me.ReferenceField1 = "" And Me.ReferenceField2 = "" And Not Me.ReferenceField3 = "" Then
+                            errmessage.AppendLine(String.Format(MsgReader.GetString("E0005080"), ctr, Me.ReferenceField3, RecordTName))
                         End If
 
                     Next

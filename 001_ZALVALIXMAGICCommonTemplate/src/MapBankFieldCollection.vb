@@ -18,7 +18,7 @@ Public Class MapBankFieldCollection
     ''' Returns the position of the first item whose BankField matches, ignoring case under the
     ''' invariant culture. Returns -1 when nothing matches.
     ''' </summary>
-    Public Function IndexOf(ByVal bankfieldname As String) As Integer
+    Public Overloads Function IndexOf(ByVal bankfieldname As String) As Integer
         Dim idx As Integer = 0
 
         For Each objBankField As MapBankField In Me.Items

@@ -357,7 +357,7 @@ Public Class MapSourceFieldCollection
     ''' Matches by name, not by reference, and removes only the first match. Returns False and
     ''' leaves the collection unchanged when no name matches.
     ''' </summary>
-    Public Function Remove(ByVal objMapSrcFld As MapSourceField) As Boolean
+    Public Overloads Function Remove(ByVal objMapSrcFld As MapSourceField) As Boolean
         Dim IsFound As Boolean = False
         Dim FoundIndex As Integer = 0
 

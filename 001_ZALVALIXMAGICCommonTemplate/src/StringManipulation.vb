@@ -359,7 +359,7 @@ Public Class StringManipulation
         ' rules: required and no duplicate.
         MyBase.ValidationEngine.AddValidationRule(AddressOf ZALVALIX.MAGIC.Common.CommonRules.StringRequired, New ValidationArgs("BankFieldName", "Bank Field"))
         MyBase.ValidationEngine.AddValidationRule(AddressOf ZALVALIX.MAGIC.Common.CommonRules.StringRequired, New ValidationArgs("FunctionName", "Manipulation Function"))
-        MyBase.ValidationEngine.AddValidationRule(AddressOf ValidateStartPosition, New ValidationArgs("StartPosition", "Start Position"))
+        MyBase.ValidationEngine.AddValidationRule(AddressOf ValidateStartPosition, New ValidationArgs("StartingPosition", "Start Position"))
         MyBase.ValidationEngine.AddValidationRule(AddressOf ZALVALIX.MAGIC.Common.CommonRules.StringRequired, New ValidationArgs("NumberOfCharacters", "Number of Characters"))
 
         MyBase.ValidationEngine.AddValidationRule(AddressOf ValidateDuplicateStringManipEntry, New ValidationArgs("BankFieldName", "Bank Field"))

@@ -299,7 +299,7 @@ Imports System.Runtime.InteropServices
         End Set
     End Property
 
-    Public Property IsZerosInDate() As Boolean Implements ICommonTemplate.IsZerosInDate
+    Public Property IsZeroInDate() As Boolean Implements ICommonTemplate.IsZerosInDate
         Get
             Return _curIsZeroInDate
         End Get
@@ -362,7 +362,7 @@ Imports System.Runtime.InteropServices
         End Set
     End Property
 
-    Public Property TransactionReferenceField1() As String Implements ICommonTemplate.TransactionReferenceField1
+    Public Property DuplicateTxnRef1() As String Implements ICommonTemplate.TransactionReferenceField1
         Get
             Return _curDuplicateTxnRef1
         End Get
@@ -377,7 +377,7 @@ Imports System.Runtime.InteropServices
         End Set
     End Property
 
-    Public Property TransactionReferenceField2() As String Implements ICommonTemplate.TransactionReferenceField2
+    Public Property DuplicateTxnRef2() As String Implements ICommonTemplate.TransactionReferenceField2
         Get
             Return _curDuplicateTxnRef2
         End Get
@@ -392,7 +392,7 @@ Imports System.Runtime.InteropServices
         End Set
     End Property
 
-    Public Property TransactionReferenceField3() As String Implements ICommonTemplate.TransactionReferenceField3
+    Public Property DuplicateTxnRef3() As String Implements ICommonTemplate.TransactionReferenceField3
         Get
             Return _curDuplicateTxnRef3
         End Get
@@ -419,7 +419,7 @@ Imports System.Runtime.InteropServices
         End Set
     End Property
 
-    Public Property IsAdviceRecordAfterChar() As Boolean Implements ICommonTemplate.IsAdviceRecordAfterChar
+    Public Property IsAdviceRecordAfterCharacter() As Boolean Implements ICommonTemplate.IsAdviceRecordAfterChar
         Get
             Return _curIsAdviceRecordAfterCharacter
         End Get
@@ -443,7 +443,7 @@ Imports System.Runtime.InteropServices
         End Set
     End Property
 
-    Public Property AdviceRecordChar() As String Implements ICommonTemplate.AdviceRecordChar
+    Public Property AdviceRecordCharPos() As String Implements ICommonTemplate.AdviceRecordChar
         Get
             Return _curAdviceRecordCharPos
         End Get
@@ -2162,7 +2162,7 @@ Imports System.Runtime.InteropServices
         Try
             ' Joining with commas and trimming them turns three unset fields into an empty
             ' string. For example, "20-1", "" and "" give "20-1,," and then "20-1".
-            strTransactionReferenceField = String.Format("{0},{1},{2}", TransactionReferenceField1, TransactionReferenceField2, TransactionReferenceField3).Trim(CChar(","))
+            strTransactionReferenceField = String.Format("{0},{1},{2}", DuplicateTxnRef1, DuplicateTxnRef2, DuplicateTxnRef3).Trim(CChar(","))
             SrcDataRowCount = _SourceData.Rows.Count
 
             'Retrieve DataTable row count
@@ -2175,17 +2175,17 @@ Imports System.Runtime.InteropServices
                 strQueryString = "1=1"
                 ' In Visual Basic a Nothing string compares equal to "", so a reference field
                 ' that is Nothing is skipped just like an empty one.
-                If TransactionReferenceField1 <> "" Then
+                If DuplicateTxnRef1 <> "" Then
                     ' Each set field adds an equality clause after "1=1". The helpers escape
                     ' the column name and the single quotes in the value, so odd names and
                     ' apostrophes still give a valid filter.
-                    strQueryString = String.Format(" {0} AND {1}='{2}'", strQueryString, HelperModule.EscapeSpecialCharsForColumnName(TransactionReferenceField1), HelperModule.EscapeSingleQuote(CStr(_SourceData.Rows(j)(TransactionReferenceField1))))
+                    strQueryString = String.Format(" {0} AND {1}='{2}'", strQueryString, HelperModule.EscapeSpecialCharsForColumnName(DuplicateTxnRef1), HelperModule.EscapeSingleQuote(CStr(_SourceData.Rows(j)(DuplicateTxnRef1))))
                 End If
-                If TransactionReferenceField2 <> "" Then
-                    strQueryString = String.Format(" {0} AND {1}='{2}'", strQueryString, HelperModule.EscapeSpecialCharsForColumnName(TransactionReferenceField2), HelperModule.EscapeSingleQuote(CStr(_SourceData.Rows(j)(TransactionReferenceField2))))
+                If DuplicateTxnRef2 <> "" Then
+                    strQueryString = String.Format(" {0} AND {1}='{2}'", strQueryString, HelperModule.EscapeSpecialCharsForColumnName(DuplicateTxnRef2), HelperModule.EscapeSingleQuote(CStr(_SourceData.Rows(j)(DuplicateTxnRef2))))
                 End If
-                If TransactionReferenceField3 <> "" Then
-                    strQueryString = String.Format(" {0} AND {1}='{2}'", strQueryString, HelperModule.EscapeSpecialCharsForColumnName(TransactionReferenceField3), HelperModule.EscapeSingleQuote(CStr(_SourceData.Rows(j)(TransactionReferenceField3))))
+                If DuplicateTxnRef3 <> "" Then
+                    strQueryString = String.Format(" {0} AND {1}='{2}'", strQueryString, HelperModule.EscapeSpecialCharsForColumnName(DuplicateTxnRef3), HelperModule.EscapeSingleQuote(CStr(_SourceData.Rows(j)(DuplicateTxnRef3))))
                 End If
 
                 ' DefaultView is shared, and its filter is cleared after each row so the next
@@ -2201,20 +2201,20 @@ Imports System.Runtime.InteropServices
                         ' The message resource is chosen by which of the three fields are set.
                         ' Each message gets the row number first, then the names of the set
                         ' fields.
-                        If TransactionReferenceField1 <> "" And TransactionReferenceField2 <> "" And TransactionReferenceField3 <> "" Then
-                            strAlertMessage.AppendLine(String.Format(MsgReader.GetString("E0005020"), i + 1, TransactionReferenceField1, TransactionReferenceField2, TransactionReferenceField3))
-                        ElseIf TransactionReferenceField1 <> "" And TransactionReferenceField2 <> "" And TransactionReferenceField3 = "" Then
-                            strAlertMessage.AppendLine(String.Format(MsgReader.GetString("E0005030"), i + 1, TransactionReferenceField1, TransactionReferenceField2))
-                        ElseIf TransactionReferenceField1 <> "" And TransactionReferenceField2 = "" And TransactionReferenceField3 <> "" Then
-                            strAlertMessage.AppendLine(String.Format(MsgReader.GetString("E0005040"), i + 1, TransactionReferenceField1, TransactionReferenceField3))
-                        ElseIf TransactionReferenceField1 = "" And TransactionReferenceField2 <> "" And TransactionReferenceField3 <> "" Then
-                            strAlertMessage.AppendLine(String.Format(MsgReader.GetString("E0005050"), i + 1, TransactionReferenceField2, TransactionReferenceField3))
-                        ElseIf TransactionReferenceField1 <> "" And TransactionReferenceField2 = "" And TransactionReferenceField3 = "" Then
-                            strAlertMessage.AppendLine(String.Format(MsgReader.GetString("E0005060"), i + 1, TransactionReferenceField1))
-                        ElseIf TransactionReferenceField1 = "" And TransactionReferenceField2 <> "" And TransactionReferenceField3 = "" Then
-                            strAlertMessage.AppendLine(String.Format(MsgReader.GetString("E0005070"), i + 1, TransactionReferenceField2))
-                        ElseIf TransactionReferenceField1 = "" And TransactionReferenceField2 = "" And TransactionReferenceField3 <> "" Then
-                            strAlertMessage.AppendLine(String.Format(MsgReader.GetString("E0005080"), i + 1, TransactionReferenceField3))
+                        If DuplicateTxnRef1 <> "" And DuplicateTxnRef2 <> "" And DuplicateTxnRef3 <> "" Then
+                            strAlertMessage.AppendLine(String.Format(MsgReader.GetString("E0005020"), i + 1, DuplicateTxnRef1, DuplicateTxnRef2, DuplicateTxnRef3))
+                        ElseIf DuplicateTxnRef1 <> "" And DuplicateTxnRef2 <> "" And DuplicateTxnRef3 = "" Then
+                            strAlertMessage.AppendLine(String.Format(MsgReader.GetString("E0005030"), i + 1, DuplicateTxnRef1, DuplicateTxnRef2))
+                        ElseIf DuplicateTxnRef1 <> "" And DuplicateTxnRef2 = "" And DuplicateTxnRef3 <> "" Then
+                            strAlertMessage.AppendLine(String.Format(MsgReader.GetString("E0005040"), i + 1, DuplicateTxnRef1, DuplicateTxnRef3))
+                        ElseIf DuplicateTxnRef1 = "" And DuplicateTxnRef2 <> "" And DuplicateTxnRef3 <> "" Then
+                            strAlertMessage.AppendLine(String.Format(MsgReader.GetString("E0005050"), i + 1, DuplicateTxnRef2, DuplicateTxnRef3))
+                        ElseIf DuplicateTxnRef1 <> "" And DuplicateTxnRef2 = "" And DuplicateTxnRef3 = "" Then
+                            strAlertMessage.AppendLine(String.Format(MsgReader.GetString("E0005060"), i + 1, DuplicateTxnRef1))
+                        ElseIf DuplicateTxnRef1 = "" And DuplicateTxnRef2 <> "" And DuplicateTxnRef3 = "" Then
+                            strAlertMessage.AppendLine(String.Format(MsgReader.GetString("E0005070"), i + 1, DuplicateTxnRef2))
+                        ElseIf DuplicateTxnRef1 = "" And DuplicateTxnRef2 = "" And DuplicateTxnRef3 <> "" Then
+                            strAlertMessage.AppendLine(String.Format(MsgReader.GetString("E0005080"), i + 1, DuplicateTxnRef3))
                         End If
                     Next
 
