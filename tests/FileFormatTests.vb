@@ -30,14 +30,14 @@ Public Class FileFormatTests
 
     ''' <summary>
     ''' One bank field of the master template: "Name", "Name:length", with "*" for mandatory,
-    ''' "!H" for a header field, "!T" for a trailer field, "!N" for Detail "No" and "=value" for the
-    ''' default value (the master template's DataSample takes the same value). Example:
+    ''' "!H" for a header field, "!T" for a trailer field, "!N" for Detail "No", "@DDMMYYYY" for the
+    ''' mapped date format and "=value" for the default value (the master template's DataSample takes the same value). Example:
     ''' "Value Date:10*=DD/MM/YYYY". The source table has one column per bank field, same name.
     ''' </summary>
     Private Class Template
         Public Format As String
         Public Fixed As Boolean
-        Public Fields As New List(Of String())   ' name, length, mandatory, flags, default
+        Public Fields As New List(Of String())   ' name, length, mandatory, flags, default, date format
         Public Master As Object
         Public Preview As BaseFileFormat
         Public DataModel As CommonTemplateExcelDetail
@@ -48,13 +48,15 @@ Public Class FileFormatTests
         For Each spec As String In fields.Split("|"c)
             Dim defaultValue As String = ""
             If spec.Contains("=") Then defaultValue = spec.Substring(spec.IndexOf("="c) + 1) : spec = spec.Substring(0, spec.IndexOf("="c))
+            Dim dateFormat As String = ""
+            If spec.Contains("@") Then dateFormat = spec.Substring(spec.IndexOf("@"c) + 1) : spec = spec.Substring(0, spec.IndexOf("@"c))
             Dim flags As String = ""
             If spec.Contains("!") Then flags = spec.Substring(spec.IndexOf("!"c) + 1) : spec = spec.Substring(0, spec.IndexOf("!"c))
             Dim mandatory As Boolean = spec.EndsWith("*")
             spec = spec.TrimEnd("*"c)
             Dim length As String = "35"
             If spec.Contains(":") Then length = spec.Substring(spec.LastIndexOf(":"c) + 1) : spec = spec.Substring(0, spec.LastIndexOf(":"c))
-            t.Fields.Add(New String() {spec, length, mandatory.ToString, flags, defaultValue})
+            t.Fields.Add(New String() {spec, length, mandatory.ToString, flags, defaultValue, dateFormat})
         Next
         Return t
     End Function
@@ -92,12 +94,12 @@ Public Class FileFormatTests
         End If
 
         Dim model As New CommonTemplateExcelDetail
-        model.OutputTemplateName = t.Format
+        model.OutputTemplate = t.Format
         Dim source As New DataTable("SourceData")
         For Each f As String() In t.Fields
             source.Columns.Add(f(0), GetType(String))
             Dim bankField As New MapBankField With {.BankField = f(0), .DataLength = CInt(f(1)), .Mandatory = CBool(f(2)), _
-                                                    .DefaultValue = f(4), .BankSampleValue = f(4), .MapSeparator = ""}
+                                                    .DefaultValue = f(4), .BankSampleValue = f(4), .MapSeparator = "", .DateFormat = f(5)}
             bankField.MappedSourceFields.Add(New MapSourceField With {.SourceFieldName = f(0)})
             model.MapBankFields.Add(bankField)
         Next
@@ -132,16 +134,16 @@ Public Class FileFormatTests
 
 #End Region
 
-    Private Const GCMSFields As String = "Settlement Account No:20*|Value Date:10*=DD/MM/YYYY|Customer Reference:16|Sector Selection:15*|Currency:3*|Remittance Amount:15*|Exchange Method:3|Contract Number:16|Intermediary Bank/Branch:35|Intermediary Bank Master Code:11|Beneficiary Bank:35|Beneficiary Bank Master Code:11|Beneficiary A/C No:34*|Beneficiary Name:35*|Message To Beneficiary:35|Purpose of Remittance:35|Information To Remitting Bank:35|Bank Charges:3|Charges Account Number:20|Consolidate Field:35"
+    Private Const GCMSFields As String = "Settlement Account No:20*|Value Date:8*@DDMMYYYY|Customer Reference:16|Sector Selection:15*|Currency:3*=USD,SGD|Remittance Amount:15*|Exchange Method:3|Contract Number:16|Intermediary Bank/Branch:35|Intermediary Bank Master Code:11|Beneficiary Bank:35|Beneficiary Bank Master Code:11|Beneficiary A/C No:34*|Beneficiary Name:35*|Message To Beneficiary:35|Purpose of Remittance:35|Information To Remitting Bank:35|Bank Charges:3|Charges Account Number:20|Consolidate Field:35"
 
     <Fact>
     Public Sub GCMS_PreviewAndGenerateFile_WritesOneCommaSeparatedLinePerRow()
         Dim t As Template = Build("GCMS", False, GCMSFields)
-        Dim preview As BaseFileFormat = RunPreview(t, "1234567890|" & Today.ToString("dd/MM/yyyy") & "|REF1|Domestic|USD|150.5|SPOT||||BANK A||9876543210|JOHN DOE|THANKS|||OUR|||")
-        Assert.Equal("", Errors(preview))
+        Dim preview As BaseFileFormat = RunPreview(t, "1234USD890|" & Today.ToString("ddMMyyyy") & "|REF1|Domestic|USD|150.5|SPT||||BANK A||9876543210|JOHN DOE|THANKS|||OUR||")
+        Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
         Dim lines As String() = Generate(t)
         Assert.Equal(1, lines.Length)
-        Assert.Equal("1234567890," & Today.ToString("dd/MM/yyyy") & ",REF1,Domestic,USD,150.50,SPOT,,,,BANK A,,9876543210,JOHN DOE,THANKS,,,OUR,", lines(0))
+        Assert.Equal("1234USD890," & Today.ToString("ddMMyyyy") & ",REF1,Domestic,USD,150.50,,,,,BANK A,,9876543210,JOHN DOE,THANKS,,,OUR,", lines(0))
     End Sub
 
     <Fact>
