@@ -63,7 +63,7 @@ Public Class FileFormatTests
 
     ''' <summary>
     ''' Saves the master template, maps every bank field to its own source column, fills the
-    ''' source table with rows (values in field order, "|"-separated) and runs DoPreview.
+    ''' source table with rows ("Field=value;Field=value", other fields empty) and runs DoPreview.
     ''' </summary>
     Private Function RunPreview(ByVal t As Template, ByVal ParamArray rows() As String) As BaseFileFormat
         Dim name As String = t.Format.Replace(" ", "") & "Test"
@@ -99,12 +99,16 @@ Public Class FileFormatTests
         For Each f As String() In t.Fields
             source.Columns.Add(f(0), GetType(String))
             Dim bankField As New MapBankField With {.BankField = f(0), .DataLength = CInt(f(1)), .Mandatory = CBool(f(2)), _
-                                                    .DefaultValue = f(4), .BankSampleValue = f(4), .MapSeparator = "", .DateFormat = f(5)}
+                                                    .DefaultValue = f(4), .BankSampleValue = f(4), .MapSeparator = "", .DateFormat = f(5), .DataType = "Text"}
             bankField.MappedSourceFields.Add(New MapSourceField With {.SourceFieldName = f(0)})
             model.MapBankFields.Add(bankField)
         Next
         For Each row As String In rows
-            source.Rows.Add(row.Split("|"c))
+            Dim sourceRow As DataRow = source.NewRow
+            For Each pair As String In row.Split(";"c)
+                sourceRow(pair.Substring(0, pair.IndexOf("="c))) = pair.Substring(pair.IndexOf("="c) + 1)
+            Next
+            source.Rows.Add(sourceRow)
         Next
         ' The source table stands where PrepareForPreview leaves the rows it read from the file.
         GetType(CommonTemplateExcelDetail).GetField("_SourceData", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(model, source)
@@ -139,11 +143,31 @@ Public Class FileFormatTests
     <Fact>
     Public Sub GCMS_PreviewAndGenerateFile_WritesOneCommaSeparatedLinePerRow()
         Dim t As Template = Build("GCMS", False, GCMSFields)
-        Dim preview As BaseFileFormat = RunPreview(t, "1234USD890|" & Today.ToString("ddMMyyyy") & "|REF1|Domestic|USD|150.5|SPT||||BANK A||9876543210|JOHN DOE|THANKS|||OUR||")
+        Dim preview As BaseFileFormat = RunPreview(t, "Settlement Account No=1234USD890;Value Date=" & Today.ToString("ddMMyyyy") & ";Customer Reference=REF1;Sector Selection=Domestic;Currency=USD;" & _
+                                                      "Remittance Amount=150.5;Beneficiary Bank=BANK A;Beneficiary A/C No=9876543210;Beneficiary Name=JOHN DOE;Message To Beneficiary=THANKS;Bank Charges=OUR")
         Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
         Dim lines As String() = Generate(t)
         Assert.Equal(1, lines.Length)
         Assert.Equal("1234USD890," & Today.ToString("ddMMyyyy") & ",REF1,Domestic,USD,150.50,,,,,BANK A,,9876543210,JOHN DOE,THANKS,,,OUR,", lines(0))
+    End Sub
+
+    Private Const EPSFields As String = "Record Type H:1!HN|Blank Field H1:17!HN|Reel Sequence:2!HN|Financial Institution:3!HN|Blank Field H2:7!HN|Customer Name:26*!HN|APCA ID:6*!HN|Description of file:12*!HN|Value Date:6*!HN@DDMMYY|Blank Field H3:40!HN|" & _
+        "Record Type D:1|BSB:7*|ACNO:9*|Indicator:1= ,N,W,X,Y|Transaction Code:2*=13,50,53|Amount:10*|Beneficiary:32*|Lodgement Reference:18*|Settlement Account BSB:7*|Settlement Account:9*|Remitter:16*|WHT:8|" & _
+        "Record Type T:1!TN|Filler 1:7!TN|Blank Field T1:12!TN|Total Amount:10!TN|Credit Amount:10!TN|Debit Amount:10!TN|Blank Field T2:24!TN|Record Count:6!TN|Blank Field T3:40!TN|Consolidate Field:35!N"
+
+    <Fact>
+    Public Sub EPS_PreviewAndGenerateFile_WritesHeaderDetailAndTrailerRecords()
+        Dim t As Template = Build("EPS", True, EPSFields)
+        Dim valueDate As String = Today.ToString("ddMMyy")
+        Dim preview As BaseFileFormat = RunPreview(t, "Reel Sequence=01;Financial Institution=WBC;Customer Name=ACME PTY LTD;APCA ID=123456;Description of file=PAYROLL;Value Date=" & valueDate & ";" & _
+                                                      "BSB=062000;ACNO=12345678;Transaction Code=50;Amount=150.50;Beneficiary=JOHN CITIZEN;Lodgement Reference=SALARY;" & _
+                                                      "Settlement Account BSB=062001;Settlement Account=87654321;Remitter=ACME;WHT=00000000;Filler 1=999-999")
+        Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+        Dim lines As String() = Generate(t)
+        Assert.Equal(3, lines.Length)
+        Assert.Equal("0                 01WBC       ACME PTY LTD              123456PAYROLL     " & valueDate & Space(40), lines(0))
+        Assert.Equal("1062-000 12345678 500000015050JOHN CITIZEN                    SALARY            062-00187654321 ACME            00000000", lines(1))
+        Assert.Equal("7999-999            000001505000000150500000000000                        000001" & Space(40), lines(2))
     End Sub
 
     <Fact>
