@@ -124,6 +124,8 @@ Public Class FileFormatTests
     ''' <summary>Runs GenerateFile into the temporary folder and returns the lines written.</summary>
     Private Function Generate(ByVal t As Template) As String()
         Dim output As String = Path.Combine(_folder, "output.txt")
+        t.Preview.SaveLocation = _folder
+        t.Preview.OutputFileName = output
         Assert.True(t.Preview.GenerateFile("tester", "source.xls", output, t.Master))
         Return File.ReadAllLines(output)
     End Function
@@ -168,6 +170,27 @@ Public Class FileFormatTests
         Assert.Equal("0                 01WBC       ACME PTY LTD              123456PAYROLL     " & valueDate & Space(40), lines(0))
         Assert.Equal("1062-000 12345678 500000015050JOHN CITIZEN                    SALARY            062-00187654321 ACME            00000000", lines(1))
         Assert.Equal("7999-999            000001505000000150500000000000                        000001" & Space(40), lines(2))
+    End Sub
+
+    Private Const GCMSPlusFields As String = "Settlement Account No:20*|Value Date:8*@DDMMYYYY|Customer Reference:16|Payment Type/Sector Selection:15*|Currency:3*=USD,SGD|Remittance Amount:15*|Exchange Method:3|Forward Contract Number:16|" & _
+        "Intermediary Bank/Branch/Address:140|Intermediary Bank Master Code:11|Beneficiary Bank/Branch/Address:140|Beneficiary Bank Master Code:11|Beneficiary Account No:34*|Beneficiary Name/Address:140*|Message To Beneficiary:140|" & _
+        "Purpose of Remittance:35|Information To Remitting Bank:140|Bank Charges:3*=OUR,BEN,SHA|Charges Account Number:20|IBAN Flag:1|Option 1:35|Option 2:35|Option 3:35|Option 4:35|Option 5:35|Option 6:35|Option 7:35|Option 8:35|Option 9:35|Option 10:35|" & _
+        "Bene Country:35!N|Bene Name:35!N|Bene Address:105!N|Bene Bank Name:35!N|Bene Bank Address:105!N|Bene Bank Country:35!N|Bene SWIFT BIC:11!N|Intermediary Bank Name:35!N|Intermediary Bank Address:105!N|Intermediary Bank Country:35!N|" & _
+        "Intm SWIFT BIC:11!N|Local Country:35!N|Local Currency:3!N|Temp1:35!N|Temp2:35!N|Holidays URL:35!N|Consolidate Field:35!N"
+
+    <Fact>
+    Public Sub GCMSPlus_PreviewAndGenerateFile_WritesTheFirstThirtyFieldsUpperCased()
+        Dim t As Template = Build("GCMSPlus", False, GCMSPlusFields)
+        Dim valueDate As String = Today.ToString("ddMMyyyy")
+        Dim preview As BaseFileFormat = RunPreview(t, "Settlement Account No=1234USD890;Value Date=" & valueDate & ";Customer Reference=Ref1;Payment Type/Sector Selection=International;Currency=USD;" & _
+                                                      "Remittance Amount=150.5;Beneficiary Account No=9876543210;Bene Name=John Doe;Bene Address=1 Main Street;Bene Country=Singapore;" & _
+                                                      "Bene Bank Name=Bank A;Bene Bank Country=Singapore;Bene SWIFT BIC=ABCDSGSGXXX;Bank Charges=OUR")
+        Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+        Dim lines As String() = Generate(t)
+        Assert.Equal(1, lines.Length)
+        ' Name, address and country of the beneficiary go into one field, 35 characters a line.
+        Assert.Equal("1234USD890," & valueDate & ",REF1,INTERNATIONAL,USD,150.50,,,,,A:ABCDSGSGXXX,,9876543210," & _
+                     "JOHN DOE".PadRight(35) & "1 MAIN STREET".PadRight(70) & "SINGAPORE,,,,OUR,,,,,,,,,,,,", lines(0))
     End Sub
 
     <Fact>

@@ -1316,7 +1316,7 @@ Public Module HelperModule
         Dim row As DataRow
 
         Try
-            giroSegCodeMapping.ReadXml(AppDomain.CurrentDomain.BaseDirectory & "SegmentCodeDescription.xml")
+            giroSegCodeMapping.ReadXml(System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SegmentCodeDescription.xml"))
 
             For Each row In giroSegCodeMapping.Tables(0).Rows
                 giroSegCode = giroSegCode & row.Item("segmentcode").ToString.Trim & ","
@@ -1346,7 +1346,7 @@ Public Module HelperModule
         Dim row As DataRow
 
         Try
-            giroPaymentDescMapping.ReadXml(AppDomain.CurrentDomain.BaseDirectory & "SegmentCodeDescription.xml")
+            giroPaymentDescMapping.ReadXml(System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SegmentCodeDescription.xml"))
             For Each row In giroPaymentDescMapping.Tables(0).Rows
                 giroPaymentDesc = giroPaymentDesc & row.Item("description").ToString.Trim & ","
             Next
@@ -1373,7 +1373,7 @@ Public Module HelperModule
         Dim row As DataRow
 
         Try
-            giroBeneBankSortCode.ReadXml(AppDomain.CurrentDomain.BaseDirectory & "beneficiary.xml")
+            giroBeneBankSortCode.ReadXml(System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "beneficiary.xml"))
 
             For Each row In giroBeneBankSortCode.Tables(0).Rows
                 giroBeneBank = giroBeneBank & row.Item("routing_number").ToString.Trim & ","
@@ -1393,7 +1393,7 @@ Public Module HelperModule
 
 #Region "Structure XML for Bank Holiday and IFSC"
     Public Function IsBankHoliday(ByVal d As Date, ByVal bcode As String) As Boolean
-        Dim bankholidayXML As String = AppDomain.CurrentDomain.BaseDirectory & "BankHolidayPC.xml"
+        Dim bankholidayXML As String = System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BankHolidayPC.xml")
         Dim BankHolidayReader As New XmlTextReader(bankholidayXML)
         BankHolidayReader.XmlResolver = Nothing
         Dim bankHolidayBranchCode As String = ""
@@ -1434,7 +1434,7 @@ Public Module HelperModule
     End Function
 
     Public Function IsValidIFSC(ByVal ifsc As String) As Boolean
-        Dim IFSCXML As String = AppDomain.CurrentDomain.BaseDirectory & "IFSCPC.xml"
+        Dim IFSCXML As String = System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "IFSCPC.xml")
         Dim IFSCReader As New XmlTextReader(IFSCXML)
         IFSCReader.XmlResolver = Nothing
 
@@ -1461,7 +1461,7 @@ Public Module HelperModule
     End Function
 
     Public Function IsValidCountry(ByVal country As String) As Boolean
-        Dim CountryXML As String = AppDomain.CurrentDomain.BaseDirectory & "BankCountry.xml"
+        Dim CountryXML As String = System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BankCountry.xml")
         Dim CountryReader As New XmlTextReader(CountryXML)
         CountryReader.XmlResolver = Nothing
 
@@ -1493,7 +1493,7 @@ Public Module HelperModule
     End Function
 
     Public Function ReadBeneCountry() As String
-        Dim CountryXML As String = AppDomain.CurrentDomain.BaseDirectory & "BankCountry.xml"
+        Dim CountryXML As String = System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BankCountry.xml")
         Dim CountryReader As New XmlTextReader(CountryXML)
         CountryReader.XmlResolver = Nothing
         Dim Value As String = ""
@@ -1531,7 +1531,7 @@ Public Module HelperModule
         Try
             If (ldsIFSCCodes Is Nothing OrElse ldsIFSCCodes.Tables.Count = 0) Then
                 ldsIFSCCodes = New DataSet
-                ldsrIFSC = XmlReader.Create(AppDomain.CurrentDomain.BaseDirectory + "IFSCPC.xml", New XmlReaderSettings())
+                ldsrIFSC = XmlReader.Create(System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "IFSCPC.xml"), New XmlReaderSettings())
                 ldsIFSCCodes.ReadXml(ldsrIFSC)
 
                 ldvIFSCCodes = New DataView(ldsIFSCCodes.Tables("IFSC"))
@@ -1567,7 +1567,7 @@ Public Module HelperModule
         Try
             If (ldsBankHolidays Is Nothing OrElse ldsBankHolidays.Tables.Count = 0) Then
                 ldsBankHolidays = New DataSet
-                ldsrBankHolidays = XmlReader.Create(AppDomain.CurrentDomain.BaseDirectory + "BankHolidayPC.xml", New XmlReaderSettings())
+                ldsrBankHolidays = XmlReader.Create(System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BankHolidayPC.xml"), New XmlReaderSettings())
                 ldsBankHolidays.ReadXml(ldsrBankHolidays)
             End If
 

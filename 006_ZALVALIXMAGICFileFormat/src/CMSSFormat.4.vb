@@ -438,7 +438,7 @@ Partial Public Class CMSSFormat
     Public Function ListOfLatinChar() As String
         Dim ListUnaccept As String = ""
         Dim ListAccept As String = ""
-        Dim filepath As String = AppDomain.CurrentDomain.BaseDirectory & "UnacceptedChar.xml"
+        Dim filepath As String = System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UnacceptedChar.xml")
         Dim reader As New Xml.XmlTextReader(filepath)
         ' No external entities or DTDs are resolved while reading the file.
         reader.XmlResolver = Nothing

@@ -634,7 +634,7 @@ Public Class CWS2_Format
     ''' not fetched. The reader is closed even on failure.
     ''' </summary>
     Private Function ReadATCCodes() As String()
-        Dim filename = AppDomain.CurrentDomain.BaseDirectory + "ATC_Codes.xml"
+        Dim filename = System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ATC_Codes.xml")
         Dim reader As New System.Xml.XmlTextReader(filename)
         reader.XmlResolver = Nothing
 

@@ -535,7 +535,7 @@ Partial Public Class GCMSPlusFormat
         Dim strUnAcceptChar As String = "" ' List of Unacceptable Latin Characters
         Dim strAcceptChar As String = "" ' List of Acceptable Latin Characters
         Dim sFileName As String
-        sFileName = AppDomain.CurrentDomain.BaseDirectory & "UnacceptedChar.xml"
+        sFileName = System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UnacceptedChar.xml")
         Dim rdr As New XmlTextReader(sFileName)
         Try
             While rdr.Read()

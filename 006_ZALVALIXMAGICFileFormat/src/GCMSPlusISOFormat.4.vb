@@ -480,7 +480,7 @@ Partial Public Class GCMSPlusISOFormat
 
         Dim UnacceptedChar As String = ""
         Dim AcceptedChar As String = ""
-        Dim UnacceptedPath As String = AppDomain.CurrentDomain.BaseDirectory & "UnacceptedChar.xml"
+        Dim UnacceptedPath As String = System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UnacceptedChar.xml")
         Dim reader As XmlTextReader = New XmlTextReader(UnacceptedPath)
         ' With no resolver, the XML file cannot pull in external entities or DTDs.
         reader.XmlResolver = Nothing

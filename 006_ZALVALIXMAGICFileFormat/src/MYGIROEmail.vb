@@ -2685,7 +2685,7 @@ Public Class MYGIROEmail
 
 
         Try
-            xmlDS.ReadXml(AppDomain.CurrentDomain.BaseDirectory + "SegmentCodeDescription.xml")
+            xmlDS.ReadXml(System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SegmentCodeDescription.xml"))
 
 
             For Each xmlrows In xmlDS.Tables(0).Rows

@@ -1561,7 +1561,7 @@ Public Class MalaysiaGIROFormat
             Dim settings As New XmlReaderSettings()
             settings.DtdProcessing = DtdProcessing.Prohibit
             settings.XmlResolver = Nothing
-            Using reader As XmlReader = XmlReader.Create(System.AppDomain.CurrentDomain.BaseDirectory + "SegmentCodeDescription.xml", settings)
+            Using reader As XmlReader = XmlReader.Create(System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SegmentCodeDescription.xml"), settings)
                 gb.ReadXml(reader)
             End Using
 

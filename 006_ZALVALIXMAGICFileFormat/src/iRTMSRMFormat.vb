@@ -710,7 +710,7 @@ Public Class iRTMSRMFormat
     Function ListOfLatinChar() As String
         Dim strUnacceptedChar As String = ""
         Dim strAcceptedChar As String = ""
-        Dim file As String = System.AppDomain.CurrentDomain.BaseDirectory + "UnacceptedChar.xml"
+        Dim file As String = System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UnacceptedChar.xml")
         Dim objXmlReader As New XmlTextReader(file)
         ' Stops the reader resolving external DTDs and entities.
         objXmlReader.XmlResolver = Nothing
