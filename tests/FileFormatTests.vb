@@ -30,7 +30,7 @@ Public Class FileFormatTests
 
     ''' <summary>
     ''' One bank field of the master template: "Name", "Name:length", with "*" for mandatory,
-    ''' "!H" for a header field, "!T" for a trailer field, "!N" for Detail "No", "@DDMMYYYY" for the
+    ''' "!H" for a header field, "!T" for a trailer field, "!N" for Detail "No", "!t" for Detail "Transaction", "@DDMMYYYY" for the
     ''' mapped date format and "=value" for the default value (the master template's DataSample takes the same value). Example:
     ''' "Value Date:10*=DD/MM/YYYY". The source table has one column per bank field, same name.
     ''' </summary>
@@ -86,7 +86,7 @@ Public Class FileFormatTests
                 master.MasterTemplateNonFixedDetailCollection.Add(New MasterTemplateNonFixedDetail With { _
                     .Position = position, .FieldName = f(0), .DataType = "Text", .DataLength = CInt(f(1)), .Mandatory = CBool(f(2)), _
                     .DefaultValue = f(4), .DataSample = f(4), .Header = f(3).Contains("H"), .Trailer = f(3).Contains("T"), _
-                    .Detail = IIf(f(3).Contains("N"), "No", "Yes"), .MapSeparator = ""})
+                    .Detail = IIf(f(3).Contains("N"), "No", IIf(f(3).Contains("t"), "Transaction", "Yes")), .MapSeparator = ""})
                 position += 1
             Next
             master.SaveToFile2(Path.Combine(_folder, name & ".mtf"))
@@ -128,6 +128,15 @@ Public Class FileFormatTests
         t.Preview.OutputFileName = output
         Assert.True(t.Preview.GenerateFile("tester", "source.xls", output, t.Master))
         Return File.ReadAllLines(output)
+    End Function
+
+    ''' <summary>Today, or the next Monday when today falls on a weekend.</summary>
+    Private Shared Function NextWeekday() As Date
+        Dim day As Date = Today
+        While day.DayOfWeek = DayOfWeek.Saturday OrElse day.DayOfWeek = DayOfWeek.Sunday
+            day = day.AddDays(1)
+        End While
+        Return day
     End Function
 
     Private Shared Function Errors(ByVal preview As BaseFileFormat) As String
@@ -191,6 +200,45 @@ Public Class FileFormatTests
         ' Name, address and country of the beneficiary go into one field, 35 characters a line.
         Assert.Equal("1234USD890," & valueDate & ",REF1,INTERNATIONAL,USD,150.50,,,,,A:ABCDSGSGXXX,,9876543210," & _
                      "JOHN DOE".PadRight(35) & "1 MAIN STREET".PadRight(70) & "SINGAPORE,,,,OUR,,,,,,,,,,,,", lines(0))
+    End Sub
+
+    Private Const CMSSFields As String = "Settlement Account No. Other Identification:35*!t|Value Date:8*!t@DDMMYYYY|End to End Identification:35!t|Payment Type:35*!t|Currency:35*!t=USD,SGD|Amount:35*!t|" & _
+        "Beneficiary Account No.:35*!t|Beneficiary Name:35*!t|Beneficiary Country:35*!t|Beneficiary Bank BIC:35!t|Beneficiary Bank Country:35*!t|Bank Charges:35*!t=OUR,BEN,SHA|" & _
+        "Advice Contents:35!N|Advice Record:35!N|Beneficiary Address / Street Name:35!N|Beneficiary Bank Address / Street Name:35!N|Beneficiary Bank City / Town Name:35!N|" & _
+        "Beneficiary Bank Country Sub Division:35!N|Beneficiary Bank Department:35!N|Beneficiary Bank District Name:35!N|Beneficiary Bank NCC:35!N|Beneficiary Bank Name:35!N|" & _
+        "Beneficiary Bank Post Code:35!N|Beneficiary Bank Sub Department:35!N|Beneficiary Bank Town Location Name:35!N|Beneficiary City / Town Name:35!N|" & _
+        "Beneficiary Country Of Residence:35!N|Beneficiary Country Sub Division:35!N|Beneficiary Department:35!N|Beneficiary District Name:35!N|Beneficiary LEI:35!N|" & _
+        "Beneficiary Post Code:35!N|Beneficiary Sub Department:35!N|Beneficiary Town Location Name:35!N|Charge Account IBAN:35!N|Charge Account Other Identification:35!N|" & _
+        "Email Address:35!N|Exchange Method:35!N|Forward Contract No.:35!N|IBAN Flag:35!N|Instruction for Debtor Agent:35!N|Intermediary Bank BIC:35!N|" & _
+        "Intermediary Bank City / Town Name:35!N|Intermediary Bank Country:35!N|Intermediary Bank Country Sub Division:35!N|Intermediary Bank Department:35!N|" & _
+        "Intermediary Bank District Name:35!N|Intermediary Bank Name:35!N|Intermediary Bank Post Code:35!N|Intermediary Bank Sub Department:35!N|" & _
+        "Intermediary Bank Town Location Name:35!N|Local Country:35!N|Local Currency:35!N|Message To Beneficiary:35!N|Option 8:35!N|Option 9:35!N|" & _
+        "Purpose Type Intermediary Trade:35!N|Purpose Type Non Trade:35!N|Purpose Type Trade:35!N|Purpose of Remittance (Contents):35!N|Purpose of Remittance (ISO Code):35!N|" & _
+        "Regulatory Reporting (Creditor Agent)1:35!N|Regulatory Reporting (Creditor Agent)10:35!N|Regulatory Reporting (Creditor Agent)2:35!N|" & _
+        "Regulatory Reporting (Creditor Agent)3:35!N|Regulatory Reporting (Creditor Agent)4:35!N|Regulatory Reporting (Creditor Agent)5:35!N|" & _
+        "Regulatory Reporting (Creditor Agent)6:35!N|Regulatory Reporting (Creditor Agent)7:35!N|Regulatory Reporting (Creditor Agent)8:35!N|" & _
+        "Regulatory Reporting (Creditor Agent)9:35!N|Regulatory Reporting (DebtorAgent)1:35!N|Regulatory Reporting (DebtorAgent)10:35!N|Regulatory Reporting (DebtorAgent)11:35!N|" & _
+        "Regulatory Reporting (DebtorAgent)12:35!N|Regulatory Reporting (DebtorAgent)13:35!N|Regulatory Reporting (DebtorAgent)14:35!N|Regulatory Reporting (DebtorAgent)2:35!N|" & _
+        "Regulatory Reporting (DebtorAgent)3:35!N|Regulatory Reporting (DebtorAgent)4:35!N|Regulatory Reporting (DebtorAgent)5:35!N|Regulatory Reporting (DebtorAgent)6:35!N|" & _
+        "Regulatory Reporting (DebtorAgent)7:35!N|Regulatory Reporting (DebtorAgent)8:35!N|Regulatory Reporting (DebtorAgent)9:35!N|Relationship:35!N|Temp1:35!N|Temp2:35!N|" & _
+        "Temp3:35!N|Temp4:35!N|Ultimate Creditor Address / Street Name:35!N|Ultimate Creditor City / Town Name:35!N|Ultimate Creditor Country:35!N|" & _
+        "Ultimate Creditor Country Of Residence:35!N|Ultimate Creditor Country Sub Division:35!N|Ultimate Creditor Department:35!N|Ultimate Creditor District Name:35!N|" & _
+        "Ultimate Creditor LEI:35!N|Ultimate Creditor Name:35!N|Ultimate Creditor Post Code:35!N|Ultimate Creditor Sub Department:35!N|Ultimate Creditor Town Location Name:35!N|" & _
+        "Ultimate Debtor Address / Street Name:35!N|Ultimate Debtor City / Town Name:35!N|Ultimate Debtor Country:35!N|Ultimate Debtor Country Of Residence:35!N|" & _
+        "Ultimate Debtor Country Sub Division:35!N|Ultimate Debtor Department:35!N|Ultimate Debtor District Name:35!N|Ultimate Debtor LEI:35!N|Ultimate Debtor Name:35!N|" & _
+        "Ultimate Debtor Post Code:35!N|Ultimate Debtor Sub Department:35!N|Ultimate Debtor Town Location Name:35!N|Urgent:35!N|Consolidate Field:35!N"
+
+    <Fact>
+    Public Sub CMSS_PreviewAndGenerateFile_WritesTheTransactionFieldsUpperCased()
+        Dim t As Template = Build("CMSS", False, CMSSFields)
+        Dim valueDate As String = NextWeekday().ToString("ddMMyyyy")
+        Dim preview As BaseFileFormat = RunPreview(t, "Settlement Account No. Other Identification=1234567890;Value Date=" & valueDate & ";End to End Identification=Ref1;" & _
+                                                      "Payment Type=International;Currency=USD;Amount=150.5;Beneficiary Account No.=9876543210;Beneficiary Name=John Doe;" & _
+                                                      "Beneficiary City / Town Name=Singapore;Beneficiary Country=SG;Beneficiary Bank BIC=ABCDSGSGXXX;Beneficiary Bank Name=Bank A;" & _
+                                                      "Beneficiary Bank City / Town Name=Singapore;Beneficiary Bank Country=SG;Bank Charges=OUR")
+        Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+        Dim lines As String() = Generate(t)
+        Assert.Equal(New String() {"1234567890," & valueDate & ",REF1,INTERNATIONAL,USD,150.50,9876543210,JOHN DOE,SG,ABCDSGSGXXX,SG,OUR"}, lines)
     End Sub
 
     <Fact>
