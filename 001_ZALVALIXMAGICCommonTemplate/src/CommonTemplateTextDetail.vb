@@ -1723,7 +1723,6 @@ Public Class CommonTemplateTextDetail
     ''' </summary>
     Public Function LoadForMigrationText(ByVal filename As String) As CommonTemplateTextDetail
 
-        Dim objList As New CommonTemplateTextDetailCollection
         Dim serializer As Xml.Serialization.XmlSerializer
         Dim objXmlSettings As New Xml.XmlReaderSettings
         Dim objXmlReader As Xml.XmlReader
@@ -1751,7 +1750,6 @@ Public Class CommonTemplateTextDetail
         mem.Position = 0
 
         'Read from memory stream Xml and deserialize it.
-        'Default: Ignore whitespace. If value is false kung text lang yung sulat at hindi sinimulan sa "<MagicFileTemplate>" magiging whitespace ito kaya ang isusulat nya ay start nya sa whitespace na "  <MagicFileTemplate>" so kung naka true hindi nya isusulat yung mga whitespace.
         objXmlSettings.IgnoreWhitespace = False
         'Create Xml reader base on the settings.
         objXmlReader = Xml.XmlReader.Create(mem, objXmlSettings)
