@@ -241,6 +241,26 @@ Public Class FileFormatTests
         Assert.Equal(New String() {"1234567890," & valueDate & ",REF1,INTERNATIONAL,USD,150.50,9876543210,JOHN DOE,SG,ABCDSGSGXXX,SG,OUR"}, lines)
     End Sub
 
+    Private Const MalaysiaGIROFields As String = "Record Type (H):2!HN=01|AccNo:6*!HN|Name:40*!HN|Value Date:8*!HN@DDMMYYYY|GrandNo:6!HN|GrandAmt:13!HN|" & _
+        "Record Type (D):2=02|Paymode:2=CR|Segment Code:1|Beneficiary Bank:8*|Beneficiary Account Number:17*|Beneficiary Name:40*|Payment Amount:13*=99999999900|Beneficiary ID:20|Payment Description:20|Recipient Reference:20|Consolidate Field:35|" & _
+        "Record Type (A):2=03|New IC No:12|Old IC No:8|EPF Member ID:19|Batch Date:8|Four Spaces:4|Business Number:20|Police/Army ID/Passport:20|Record Type (T):7!TN=9999999|Currency:3!N=MYR"
+
+    <Fact>
+    Public Sub MalaysiaGIRO_PreviewAndGenerateFile_WritesHeaderDetailAndAddendaRecords()
+        Dim t As Template = Build("Malaysia GIRO", True, MalaysiaGIROFields)
+        Dim valueDate As String = NextWeekday().ToString("ddMMyyyy")
+        Dim preview As BaseFileFormat = RunPreview(t, "AccNo=123456;Name=Acme Sdn Bhd;Value Date=" & valueDate & ";Segment Code=N;Beneficiary Bank=12345678;" & _
+                                                      "Beneficiary Account Number=98765432101234567;Beneficiary Name=Ali bin Abu;Payment Amount=150.50;New IC No=800101015555;EPF Member ID=12345678;Batch Date=" & valueDate)
+        Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+        Dim lines As String() = Generate(t)
+        ' Segment N takes its Recipient Reference from SegmentCodeDescription.xml and leaves out the
+        ' Business Number from its addenda record.
+        Assert.Equal(New String() {"01123456" & "ACME SDN BHD".PadRight(40) & valueDate & "000001" & "0000000015050", _
+                                   "02CRN12345678" & "98765432101234567" & "ALI BIN ABU".PadRight(40) & "0000000015050" & Space(40) & "PAYMENT".PadRight(20), _
+                                   "03800101015555" & Space(8) & "12345678".PadRight(19) & valueDate & Space(24), _
+                                   "9999999"}, lines)
+    End Sub
+
     <Fact>
     Public Sub CreateFileFormat_UnknownName_Fails()
         Assert.Throws(Of MagicException)(Function() BaseFileFormat.CreateFileFormat("NO SUCH FORMAT"))
