@@ -1,0 +1,278 @@
+Imports System.IO
+Imports Xunit
+Imports ZALVALIX.MAGIC.Common
+Imports ZALVALIX.MAGIC.UnstructuredFileConverter
+
+''' <summary>
+''' Part 007: definitions built the way the editor screens build them, saved with SaveToFile and
+''' run through Preview and the conversion call the Convert screens make.
+''' </summary>
+Public Class UnstructuredTests
+
+    Private ReadOnly _dir As String = Path.Combine(Path.GetTempPath(), "unstructured-tests-" & Guid.NewGuid.ToString("N"))
+
+    Public Sub New()
+        Directory.CreateDirectory(_dir)
+    End Sub
+
+    Private Shared Function NewIdentifier(ByVal idNo As String, ByVal idString As String, ByVal idType As String, ByVal lineOffset As String) As Identifier
+        Dim id As New Identifier
+        id.IDNo = idNo
+        id.IDString = idString
+        id.IDType = idType
+        id.LineOffset = lineOffset
+        Return id
+    End Function
+
+    ''' <summary>
+    ''' A column as the property box leaves it: Start 0-based, ColNo the field of a delimited line.
+    ''' </summary>
+    Private Shared Function NewColumn(ByVal name As String, ByVal idNo As String, ByVal start As String, ByVal length As String, _
+                                      Optional ByVal repeat As String = "0", Optional ByVal dataType As String = "T", _
+                                      Optional ByVal colNo As String = "0") As Column
+        Dim col As New Column
+        col.ColName = name
+        col.IDNo = idNo
+        col.Start = start
+        col.ColLength = length
+        col.Repeat = repeat
+        col.ColDataType = dataType
+        col.ColNo = colNo
+        col.DataFormat = "Trim"
+        col.ColLineNo = "0"
+        col.DelimColNo = "0"
+        col.MultiLineEnd = ""
+        col.Delimiter = ""
+        col.TextQualifier = ""
+        Return col
+    End Function
+
+    Private Function WriteSource(ByVal name As String, ByVal ParamArray lines() As String) As String
+        Dim file As String = Path.Combine(_dir, name)
+        System.IO.File.WriteAllText(file, String.Join(vbCrLf, lines) & vbCrLf)
+        Return file
+    End Function
+
+    ''' <summary>
+    ''' Saves the definition beside the source and previews it with a fresh converter, as frmMA5002
+    ''' does.
+    ''' </summary>
+    Private Function SaveAndPreview(ByVal converter As UnstructuredFileConverter.UnstructuredFileConverter, ByVal source As String, ByRef errlog As String) As DataTable
+        Dim definition As String = Path.Combine(_dir, Path.GetFileNameWithoutExtension(source) & ".mdt")
+        converter.SourceFile = source
+        converter.DefinitionFile = definition
+        converter.SaveToFile(definition)
+        Return New UnstructuredFileConverter.UnstructuredFileConverter().Preview(definition, source, errlog)
+    End Function
+
+    Private Shared Function Rows(ByVal table As DataTable) As String()
+        Return table.Rows.Cast(Of DataRow)().Select(Function(r) String.Join("|", r.ItemArray.Select(Function(o) o.ToString))).ToArray()
+    End Function
+
+    Private Function FixedWidthBatch(ByVal repeat As String) As UnstructuredFileConverter.UnstructuredFileConverter
+        Dim converter As New UnstructuredFileConverter.UnstructuredFileConverter
+        converter.SourceFileType = "F"
+        converter.IdentifierCollection.Add(NewIdentifier("ID1", "HDR", "H", "0"))
+        converter.IdentifierCollection.Add(NewIdentifier("ID2", "DTL", "D", "0"))
+        converter.IdentifierCollection.Add(NewIdentifier("ID3", "TRL", "T", "0"))
+        converter.ColumnCollection.Add(NewColumn("Batch", "ID1", "4", "7", repeat))
+        converter.ColumnCollection.Add(NewColumn("Account", "ID2", "4", "6"))
+        converter.ColumnCollection.Add(NewColumn("Amount", "ID2", "11", "8", "0", "N"))
+        converter.ColumnCollection.Add(NewColumn("Count", "ID3", "4", "3", repeat))
+        Return converter
+    End Function
+
+    <Fact>
+    Public Sub FixedWidth_HeaderDetailAndTrailerColumnsByStartAndLength()
+        Dim source As String = WriteSource("fixed.txt", "HDR BATCH01 20260101", "DTL ACC001 00100.50", "DTL ACC002 00200.00", "TRL 002")
+        Dim errlog As String = ""
+
+        Dim table As DataTable = SaveAndPreview(FixedWidthBatch("1"), source, errlog)
+
+        Assert.Equal("", errlog)
+        Assert.Equal(New String() {"Line No", "Batch", "Account", "Amount", "Count"}, table.Columns.Cast(Of DataColumn)().Select(Function(c) c.ColumnName).ToArray())
+        Assert.Equal(New String() {"1|BATCH01|ACC001|100.5|002", "2|BATCH01|ACC002|200|002"}, Rows(table))
+    End Sub
+
+    ''' <summary>
+    ''' A second header with a blank batch: No leaves the value on the first row of the header,
+    ''' 1 and 3 spread it over the header's details, 2 also carries it past the blank header.
+    ''' </summary>
+    <Theory>
+    <InlineData("0", "BATCH01,,")>
+    <InlineData("1", "BATCH01,BATCH01,")>
+    <InlineData("2", "BATCH01,BATCH01,BATCH01")>
+    <InlineData("3", "BATCH01,BATCH01,")>
+    Public Sub FixedWidth_RepeatModesOfHeaderColumns(ByVal repeat As String, ByVal expectedBatches As String)
+        Dim source As String = WriteSource("repeat" & repeat & ".txt", "HDR BATCH01 20260101", "DTL ACC001 00100.50", "DTL ACC002 00200.00", _
+                                           "HDR         20260102", "DTL ACC003 00300.00", "TRL 003")
+        Dim errlog As String = ""
+
+        Dim table As DataTable = SaveAndPreview(FixedWidthBatch(repeat), source, errlog)
+
+        Assert.Equal("", errlog)
+        Assert.Equal(expectedBatches, String.Join(",", table.Rows.Cast(Of DataRow)().Select(Function(r) r("Batch").ToString)))
+        Assert.Equal("ACC001,ACC002,ACC003", String.Join(",", table.Rows.Cast(Of DataRow)().Select(Function(r) r("Account").ToString)))
+    End Sub
+
+    ''' <summary>
+    ''' "_" a blank, "?" any non-blank, "@" a letter, "#" a digit, a space any character; the
+    ''' pattern is a prefix test from the start of the line.
+    ''' </summary>
+    <Theory>
+    <InlineData("@#", "X,Y,W")>
+    <InlineData("?_", "Z")>
+    <InlineData("#", "V")>
+    <InlineData(" #", "X,Y,W,V")>
+    <InlineData("@", "X,Y,Z,W")>
+    <InlineData("B2", "Y")>
+    Public Sub FixedWidth_IdentifierPatternRules(ByVal pattern As String, ByVal expected As String)
+        Dim source As String = WriteSource("pattern.txt", "A1 X", "B2 Y", "C  Z", "D3 W", "99 V")
+        Dim converter As New UnstructuredFileConverter.UnstructuredFileConverter
+        converter.SourceFileType = "F"
+        converter.IdentifierCollection.Add(NewIdentifier("ID1", pattern, "D", "0"))
+        converter.ColumnCollection.Add(NewColumn("Value", "ID1", "3", "1"))
+        Dim errlog As String = ""
+
+        Dim table As DataTable = SaveAndPreview(converter, source, errlog)
+
+        Assert.Equal("", errlog)
+        Assert.Equal(expected, String.Join(",", table.Rows.Cast(Of DataRow)().Select(Function(r) r("Value").ToString)))
+    End Sub
+
+    <Fact>
+    Public Sub Delimited_FieldsByColumnNoWithQualifierAndHeaderRepeat()
+        Dim source As String = WriteSource("delimited.csv", "HDR,BATCH01,20260101", "DTL,""ACC,001"",100.50", "DTL,ACC002,200", "TRL,2")
+        Dim converter As New UnstructuredFileConverter.UnstructuredFileConverter
+        converter.SourceFileType = "D"
+        converter.Delimiter = "{,}"
+        converter.TextQualifier = "{""}"
+        converter.ImportFirstLine = "Y"
+        converter.IdentifierCollection.Add(NewIdentifier("ID1", "HDR", "H", "1"))
+        converter.IdentifierCollection.Add(NewIdentifier("ID2", "DTL", "D", "1"))
+        converter.ColumnCollection.Add(NewColumn("Batch", "ID1", "0", "0", "1", "T", "2"))
+        converter.ColumnCollection.Add(NewColumn("Account", "ID2", "0", "0", "0", "T", "2"))
+        converter.ColumnCollection.Add(NewColumn("Amount", "ID2", "0", "0", "0", "N", "3"))
+        Dim errlog As String = ""
+
+        Dim table As DataTable = SaveAndPreview(converter, source, errlog)
+
+        Assert.Equal("", errlog)
+        Assert.Equal(New String() {"1|BATCH01|ACC,001|100.5", "2|BATCH01|ACC002|200"}, Rows(table))
+    End Sub
+
+    Private Shared Function FindDataFile(ByVal ParamArray parts() As String) As String
+        Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        Do Until dir Is Nothing
+            Dim candidate As String = Path.Combine(dir.FullName, Path.Combine(parts))
+            If File.Exists(candidate) Then Return candidate
+            dir = dir.Parent
+        Loop
+        Throw New FileNotFoundException(Path.Combine(parts))
+    End Function
+
+    Private Shared Function ExcelDefinition() As UnstructuredFileConverter.UnstructuredFileConverter
+        Dim converter As New UnstructuredFileConverter.UnstructuredFileConverter
+        converter.SourceFileType = "E"
+        converter.Delimiter = "Sheet1"
+        converter.ImportFirstLine = "Y"
+        converter.IdentifierCollection.Add(NewIdentifier("ID1", "HDR", "H", "1"))
+        converter.IdentifierCollection.Add(NewIdentifier("ID2", "DTL", "D", "1"))
+        converter.ColumnCollection.Add(NewColumn("Batch", "ID1", "0", "0", "1", "T", "2"))
+        converter.ColumnCollection.Add(NewColumn("Account", "ID2", "0", "0", "0", "T", "2"))
+        converter.ColumnCollection.Add(NewColumn("Amount", "ID2", "0", "0", "0", "N", "3"))
+        Return converter
+    End Function
+
+    <Fact>
+    Public Sub Excel_WorksheetReadThroughTheExcelStandIn()
+        Dim source As String = Path.Combine(_dir, "transfers.xlsx")
+        File.Copy(FindDataFile("data", "unstructured", "transfers.xlsx"), source)
+        Dim errlog As String = ""
+
+        Dim table As DataTable = SaveAndPreview(ExcelDefinition(), source, errlog)
+
+        Assert.Equal("", errlog)
+        Assert.Equal(New String() {"1|BATCH01|ACC001|100.5", "2|BATCH01|ACC002|200"}, Rows(table))
+    End Sub
+
+    <Fact>
+    Public Sub Excel_WorkbookThatDoesNotOpenIsReported()
+        Dim source As String = WriteSource("broken.xlsx", "not a workbook")
+        Dim errlog As String = ""
+
+        Dim table As DataTable = SaveAndPreview(ExcelDefinition(), source, errlog)
+
+        Assert.Equal(0, table.Rows.Count)
+        Assert.Contains("Invalid source file.", errlog)
+    End Sub
+
+    <Fact>
+    Public Sub Definition_SavedEncryptedAndLoadedBack()
+        Dim definition As String = Path.Combine(_dir, "saved.mdt")
+        Dim converter As UnstructuredFileConverter.UnstructuredFileConverter = FixedWidthBatch("2")
+        converter.DefinitionDesc = "Batch^file"
+        converter.SourceFile = "batch.txt"
+
+        converter.SaveToFile(definition)
+
+        Dim text As String = File.ReadAllText(definition)
+        Assert.DoesNotContain("IdentifierCollection", text)
+        Assert.Contains("IdentifierCollection", HelperModule.AESDecrypt(text))
+        Assert.False(File.Exists(definition & ".tmp"))
+
+        Dim loaded As New UnstructuredFileConverter.UnstructuredFileConverter
+        loaded.LoadFromFile(definition)
+        Assert.Equal("F", loaded.SourceFileType)
+        Assert.Equal("Batch^file", loaded.DefinitionDesc)
+        Assert.Equal(3, loaded.IdentifierCollection.Count)
+        Assert.Equal("TRL", loaded.IdentifierCollection(2).IDString)
+        Assert.Equal("T", loaded.IdentifierCollection(2).IDType)
+        Assert.Equal(4, loaded.ColumnCollection.Count)
+        Assert.Equal("Amount", loaded.ColumnCollection(2).ColName)
+        Assert.Equal("11", loaded.ColumnCollection(2).Start)
+        Assert.Equal("8", loaded.ColumnCollection(2).ColLength)
+        Assert.Equal("N", loaded.ColumnCollection(2).ColDataType)
+        Assert.Equal("2", loaded.ColumnCollection(0).Repeat)
+    End Sub
+
+    <Fact>
+    Public Sub Convert_WritesTheIntermediateFileAndLogsIt()
+        Dim source As String = WriteSource("convert.txt", "HDR BATCH01 20260101", "DTL ACC001 00100.50", "DTL ACC002 00200.00", "TRL 002")
+        Dim definition As String = Path.Combine(_dir, "convert.mdt")
+        Dim output As String = Path.Combine(_dir, "convert-out.txt")
+        FixedWidthBatch("1").SaveToFile(definition)
+
+        Dim converted As Boolean = New UnstructuredFileConverter.UnstructuredFileConverter().UnstructuredFileConverter( _
+            "BKMASTER", definition, source, output, "D", ";", "{""}")
+
+        Assert.True(converted)
+        Dim lines() As String = File.ReadAllLines(output).Where(Function(l) l <> "").ToArray()
+        Assert.Equal(3, lines.Length)
+        Assert.Contains("Account", lines(0))
+        Assert.Contains("ACC001", lines(1))
+        Assert.Contains("ACC002", lines(2))
+        Dim todayLog As String = DateTime.Now.ToString("yyyyMMdd", HelperModule.enUSCulture) & ".log"
+        Assert.Contains(output, HelperModule.ReadActivityLog(todayLog, False, "BKMASTER"))
+    End Sub
+
+    <Fact>
+    Public Sub SourceMatchingNoIdentifier_IsReportedAndNothingIsWritten()
+        Dim source As String = WriteSource("nomatch.txt", "A1 X", "B2 Y")
+        Dim converter As New UnstructuredFileConverter.UnstructuredFileConverter
+        converter.SourceFileType = "F"
+        converter.IdentifierCollection.Add(NewIdentifier("ID1", "ZZ", "D", "0"))
+        converter.ColumnCollection.Add(NewColumn("Value", "ID1", "3", "1"))
+        Dim errlog As String = ""
+
+        Dim table As DataTable = SaveAndPreview(converter, source, errlog)
+
+        Assert.Equal(0, table.Rows.Count)
+        Assert.Contains("No line of the source file matches an identifier.", errlog)
+        Dim output As String = Path.Combine(_dir, "nomatch-out.txt")
+        Assert.False(New UnstructuredFileConverter.UnstructuredFileConverter().UnstructuredFileConverter( _
+            "BKMASTER", converter.DefinitionFile, source, output, "D", ";", "{""}"))
+        Assert.False(File.Exists(output))
+    End Sub
+
+End Class
