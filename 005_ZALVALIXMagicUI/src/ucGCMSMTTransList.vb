@@ -148,6 +148,9 @@ Public Class ucGCMSMTTransList
             Dim objTransDet As GCMSMTTransactionDetail
             objTransDet = CType(GCMSMTTransactionDetailCollectionBindingSource.AddNew(), GCMSMTTransactionDetail)
             GCMSMTTransactionDetailCollectionBindingSource.EndEdit()
+            ' The new row is the current one: its sequence is its position, and Back on the detail
+            ' screen removes the current row.
+            GCMSMTTransactionDetailCollectionBindingSource.Position = GCMSMTTransactionDetailCollectionBindingSource.Count - 1
 
             ContainerForm.PRecordState = frmGCMSMTBase.eRecordState.ENTRY
             ContainerForm.UcGCMSMTTransDetail1.PopulateTransactionDetailNew(objTransDet)
