@@ -1,7 +1,10 @@
 Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
 Imports Xunit
 Imports ZALVALIX.MAGIC.Common
 Imports ZALVALIX.MAGIC.UnstructuredFileConverter
+Imports ZALVALIX.Magic.UI
 
 ''' <summary>
 ''' Part 007: definitions built the way the editor screens build them, saved with SaveToFile and
@@ -161,7 +164,7 @@ Public Class UnstructuredTests
         Assert.Equal(New String() {"1|BATCH01|ACC,001|100.5", "2|BATCH01|ACC002|200"}, Rows(table))
     End Sub
 
-    Private Shared Function FindDataFile(ByVal ParamArray parts() As String) As String
+    Friend Shared Function FindDataFile(ByVal ParamArray parts() As String) As String
         Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
         Do Until dir Is Nothing
             Dim candidate As String = Path.Combine(dir.FullName, Path.Combine(parts))
@@ -273,6 +276,217 @@ Public Class UnstructuredTests
         Assert.False(New UnstructuredFileConverter.UnstructuredFileConverter().UnstructuredFileConverter( _
             "BKMASTER", converter.DefinitionFile, source, output, "D", ";", "{""}"))
         Assert.False(File.Exists(output))
+    End Sub
+
+End Class
+
+''' <summary>
+''' Template > Create Definition File: frmMA5001 writes the draft, frmMA5003 edits it the way a
+''' user clicks through the tree and the property boxes, and saves the .mdt.
+''' </summary>
+<Collection("WinForms")>
+Public Class UnstructuredScreenTests
+    Implements IDisposable
+
+    Private ReadOnly _dir As String = Path.Combine(Path.GetTempPath(), "unstructured-screen-" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly _forms As New List(Of Form)
+    Private Const AnyMember As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance
+
+    ''' <summary>
+    ''' Closes any modal box the code opens and keeps its text.
+    ''' </summary>
+    Private WithEvents _modalTimer As New Timer With {.Interval = 100}
+    Private ReadOnly _modalTexts As New List(Of String)
+
+    Private Sub CloseModal(ByVal sender As Object, ByVal e As EventArgs) Handles _modalTimer.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+            If f.Modal Then
+                _modalTexts.Add(f.Text & " | " & String.Join(" | ", f.Controls.Cast(Of Control).Select(Function(c) c.Text)))
+                f.Close()
+            End If
+        Next
+    End Sub
+
+    Public Sub New()
+        Directory.CreateDirectory(_dir)
+        _modalTimer.Start()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _modalTimer.Stop()
+        For Each f As Form In _forms
+            f.Dispose()
+        Next
+    End Sub
+
+    Private Shared Function Part(Of T)(ByVal target As Object, ByVal name As String) As T
+        Return CType(target.GetType().GetProperty(name, AnyMember).GetValue(target, Nothing), T)
+    End Function
+
+    Private Shared Sub Click(ByVal target As Object, ByVal handler As String)
+        target.GetType().GetMethod(handler, AnyMember).Invoke(target, New Object() {target, EventArgs.Empty})
+    End Sub
+
+    Private Function WriteSource(ByVal name As String, ByVal ParamArray lines() As String) As String
+        Dim file As String = Path.Combine(_dir, name)
+        System.IO.File.WriteAllText(file, String.Join(vbCrLf, lines) & vbCrLf)
+        Return file
+    End Function
+
+    ''' <summary>
+    ''' frmMA5001 as New opens it: the source is picked and Next writes the ".mdt.new" draft.
+    ''' </summary>
+    Private Function NewDraft(ByVal source As String) As UnstructuredFileConverter.UnstructuredFileConverter
+        Dim setup As New frmMA5001
+        _forms.Add(setup)
+        Part(Of TextBox)(setup, "SourceFileTextBox").Text = source
+        Part(Of TextBox)(setup, "DefinitionDescriptionTextBox").Text = "Transfers"
+        Click(setup, "btnNext_Click")
+        Assert.Equal(DialogResult.OK, setup.DialogResult)
+        Return setup.unstructuredFileConverter
+    End Function
+
+    ''' <summary>
+    ''' frmMA5003 opened as frmMA5000 opens it, shown so that its controls load.
+    ''' </summary>
+    Private Function OpenEditor(ByVal converter As UnstructuredFileConverter.UnstructuredFileConverter, _
+                                ByVal original As UnstructuredFileConverter.UnstructuredFileConverter) As frmMA5003
+        Dim editor As New frmMA5003
+        _forms.Add(editor)
+        editor.UserID = "BKMASTER"
+        editor.definationFilePath = converter.DefinitionFile
+        editor.unstructuredFileConverter = converter
+        editor.originalUnstructuredFileConverter = original
+        editor.Show()
+        Application.DoEvents()
+        Return editor
+    End Function
+
+    Private Shared Sub AddIdentifier(ByVal editor As frmMA5003, ByVal pattern As String, ByVal typeName As String)
+        editor.CreateNewIdentifier()
+        Part(Of TextBox)(Part(Of Object)(editor, "UcTextEditor1"), "patternTextBox").Text = pattern
+        Part(Of ComboBox)(Part(Of Object)(editor, "UcIdentifierProperty1"), "TypeComboBox").Text = typeName
+    End Sub
+
+    ''' <summary>
+    ''' A column of the current identifier, with its start (as shown, from 1) and length keyed in.
+    ''' </summary>
+    Private Shared Sub AddColumn(ByVal editor As frmMA5003, ByVal idNo As String, ByVal name As String, ByVal start As String, ByVal length As String, _
+                                 Optional ByVal dataType As String = "Text")
+        editor.CreateNewColumn(idNo)
+        Dim box As Object = Part(Of Object)(editor, "UcColumnsProperty1")
+        Part(Of TextBox)(box, "NameTextBox").Text = name
+        Part(Of ComboBox)(box, "DataTypeComboBox").Text = dataType
+        Part(Of TextBox)(box, "StartTextBox").Text = start
+        Part(Of TextBox)(box, "LengthTextBox").Text = length
+    End Sub
+
+    Private Shared Function Rows(ByVal table As DataTable) As String()
+        Return table.Rows.Cast(Of DataRow)().Select(Function(r) String.Join("|", r.ItemArray.Select(Function(o) o.ToString))).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub FixedWidthDefinition_CreatedSavedEditedAndPreviewed()
+        Dim source As String = WriteSource("batch.txt", "HDR BATCH01 20260101", "DTL ACC001 00100.50", "DTL ACC002 00200.00", "TRL 002")
+        Dim converter As UnstructuredFileConverter.UnstructuredFileConverter = NewDraft(source)
+        Assert.Equal("F", converter.SourceFileType)
+        Assert.True(File.Exists(Path.Combine(_dir, "batch.mdt.new")))
+
+        ' Create: a header and a detail identifier with their columns, then Save.
+        Dim editor As frmMA5003 = OpenEditor(converter, Nothing)
+        AddIdentifier(editor, "HDR", "Header")
+        AddColumn(editor, "ID1", "Batch", "5", "7")
+        Part(Of ComboBox)(Part(Of Object)(editor, "UcColumnsProperty1"), "RepeatComboBox").Text = "Yes, repeat when imported value is blank"
+        AddIdentifier(editor, "DTL", "Detail")
+        AddColumn(editor, "ID2", "Account", "5", "6")
+        AddColumn(editor, "ID2", "Amount", "12", "8", "Numeric")
+        Assert.True(editor.CloseEditing())
+        Assert.Equal("", editor.CheckDefinition())
+        Dim definition As String = editor.GetTargetFile()
+        editor.SaveDefinition(definition)
+
+        Assert.Equal(Path.Combine(_dir, "batch.mdt"), definition)
+        Assert.False(File.Exists(Path.Combine(_dir, "batch.mdt.new")))
+        Dim errlog As String = ""
+        Dim table As DataTable = New UnstructuredFileConverter.UnstructuredFileConverter().Preview(definition, source, errlog)
+        Assert.Equal("", errlog)
+        Assert.Equal(New String() {"1|BATCH01|ACC001|100.5", "2|BATCH01|ACC002|200"}, Rows(table))
+        Dim todayLog As String = DateTime.Now.ToString("yyyyMMdd", HelperModule.enUSCulture) & ".log"
+        Assert.Contains(definition, HelperModule.ReadActivityLog(todayLog, False, "BKMASTER"))
+
+        ' Edit: frmMA5000 works on a ".edit" copy; the account column is shortened and saved.
+        Dim edited As New UnstructuredFileConverter.UnstructuredFileConverter
+        edited.LoadFromFile(definition)
+        Dim original As New UnstructuredFileConverter.UnstructuredFileConverter
+        CloneUnstructuredFileConverter(edited, original)
+        File.Copy(definition, definition & ".edit")
+        edited.DefinitionFile = definition & ".edit"
+        Dim editor2 As frmMA5003 = OpenEditor(edited, original)
+        editor2.SelectObject(edited.ColumnCollection(1))
+        Part(Of TextBox)(Part(Of Object)(editor2, "UcColumnsProperty1"), "LengthTextBox").Text = "3"
+        Assert.True(editor2.CloseEditing())
+        editor2.SaveDefinition(editor2.GetTargetFile())
+
+        Assert.False(File.Exists(definition & ".edit"))
+        table = New UnstructuredFileConverter.UnstructuredFileConverter().Preview(definition, source, errlog)
+        Assert.Equal(New String() {"1|BATCH01|ACC|100.5", "2|BATCH01|ACC|200"}, Rows(table))
+        Assert.Empty(_modalTexts)
+    End Sub
+
+    <Fact>
+    Public Sub FixedWidthDefinition_OverlappingColumnsAreReported()
+        Dim source As String = WriteSource("overlap.txt", "DTL ACC001 00100.50")
+        Dim editor As frmMA5003 = OpenEditor(NewDraft(source), Nothing)
+        AddIdentifier(editor, "DTL", "Detail")
+        AddColumn(editor, "ID1", "Account", "5", "6")
+        AddColumn(editor, "ID1", "Amount", "10", "8")
+        Assert.True(editor.CloseEditing())
+
+        Assert.Contains("Column 'Account' overlaps column 'Amount'", editor.CheckDefinition())
+    End Sub
+
+    <Fact>
+    Public Sub DelimitedDefinition_GridEditorMakesTheColumns()
+        Dim source As String = WriteSource("transfers.csv", "DTL,ACC001,100.50", "DTL,ACC002,200")
+        Dim converter As UnstructuredFileConverter.UnstructuredFileConverter = NewDraft(source)
+        Part(Of ComboBox)(New frmMA5001, "SourceFileTypeComboBox").Dispose()
+        converter.SourceFileType = "D"
+        Dim editor As frmMA5003 = OpenEditor(converter, Nothing)
+        Dim grid As Object = Part(Of Object)(editor, "UcGridEditor1")
+
+        Part(Of ComboBox)(grid, "DelimiterComboBox").Text = "{,}"
+        Assert.Equal(1, converter.IdentifierCollection.Count)
+        Assert.Equal(3, converter.ColumnCollection.Count)
+        Part(Of TextBox)(grid, "PatternTextBox").Text = "DTL"
+        Assert.True(editor.CloseEditing())
+        editor.SaveDefinition(editor.GetTargetFile())
+
+        Dim errlog As String = ""
+        Dim table As DataTable = New UnstructuredFileConverter.UnstructuredFileConverter().Preview(editor.GetTargetFile(), source, errlog)
+        Assert.Equal("", errlog)
+        Assert.Equal(New String() {"1|DTL|ACC001|100.50", "2|DTL|ACC002|200"}, Rows(table))
+    End Sub
+
+    <Fact>
+    Public Sub ExcelDefinition_GridEditorReadsTheWorksheet()
+        Dim source As String = Path.Combine(_dir, "transfers.xlsx")
+        File.Copy(UnstructuredTests.FindDataFile("data", "unstructured", "transfers.xlsx"), source)
+        Dim converter As UnstructuredFileConverter.UnstructuredFileConverter = NewDraft(source)
+        Assert.Equal("E", converter.SourceFileType)
+        Dim editor As frmMA5003 = OpenEditor(converter, Nothing)
+        Dim grid As Object = Part(Of Object)(editor, "UcGridEditor1")
+
+        Assert.Equal("Sheet1", Part(Of ComboBox)(grid, "SheetComboBox").Text)
+        Assert.Equal(1, converter.IdentifierCollection.Count)
+        Assert.Equal(3, converter.ColumnCollection.Count)
+        Part(Of TextBox)(grid, "PatternTextBox").Text = "DTL"
+        Assert.True(editor.CloseEditing())
+        editor.SaveDefinition(editor.GetTargetFile())
+
+        Dim errlog As String = ""
+        Dim table As DataTable = New UnstructuredFileConverter.UnstructuredFileConverter().Preview(editor.GetTargetFile(), source, errlog)
+        Assert.Equal("", errlog)
+        Assert.Equal(New String() {"1|DTL|ACC001|100.5", "2|DTL|ACC002|200"}, Rows(table))
     End Sub
 
 End Class

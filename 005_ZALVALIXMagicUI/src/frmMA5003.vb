@@ -165,11 +165,11 @@ Public Class frmMA5003
 
     Private Sub btnDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDelete.Click
         Dim node As TreeNode = DefinitionTreeView.SelectedNode
-        If node Is Nothing OrElse node.Tag Is Nothing Then Exit Sub
+        If GetNodeObject(node) Is Nothing Then Exit Sub
 
         If MessageBox.Show("Do you want to delete " & node.Text & "?", "Unstructured File Converter", _
                            MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.Yes Then
-            DeleteObject(node.Tag)
+            DeleteObject(GetNodeObject(node))
         End If
     End Sub
 
@@ -185,10 +185,25 @@ Public Class frmMA5003
 
     Private Sub DefinitionTreeView_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles DefinitionTreeView.AfterSelect
         If _isLoading Then Exit Sub
-        If e.Node.Tag IsNot Nothing Then
-            ShowObject(e.Node.Tag)
+        Dim nodeObject As Object = GetNodeObject(e.Node)
+        If nodeObject IsNot Nothing Then
+            ShowObject(nodeObject)
         End If
     End Sub
+
+    ''' <summary>
+    ''' The n-th node under a root stands for the n-th identifier or column, also when the grid
+    ''' editor rebuilds the nodes itself (RefreshIdentifierColumnCollection).
+    ''' </summary>
+    Private Function GetNodeObject(ByVal node As TreeNode) As Object
+        If node Is Nothing OrElse node.Parent Is Nothing Then Return Nothing
+        If node.Parent.Name = "IdentifiersRootNode" AndAlso node.Index < unstructuredFileConverter.IdentifierCollection.Count Then
+            Return unstructuredFileConverter.IdentifierCollection(node.Index)
+        ElseIf node.Parent.Name = "ColumnsRootNode" AndAlso node.Index < unstructuredFileConverter.ColumnCollection.Count Then
+            Return unstructuredFileConverter.ColumnCollection(node.Index)
+        End If
+        Return Nothing
+    End Function
 
     ''' <summary>
     ''' Node texts follow the grid editor's: "ID1 || [ pattern , Detail ]" and
@@ -212,10 +227,10 @@ Public Class frmMA5003
         identifierRoot.Nodes.Clear()
         columnRoot.Nodes.Clear()
         For Each bIdentifier As Identifier In unstructuredFileConverter.IdentifierCollection
-            identifierRoot.Nodes.Add(GetNodeText(bIdentifier)).Tag = bIdentifier
+            identifierRoot.Nodes.Add(GetNodeText(bIdentifier))
         Next
         For Each bColumn As Column In unstructuredFileConverter.ColumnCollection
-            columnRoot.Nodes.Add(GetNodeText(bColumn)).Tag = bColumn
+            columnRoot.Nodes.Add(GetNodeText(bColumn))
         Next
         DefinitionTreeView.ExpandAll()
         _isLoading = wasLoading
@@ -224,7 +239,7 @@ Public Class frmMA5003
     Private Sub RefreshNodeTexts()
         For Each rootNode As TreeNode In DefinitionTreeView.Nodes
             For Each node As TreeNode In rootNode.Nodes
-                node.Text = GetNodeText(node.Tag)
+                If GetNodeObject(node) IsNot Nothing Then node.Text = GetNodeText(GetNodeObject(node))
             Next
         Next
     End Sub
@@ -235,7 +250,7 @@ Public Class frmMA5003
     Public Sub SelectObject(ByVal nodeObject As Object)
         For Each rootNode As TreeNode In DefinitionTreeView.Nodes
             For Each node As TreeNode In rootNode.Nodes
-                If node.Tag Is nodeObject Then
+                If GetNodeObject(node) Is nodeObject Then
                     If DefinitionTreeView.SelectedNode Is node Then
                         ShowObject(nodeObject)
                     Else
