@@ -336,10 +336,11 @@ Public Class UnstructuredScreenTests
     ''' <summary>
     ''' frmMA5001 as New opens it: the source is picked and Next writes the ".mdt.new" draft.
     ''' </summary>
-    Private Function NewDraft(ByVal source As String) As UnstructuredFileConverter.UnstructuredFileConverter
+    Private Function NewDraft(ByVal source As String, Optional ByVal fileType As String = Nothing) As UnstructuredFileConverter.UnstructuredFileConverter
         Dim setup As New frmMA5001
         _forms.Add(setup)
         Part(Of TextBox)(setup, "SourceFileTextBox").Text = source
+        If fileType IsNot Nothing Then Part(Of ComboBox)(setup, "SourceFileTypeComboBox").Text = fileType
         Part(Of TextBox)(setup, "DefinitionDescriptionTextBox").Text = "Transfers"
         Click(setup, "btnNext_Click")
         Assert.Equal(DialogResult.OK, setup.DialogResult)
@@ -448,9 +449,8 @@ Public Class UnstructuredScreenTests
     <Fact>
     Public Sub DelimitedDefinition_GridEditorMakesTheColumns()
         Dim source As String = WriteSource("transfers.csv", "DTL,ACC001,100.50", "DTL,ACC002,200")
-        Dim converter As UnstructuredFileConverter.UnstructuredFileConverter = NewDraft(source)
-        Part(Of ComboBox)(New frmMA5001, "SourceFileTypeComboBox").Dispose()
-        converter.SourceFileType = "D"
+        Dim converter As UnstructuredFileConverter.UnstructuredFileConverter = NewDraft(source, "Delimited File")
+        Assert.Equal("D", converter.SourceFileType)
         Dim editor As frmMA5003 = OpenEditor(converter, Nothing)
         Dim grid As Object = Part(Of Object)(editor, "UcGridEditor1")
 

@@ -58,19 +58,24 @@ Public Class ucTextEditor
     ''' no sample yet. A change repaints and renumbers the visible lines.
     ''' </summary>
     Private Sub CheckVertical(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles VerticalTimer.Tick
-        If currentVertical = -1 Then
-            currentVertical = GetScrollPos(WorkShopTextBox.Handle, SB_VERT)
-        Else
-            If currentVertical <> GetScrollPos(WorkShopTextBox.Handle, SB_VERT) Then
-                ' During an Rtf swap the change is left unrecorded, so a later tick handles it.
-                If _StillSroll Then Exit Sub
-                LineNoPictureBox.Invalidate()
-                SearchPattenTextInHideView()
-                RepairLineNoArray()
-                LineNoPictureBox.Invalidate()
+        Try
+            If currentVertical = -1 Then
                 currentVertical = GetScrollPos(WorkShopTextBox.Handle, SB_VERT)
+            Else
+                If currentVertical <> GetScrollPos(WorkShopTextBox.Handle, SB_VERT) Then
+                    ' During an Rtf swap the change is left unrecorded, so a later tick handles it.
+                    If _StillSroll Then Exit Sub
+                    LineNoPictureBox.Invalidate()
+                    SearchPattenTextInHideView()
+                    RepairLineNoArray()
+                    LineNoPictureBox.Invalidate()
+                    currentVertical = GetScrollPos(WorkShopTextBox.Handle, SB_VERT)
+                End If
             End If
-        End If
+        Catch ex As TypeLoadException
+            ' user32 exists on Windows only; elsewhere there is no position to poll.
+            VerticalTimer.Enabled = False
+        End Try
 
     End Sub
     Private Sub pbLineNo_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles LineNoPictureBox.Paint
@@ -85,14 +90,18 @@ Public Class ucTextEditor
         If _StillSroll Then Exit Sub
         If vStillProcessInPaint Then Exit Sub
         RulerPictureBox.Invalidate()
-        Dim vCurrentHorizontal As Integer = GetScrollPos(WorkShopTextBox.Handle, SB_HORZ)
-        ' Keeps the pattern box scrolled in step with the editor, so the pattern stays under the
-        ' same text columns.
-        SetScrollPos(patternTextBox.Handle, SB_HORZ, vCurrentHorizontal, True)
-        ' The low word of wParam is SB_THUMBPOSITION (4) and the high word is the position, e.g.
-        ' position 12 gives 4 + 786432. SetScrollPos only moves the thumb; this message scrolls
-        ' the content to match.
-        SendMessage(patternTextBox.Handle, WM_HSCROLL, 4 + 65536 * vCurrentHorizontal, 0)
+        Try
+            Dim vCurrentHorizontal As Integer = GetScrollPos(WorkShopTextBox.Handle, SB_HORZ)
+            ' Keeps the pattern box scrolled in step with the editor, so the pattern stays under the
+            ' same text columns.
+            SetScrollPos(patternTextBox.Handle, SB_HORZ, vCurrentHorizontal, True)
+            ' The low word of wParam is SB_THUMBPOSITION (4) and the high word is the position, e.g.
+            ' position 12 gives 4 + 786432. SetScrollPos only moves the thumb; this message scrolls
+            ' the content to match.
+            SendMessage(patternTextBox.Handle, WM_HSCROLL, 4 + 65536 * vCurrentHorizontal, 0)
+        Catch ex As TypeLoadException
+            ' user32 exists on Windows only; elsewhere the pattern box is not scrolled along.
+        End Try
     End Sub
     Private Sub pbRuler_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles RulerPictureBox.Paint
         DrawRichRuler(e.Graphics)
@@ -127,12 +136,16 @@ Public Class ucTextEditor
         Exit Sub
     End Sub
     Private Sub SaveCurrentScrollPosition(ByVal isVertical As Boolean, ByVal isHorizontal As Boolean)
-        If isVertical = True Then
-            vCrrHorz = GetScrollPos(WorkShopTextBox.Handle, SB_HORZ)
-        End If
-        If isHorizontal = True Then
-            vCrrVer = GetScrollPos(WorkShopTextBox.Handle, SB_VERT)
-        End If
+        Try
+            If isVertical = True Then
+                vCrrHorz = GetScrollPos(WorkShopTextBox.Handle, SB_HORZ)
+            End If
+            If isHorizontal = True Then
+                vCrrVer = GetScrollPos(WorkShopTextBox.Handle, SB_VERT)
+            End If
+        Catch ex As TypeLoadException
+            ' user32 exists on Windows only; elsewhere the scroll position is not kept.
+        End Try
 
     End Sub
 
@@ -140,14 +153,18 @@ Public Class ucTextEditor
     ''' Both the thumb and the content are moved; setting the thumb alone would not scroll the text.
     ''' </summary>
     Private Sub BackCurrentScrollPosition(ByVal isVertical As Boolean, ByVal isHorizontal As Boolean)
-        If isVertical = True Then
-            SetScrollPos(WorkShopTextBox.Handle, SB_VERT, vCrrVer, True)
-            SendMessage(WorkShopTextBox.Handle, WM_VSCROLL, 4 + 65536 * vCrrVer, 0)
-        End If
-        If isHorizontal = True Then
-            SetScrollPos(WorkShopTextBox.Handle, SB_HORZ, vCrrHorz, True)
-            SendMessage(WorkShopTextBox.Handle, WM_HSCROLL, 4 + 65536 * vCrrHorz, 0)
-        End If
+        Try
+            If isVertical = True Then
+                SetScrollPos(WorkShopTextBox.Handle, SB_VERT, vCrrVer, True)
+                SendMessage(WorkShopTextBox.Handle, WM_VSCROLL, 4 + 65536 * vCrrVer, 0)
+            End If
+            If isHorizontal = True Then
+                SetScrollPos(WorkShopTextBox.Handle, SB_HORZ, vCrrHorz, True)
+                SendMessage(WorkShopTextBox.Handle, WM_HSCROLL, 4 + 65536 * vCrrHorz, 0)
+            End If
+        Catch ex As TypeLoadException
+            ' user32 exists on Windows only; elsewhere the scroll position is not kept.
+        End Try
 
     End Sub
     Private Sub PatternTextChange(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles patternTextBox.TextChanged
