@@ -249,18 +249,18 @@ Imports System.Data.OleDb
     ''' Writes the output and logs the export only when the conversion produced no message at all,
     ''' and returns True in that case.
     ''' </summary>
-    Public Function ImportFile(ByVal user As String, ByVal dfilename As String, ByVal sourcefilename As String, _
+    Public Function UnstructuredFileConverter(ByVal user As String, ByVal dfilename As String, ByVal sourcefilename As String, _
                                ByVal outputfilepath As String, ByVal fileformat As String, _
                                ByVal delimitertext As String, ByVal txtqualifier As String) As Boolean
         Dim dtable As New DataTable
         Dim errortext As String
-        ImportFile = False
+        UnstructuredFileConverter = False
         errortext = ""
         dtable = FileConverter(dfilename, sourcefilename, errortext)
         If errortext = "" Then
             OutputfileCreation(dfilename, dtable, outputfilepath, fileformat, delimitertext, txtqualifier)
 
-            ImportFile = True
+            UnstructuredFileConverter = True
             ' The logged count is the number of output rows.
             HelperModule.Log_ConvertSourceFile(user, sourcefilename,
                                 outputfilepath, dtable.Rows.Count.ToString, Nothing)
@@ -499,7 +499,7 @@ Imports System.Data.OleDb
 
         xmlDataTable = New DataTable
 
-        ' A definition without columns returns an empty table and an error message, so ImportFile
+        ' A definition without columns returns an empty table and an error message, so UnstructuredFileConverter
         ' writes nothing.
         If xmlCol.Rows.Count = 0 Then
             errlog = "No column is defined." & vbNewLine
@@ -527,9 +527,16 @@ Imports System.Data.OleDb
                 Dim tmpexcelDataTable As DataTable = ReadWorkSheet2(sourcefilename, errlogtxt)
                 errlog = errlog & errlogtxt
                 textfile = Nothing
+                ' A workbook that does not open gives Nothing, with "Invalid source file." logged.
+                If tmpexcelDataTable Is Nothing Then Return xmlDataTable
                 DelimitedAndExcelFileConverter(textfile, tmpexcelDataTable, xmlId, xmlCK, xmlDataTable, errlog)
         End Select
 
+        ' A source in which no line matches an identifier gives no rows; it is reported so that
+        ' nothing empty is written.
+        If xmlDataTable.Rows.Count = 0 And errlog = "" Then
+            errlog = "No line of the source file matches an identifier." & vbNewLine
+        End If
 
         FileConverter = xmlDataTable
 
@@ -948,7 +955,7 @@ Imports System.Data.OleDb
                                     Else
                                         ' Non-numeric text is kept as it is. It is logged against
                                         ' the output row number it will get (Count + 1), not the
-                                        ' source line number. Any logged message makes ImportFile
+                                        ' source line number. Any logged message makes UnstructuredFileConverter
                                         ' skip the export.
                                         errlog = errlog & "Line " & (xmlDataTable.Rows.Count + 1).ToString & " Column '" & colName & "' should be numeric." & vbNewLine
                                         startLinestring = startLinestring.ToString
@@ -2017,7 +2024,7 @@ Imports System.Data.OleDb
                             ' Drops the five-character prefix and the final character, so
                             ' "<LINE3,2>" leaves "3,2".
                             startidstring1 = Mid(startidstring1, 6, (startidstring1.Length - 6))
-                            idLineArr = Split(startidstring1, ",")
+                            idLineArr = Strings.Split(startidstring1, ",")
 
                             If i = 0 Then
                                 Try
@@ -2480,7 +2487,7 @@ Imports System.Data.OleDb
                 ' Otherwise, MultiLineEnd from its 12th character on is a comma-separated list of
                 ' IDNo values that end the block. Lines matching other identifiers that are not in
                 ' the list are still appended.
-                multilineEndarr = Split(Mid(multilineEnd, 12, (multilineEnd.Length - 10)), ",")
+                multilineEndarr = Strings.Split(Mid(multilineEnd, 12, (multilineEnd.Length - 10)), ",")
 
                 If multilineEndarr.Length = 0 Then
                     multilineEndarr(0) = Mid(multilineEnd, 12, (multilineEnd.Length - 10))

@@ -1,0 +1,269 @@
+Imports System.IO
+Imports System.Reflection
+Imports Xunit
+Imports ZALVALIX.MAGIC.Common
+Imports ZALVALIX.MAGIC.CommonTemplate
+Imports ZALVALIX.MAGIC.MasterTemplate
+Imports ZALVALIX.MAGIC.FileFormat
+
+''' <summary>
+''' Output formats of part 006: a master template saved in a temporary master template folder and a
+''' common template over a small source table go through BaseFileFormat.CreateFileFormat,
+''' DoPreview and GenerateFile, as the conversion screens join them.
+''' </summary>
+Public Class FileFormatTests
+    Implements IDisposable
+
+    Private ReadOnly _folder As String = Path.Combine(Path.GetTempPath(), "p006-" & Guid.NewGuid.ToString("N"))
+
+    Public Sub New()
+        Directory.CreateDirectory(_folder)
+        MasterTemplateSharedFunction._masterTemplateViewFolder = _folder
+        MasterTemplateSharedFunction._masterTemplateFileExtension = ".mtf"
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(_folder, True)
+    End Sub
+
+#Region "Template builder"
+
+    ''' <summary>
+    ''' One bank field of the master template: "Name", "Name:length", with "*" for mandatory,
+    ''' "!H" for a header field, "!T" for a trailer field, "!N" for Detail "No", "!t" for Detail "Transaction", "@DDMMYYYY" for the
+    ''' mapped date format and "=value" for the default value (the master template's DataSample takes the same value). Example:
+    ''' "Value Date:10*=DD/MM/YYYY". The source table has one column per bank field, same name.
+    ''' </summary>
+    Private Class Template
+        Public Format As String
+        Public Fixed As Boolean
+        Public Fields As New List(Of String())   ' name, length, mandatory, flags, default, date format
+        Public Master As Object
+        Public Preview As BaseFileFormat
+        Public DataModel As CommonTemplateExcelDetail
+    End Class
+
+    Private Function Build(ByVal format As String, ByVal fixed As Boolean, ByVal fields As String) As Template
+        Dim t As New Template With {.Format = format, .Fixed = fixed}
+        For Each spec As String In fields.Split("|"c)
+            Dim defaultValue As String = ""
+            If spec.Contains("=") Then defaultValue = spec.Substring(spec.IndexOf("="c) + 1) : spec = spec.Substring(0, spec.IndexOf("="c))
+            Dim dateFormat As String = ""
+            If spec.Contains("@") Then dateFormat = spec.Substring(spec.IndexOf("@"c) + 1) : spec = spec.Substring(0, spec.IndexOf("@"c))
+            Dim flags As String = ""
+            If spec.Contains("!") Then flags = spec.Substring(spec.IndexOf("!"c) + 1) : spec = spec.Substring(0, spec.IndexOf("!"c))
+            Dim mandatory As Boolean = spec.EndsWith("*")
+            spec = spec.TrimEnd("*"c)
+            Dim length As String = "35"
+            If spec.Contains(":") Then length = spec.Substring(spec.LastIndexOf(":"c) + 1) : spec = spec.Substring(0, spec.LastIndexOf(":"c))
+            t.Fields.Add(New String() {spec, length, mandatory.ToString, flags, defaultValue, dateFormat})
+        Next
+        Return t
+    End Function
+
+    ''' <summary>
+    ''' Saves the master template, maps every bank field to its own source column, fills the
+    ''' source table with rows ("Field=value;Field=value", other fields empty) and runs DoPreview.
+    ''' </summary>
+    Private Function RunPreview(ByVal t As Template, ByVal ParamArray rows() As String) As BaseFileFormat
+        Dim name As String = t.Format.Replace(" ", "") & "Test"
+        If t.Fixed Then
+            Dim master As New MasterTemplateFixed With {.TemplateName = name, .OutputFormat = t.Format, .TemplateStatus = True}
+            Dim position As Integer = 1
+            For Each f As String() In t.Fields
+                master.MasterTemplateFixedDetailCollection.Add(New MasterTemplateFixedDetail With { _
+                    .Position = position, .FieldName = f(0), .DataType = "Text", .DataLength = CInt(f(1)), .Mandatory = CBool(f(2)), _
+                    .DefaultValue = f(4), .DataSample = f(4), .Header = f(3).Contains("H"), .Trailer = f(3).Contains("T"), _
+                    .Detail = IIf(f(3).Contains("N"), "No", "Yes"), .IncludeDecimal = "No", .DecimalSeparator = "", .MapSeparator = ""})
+                position += CInt(f(1))
+            Next
+            master.SaveToFile2(Path.Combine(_folder, name & ".mtf"), "")
+            t.Master = master
+        Else
+            Dim master As New MasterTemplateNonFixed With {.TemplateName = name, .OutputFormat = t.Format, .TemplateStatus = True, .EnclosureCharacter = ""}
+            Dim position As Integer = 1
+            For Each f As String() In t.Fields
+                master.MasterTemplateNonFixedDetailCollection.Add(New MasterTemplateNonFixedDetail With { _
+                    .Position = position, .FieldName = f(0), .DataType = "Text", .DataLength = CInt(f(1)), .Mandatory = CBool(f(2)), _
+                    .DefaultValue = f(4), .DataSample = f(4), .Header = f(3).Contains("H"), .Trailer = f(3).Contains("T"), _
+                    .Detail = IIf(f(3).Contains("N"), "No", IIf(f(3).Contains("t"), "Transaction", "Yes")), .MapSeparator = ""})
+                position += 1
+            Next
+            master.SaveToFile2(Path.Combine(_folder, name & ".mtf"))
+            t.Master = master
+        End If
+
+        Dim model As New CommonTemplateExcelDetail
+        model.OutputTemplate = t.Format
+        Dim source As New DataTable("SourceData")
+        For Each f As String() In t.Fields
+            source.Columns.Add(f(0), GetType(String))
+            Dim bankField As New MapBankField With {.BankField = f(0), .DataLength = CInt(f(1)), .Mandatory = CBool(f(2)), _
+                                                    .DefaultValue = f(4), .BankSampleValue = f(4), .MapSeparator = "", .DateFormat = f(5), .DataType = "Text"}
+            bankField.MappedSourceFields.Add(New MapSourceField With {.SourceFieldName = f(0)})
+            model.MapBankFields.Add(bankField)
+        Next
+        For Each row As String In rows
+            Dim sourceRow As DataRow = source.NewRow
+            For Each pair As String In row.Split(";"c)
+                sourceRow(pair.Substring(0, pair.IndexOf("="c))) = pair.Substring(pair.IndexOf("="c) + 1)
+            Next
+            source.Rows.Add(sourceRow)
+        Next
+        ' The source table stands where PrepareForPreview leaves the rows it read from the file.
+        GetType(CommonTemplateExcelDetail).GetField("_SourceData", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(model, source)
+        GetType(CommonTemplateExcelDetail).GetField("_FilteredSourceData", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(model, source.DefaultView)
+        t.DataModel = model
+
+        Dim list As New MasterTemplateList With {.TemplateName = name, .OutputFormat = t.Format, .IsFixed = t.Fixed}
+        t.Preview = BaseFileFormat.CreateFileFormat(t.Format)
+        t.Preview.DoPreview(model, list, "")
+        Return t.Preview
+    End Function
+
+    ''' <summary>Runs GenerateFile into the temporary folder and returns the lines written.</summary>
+    Private Function Generate(ByVal t As Template) As String()
+        Dim output As String = Path.Combine(_folder, "output.txt")
+        t.Preview.SaveLocation = _folder
+        t.Preview.OutputFileName = output
+        Assert.True(t.Preview.GenerateFile("tester", "source.xls", output, t.Master))
+        Return File.ReadAllLines(output)
+    End Function
+
+    ''' <summary>Today, or the next Monday when today falls on a weekend.</summary>
+    Private Shared Function NextWeekday() As Date
+        Dim day As Date = Today
+        While day.DayOfWeek = DayOfWeek.Saturday OrElse day.DayOfWeek = DayOfWeek.Sunday
+            day = day.AddDays(1)
+        End While
+        Return day
+    End Function
+
+    Private Shared Function Errors(ByVal preview As BaseFileFormat) As String
+        Dim text As String = ""
+        For Each e As FileFormatError In preview.ValidationErrors
+            text &= e.ColumnName & ": " & e.Description & vbLf
+        Next
+        Return text
+    End Function
+
+#End Region
+
+    Private Const GCMSFields As String = "Settlement Account No:20*|Value Date:8*@DDMMYYYY|Customer Reference:16|Sector Selection:15*|Currency:3*=USD,SGD|Remittance Amount:15*|Exchange Method:3|Contract Number:16|Intermediary Bank/Branch:35|Intermediary Bank Master Code:11|Beneficiary Bank:35|Beneficiary Bank Master Code:11|Beneficiary A/C No:34*|Beneficiary Name:35*|Message To Beneficiary:35|Purpose of Remittance:35|Information To Remitting Bank:35|Bank Charges:3|Charges Account Number:20|Consolidate Field:35"
+
+    <Fact>
+    Public Sub GCMS_PreviewAndGenerateFile_WritesOneCommaSeparatedLinePerRow()
+        Dim t As Template = Build("GCMS", False, GCMSFields)
+        Dim preview As BaseFileFormat = RunPreview(t, "Settlement Account No=1234USD890;Value Date=" & Today.ToString("ddMMyyyy") & ";Customer Reference=REF1;Sector Selection=Domestic;Currency=USD;" & _
+                                                      "Remittance Amount=150.5;Beneficiary Bank=BANK A;Beneficiary A/C No=9876543210;Beneficiary Name=JOHN DOE;Message To Beneficiary=THANKS;Bank Charges=OUR")
+        Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+        Dim lines As String() = Generate(t)
+        Assert.Equal(1, lines.Length)
+        Assert.Equal("1234USD890," & Today.ToString("ddMMyyyy") & ",REF1,Domestic,USD,150.50,,,,,BANK A,,9876543210,JOHN DOE,THANKS,,,OUR,", lines(0))
+    End Sub
+
+    Private Const EPSFields As String = "Record Type H:1!HN|Blank Field H1:17!HN|Reel Sequence:2!HN|Financial Institution:3!HN|Blank Field H2:7!HN|Customer Name:26*!HN|APCA ID:6*!HN|Description of file:12*!HN|Value Date:6*!HN@DDMMYY|Blank Field H3:40!HN|" & _
+        "Record Type D:1|BSB:7*|ACNO:9*|Indicator:1= ,N,W,X,Y|Transaction Code:2*=13,50,53|Amount:10*|Beneficiary:32*|Lodgement Reference:18*|Settlement Account BSB:7*|Settlement Account:9*|Remitter:16*|WHT:8|" & _
+        "Record Type T:1!TN|Filler 1:7!TN|Blank Field T1:12!TN|Total Amount:10!TN|Credit Amount:10!TN|Debit Amount:10!TN|Blank Field T2:24!TN|Record Count:6!TN|Blank Field T3:40!TN|Consolidate Field:35!N"
+
+    <Fact>
+    Public Sub EPS_PreviewAndGenerateFile_WritesHeaderDetailAndTrailerRecords()
+        Dim t As Template = Build("EPS", True, EPSFields)
+        Dim valueDate As String = Today.ToString("ddMMyy")
+        Dim preview As BaseFileFormat = RunPreview(t, "Reel Sequence=01;Financial Institution=WBC;Customer Name=ACME PTY LTD;APCA ID=123456;Description of file=PAYROLL;Value Date=" & valueDate & ";" & _
+                                                      "BSB=062000;ACNO=12345678;Transaction Code=50;Amount=150.50;Beneficiary=JOHN CITIZEN;Lodgement Reference=SALARY;" & _
+                                                      "Settlement Account BSB=062001;Settlement Account=87654321;Remitter=ACME;WHT=00000000;Filler 1=999-999")
+        Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+        Dim lines As String() = Generate(t)
+        Assert.Equal(3, lines.Length)
+        Assert.Equal("0                 01WBC       ACME PTY LTD              123456PAYROLL     " & valueDate & Space(40), lines(0))
+        Assert.Equal("1062-000 12345678 500000015050JOHN CITIZEN                    SALARY            062-00187654321 ACME            00000000", lines(1))
+        Assert.Equal("7999-999            000001505000000150500000000000                        000001" & Space(40), lines(2))
+    End Sub
+
+    Private Const GCMSPlusFields As String = "Settlement Account No:20*|Value Date:8*@DDMMYYYY|Customer Reference:16|Payment Type/Sector Selection:15*|Currency:3*=USD,SGD|Remittance Amount:15*|Exchange Method:3|Forward Contract Number:16|" & _
+        "Intermediary Bank/Branch/Address:140|Intermediary Bank Master Code:11|Beneficiary Bank/Branch/Address:140|Beneficiary Bank Master Code:11|Beneficiary Account No:34*|Beneficiary Name/Address:140*|Message To Beneficiary:140|" & _
+        "Purpose of Remittance:35|Information To Remitting Bank:140|Bank Charges:3*=OUR,BEN,SHA|Charges Account Number:20|IBAN Flag:1|Option 1:35|Option 2:35|Option 3:35|Option 4:35|Option 5:35|Option 6:35|Option 7:35|Option 8:35|Option 9:35|Option 10:35|" & _
+        "Bene Country:35!N|Bene Name:35!N|Bene Address:105!N|Bene Bank Name:35!N|Bene Bank Address:105!N|Bene Bank Country:35!N|Bene SWIFT BIC:11!N|Intermediary Bank Name:35!N|Intermediary Bank Address:105!N|Intermediary Bank Country:35!N|" & _
+        "Intm SWIFT BIC:11!N|Local Country:35!N|Local Currency:3!N|Temp1:35!N|Temp2:35!N|Holidays URL:35!N|Consolidate Field:35!N"
+
+    <Fact>
+    Public Sub GCMSPlus_PreviewAndGenerateFile_WritesTheFirstThirtyFieldsUpperCased()
+        Dim t As Template = Build("GCMSPlus", False, GCMSPlusFields)
+        Dim valueDate As String = Today.ToString("ddMMyyyy")
+        Dim preview As BaseFileFormat = RunPreview(t, "Settlement Account No=1234USD890;Value Date=" & valueDate & ";Customer Reference=Ref1;Payment Type/Sector Selection=International;Currency=USD;" & _
+                                                      "Remittance Amount=150.5;Beneficiary Account No=9876543210;Bene Name=John Doe;Bene Address=1 Main Street;Bene Country=Singapore;" & _
+                                                      "Bene Bank Name=Bank A;Bene Bank Country=Singapore;Bene SWIFT BIC=ABCDSGSGXXX;Bank Charges=OUR")
+        Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+        Dim lines As String() = Generate(t)
+        Assert.Equal(1, lines.Length)
+        ' Name, address and country of the beneficiary go into one field, 35 characters a line.
+        Assert.Equal("1234USD890," & valueDate & ",REF1,INTERNATIONAL,USD,150.50,,,,,A:ABCDSGSGXXX,,9876543210," & _
+                     "JOHN DOE".PadRight(35) & "1 MAIN STREET".PadRight(70) & "SINGAPORE,,,,OUR,,,,,,,,,,,,", lines(0))
+    End Sub
+
+    Private Const CMSSFields As String = "Settlement Account No. Other Identification:35*!t|Value Date:8*!t@DDMMYYYY|End to End Identification:35!t|Payment Type:35*!t|Currency:35*!t=USD,SGD|Amount:35*!t|" & _
+        "Beneficiary Account No.:35*!t|Beneficiary Name:35*!t|Beneficiary Country:35*!t|Beneficiary Bank BIC:35!t|Beneficiary Bank Country:35*!t|Bank Charges:35*!t=OUR,BEN,SHA|" & _
+        "Advice Contents:35!N|Advice Record:35!N|Beneficiary Address / Street Name:35!N|Beneficiary Bank Address / Street Name:35!N|Beneficiary Bank City / Town Name:35!N|" & _
+        "Beneficiary Bank Country Sub Division:35!N|Beneficiary Bank Department:35!N|Beneficiary Bank District Name:35!N|Beneficiary Bank NCC:35!N|Beneficiary Bank Name:35!N|" & _
+        "Beneficiary Bank Post Code:35!N|Beneficiary Bank Sub Department:35!N|Beneficiary Bank Town Location Name:35!N|Beneficiary City / Town Name:35!N|" & _
+        "Beneficiary Country Of Residence:35!N|Beneficiary Country Sub Division:35!N|Beneficiary Department:35!N|Beneficiary District Name:35!N|Beneficiary LEI:35!N|" & _
+        "Beneficiary Post Code:35!N|Beneficiary Sub Department:35!N|Beneficiary Town Location Name:35!N|Charge Account IBAN:35!N|Charge Account Other Identification:35!N|" & _
+        "Email Address:35!N|Exchange Method:35!N|Forward Contract No.:35!N|IBAN Flag:35!N|Instruction for Debtor Agent:35!N|Intermediary Bank BIC:35!N|" & _
+        "Intermediary Bank City / Town Name:35!N|Intermediary Bank Country:35!N|Intermediary Bank Country Sub Division:35!N|Intermediary Bank Department:35!N|" & _
+        "Intermediary Bank District Name:35!N|Intermediary Bank Name:35!N|Intermediary Bank Post Code:35!N|Intermediary Bank Sub Department:35!N|" & _
+        "Intermediary Bank Town Location Name:35!N|Local Country:35!N|Local Currency:35!N|Message To Beneficiary:35!N|Option 8:35!N|Option 9:35!N|" & _
+        "Purpose Type Intermediary Trade:35!N|Purpose Type Non Trade:35!N|Purpose Type Trade:35!N|Purpose of Remittance (Contents):35!N|Purpose of Remittance (ISO Code):35!N|" & _
+        "Regulatory Reporting (Creditor Agent)1:35!N|Regulatory Reporting (Creditor Agent)10:35!N|Regulatory Reporting (Creditor Agent)2:35!N|" & _
+        "Regulatory Reporting (Creditor Agent)3:35!N|Regulatory Reporting (Creditor Agent)4:35!N|Regulatory Reporting (Creditor Agent)5:35!N|" & _
+        "Regulatory Reporting (Creditor Agent)6:35!N|Regulatory Reporting (Creditor Agent)7:35!N|Regulatory Reporting (Creditor Agent)8:35!N|" & _
+        "Regulatory Reporting (Creditor Agent)9:35!N|Regulatory Reporting (DebtorAgent)1:35!N|Regulatory Reporting (DebtorAgent)10:35!N|Regulatory Reporting (DebtorAgent)11:35!N|" & _
+        "Regulatory Reporting (DebtorAgent)12:35!N|Regulatory Reporting (DebtorAgent)13:35!N|Regulatory Reporting (DebtorAgent)14:35!N|Regulatory Reporting (DebtorAgent)2:35!N|" & _
+        "Regulatory Reporting (DebtorAgent)3:35!N|Regulatory Reporting (DebtorAgent)4:35!N|Regulatory Reporting (DebtorAgent)5:35!N|Regulatory Reporting (DebtorAgent)6:35!N|" & _
+        "Regulatory Reporting (DebtorAgent)7:35!N|Regulatory Reporting (DebtorAgent)8:35!N|Regulatory Reporting (DebtorAgent)9:35!N|Relationship:35!N|Temp1:35!N|Temp2:35!N|" & _
+        "Temp3:35!N|Temp4:35!N|Ultimate Creditor Address / Street Name:35!N|Ultimate Creditor City / Town Name:35!N|Ultimate Creditor Country:35!N|" & _
+        "Ultimate Creditor Country Of Residence:35!N|Ultimate Creditor Country Sub Division:35!N|Ultimate Creditor Department:35!N|Ultimate Creditor District Name:35!N|" & _
+        "Ultimate Creditor LEI:35!N|Ultimate Creditor Name:35!N|Ultimate Creditor Post Code:35!N|Ultimate Creditor Sub Department:35!N|Ultimate Creditor Town Location Name:35!N|" & _
+        "Ultimate Debtor Address / Street Name:35!N|Ultimate Debtor City / Town Name:35!N|Ultimate Debtor Country:35!N|Ultimate Debtor Country Of Residence:35!N|" & _
+        "Ultimate Debtor Country Sub Division:35!N|Ultimate Debtor Department:35!N|Ultimate Debtor District Name:35!N|Ultimate Debtor LEI:35!N|Ultimate Debtor Name:35!N|" & _
+        "Ultimate Debtor Post Code:35!N|Ultimate Debtor Sub Department:35!N|Ultimate Debtor Town Location Name:35!N|Urgent:35!N|Consolidate Field:35!N"
+
+    <Fact>
+    Public Sub CMSS_PreviewAndGenerateFile_WritesTheTransactionFieldsUpperCased()
+        Dim t As Template = Build("CMSS", False, CMSSFields)
+        Dim valueDate As String = NextWeekday().ToString("ddMMyyyy")
+        Dim preview As BaseFileFormat = RunPreview(t, "Settlement Account No. Other Identification=1234567890;Value Date=" & valueDate & ";End to End Identification=Ref1;" & _
+                                                      "Payment Type=International;Currency=USD;Amount=150.5;Beneficiary Account No.=9876543210;Beneficiary Name=John Doe;" & _
+                                                      "Beneficiary City / Town Name=Singapore;Beneficiary Country=SG;Beneficiary Bank BIC=ABCDSGSGXXX;Beneficiary Bank Name=Bank A;" & _
+                                                      "Beneficiary Bank City / Town Name=Singapore;Beneficiary Bank Country=SG;Bank Charges=OUR")
+        Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+        Dim lines As String() = Generate(t)
+        Assert.Equal(New String() {"1234567890," & valueDate & ",REF1,INTERNATIONAL,USD,150.50,9876543210,JOHN DOE,SG,ABCDSGSGXXX,SG,OUR"}, lines)
+    End Sub
+
+    Private Const MalaysiaGIROFields As String = "Record Type (H):2!HN=01|AccNo:6*!HN|Name:40*!HN|Value Date:8*!HN@DDMMYYYY|GrandNo:6!HN|GrandAmt:13!HN|" & _
+        "Record Type (D):2=02|Paymode:2=CR|Segment Code:1|Beneficiary Bank:8*|Beneficiary Account Number:17*|Beneficiary Name:40*|Payment Amount:13*=99999999900|Beneficiary ID:20|Payment Description:20|Recipient Reference:20|Consolidate Field:35|" & _
+        "Record Type (A):2=03|New IC No:12|Old IC No:8|EPF Member ID:19|Batch Date:8|Four Spaces:4|Business Number:20|Police/Army ID/Passport:20|Record Type (T):7!TN=9999999|Currency:3!N=MYR"
+
+    <Fact>
+    Public Sub MalaysiaGIRO_PreviewAndGenerateFile_WritesHeaderDetailAndAddendaRecords()
+        Dim t As Template = Build("Malaysia GIRO", True, MalaysiaGIROFields)
+        Dim valueDate As String = NextWeekday().ToString("ddMMyyyy")
+        Dim preview As BaseFileFormat = RunPreview(t, "AccNo=123456;Name=Acme Sdn Bhd;Value Date=" & valueDate & ";Segment Code=N;Beneficiary Bank=12345678;" & _
+                                                      "Beneficiary Account Number=98765432101234567;Beneficiary Name=Ali bin Abu;Payment Amount=150.50;New IC No=800101015555;EPF Member ID=12345678;Batch Date=" & valueDate)
+        Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+        Dim lines As String() = Generate(t)
+        ' Segment N takes its Recipient Reference from SegmentCodeDescription.xml and leaves out the
+        ' Business Number from its addenda record.
+        Assert.Equal(New String() {"01123456" & "ACME SDN BHD".PadRight(40) & valueDate & "000001" & "0000000015050", _
+                                   "02CRN12345678" & "98765432101234567" & "ALI BIN ABU".PadRight(40) & "0000000015050" & Space(40) & "PAYMENT".PadRight(20), _
+                                   "03800101015555" & Space(8) & "12345678".PadRight(19) & valueDate & Space(24), _
+                                   "9999999"}, lines)
+    End Sub
+
+    <Fact>
+    Public Sub CreateFileFormat_UnknownName_Fails()
+        Assert.Throws(Of MagicException)(Function() BaseFileFormat.CreateFileFormat("NO SUCH FORMAT"))
+    End Sub
+
+End Class
