@@ -202,6 +202,58 @@ Public Class TemplateScreenTests
         Return bs.List.Cast(Of Object).Select(Function(o) CStr(CallByName(o, "TemplateName", CallType.Get))).ToList()
     End Function
 
+
+    ''' <summary>A finished, enabled non-fixed master template saved as the master screen saves it.</summary>
+    Private Shared Function MakeMasterTemplate(ByVal outputFormat As String, ParamArray fields As String()) As String
+        Dim name As String = Unique("M")
+        Dim objE As New MasterTemplateNonFixed
+        objE.TemplateName = name
+        objE.Description = "Master"
+        objE.CustomerOutputExtension = "txt"
+        objE.OutputFormat = outputFormat
+        objE.TemplateStatus = True
+        For Each f As String In fields
+            Dim row As New MasterTemplateNonFixedDetail
+            row.FieldName = f
+            row.DataType = "Text"
+            row.DataLength = 35
+            row.Detail = "Yes"
+            objE.MasterTemplateNonFixedDetailCollection.Add(row)
+        Next
+        objE.ApplyEdit()
+        objE.SaveToFile2(MasterFile(MasterFolder, name), "")
+        Return name
+    End Function
+
+    ''' <summary>Picks the master template in the editor's output template combo.</summary>
+    Private Shared Sub ChooseMaster(ByVal detail As Control, ByVal combo As String, ByVal master As String)
+        Dim cbo As ComboBox = Ctl(Of ComboBox)(detail, combo)
+        Dim names = cbo.Items.Cast(Of MasterTemplateList).Select(Function(m) m.TemplateName).ToList()
+        Assert.Contains(master, names)
+        cbo.SelectedIndex = names.IndexOf(master)
+        For Each b As Binding In cbo.DataBindings
+            b.WriteValue()
+        Next
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>Picks an entry of a combo as the user does, and leaves it.</summary>
+    Private Shared Sub Pick(ByVal screen As Control, ByVal combo As String, ByVal value As String)
+        Dim cbo As ComboBox = Ctl(Of ComboBox)(screen, combo)
+        cbo.SelectedIndex = cbo.FindStringExact(value)
+        Assert.True(cbo.SelectedIndex >= 0, combo & " has no " & value)
+        For Each b As Binding In cbo.DataBindings
+            b.WriteValue()
+        Next
+    End Sub
+
+    ''' <summary>Drops a file on a box, as the user drags it from the file manager.</summary>
+    Private Shared Sub DropFile(ByVal screen As Control, ByVal handler As String, ByVal box As Control, ByVal file As String)
+        Dim data As New DataObject(DataFormats.FileDrop, New String() {file})
+        screen.GetType().GetMethod(handler, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(screen, New Object() {box, New DragEventArgs(data, 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)})
+        Application.DoEvents()
+    End Sub
+
 #End Region
 
 #Region "Master templates"
@@ -354,6 +406,47 @@ Public Class TemplateScreenTests
                 Assert.True(Ctl(Of Button)(detail, "btnModify").Enabled)
                 Click(detail, "btnModify")
                 Assert.True(Ctl(Of Button)(detail, "btnSave").Enabled)
+            Finally
+                frm.Dispose()
+            End Try
+        End Using
+    End Sub
+
+#End Region
+
+#Region "SWIFT templates"
+
+    <Fact>
+    Public Sub SwiftTemplate_FromSampleMtFile_SeparatesFieldsAndSavesDraft()
+        Dim master As String = MakeMasterTemplate("CWS", "Transaction Reference", "Amount", "Beneficiary Name")
+        Dim mt As String = Path.Combine(Root, Unique("sample") & ".txt")
+        File.WriteAllLines(mt, {":20:REF0001", ":32A:091231USD1000,00", ":50:ORDERING CUSTOMER", ":59:/123456789", "BENEFICIARY NAME", ":71A:OUR", "-"})
+        Dim name As String = Unique("SW")
+        Using answers As New ModalAnswerer(Function(t) "Yes")
+            Dim frm = OpenForm(Of frmSwiftTemplate)()
+            Try
+                Dim view As Control = Ctl(Of Control)(frm, "UcSwiftView1")
+                Dim detail As Control = Ctl(Of Control)(frm, "UcSwiftTemplate1")
+                Click(view, "btnNew")
+                Assert.True(detail.Visible)
+                Type(Ctl(Of TextBox)(detail, "txtSwiftTemplateName"), name)
+                ChooseMaster(detail, "cboOutputTemplate", master)
+                Dim sourceBox As TextBox = Ctl(Of TextBox)(detail, "txtSourceFileName")
+                DropFile(detail, "txtSourceFileName_DragDrop", sourceBox, mt)
+                Dim model As SwiftTemplate = Member(Of SwiftTemplate)(detail, "_dataModel")
+                Assert.Equal(mt, sourceBox.Text)
+                Pick(detail, "cboDecimalSep", ".")
+                Pick(detail, "cboDateType", "YYMMDD")
+
+                Click(detail, "btnSeparate")
+                Assert.True(model.MapSourceFields.Count > 0, String.Join(" / ", answers.Seen))
+                Assert.Equal(3, model.MapBankFields.Count)
+
+                Click(detail, "btnSaveAsDraft")
+                Dim draft As String = Path.Combine(CommonTemplateModule.SwiftDraftFolder, name & HelperModule.GetCommonTemplateFileExtension)
+                Assert.True(File.Exists(draft), String.Join(" / ", answers.Seen))
+                Assert.True(view.Visible)
+                Assert.Equal(master, SwiftTemplate.LoadFromFile2(draft).OutputTemplateName)
             Finally
                 frm.Dispose()
             End Try

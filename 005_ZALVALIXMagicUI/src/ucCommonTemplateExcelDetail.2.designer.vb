@@ -359,7 +359,7 @@ Partial Class ucCommonTemplateExcelDetail
         '
         'bsDetailCollection
         '
-        Me.bsDetailCollection.DataSource = GetType(ZALVALIX.MAGIC.CommonTemplate.CommonTemplateExcelDetailCollection)
+        Me.bsDetailCollection.DataSource = GetType(ZALVALIX.MAGIC.CommonTemplate.CommonTemplateExcelDetail)
         '
         'dgvSource
         '

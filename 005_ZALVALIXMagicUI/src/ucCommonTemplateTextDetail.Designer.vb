@@ -345,7 +345,7 @@ Partial Class ucCommonTemplateTextDetail
         '
         'bindingSrcCommonTemplateTextDetailCollection
         '
-        Me.bindingSrcCommonTemplateTextDetailCollection.DataSource = GetType(ZALVALIX.MAGIC.CommonTemplate.CommonTemplateTextDetailCollection)
+        Me.bindingSrcCommonTemplateTextDetailCollection.DataSource = GetType(ZALVALIX.MAGIC.CommonTemplate.CommonTemplateTextDetail)
         '
         'txtCommonTemplateName
         '

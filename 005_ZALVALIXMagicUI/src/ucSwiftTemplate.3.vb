@@ -438,6 +438,9 @@ Partial Public Class ucSwiftTemplate
 
         Try
             _dataModel.RetrieveSampleRow(filename)
+            ' Mono's bindings do not follow a bound item's PropertyChanged, so the boxes showing
+            ' the source file and sample row are refreshed here.
+            bindingSrcSwiftTemplateCollection.ResetBindings(False)
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Generate SWIFT Transaction Template", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try

@@ -264,7 +264,7 @@ Partial Class ucSwiftTemplate
         '
         'bindingSrcSwiftTemplateCollection
         '
-        Me.bindingSrcSwiftTemplateCollection.DataSource = GetType(ZALVALIX.MAGIC.CommonTemplate.SwiftTemplateCollection)
+        Me.bindingSrcSwiftTemplateCollection.DataSource = GetType(ZALVALIX.MAGIC.CommonTemplate.SwiftTemplate)
         '
         'bindingSrcOutputTemplate
         '
