@@ -455,4 +455,61 @@ Public Class TemplateScreenTests
 
 #End Region
 
+#Region "Text common templates"
+
+    <Fact>
+    Public Sub TextTemplate_FromDelimitedSample_MapsFieldsAndSavesDraft()
+        Dim master As String = MakeMasterTemplate("CWS", "Beneficiary Name", "Amount")
+        Dim sample As String = Path.Combine(Root, Unique("payees") & ".txt")
+        File.WriteAllLines(sample, {"Name,Amount", "John Smith,100.00", "Mary Jones,250.50"})
+        Dim name As String = Unique("TX")
+        Using answers As New ModalAnswerer(Function(t) "Yes")
+            Dim frm = OpenForm(Of frmCommonTemplateText)()
+            Try
+                Dim view As Control = Ctl(Of Control)(frm, "UcCommonTemplateTextView1")
+                Dim detail As Control = Ctl(Of Control)(frm, "UcCommonTemplateTextDetail1")
+                Click(view, "btnNew")
+                Assert.True(detail.Visible)
+                Type(Ctl(Of TextBox)(detail, "txtCommonTemplateName"), name)
+                ChooseMaster(detail, "cboOutputTemplate", master)
+                Dim sourceBox As TextBox = Ctl(Of TextBox)(detail, "txtSourceFileName")
+                DropFile(detail, "txtSourceFileName_DragDrop", sourceBox, sample)
+                Assert.Equal(sample, sourceBox.Text)
+                Pick(detail, "cboDelimiter", ",")
+                Pick(detail, "cboEnclosureChar", "None")
+                Pick(detail, "cboDecimalSep", ".")
+                Pick(detail, "cboThousandSep", ",")
+                Pick(detail, "cboDateSep", "No Space")
+                Pick(detail, "cboDateType", "DDMMYYYY")
+                Type(Ctl(Of TextBox)(detail, "txtHeaderRowNo"), "1")
+                Type(Ctl(Of TextBox)(detail, "txtTransactionStartRow"), "2")
+                Type(Ctl(Of TextBox)(detail, "txtSampleRow"), "2")
+
+                Click(detail, "btnRetrieve")
+                Assert.Equal("John Smith,100.00", Ctl(Of TextBox)(detail, "txtSampleRowData").Text)
+                Click(detail, "btnSeparate")
+                Dim model As CommonTemplateTextDetail = Member(Of CommonTemplateTextDetail)(detail, "_dataModel")
+                Assert.True(model.MapSourceFields.Count = 2, String.Join(" / ", answers.Seen))
+                Assert.Equal(2, model.MapBankFields.Count)
+
+                ' Drag each source field onto its bank field.
+                Dim doMapping As MethodInfo = detail.GetType().GetMethod("DoMapping", BindingFlags.Instance Or BindingFlags.NonPublic)
+                doMapping.Invoke(detail, New Object() {0, 0})
+                doMapping.Invoke(detail, New Object() {1, 1})
+
+                Click(detail, "btnSaveAsDraft")
+                Dim draft As String = Path.Combine(CommonTemplateModule.CommonTemplateTextDraftFolder, name & HelperModule.GetCommonTemplateFileExtension)
+                Assert.True(File.Exists(draft), String.Join(" / ", answers.Seen))
+                Assert.True(view.Visible)
+                Dim saved As CommonTemplateTextDetail = CommonTemplateTextDetail.LoadFromFile2(draft)
+                Assert.Equal(master, saved.OutputTemplateName)
+                Assert.Equal(2, saved.MapBankFields.Count)
+            Finally
+                frm.Dispose()
+            End Try
+        End Using
+    End Sub
+
+#End Region
+
 End Class

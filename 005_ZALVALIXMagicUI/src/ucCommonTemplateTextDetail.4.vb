@@ -563,6 +563,8 @@ Partial Public Class ucCommonTemplateTextDetail
         If ValidateNewSourceFile(filename) Then
             If _dataModel IsNot Nothing Then
                 _dataModel.SourceFileName = filename
+                ' Mono's bindings do not follow the model's PropertyChanged; the box is refreshed here.
+                bindingSrcCommonTemplateTextDetailCollection.ResetBindings(False)
             End If
         End If
     End Sub
@@ -683,6 +685,8 @@ Partial Public Class ucCommonTemplateTextDetail
         If ValidateNewSourceFile(filename) Then
             If _dataModel IsNot Nothing Then
                 _dataModel.SourceFileName = filename
+                ' Mono's bindings do not follow the model's PropertyChanged; the box is refreshed here.
+                bindingSrcCommonTemplateTextDetailCollection.ResetBindings(False)
             End If
         End If
     End Sub

@@ -114,6 +114,7 @@ Partial Public Class ucCommonTemplateTextDetail
                     _dataModel.SampleRow = ""
 
                 End If
+                bindingSrcCommonTemplateTextDetailCollection.ResetBindings(False)
             End If
         Catch ex As MagicException
             ZALVALIXExceptionManager.LogAndShowError(ex.Message.ToString, "")

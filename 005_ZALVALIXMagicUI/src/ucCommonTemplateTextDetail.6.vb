@@ -172,6 +172,7 @@ Partial Public Class ucCommonTemplateTextDetail
 
         _dataModel.SourceFileName = SrcFileName
         _dataModel.DefinitionFileName = DfnFileName
+        bindingSrcCommonTemplateTextDetailCollection.ResetBindings(False)
 
         ' Source and definition file names are set before SetDefaultTranslation runs.
         _dataModel.SetDefaultTranslation()

@@ -1292,7 +1292,6 @@ Partial Class ucCommonTemplateTextDetail
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.chkHeaderAsField.AutoSize = True
         Me.chkHeaderAsField.DataBindings.Add(New System.Windows.Forms.Binding("Checked", Me.bindingSrcCommonTemplateTextDetailCollection, "IsHeaderAField", True))
-        Me.chkHeaderAsField.DataBindings.Add(New System.Windows.Forms.Binding("Checked", Me.bindingSrcCommonTemplateTextDetailCollection, "IsHeaderAField", True))
         Me.chkHeaderAsField.Location = New System.Drawing.Point(6, 84)
         Me.chkHeaderAsField.Name = "chkHeaderAsField"
         Me.chkHeaderAsField.Size = New System.Drawing.Size(128, 19)
