@@ -66,6 +66,11 @@ Public Class FileFormatTests
     ''' source table with rows ("Field=value;Field=value", other fields empty) and runs DoPreview.
     ''' </summary>
     Private Function RunPreview(ByVal t As Template, ByVal ParamArray rows() As String) As BaseFileFormat
+        Prepare(t, rows)
+        Return DoPreview(t)
+    End Function
+
+    Private Sub Prepare(ByVal t As Template, ByVal rows() As String)
         Dim name As String = t.Format.Replace(" ", "") & "Test"
         If t.Fixed Then
             Dim master As New MasterTemplateFixed With {.TemplateName = name, .OutputFormat = t.Format, .TemplateStatus = True}
@@ -95,6 +100,8 @@ Public Class FileFormatTests
 
         Dim model As New CommonTemplateExcelDetail
         model.OutputTemplate = t.Format
+        model.DecimalSeparator = "."
+        model.ThousandSeparator = ","
         Dim source As New DataTable("SourceData")
         For Each f As String() In t.Fields
             source.Columns.Add(f(0), GetType(String))
@@ -106,6 +113,7 @@ Public Class FileFormatTests
         For Each row As String In rows
             Dim sourceRow As DataRow = source.NewRow
             For Each pair As String In row.Split(";"c)
+                If Not source.Columns.Contains(pair.Substring(0, pair.IndexOf("="c))) Then source.Columns.Add(pair.Substring(0, pair.IndexOf("="c)))
                 sourceRow(pair.Substring(0, pair.IndexOf("="c))) = pair.Substring(pair.IndexOf("="c) + 1)
             Next
             source.Rows.Add(sourceRow)
@@ -114,10 +122,12 @@ Public Class FileFormatTests
         GetType(CommonTemplateExcelDetail).GetField("_SourceData", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(model, source)
         GetType(CommonTemplateExcelDetail).GetField("_FilteredSourceData", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(model, source.DefaultView)
         t.DataModel = model
+    End Sub
 
-        Dim list As New MasterTemplateList With {.TemplateName = name, .OutputFormat = t.Format, .IsFixed = t.Fixed}
+    Private Function DoPreview(ByVal t As Template) As BaseFileFormat
+        Dim list As New MasterTemplateList With {.TemplateName = t.Format.Replace(" ", "") & "Test", .OutputFormat = t.Format, .IsFixed = t.Fixed}
         t.Preview = BaseFileFormat.CreateFileFormat(t.Format)
-        t.Preview.DoPreview(model, list, "")
+        t.Preview.DoPreview(t.DataModel, list, "")
         Return t.Preview
     End Function
 
@@ -259,6 +269,51 @@ Public Class FileFormatTests
                                    "02CRN12345678" & "98765432101234567" & "ALI BIN ABU".PadRight(40) & "0000000015050" & Space(40) & "PAYMENT".PadRight(20), _
                                    "03800101015555" & Space(8) & "12345678".PadRight(19) & valueDate & Space(24), _
                                    "9999999"}, lines)
+    End Sub
+
+    Private Const iFTS2PaymentFields As String = "Record Type-P:1*|Beneficiary Name:70*|Account No.:20*|Bank Code:3*|Branch Code:4|Bank Charge:3|Service Type:2|Gross Amount:15*|Fax No.:20|E-mail Address:50|Attention:35|Message to Beneficiary:100|WHT Delivery Method:1|Consolidate Field:35"
+    Private Const iFTS2TaxFields As String = "Record Type-W:1|W/H Tax No.:10|Name:70|Address:140|Tax ID/ID Card No.:13|No. (in the form):10|Tax Form:2|The Payer of Income:1|The Payer of Income Description:35|" & _
+        "Type of Income (1):2|Type of Income (1) Description:35|Date (1):8|Amount Paid (1):15|Tax Rate (1):6|WHT Amount (1):15|Type of Income (2):2|Type of Income (2) Description:35|Date (2):8|Amount Paid (2):15|Tax Rate (2):6|WHT Amount (2):15|" & _
+        "Type of Income (3):2|Type of Income (3) Description:35|Date (3):8|Amount Paid (3):15|Tax Rate (3):6|WHT Amount (3):15"
+    Private Const iFTS2InvoiceFields As String = "Record Type-I:1|Invoice No.:20|Invoice Date:8@DDMMYYYY|Description:50|Invoice Amount:15|VAT:15|Net Amount:15"
+
+    ''' <summary>
+    ''' iFTS-2 MultiLine reads payment, tax and invoice rows from three source tables joined by ID, as
+    ''' PrepareForPreview leaves them; the rows of the source table are split there by their fields.
+    ''' </summary>
+    Private Function PreviewRecordTypes(ByVal t As Template, ByVal ParamArray rows() As String) As BaseFileFormat
+        Prepare(t, rows)
+        Dim source As DataTable = t.DataModel.SourceData
+        Dim tables As New List(Of DataTable)
+        For Each fields As String In New String() {iFTS2PaymentFields, iFTS2TaxFields, iFTS2InvoiceFields}
+            Dim names As New List(Of String) From {"ID"}
+            For Each f As String() In Build("", False, fields).Fields : names.Add(f(0)) : Next
+            Dim view As New DataView(source, "[" & names(1) & "] <> ''", "", DataViewRowState.CurrentRows)
+            tables.Add(view.ToTable(names(1), False, names.ToArray))
+        Next
+        t.DataModel._tblPaymentSrc = tables(0)
+        t.DataModel._tblTaxSrc = tables(1)
+        t.DataModel._tblInvoiceSrc = tables(2)
+        Return DoPreview(t)
+    End Function
+
+    <Fact>
+    Public Sub iFTS2MultiLine_ConsolidatedPreviewAndGenerateFile_WritesOnePaymentWithBothInvoices()
+        Dim t As Template = Build("iFTS-2 MultiLine", False, "File Format Type:2|" & iFTS2PaymentFields & "|" & iFTS2TaxFields & "|" & iFTS2InvoiceFields)
+        Dim preview As BaseFileFormat = PreviewRecordTypes(t, _
+            "ID=1;Record Type-P=P;Beneficiary Name=Somchai;Account No.=1234567890;Bank Code=002;Branch Code=0001;Bank Charge=OUR;Service Type=01;Gross Amount=100.00", _
+            "ID=1;Record Type-I=I;Invoice No.=INV1;Invoice Date=01122026;Invoice Amount=100.00;Net Amount=100.00", _
+            "ID=2;Record Type-P=P;Beneficiary Name=Somchai;Account No.=1234567890;Bank Code=002;Branch Code=0001;Bank Charge=OUR;Service Type=01;Gross Amount=50.25", _
+            "ID=2;Record Type-I=I;Invoice No.=INV2;Invoice Date=02122026;Invoice Amount=50.25;Net Amount=50.25")
+        Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+        preview.IsCheckedSumAmount = True
+        preview.GenerateConsolidatedData(New List(Of String) From {"Beneficiary Name"}, New List(Of String), New List(Of String))
+        Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+        Dim lines As String() = Generate(t)
+        ' The two payments to one beneficiary become one payment of the summed amount, followed by
+        ' the invoices of both.
+        Assert.Equal(New String() {"F2", "", "", "", "P,Somchai,1234567890,002,0001,OUR,01,150.25,,,,,", _
+                                   "I,INV1,01122026,,100.00,,100.00", "I,INV2,02122026,,50.25,,50.25"}, lines)
     End Sub
 
     <Fact>
