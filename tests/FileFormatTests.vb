@@ -316,6 +316,27 @@ Public Class FileFormatTests
                                    "I,INV1,01122026,,100.00,,100.00", "I,INV2,02122026,,50.25,,50.25"}, lines)
     End Sub
 
+    Private Const GCPFields As String = "File Record ID:35!HN|File Creation Date:35!HN|Total Instructions:35!HN|Group Record ID:35|Group Sequence Number:35|Group Name:35|Value Date:6*@DDMMYY|Debit Type:35*|" & _
+        "Confidential:35*|Settlement Account No.:35*|Currency:35*=USD,INR,MYR|Total Transactions:35|Total Amount:35|Trans Record ID:35|TGroup Sequence Number:35|Transaction Sequence Number:35|" & _
+        "Payment System:35*|Amount:35*|Customer Reference:35|Beneficiary Account No.:35*|Beneficiary Name:35*|Beneficiary Short Name:35|Beneficiary Address:35|" & _
+        "Beneficiary Bank Code:35*|Purpose of Remittance:35|Segment Code:35|Identification Type:35|Identification Number:35|Beneficiary ID:35|Other Payment Details:35|" & _
+        "Recipient Reference:35|Beneficiary Email Address (India, Malaysia):35|Contents (India):35|Message to Beneficiary:35|Information to Remitting Bank:35|" & _
+        "Beneficiary Email Address:35|Contents:35|Applicant E-mail Address (Malaysia):35|Other 2:35|Other 3:35|Other 4:35|Other 5:35|Other 6:35|Other 7:35|Other 8:35|Other 9:35|" & _
+        "Other 10:35|Other 11:35|Other 12:35|Other 13:35|Other 14:35|Other 15:35|Other 16:35|Other 17:35|Other 18:35|Other 19:35|Other 20:35|Consolidate Field:35!N"
+    <Fact>
+    Public Sub GCP_PreviewAndGenerateFile_WritesGroupAndTransactionLines()
+        Dim t As Template = Build("GCP", False, GCPFields)
+        Dim valueDate As String = NextWeekday().ToString("ddMMyy")
+        Dim preview As BaseFileFormat = RunPreview(t, "Value Date=" & valueDate & ";Debit Type=0;Confidential=0;Settlement Account No.=1234567890;Currency=USD;Payment System=RTGS;" & _
+                                                      "Amount=150.5;Beneficiary Account No.=9876543210;Beneficiary Name=John Doe;Beneficiary Bank Code=ABCD0001")
+        Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+        Dim lines As String() = Generate(t)
+        ' A file record, then a group record for the group and its transaction record.
+        Assert.Equal(New String() {"""0001"",""" & Today.ToString("ddMMyy") & """,""00001""", _
+                                   "0010,00001,," & valueDate & ",0,0,1234567890,USD,00001,150.5", _
+                                   "0100,00001,00001,RTGS,150.5,,9876543210,John Doe,,,ABCD0001" & New String(","c, 33)}, lines)
+    End Sub
+
     <Fact>
     Public Sub CreateFileFormat_UnknownName_Fails()
         Assert.Throws(Of MagicException)(Function() BaseFileFormat.CreateFileFormat("NO SUCH FORMAT"))
