@@ -149,6 +149,14 @@ Public Class FileFormatTests
         Return day
     End Function
 
+    Private Shared Function ErrorColumns(ByVal preview As BaseFileFormat) As String()
+        Dim columns As New List(Of String)
+        For Each e As FileFormatError In preview.ValidationErrors
+            If Not columns.Contains(e.ColumnName) Then columns.Add(e.ColumnName)
+        Next
+        Return columns.ToArray
+    End Function
+
     Private Shared Function Errors(ByVal preview As BaseFileFormat) As String
         Dim text As String = ""
         For Each e As FileFormatError In preview.ValidationErrors
@@ -335,6 +343,24 @@ Public Class FileFormatTests
         Assert.Equal(New String() {"""0001"",""" & Today.ToString("ddMMyy") & """,""00001""", _
                                    "0010,00001,," & valueDate & ",0,0,1234567890,USD,00001,150.5", _
                                    "0100,00001,00001,RTGS,150.5,,9876543210,John Doe,,,ABCD0001" & New String(","c, 33)}, lines)
+    End Sub
+
+    <Fact>
+    Public Sub DelimitedFormat_MissingMandatoryAndTooLongFields_AreValidationErrors()
+        Dim t As Template = Build("GCMS", False, GCMSFields)
+        Dim preview As BaseFileFormat = RunPreview(t, "Settlement Account No=1234USD890;Value Date=" & Today.ToString("ddMMyyyy") & ";Customer Reference=REFERENCE-LONGER-THAN-16;" & _
+                                                      "Sector Selection=Domestic;Currency=USD;Remittance Amount=150.5;Beneficiary A/C No=9876543210;Beneficiary Name=;Bank Charges=OUR")
+        Assert.Equal(New String() {"Customer Reference", "Beneficiary Name"}, ErrorColumns(preview))
+        Assert.True(preview.IsErrorWithMandatoryFields)
+    End Sub
+
+    <Fact>
+    Public Sub FixedWidthFormat_MissingMandatoryAndTooLongFields_AreValidationErrors()
+        Dim t As Template = Build("EPS", True, EPSFields)
+        Dim preview As BaseFileFormat = RunPreview(t, "Reel Sequence=01;Financial Institution=WBC;Customer Name=ACME PTY LTD;APCA ID=123456;Description of file=PAYROLL;Value Date=" & Today.ToString("ddMMyy") & ";" & _
+                                                      "BSB=062000;ACNO=12345678;Transaction Code=50;Amount=150.50;Beneficiary=JOHN CITIZEN;Lodgement Reference=SALARY;" & _
+                                                      "Settlement Account BSB=062001;Settlement Account=87654321;Remitter=;WHT=000000001;Filler 1=999-999")
+        Assert.Equal(New String() {"WHT", "Remitter"}, ErrorColumns(preview))
     End Sub
 
     <Fact>
