@@ -37,6 +37,7 @@ Public Class FileFormatTests
     Private Class Template
         Public Format As String
         Public Fixed As Boolean
+        Public Encrypt As Boolean
         Public Fields As New List(Of String())   ' name, length, mandatory, flags, default, date format
         Public Master As Object
         Public Preview As BaseFileFormat
@@ -73,7 +74,7 @@ Public Class FileFormatTests
     Private Sub Prepare(ByVal t As Template, ByVal rows() As String)
         Dim name As String = t.Format.Replace(" ", "") & "Test"
         If t.Fixed Then
-            Dim master As New MasterTemplateFixed With {.TemplateName = name, .OutputFormat = t.Format, .TemplateStatus = True}
+            Dim master As New MasterTemplateFixed With {.TemplateName = name, .OutputFormat = t.Format, .TemplateStatus = True, .EncryptCustomerOutputFile = t.Encrypt}
             Dim position As Integer = 1
             For Each f As String() In t.Fields
                 master.MasterTemplateFixedDetailCollection.Add(New MasterTemplateFixedDetail With { _
@@ -85,7 +86,7 @@ Public Class FileFormatTests
             master.SaveToFile2(Path.Combine(_folder, name & ".mtf"), "")
             t.Master = master
         Else
-            Dim master As New MasterTemplateNonFixed With {.TemplateName = name, .OutputFormat = t.Format, .TemplateStatus = True, .EnclosureCharacter = ""}
+            Dim master As New MasterTemplateNonFixed With {.TemplateName = name, .OutputFormat = t.Format, .TemplateStatus = True, .EnclosureCharacter = "", .EncryptCustomerOutputFile = t.Encrypt}
             Dim position As Integer = 1
             For Each f As String() In t.Fields
                 master.MasterTemplateNonFixedDetailCollection.Add(New MasterTemplateNonFixedDetail With { _
@@ -361,6 +362,53 @@ Public Class FileFormatTests
                                                       "BSB=062000;ACNO=12345678;Transaction Code=50;Amount=150.50;Beneficiary=JOHN CITIZEN;Lodgement Reference=SALARY;" & _
                                                       "Settlement Account BSB=062001;Settlement Account=87654321;Remitter=;WHT=000000001;Filler 1=999-999")
         Assert.Equal(New String() {"WHT", "Remitter"}, ErrorColumns(preview))
+    End Sub
+
+    ''' <summary>Runs a program and returns what it writes; a failure ends the test.</summary>
+    Private Shared Function Run(ByVal program As String, ByVal arguments As String) As String
+        Dim info As New ProcessStartInfo(program, arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        Using p As Process = Process.Start(info)
+            Dim output As String = p.StandardOutput.ReadToEnd
+            Dim errors As String = p.StandardError.ReadToEnd
+            p.WaitForExit()
+            Assert.True(p.ExitCode = 0, program & " " & arguments & ": " & errors)
+            Return output
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub GCMSPlus_EncryptedOutput_IsEncryptedWithTheGpgBesideTheKeyring()
+        ' The key folder holds the keyring and the gpg program, as the GIROENGnu147 setting names it.
+        Dim keys As String = Path.Combine(_folder, "keys")
+        Directory.CreateDirectory(keys)
+        Run("chmod", "700 """ & keys & """")
+        Run("gpg", "--batch --homedir """ & keys & """ --pinentry-mode loopback --passphrase """" --quick-gen-key mygiro_normal default default never")
+        Run("ln", "-s /usr/bin/gpg """ & Path.Combine(keys, "gpg") & """")
+        BaseFileFormat.GIROENGnu147 = Path.Combine(keys, "gpg")
+        Try
+            Dim t As Template = Build("GCMSPlus", False, GCMSPlusFields)
+            t.Encrypt = True
+            RunPreview(t, "Settlement Account No=1234USD890;Value Date=" & Today.ToString("ddMMyyyy") & ";Payment Type/Sector Selection=International;Currency=USD;" & _
+                          "Remittance Amount=150.5;Beneficiary Account No=9876543210;Bene Name=John Doe;Bene Country=Singapore;Bene SWIFT BIC=ABCDSGSGXXX;Bank Charges=OUR")
+            Dim output As String = Path.Combine(_folder, "GCMSP20261215120000.txt")
+            t.Preview.OutputFileName = output
+            Assert.True(t.Preview.GenerateFile("tester", "source.xls", output, t.Master))
+            Assert.StartsWith("-----BEGIN PGP MESSAGE-----", File.ReadAllText(output))
+            Assert.StartsWith("1234USD890,", Run("gpg", "--batch --homedir """ & keys & """ --decrypt """ & output & """"))
+        Finally
+            Run("gpgconf", "--homedir """ & keys & """ --kill gpg-agent")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CreateFileFormat_EveryOfferedName_CreatesItsFormat()
+        For Each name As String In New String() {"BACHO", "BULKVN", "CARROTCustomer", "CARROTInvoice", "CWS", "CWS2", "CWS2B2", "EPS", "GCMS", "GCMSPlus", "GCMSPlusISO", "CMSS", _
+                                                  "GCP", "GCP_INV", "G3BULK", "G3REALTIME", "MTS", "iFTS", "iFTS-2 MultiLine", "iRTMSCI", "iRTMSGC", "iRTMSGD", "iRTMSRM", _
+                                                  "OiRTMSCI", "OiRTMSGC", "OiRTMSGD", "OiRTMSRM", "Mr.Omakase India", "Mr.Omakase India II", "Malaysia GIRO", "MYGIROEmail", _
+                                                  "MYGIROReconciliation", "OMAFundsTransfer", "OMAFundsTransferInv", "OMACustomDuty", "OMACheque", "OMACheque2", "IndiaNACH", "VPS"}
+            Assert.NotNull(BaseFileFormat.CreateFileFormat(name))
+            Assert.NotEmpty(BaseFileFormat.GetEditableFields(name))
+        Next
     End Sub
 
     <Fact>
