@@ -181,6 +181,22 @@ Public Class FileFormatTests
         Assert.Equal("1234USD890," & Today.ToString("ddMMyyyy") & ",REF1,Domestic,USD,150.50,,,,,BANK A,,9876543210,JOHN DOE,THANKS,,,OUR,", lines(0))
     End Sub
 
+    <Fact>
+    Public Sub CWS_Preview_GroupsTheInvoicesOfEachPayeeIntoOneCheque()
+        Dim t As Template = Build("CWS", False, "Record Type (H):1!HN|Customer Code (H):10!HN|Total No. of Checks (H):5!HN|Total Check Amount (H):15!HN|" & _
+                                                "Record Type (D):1|Reference ID (D):20|Beneficiary Code:10|Payee Name:60|Check Amount:15|Total Invoice No.:5|Total Invoice Amount:15|" & _
+                                                "Reference ID (I):20|Invoice No.:20|Invoice Date:8@DDMMYYYY|Invoice Amount:15|" & _
+                                                "Record Type (T):1!TN|Customer Code (T):10!TN|Total No. of Checks (T):5!TN|Total Check Amount (T):15!TN|Consolidate Field:35!N")
+        Dim preview As BaseFileFormat = RunPreview(t, _
+            "Customer Code (H)=C001;Beneficiary Code=B1;Payee Name=ALPHA;Invoice No.=I1;Invoice Date=01122026;Invoice Amount=100.00", _
+            "Customer Code (H)=C001;Beneficiary Code=B2;Payee Name=BETA;Invoice No.=I2;Invoice Date=01122026;Invoice Amount=20.00", _
+            "Customer Code (H)=C001;Beneficiary Code=B1;Payee Name=ALPHA;Invoice No.=I3;Invoice Date=02122026;Invoice Amount=50.50")
+        Dim rows As DataRowCollection = preview.PreviewDataTable.Rows
+        Assert.Equal("2", rows(0)("Total No. of Checks (H)").ToString.Trim)
+        Assert.Equal(170.5D, CDec(rows(0)("Total Check Amount (H)")))
+        Assert.Equal(New Decimal() {150.5D, 150.5D, 20D}, New Decimal() {CDec(rows(0)("Check Amount")), CDec(rows(1)("Check Amount")), CDec(rows(2)("Check Amount"))})
+    End Sub
+
     Private Const EPSFields As String = "Record Type H:1!HN|Blank Field H1:17!HN|Reel Sequence:2!HN|Financial Institution:3!HN|Blank Field H2:7!HN|Customer Name:26*!HN|APCA ID:6*!HN|Description of file:12*!HN|Value Date:6*!HN@DDMMYY|Blank Field H3:40!HN|" & _
         "Record Type D:1|BSB:7*|ACNO:9*|Indicator:1= ,N,W,X,Y|Transaction Code:2*=13,50,53|Amount:10*|Beneficiary:32*|Lodgement Reference:18*|Settlement Account BSB:7*|Settlement Account:9*|Remitter:16*|WHT:8|" & _
         "Record Type T:1!TN|Filler 1:7!TN|Blank Field T1:12!TN|Total Amount:10!TN|Credit Amount:10!TN|Debit Amount:10!TN|Blank Field T2:24!TN|Record Count:6!TN|Blank Field T3:40!TN|Consolidate Field:35!N"
