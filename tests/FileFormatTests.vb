@@ -29,10 +29,11 @@ Public Class FileFormatTests
 #Region "Template builder"
 
     ''' <summary>
-    ''' One bank field of the master template: "Name", "Name:length", with "*" for mandatory,
-    ''' "!H" for a header field, "!T" for a trailer field, "!N" for Detail "No", "!t" for Detail "Transaction", "@DDMMYYYY" for the
-    ''' mapped date format and "=value" for the default value (the master template's DataSample takes the same value). Example:
-    ''' "Value Date:10*=DD/MM/YYYY". The source table has one column per bank field, same name.
+    ''' A master template and its mapping, built from "|"-separated field specifications: "Name" or
+    ''' "Name:length", then "*" for mandatory, "!H" header, "!T" trailer, "!N" Detail "No", "!t"
+    ''' Detail "Transaction", "@DDMMYYYY" the mapped date format and "=value" the default value
+    ''' (also the sample value). Example: "Value Date:8*@DDMMYYYY". Each bank field is mapped to a
+    ''' source column of the same name.
     ''' </summary>
     Private Class Template
         Public Format As String
