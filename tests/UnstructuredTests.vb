@@ -454,7 +454,8 @@ Public Class UnstructuredScreenTests
         Dim editor As frmMA5003 = OpenEditor(converter, Nothing)
         Dim grid As Object = Part(Of Object)(editor, "UcGridEditor1")
 
-        Part(Of ComboBox)(grid, "DelimiterComboBox").Text = "{,}"
+        Dim delimiter As ComboBox = Part(Of ComboBox)(grid, "DelimiterComboBox")
+        delimiter.SelectedIndex = delimiter.Items.IndexOf("{,}")
         Assert.Equal(1, converter.IdentifierCollection.Count)
         Assert.Equal(3, converter.ColumnCollection.Count)
         Part(Of TextBox)(grid, "PatternTextBox").Text = "DTL"

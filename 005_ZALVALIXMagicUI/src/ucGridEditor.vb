@@ -604,6 +604,9 @@ Public Class ucGridEditor
     End Sub
 
     Public Sub FillDataIntoGrid()
+        ' The same table comes back with other columns after a delimiter change; the grid makes its
+        ' columns again only when the source is cleared first (Mono keeps the old ones otherwise).
+        EditWorkShopGirdView.DataSource = Nothing
         EditWorkShopGirdView.DataSource = editDataTable
 
         EditWorkShopGirdView.RowsDefaultCellStyle.BackColor = Color.Gainsboro
