@@ -459,6 +459,8 @@ Public Class UnstructuredScreenTests
         Assert.Equal(1, converter.IdentifierCollection.Count)
         Assert.Equal(3, converter.ColumnCollection.Count)
         Part(Of TextBox)(grid, "PatternTextBox").Text = "DTL"
+        ' The source has no heading line, so its first line is data.
+        Part(Of CheckBox)(grid, "IncludeFirstLineCheckBox").Checked = True
         Assert.True(editor.CloseEditing())
         editor.SaveDefinition(editor.GetTargetFile())
 
