@@ -29,14 +29,16 @@ Public Class FileFormatTests
 #Region "Template builder"
 
     ''' <summary>
-    ''' One bank field of the master template: "Name", "Name:length", with "*" for mandatory,
-    ''' "!H" for a header field, "!T" for a trailer field, "!N" for Detail "No", "!t" for Detail "Transaction", "@DDMMYYYY" for the
-    ''' mapped date format and "=value" for the default value (the master template's DataSample takes the same value). Example:
-    ''' "Value Date:10*=DD/MM/YYYY". The source table has one column per bank field, same name.
+    ''' A master template and its mapping, built from "|"-separated field specifications: "Name" or
+    ''' "Name:length", then "*" for mandatory, "!H" header, "!T" trailer, "!N" Detail "No", "!t"
+    ''' Detail "Transaction", "@DDMMYYYY" the mapped date format and "=value" the default value
+    ''' (also the sample value). Example: "Value Date:8*@DDMMYYYY". Each bank field is mapped to a
+    ''' source column of the same name.
     ''' </summary>
     Private Class Template
         Public Format As String
         Public Fixed As Boolean
+        Public Encrypt As Boolean
         Public Fields As New List(Of String())   ' name, length, mandatory, flags, default, date format
         Public Master As Object
         Public Preview As BaseFileFormat
@@ -66,9 +68,14 @@ Public Class FileFormatTests
     ''' source table with rows ("Field=value;Field=value", other fields empty) and runs DoPreview.
     ''' </summary>
     Private Function RunPreview(ByVal t As Template, ByVal ParamArray rows() As String) As BaseFileFormat
+        Prepare(t, rows)
+        Return DoPreview(t)
+    End Function
+
+    Private Sub Prepare(ByVal t As Template, ByVal rows() As String)
         Dim name As String = t.Format.Replace(" ", "") & "Test"
         If t.Fixed Then
-            Dim master As New MasterTemplateFixed With {.TemplateName = name, .OutputFormat = t.Format, .TemplateStatus = True}
+            Dim master As New MasterTemplateFixed With {.TemplateName = name, .OutputFormat = t.Format, .TemplateStatus = True, .EncryptCustomerOutputFile = t.Encrypt}
             Dim position As Integer = 1
             For Each f As String() In t.Fields
                 master.MasterTemplateFixedDetailCollection.Add(New MasterTemplateFixedDetail With { _
@@ -80,7 +87,7 @@ Public Class FileFormatTests
             master.SaveToFile2(Path.Combine(_folder, name & ".mtf"), "")
             t.Master = master
         Else
-            Dim master As New MasterTemplateNonFixed With {.TemplateName = name, .OutputFormat = t.Format, .TemplateStatus = True, .EnclosureCharacter = ""}
+            Dim master As New MasterTemplateNonFixed With {.TemplateName = name, .OutputFormat = t.Format, .TemplateStatus = True, .EnclosureCharacter = "", .EncryptCustomerOutputFile = t.Encrypt}
             Dim position As Integer = 1
             For Each f As String() In t.Fields
                 master.MasterTemplateNonFixedDetailCollection.Add(New MasterTemplateNonFixedDetail With { _
@@ -95,6 +102,8 @@ Public Class FileFormatTests
 
         Dim model As New CommonTemplateExcelDetail
         model.OutputTemplate = t.Format
+        model.DecimalSeparator = "."
+        model.ThousandSeparator = ","
         Dim source As New DataTable("SourceData")
         For Each f As String() In t.Fields
             source.Columns.Add(f(0), GetType(String))
@@ -106,6 +115,7 @@ Public Class FileFormatTests
         For Each row As String In rows
             Dim sourceRow As DataRow = source.NewRow
             For Each pair As String In row.Split(";"c)
+                If Not source.Columns.Contains(pair.Substring(0, pair.IndexOf("="c))) Then source.Columns.Add(pair.Substring(0, pair.IndexOf("="c)))
                 sourceRow(pair.Substring(0, pair.IndexOf("="c))) = pair.Substring(pair.IndexOf("="c) + 1)
             Next
             source.Rows.Add(sourceRow)
@@ -114,10 +124,12 @@ Public Class FileFormatTests
         GetType(CommonTemplateExcelDetail).GetField("_SourceData", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(model, source)
         GetType(CommonTemplateExcelDetail).GetField("_FilteredSourceData", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(model, source.DefaultView)
         t.DataModel = model
+    End Sub
 
-        Dim list As New MasterTemplateList With {.TemplateName = name, .OutputFormat = t.Format, .IsFixed = t.Fixed}
+    Private Function DoPreview(ByVal t As Template) As BaseFileFormat
+        Dim list As New MasterTemplateList With {.TemplateName = t.Format.Replace(" ", "") & "Test", .OutputFormat = t.Format, .IsFixed = t.Fixed}
         t.Preview = BaseFileFormat.CreateFileFormat(t.Format)
-        t.Preview.DoPreview(model, list, "")
+        t.Preview.DoPreview(t.DataModel, list, "")
         Return t.Preview
     End Function
 
@@ -137,6 +149,14 @@ Public Class FileFormatTests
             day = day.AddDays(1)
         End While
         Return day
+    End Function
+
+    Private Shared Function ErrorColumns(ByVal preview As BaseFileFormat) As String()
+        Dim columns As New List(Of String)
+        For Each e As FileFormatError In preview.ValidationErrors
+            If Not columns.Contains(e.ColumnName) Then columns.Add(e.ColumnName)
+        Next
+        Return columns.ToArray
     End Function
 
     Private Shared Function Errors(ByVal preview As BaseFileFormat) As String
@@ -160,6 +180,22 @@ Public Class FileFormatTests
         Dim lines As String() = Generate(t)
         Assert.Equal(1, lines.Length)
         Assert.Equal("1234USD890," & Today.ToString("ddMMyyyy") & ",REF1,Domestic,USD,150.50,,,,,BANK A,,9876543210,JOHN DOE,THANKS,,,OUR,", lines(0))
+    End Sub
+
+    <Fact>
+    Public Sub CWS_Preview_GroupsTheInvoicesOfEachPayeeIntoOneCheque()
+        Dim t As Template = Build("CWS", False, "Record Type (H):1!HN|Customer Code (H):10!HN|Total No. of Checks (H):5!HN|Total Check Amount (H):15!HN|" & _
+                                                "Record Type (D):1|Reference ID (D):20|Beneficiary Code:10|Payee Name:60|Check Amount:15|Total Invoice No.:5|Total Invoice Amount:15|" & _
+                                                "Reference ID (I):20|Invoice No.:20|Invoice Date:8@DDMMYYYY|Invoice Amount:15|" & _
+                                                "Record Type (T):1!TN|Customer Code (T):10!TN|Total No. of Checks (T):5!TN|Total Check Amount (T):15!TN|Consolidate Field:35!N")
+        Dim preview As BaseFileFormat = RunPreview(t, _
+            "Customer Code (H)=C001;Beneficiary Code=B1;Payee Name=ALPHA;Invoice No.=I1;Invoice Date=01122026;Invoice Amount=100.00", _
+            "Customer Code (H)=C001;Beneficiary Code=B2;Payee Name=BETA;Invoice No.=I2;Invoice Date=01122026;Invoice Amount=20.00", _
+            "Customer Code (H)=C001;Beneficiary Code=B1;Payee Name=ALPHA;Invoice No.=I3;Invoice Date=02122026;Invoice Amount=50.50")
+        Dim rows As DataRowCollection = preview.PreviewDataTable.Rows
+        Assert.Equal("2", rows(0)("Total No. of Checks (H)").ToString.Trim)
+        Assert.Equal(170.5D, CDec(rows(0)("Total Check Amount (H)")))
+        Assert.Equal(New Decimal() {150.5D, 150.5D, 20D}, New Decimal() {CDec(rows(0)("Check Amount")), CDec(rows(1)("Check Amount")), CDec(rows(2)("Check Amount"))})
     End Sub
 
     Private Const EPSFields As String = "Record Type H:1!HN|Blank Field H1:17!HN|Reel Sequence:2!HN|Financial Institution:3!HN|Blank Field H2:7!HN|Customer Name:26*!HN|APCA ID:6*!HN|Description of file:12*!HN|Value Date:6*!HN@DDMMYY|Blank Field H3:40!HN|" & _
@@ -259,6 +295,137 @@ Public Class FileFormatTests
                                    "02CRN12345678" & "98765432101234567" & "ALI BIN ABU".PadRight(40) & "0000000015050" & Space(40) & "PAYMENT".PadRight(20), _
                                    "03800101015555" & Space(8) & "12345678".PadRight(19) & valueDate & Space(24), _
                                    "9999999"}, lines)
+    End Sub
+
+    Private Const iFTS2PaymentFields As String = "Record Type-P:1*|Beneficiary Name:70*|Account No.:20*|Bank Code:3*|Branch Code:4|Bank Charge:3|Service Type:2|Gross Amount:15*|Fax No.:20|E-mail Address:50|Attention:35|Message to Beneficiary:100|WHT Delivery Method:1|Consolidate Field:35"
+    Private Const iFTS2TaxFields As String = "Record Type-W:1|W/H Tax No.:10|Name:70|Address:140|Tax ID/ID Card No.:13|No. (in the form):10|Tax Form:2|The Payer of Income:1|The Payer of Income Description:35|" & _
+        "Type of Income (1):2|Type of Income (1) Description:35|Date (1):8|Amount Paid (1):15|Tax Rate (1):6|WHT Amount (1):15|Type of Income (2):2|Type of Income (2) Description:35|Date (2):8|Amount Paid (2):15|Tax Rate (2):6|WHT Amount (2):15|" & _
+        "Type of Income (3):2|Type of Income (3) Description:35|Date (3):8|Amount Paid (3):15|Tax Rate (3):6|WHT Amount (3):15"
+    Private Const iFTS2InvoiceFields As String = "Record Type-I:1|Invoice No.:20|Invoice Date:8@DDMMYYYY|Description:50|Invoice Amount:15|VAT:15|Net Amount:15"
+
+    ''' <summary>
+    ''' iFTS-2 MultiLine reads payment, tax and invoice rows from three source tables joined by ID, as
+    ''' PrepareForPreview leaves them; the rows of the source table are split there by their fields.
+    ''' </summary>
+    Private Function PreviewRecordTypes(ByVal t As Template, ByVal ParamArray rows() As String) As BaseFileFormat
+        Prepare(t, rows)
+        Dim source As DataTable = t.DataModel.SourceData
+        Dim tables As New List(Of DataTable)
+        For Each fields As String In New String() {iFTS2PaymentFields, iFTS2TaxFields, iFTS2InvoiceFields}
+            Dim names As New List(Of String) From {"ID"}
+            For Each f As String() In Build("", False, fields).Fields : names.Add(f(0)) : Next
+            Dim view As New DataView(source, "[" & names(1) & "] <> ''", "", DataViewRowState.CurrentRows)
+            tables.Add(view.ToTable(names(1), False, names.ToArray))
+        Next
+        t.DataModel._tblPaymentSrc = tables(0)
+        t.DataModel._tblTaxSrc = tables(1)
+        t.DataModel._tblInvoiceSrc = tables(2)
+        Return DoPreview(t)
+    End Function
+
+    <Fact>
+    Public Sub iFTS2MultiLine_ConsolidatedPreviewAndGenerateFile_WritesOnePaymentWithBothInvoices()
+        Dim t As Template = Build("iFTS-2 MultiLine", False, "File Format Type:2|" & iFTS2PaymentFields & "|" & iFTS2TaxFields & "|" & iFTS2InvoiceFields)
+        Dim preview As BaseFileFormat = PreviewRecordTypes(t, _
+            "ID=1;Record Type-P=P;Beneficiary Name=Somchai;Account No.=1234567890;Bank Code=002;Branch Code=0001;Bank Charge=OUR;Service Type=01;Gross Amount=100.00", _
+            "ID=1;Record Type-I=I;Invoice No.=INV1;Invoice Date=01122026;Invoice Amount=100.00;Net Amount=100.00", _
+            "ID=2;Record Type-P=P;Beneficiary Name=Somchai;Account No.=1234567890;Bank Code=002;Branch Code=0001;Bank Charge=OUR;Service Type=01;Gross Amount=50.25", _
+            "ID=2;Record Type-I=I;Invoice No.=INV2;Invoice Date=02122026;Invoice Amount=50.25;Net Amount=50.25")
+        Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+        preview.IsCheckedSumAmount = True
+        preview.GenerateConsolidatedData(New List(Of String) From {"Beneficiary Name"}, New List(Of String), New List(Of String))
+        Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+        Dim lines As String() = Generate(t)
+        ' The two payments to one beneficiary become one payment of the summed amount, followed by
+        ' the invoices of both.
+        Assert.Equal(New String() {"F2", "", "", "", "P,Somchai,1234567890,002,0001,OUR,01,150.25,,,,,", _
+                                   "I,INV1,01122026,,100.00,,100.00", "I,INV2,02122026,,50.25,,50.25"}, lines)
+    End Sub
+
+    Private Const GCPFields As String = "File Record ID:35!HN|File Creation Date:35!HN|Total Instructions:35!HN|Group Record ID:35|Group Sequence Number:35|Group Name:35|Value Date:6*@DDMMYY|Debit Type:35*|" & _
+        "Confidential:35*|Settlement Account No.:35*|Currency:35*=USD,INR,MYR|Total Transactions:35|Total Amount:35|Trans Record ID:35|TGroup Sequence Number:35|Transaction Sequence Number:35|" & _
+        "Payment System:35*|Amount:35*|Customer Reference:35|Beneficiary Account No.:35*|Beneficiary Name:35*|Beneficiary Short Name:35|Beneficiary Address:35|" & _
+        "Beneficiary Bank Code:35*|Purpose of Remittance:35|Segment Code:35|Identification Type:35|Identification Number:35|Beneficiary ID:35|Other Payment Details:35|" & _
+        "Recipient Reference:35|Beneficiary Email Address (India, Malaysia):35|Contents (India):35|Message to Beneficiary:35|Information to Remitting Bank:35|" & _
+        "Beneficiary Email Address:35|Contents:35|Applicant E-mail Address (Malaysia):35|Other 2:35|Other 3:35|Other 4:35|Other 5:35|Other 6:35|Other 7:35|Other 8:35|Other 9:35|" & _
+        "Other 10:35|Other 11:35|Other 12:35|Other 13:35|Other 14:35|Other 15:35|Other 16:35|Other 17:35|Other 18:35|Other 19:35|Other 20:35|Consolidate Field:35!N"
+    <Fact>
+    Public Sub GCP_PreviewAndGenerateFile_WritesGroupAndTransactionLines()
+        Dim t As Template = Build("GCP", False, GCPFields)
+        Dim valueDate As String = NextWeekday().ToString("ddMMyy")
+        Dim preview As BaseFileFormat = RunPreview(t, "Value Date=" & valueDate & ";Debit Type=0;Confidential=0;Settlement Account No.=1234567890;Currency=USD;Payment System=RTGS;" & _
+                                                      "Amount=150.5;Beneficiary Account No.=9876543210;Beneficiary Name=John Doe;Beneficiary Bank Code=ABCD0001")
+        Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+        Dim lines As String() = Generate(t)
+        ' A file record, then a group record for the group and its transaction record.
+        Assert.Equal(New String() {"""0001"",""" & Today.ToString("ddMMyy") & """,""00001""", _
+                                   "0010,00001,," & valueDate & ",0,0,1234567890,USD,00001,150.5", _
+                                   "0100,00001,00001,RTGS,150.5,,9876543210,John Doe,,,ABCD0001" & New String(","c, 33)}, lines)
+    End Sub
+
+    <Fact>
+    Public Sub DelimitedFormat_MissingMandatoryAndTooLongFields_AreValidationErrors()
+        Dim t As Template = Build("GCMS", False, GCMSFields)
+        Dim preview As BaseFileFormat = RunPreview(t, "Settlement Account No=1234USD890;Value Date=" & Today.ToString("ddMMyyyy") & ";Customer Reference=REFERENCE-LONGER-THAN-16;" & _
+                                                      "Sector Selection=Domestic;Currency=USD;Remittance Amount=150.5;Beneficiary A/C No=9876543210;Beneficiary Name=;Bank Charges=OUR")
+        Assert.Equal(New String() {"Customer Reference", "Beneficiary Name"}, ErrorColumns(preview))
+        Assert.True(preview.IsErrorWithMandatoryFields)
+    End Sub
+
+    <Fact>
+    Public Sub FixedWidthFormat_MissingMandatoryAndTooLongFields_AreValidationErrors()
+        Dim t As Template = Build("EPS", True, EPSFields)
+        Dim preview As BaseFileFormat = RunPreview(t, "Reel Sequence=01;Financial Institution=WBC;Customer Name=ACME PTY LTD;APCA ID=123456;Description of file=PAYROLL;Value Date=" & Today.ToString("ddMMyy") & ";" & _
+                                                      "BSB=062000;ACNO=12345678;Transaction Code=50;Amount=150.50;Beneficiary=JOHN CITIZEN;Lodgement Reference=SALARY;" & _
+                                                      "Settlement Account BSB=062001;Settlement Account=87654321;Remitter=;WHT=000000001;Filler 1=999-999")
+        Assert.Equal(New String() {"WHT", "Remitter"}, ErrorColumns(preview))
+    End Sub
+
+    ''' <summary>Runs a program and returns what it writes; a failure ends the test.</summary>
+    Private Shared Function Run(ByVal program As String, ByVal arguments As String) As String
+        Dim info As New ProcessStartInfo(program, arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        Using p As Process = Process.Start(info)
+            Dim output As String = p.StandardOutput.ReadToEnd
+            Dim errors As String = p.StandardError.ReadToEnd
+            p.WaitForExit()
+            Assert.True(p.ExitCode = 0, program & " " & arguments & ": " & errors)
+            Return output
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub GCMSPlus_EncryptedOutput_IsEncryptedWithTheGpgBesideTheKeyring()
+        ' The key folder holds the keyring and the gpg program, as the GIROENGnu147 setting names it.
+        Dim keys As String = Path.Combine(_folder, "keys")
+        Directory.CreateDirectory(keys)
+        Run("chmod", "700 """ & keys & """")
+        Run("gpg", "--batch --homedir """ & keys & """ --pinentry-mode loopback --passphrase """" --quick-gen-key mygiro_normal default default never")
+        Run("ln", "-s /usr/bin/gpg """ & Path.Combine(keys, "gpg") & """")
+        BaseFileFormat.GIROENGnu147 = Path.Combine(keys, "gpg")
+        Try
+            Dim t As Template = Build("GCMSPlus", False, GCMSPlusFields)
+            t.Encrypt = True
+            RunPreview(t, "Settlement Account No=1234USD890;Value Date=" & Today.ToString("ddMMyyyy") & ";Payment Type/Sector Selection=International;Currency=USD;" & _
+                          "Remittance Amount=150.5;Beneficiary Account No=9876543210;Bene Name=John Doe;Bene Country=Singapore;Bene SWIFT BIC=ABCDSGSGXXX;Bank Charges=OUR")
+            Dim output As String = Path.Combine(_folder, "GCMSP20261215120000.txt")
+            t.Preview.OutputFileName = output
+            Assert.True(t.Preview.GenerateFile("tester", "source.xls", output, t.Master))
+            Assert.StartsWith("-----BEGIN PGP MESSAGE-----", File.ReadAllText(output))
+            Assert.StartsWith("1234USD890,", Run("gpg", "--batch --homedir """ & keys & """ --decrypt """ & output & """"))
+        Finally
+            Run("gpgconf", "--homedir """ & keys & """ --kill gpg-agent")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CreateFileFormat_EveryOfferedName_CreatesItsFormat()
+        For Each name As String In New String() {"BACHO", "BULKVN", "CARROTCustomer", "CARROTInvoice", "CWS", "CWS2", "CWS2B2", "EPS", "GCMS", "GCMSPlus", "GCMSPlusISO", "CMSS", _
+                                                  "GCP", "GCP_INV", "G3BULK", "G3REALTIME", "MTS", "iFTS", "iFTS-2 MultiLine", "iRTMSCI", "iRTMSGC", "iRTMSGD", "iRTMSRM", _
+                                                  "OiRTMSCI", "OiRTMSGC", "OiRTMSGD", "OiRTMSRM", "Mr.Omakase India", "Mr.Omakase India II", "Malaysia GIRO", "MYGIROEmail", _
+                                                  "MYGIROReconciliation", "OMAFundsTransfer", "OMAFundsTransferInv", "OMACustomDuty", "OMACheque", "OMACheque2", "IndiaNACH", "VPS"}
+            Assert.NotNull(BaseFileFormat.CreateFileFormat(name))
+            Assert.NotEmpty(BaseFileFormat.GetEditableFields(name))
+        Next
     End Sub
 
     <Fact>
