@@ -512,4 +512,55 @@ Public Class TemplateScreenTests
 
 #End Region
 
+#Region "Excel common templates"
+
+    ''' <summary>A workbook with one worksheet "Payees": a header row and two payments.</summary>
+    Private Const PayeesXlsx As String = "UEsDBBQAAAAIAB0rj11uYbgN/gAAAC0CAAATAAAAW0NvbnRlbnRfVHlwZXNdLnhtbK2RzU7DMBCEX8XytYqdckAIJe2BnyNwKA+w2JvEiv/kdUv69jhp4YAKXDit7JnZb2Q328lZdsBEJviWr0XNGXoVtPF9y193j9UNZ5TBa7DBY8uPSHy7aXbHiMRK1lPLh5zjrZSkBnRAIkT0RelCcpDLMfUyghqhR3lV19dSBZ/R5yrPO/imuccO9jazh6lcn3oktMTZ3ck4s1oOMVqjIBddHrz+RqnOBFGSi4cGE2lVDFxeJMzKz4Bz7rk8TDIa2Quk/ASuuORk5XtI41sIo/h9yYWWoeuMQh3U3pWIoJgQNA2I2VmxTOHA+NXf/MVMchnrfy7ytf+zh1y+e/MBUEsDBBQAAAAIAB0rj12Y2uuLrgAAACcBAAALAAAAX3JlbHMvLnJlbHONz8EOgjAMBuBXWXqXgQdjDIOLMeFq8AHmVgYB1mWbCm/vjmI8eGz69/vTsl7miT3Rh4GsgCLLgaFVpAdrBNzay+4ILERptZzIooAVA9RVecVJxnQS+sEFlgwbBPQxuhPnQfU4y5CRQ5s2HflZxjR6w51UozTI93l+4P7TgK3JGi3AN7oA1q4O/7Gp6waFZ1KPGW38UfGVSLL0BqOAZeIv8uOdaMwSCrwq+ebB6g1QSwMEFAAAAAgAHSuPXc7FysO8AAAAGwEAAA8AAAB4bC93b3JrYm9vay54bWyNj01uwkAMha8y8h4mdIGqKAkbVCk7FuUAbsYhIzJ2ZA8Ubt8RlD0r/+k9f6/Z3dLsrqQWhVvYrCtwxIOEyKcWjt9fq09wlpEDzsLUwp0Mdl3zK3r+ETm7ImdrYcp5qb23YaKEtpaFuFxG0YS5jHrytihhsIkop9l/VNXWJ4wMT4da3/GQcYwD7WW4JOL8NFGaMRd4m+Ji0DWPD/ZfHWMq0Ae8U+F2j10fSk5wWsfSaB824LvGv2T+laz7A1BLAwQUAAAACAAdK49dWv2Ca7EAAAAoAQAAGgAAAHhsL19yZWxzL3dvcmtib29rLnhtbC5yZWxzjc/JCsJADAbgVxlyt2k9iEinXkToVeoDDNN0oZ2Fybj07R08iAUPnkLyky+kPD7NLO4UeHRWQpHlIMhq1462l3Btzps9CI7Ktmp2liQsxHCsygvNKqYVHkbPIhmWJQwx+gMi64GM4sx5sinpXDAqpjb06JWeVE+4zfMdhm8D1qaoWwmhbgsQzeLpH9t13ajp5PTNkI0/TuDDhYkHophQFXqKEj4jxncpsqQCViWuPqxeUEsDBBQAAAAIAB0rj11r1KNW8QAAANoBAAAYAAAAeGwvd29ya3NoZWV0cy9zaGVldDEueG1sdZHRSsQwEEV/JeTdTtqyIpJmWREfFvRl9QNCGzfBZlKSsev+vWmRotK+zdzMPTfMyP2X79loYnIBG14WgjODbegcnhv+9vp0c8dZIo2d7gOahl9N4nslLyF+JGsMsezH1HBLNNwDpNYar1MRBoP55T1Erym38QxpiEZ3s8n3UAlxC1475ErO2qMmrWQMFxbzP7LaTsWh5Iwa7rB3aE4Us+6SkqRetDcSSEmYemh/5h+25g8+fCL9dUBOWyKrJbLaQByDRXbyjuxa8OQfVSmEhHEFXy/4egP/rOOVHfOS0xq+nvHVThS7fwHwa32w3EV9A1BLAQIUAxQAAAAIAB0rj11uYbgN/gAAAC0CAAATAAAAAAAAAAAAAACAAQAAAABbQ29udGVudF9UeXBlc10ueG1sUEsBAhQDFAAAAAgAHSuPXZja64uuAAAAJwEAAAsAAAAAAAAAAAAAAIABLwEAAF9yZWxzLy5yZWxzUEsBAhQDFAAAAAgAHSuPXc7FysO8AAAAGwEAAA8AAAAAAAAAAAAAAIABBgIAAHhsL3dvcmtib29rLnhtbFBLAQIUAxQAAAAIAB0rj11a/YJrsQAAACgBAAAaAAAAAAAAAAAAAACAAe8CAAB4bC9fcmVscy93b3JrYm9vay54bWwucmVsc1BLAQIUAxQAAAAIAB0rj11r1KNW8QAAANoBAAAYAAAAAAAAAAAAAACAAdgDAAB4bC93b3Jrc2hlZXRzL3NoZWV0MS54bWxQSwUGAAAAAAUABQBFAQAA/wQAAAAA"
+
+    <Fact>
+    Public Sub ExcelTemplate_FromSampleWorkbook_MapsFieldsAndSavesDraft()
+        Dim master As String = MakeMasterTemplate("CWS", "Beneficiary Name", "Amount")
+        Dim book As String = Path.Combine(Root, Unique("payees") & ".xlsx")
+        File.WriteAllBytes(book, Convert.FromBase64String(PayeesXlsx))
+        Dim name As String = Unique("XL")
+        Using answers As New ModalAnswerer(Function(t) "Yes")
+            Dim frm = OpenForm(Of frmCommonTemplateExcel)()
+            Try
+                Dim view As Control = Ctl(Of Control)(frm, "UcCommonTemplateExcelView1")
+                Dim detail As Control = Ctl(Of Control)(frm, "UcCommonTemplateExcelDetail1")
+                Click(view, "btnNew")
+                Assert.True(detail.Visible)
+                Type(Ctl(Of TextBox)(detail, "txtTemplateName"), name)
+                ChooseMaster(detail, "cboOutputTemplate", master)
+                Dim sourceBox As TextBox = Ctl(Of TextBox)(detail, "txtSource")
+                DropFile(detail, "txtSource_DragDrop", sourceBox, book)
+                Dim model As CommonTemplateExcelDetail = Member(Of CommonTemplateExcelDetail)(detail, "_dataModel")
+                Assert.Equal(book, model.SampleSourceFile)
+                Pick(detail, "cboWorksheet", "Payees")
+                Type(Ctl(Of TextBox)(detail, "txtStartCol"), "A")
+                Type(Ctl(Of TextBox)(detail, "txtEndCol"), "B")
+                Type(Ctl(Of TextBox)(detail, "txtHeaderAtRow"), "1")
+                Type(Ctl(Of TextBox)(detail, "txtTransactionStartRow"), "2")
+                Type(Ctl(Of TextBox)(detail, "txtSampleRowNo"), "2")
+
+                Click(detail, "btnRetrieve")
+                Assert.True(model.MapSourceFields.Count = 2, String.Join(" / ", answers.Seen))
+                Assert.Equal(2, model.MapBankFields.Count)
+                Dim doMapping As MethodInfo = detail.GetType().GetMethod("DoMapping", BindingFlags.Instance Or BindingFlags.NonPublic)
+                doMapping.Invoke(detail, New Object() {0, 0})
+                doMapping.Invoke(detail, New Object() {1, 1})
+
+                Click(detail, "btnSaveAsDraft")
+                Dim draft As String = Path.Combine(CommonTemplateModule.CommonTemplateExcelDraftFolder, name & HelperModule.GetCommonTemplateFileExtension)
+                Assert.True(File.Exists(draft), String.Join(" / ", answers.Seen))
+                Assert.True(view.Visible)
+                Assert.Equal(master, New CommonTemplateExcelDetail().LoadFromFile2(draft).OutputTemplate)
+            Finally
+                frm.Dispose()
+            End Try
+        End Using
+    End Sub
+
+#End Region
+
 End Class
