@@ -563,4 +563,80 @@ Public Class TemplateScreenTests
 
 #End Region
 
+#Region "Unstructure Text"
+
+    ''' <summary>The default instance (My.Forms) of a UI form, which the screens open one another by.</summary>
+    Private Shared Function DefaultForm(ByVal name As String) As Form
+        Dim myProject As Type = UiAssembly.GetType("ZALVALIX.Magic.UI.My.MyProject")
+        Dim forms As Object = myProject.GetProperty("Forms", BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(Nothing, Nothing)
+        Return CType(forms.GetType().GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(forms, Nothing), Form)
+    End Function
+
+    <Fact>
+    Public Sub UnstructuredText_ConvertsSourceByDefinitionAndOpensTextTemplate()
+        Dim dir As String = Path.Combine(Root, Unique("unstructured"))
+        Directory.CreateDirectory(dir)
+        Dim source As String = Path.Combine(dir, "statement.txt")
+        File.WriteAllText(source, String.Join(vbCrLf, "HDR BATCH01 20260101", "DTL ACC001 00100.50", "DTL ACC002 00200.00", "TRL 002") & vbCrLf)
+        ' A definition as the Create Definition File screens save it: detail lines "DTL", two columns.
+        Dim definition As New UnstructuredFileConverter.UnstructuredFileConverter
+        definition.SourceFileType = "F"
+        Dim id As New UnstructuredFileConverter.Identifier
+        id.IDNo = "ID1" : id.IDString = "DTL" : id.IDType = "D" : id.LineOffset = "0"
+        definition.IdentifierCollection.Add(id)
+        For Each c In {New With {.Name = "Account", .Start = "4", .Length = "6", .Type = "T"}, New With {.Name = "Amount", .Start = "11", .Length = "8", .Type = "N"}}
+            Dim col As New UnstructuredFileConverter.Column
+            col.ColName = c.Name : col.IDNo = "ID1" : col.Start = c.Start : col.ColLength = c.Length : col.Repeat = "0"
+            col.ColDataType = c.Type : col.ColNo = "0" : col.DataFormat = "Trim" : col.ColLineNo = "0" : col.DelimColNo = "0"
+            col.MultiLineEnd = "" : col.Delimiter = "" : col.TextQualifier = ""
+            definition.ColumnCollection.Add(col)
+        Next
+        Dim definitionFile As String = Path.Combine(dir, "statement.mdt")
+        definition.SourceFile = source
+        definition.DefinitionFile = definitionFile
+        definition.SaveToFile(definitionFile)
+        Dim intermediate As String = Path.Combine(dir, "intermediate.txt")
+
+        Using answers As New ModalAnswerer()
+            ' The menu opens it as a child of the main window, which it centres itself in.
+            Dim host As New Form With {.IsMdiContainer = True, .Width = 1024, .Height = 768}
+            host.Show()
+            Dim frm As New frmCommonTemplateUnstructuredText With {.MdiParent = host}
+            frm.Show()
+            Application.DoEvents()
+            Dim textForm As Form = Nothing
+            Try
+                ' An intermediary file that already has content is refused.
+                File.WriteAllText(intermediate, "old")
+                Ctl(Of TextBox)(frm, "textSourceFile").Text = source
+                Ctl(Of TextBox)(frm, "textDefinitionFile").Text = definitionFile
+                Ctl(Of TextBox)(frm, "textIntermediaryFile").Text = intermediate
+                Click(frm, "btnProceed")
+                Assert.True(frm.Visible)
+                File.Delete(intermediate)
+
+                Click(frm, "btnProceed")
+                Assert.False(frm.Visible, String.Join(" / ", answers.Seen))
+                Dim lines = File.ReadAllLines(intermediate).Where(Function(l) l <> "").ToArray()
+                Assert.Equal(3, lines.Length)
+                Assert.Contains("ACC002", lines(2))
+
+                ' The Text template editor opens on a new template for the intermediate file.
+                textForm = DefaultForm("frmCommonTemplateText")
+                Dim detail As Control = Ctl(Of Control)(textForm, "UcCommonTemplateTextDetail1")
+                Assert.True(detail.Visible)
+                Dim model As CommonTemplateTextDetail = Member(Of CommonTemplateTextDetail)(detail, "_dataModel")
+                Assert.Equal(intermediate, model.SourceFileName)
+                Assert.Equal(definitionFile, model.DefinitionFileName)
+                Assert.Equal(intermediate, Ctl(Of TextBox)(detail, "txtSourceFileName").Text)
+            Finally
+                If textForm IsNot Nothing Then textForm.Dispose()
+                frm.Dispose()
+                host.Dispose()
+            End Try
+        End Using
+    End Sub
+
+#End Region
+
 End Class
