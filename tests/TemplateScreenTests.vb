@@ -191,6 +191,12 @@ Public Class TemplateScreenTests
         Throw New Xunit.Sdk.XunitException("no row " & name & " rows=" & grid.Rows.Count & " bound=" & CType(grid.DataSource, BindingSource).Count & " cells=" & String.Join(",", grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(0).Value))))
     End Sub
 
+    ''' <summary>The common template names a view grid lists, read through the list it is bound to.</summary>
+    Private Shared Function ListedTemplates(ByVal grid As DataGridView) As List(Of String)
+        Dim bs As BindingSource = CType(grid.DataSource, BindingSource)
+        Return bs.List.Cast(Of Object).Select(Function(o) CStr(CallByName(o, "CommonTemplate", CallType.Get))).ToList()
+    End Function
+
     Private Shared Sub ShowTab(ByVal view As Control, ByVal index As Integer)
         Ctl(Of TabControl)(view, "TabControl1").SelectedIndex = index
         Application.DoEvents()
@@ -458,7 +464,7 @@ Public Class TemplateScreenTests
 #Region "Text common templates"
 
     <Fact>
-    Public Sub TextTemplate_FromDelimitedSample_MapsFieldsAndSavesDraft()
+    Public Sub TextTemplate_FromDelimitedSample_MapsSavesListsEnablesAndDisables()
         Dim master As String = MakeMasterTemplate("CWS", "Beneficiary Name", "Amount")
         Dim sample As String = Path.Combine(Root, Unique("payees") & ".txt")
         File.WriteAllLines(sample, {"Name,Amount", "John Smith,100.00", "Mary Jones,250.50"})
@@ -504,6 +510,41 @@ Public Class TemplateScreenTests
                 Dim saved As CommonTemplateTextDetail = CommonTemplateTextDetail.LoadFromFile2(draft)
                 Assert.Equal(master, saved.OutputTemplateName)
                 Assert.Equal(2, saved.MapBankFields.Count)
+
+                ' Edit the draft, untick Enabled and save: it moves to the View tab as disabled,
+                ' and the convert screens no longer offer it.
+                Dim viewGrid = Member(Of DataGridView)(view, "dgvView")
+                Dim draftGrid = Member(Of DataGridView)(view, "dgvDraft")
+                Assert.Contains(name, ListedTemplates(draftGrid))
+                SelectRow(draftGrid, name)
+                Click(view, "btnEditDraft")
+                Dim enabled As CheckBox = Ctl(Of CheckBox)(detail, "chkEnable")
+                enabled.Checked = False
+                For Each b As Binding In enabled.DataBindings
+                    b.WriteValue()
+                Next
+                Click(detail, "btnSave")
+                Dim final As String = Path.Combine(CommonTemplateModule.CommonTemplateTextFolder, name & HelperModule.GetCommonTemplateFileExtension)
+                Assert.True(File.Exists(final), String.Join(" / ", answers.Seen))
+                Assert.False(File.Exists(draft))
+                Assert.Contains(name, ListedTemplates(viewGrid))
+                Assert.False(CommonTemplateTextDetail.LoadFromFile2(final).IsEnabled)
+                Assert.DoesNotContain(name, CommonTemplateModule.ListAllTextCommonTemplates().Select(Function(t) t.CommonTemplate))
+
+                ' Enable it again through Edit: now it is offered.
+                SelectRow(viewGrid, name)
+                Click(view, "btnEdit")
+                enabled.Checked = True
+                For Each b As Binding In enabled.DataBindings
+                    b.WriteValue()
+                Next
+                Click(detail, "btnSave")
+                Assert.Contains(name, CommonTemplateModule.ListAllTextCommonTemplates().Select(Function(t) t.CommonTemplate))
+
+                ' View opens it read only.
+                SelectRow(viewGrid, name)
+                Click(view, "btnView")
+                Assert.False(Ctl(Of Button)(detail, "btnSave").Enabled)
             Finally
                 frm.Dispose()
             End Try

@@ -216,7 +216,7 @@ Partial Class ucCommonTemplateExcelView
         '
         'bsDraftListCollection
         '
-        Me.bsDraftListCollection.DataSource = GetType(ZALVALIX.MAGIC.CommonTemplate.CommonTemplateExcelListCollection)
+        Me.bsDraftListCollection.DataSource = GetType(ZALVALIX.MAGIC.CommonTemplate.CommonTemplateExcelList)
         '
         'btnView
         '
@@ -337,7 +337,7 @@ Partial Class ucCommonTemplateExcelView
         '
         'bsViewListCollection
         '
-        Me.bsViewListCollection.DataSource = GetType(ZALVALIX.MAGIC.CommonTemplate.CommonTemplateExcelListCollection)
+        Me.bsViewListCollection.DataSource = GetType(ZALVALIX.MAGIC.CommonTemplate.CommonTemplateExcelList)
         '
         'pnlViewTop
         '

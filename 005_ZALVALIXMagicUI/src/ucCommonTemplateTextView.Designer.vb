@@ -142,7 +142,7 @@ Partial Class ucCommonTemplateTextView
         '
         'bindingSrcTextTemplateCollection
         '
-        Me.bindingSrcTextTemplateCollection.DataSource = GetType(ZALVALIX.MAGIC.CommonTemplate.TextTemplateListCollection)
+        Me.bindingSrcTextTemplateCollection.DataSource = GetType(ZALVALIX.MAGIC.CommonTemplate.TextTemplateList)
         Me.bindingSrcTextTemplateCollection.Filter = ""
         '
         'pnlBottom
@@ -355,7 +355,7 @@ Partial Class ucCommonTemplateTextView
         '
         'bindingSrcTextTemplateDraftCollection
         '
-        Me.bindingSrcTextTemplateDraftCollection.DataSource = GetType(ZALVALIX.MAGIC.CommonTemplate.TextTemplateListCollection)
+        Me.bindingSrcTextTemplateDraftCollection.DataSource = GetType(ZALVALIX.MAGIC.CommonTemplate.TextTemplateList)
         '
         'pnlTopDraft
         '

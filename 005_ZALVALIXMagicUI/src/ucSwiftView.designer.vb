@@ -142,7 +142,7 @@ Partial Class ucSwiftView
         '
         'bindingSrcSwiftTemplateCollection
         '
-        Me.bindingSrcSwiftTemplateCollection.DataSource = GetType(ZALVALIX.MAGIC.CommonTemplate.SwiftTemplateListCollection)
+        Me.bindingSrcSwiftTemplateCollection.DataSource = GetType(ZALVALIX.MAGIC.CommonTemplate.SwiftTemplateList)
         Me.bindingSrcSwiftTemplateCollection.Filter = ""
         '
         'pnlBottom
@@ -355,7 +355,7 @@ Partial Class ucSwiftView
         '
         'bindingSrcSwiftTemplateDraftCollection
         '
-        Me.bindingSrcSwiftTemplateDraftCollection.DataSource = GetType(ZALVALIX.MAGIC.CommonTemplate.SwiftTemplateListCollection)
+        Me.bindingSrcSwiftTemplateDraftCollection.DataSource = GetType(ZALVALIX.MAGIC.CommonTemplate.SwiftTemplateList)
         '
         'pnlTopDraft
         '
