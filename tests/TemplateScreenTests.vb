@@ -224,6 +224,8 @@ Public Class TemplateScreenTests
             row.DataType = "Text"
             row.DataLength = 35
             row.Detail = "Yes"
+            ' The formats read the currencies and their decimals from the Currency default.
+            If f = "Currency" Then row.DefaultValue = "USD-2,SGD-2"
             objE.MasterTemplateNonFixedDetailCollection.Add(row)
         Next
         objE.ApplyEdit()
@@ -546,6 +548,58 @@ Public Class TemplateScreenTests
                 Click(view, "btnView")
                 Assert.False(Ctl(Of Button)(detail, "btnSave").Enabled)
             Finally
+                frm.Dispose()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TextTemplate_PreviewShowsTheMappedSampleRows()
+        Dim master As String = MakeMasterTemplate("CARROTCustomer", "Account No", "Currency", "Reconciliation Pattern ID", "Alias")
+        Dim sample As String = Path.Combine(Root, Unique("payees") & ".txt")
+        File.WriteAllLines(sample, {"Account,Currency", "0012345,USD", "0067890,SGD"})
+        Using answers As New ModalAnswerer(Function(t) "Yes")
+            Dim frm = OpenForm(Of frmCommonTemplateText)()
+            Dim preview As Form = Nothing
+            Try
+                Dim view As Control = Ctl(Of Control)(frm, "UcCommonTemplateTextView1")
+                Dim detail As Control = Ctl(Of Control)(frm, "UcCommonTemplateTextDetail1")
+                Click(view, "btnNew")
+                Type(Ctl(Of TextBox)(detail, "txtCommonTemplateName"), Unique("PV"))
+                ChooseMaster(detail, "cboOutputTemplate", master)
+                DropFile(detail, "txtSourceFileName_DragDrop", Ctl(Of TextBox)(detail, "txtSourceFileName"), sample)
+                Pick(detail, "cboDelimiter", ",")
+                Pick(detail, "cboEnclosureChar", "None")
+                Pick(detail, "cboDecimalSep", ".")
+                Pick(detail, "cboThousandSep", ",")
+                Pick(detail, "cboDateSep", "No Space")
+                Pick(detail, "cboDateType", "DDMMYYYY")
+                Type(Ctl(Of TextBox)(detail, "txtHeaderRowNo"), "1")
+                Type(Ctl(Of TextBox)(detail, "txtTransactionStartRow"), "2")
+                Type(Ctl(Of TextBox)(detail, "txtSampleRow"), "2")
+                Click(detail, "btnRetrieve")
+                Click(detail, "btnSeparate")
+                Dim doMapping As MethodInfo = detail.GetType().GetMethod("DoMapping", BindingFlags.Instance Or BindingFlags.NonPublic)
+                doMapping.Invoke(detail, New Object() {0, 0})
+                doMapping.Invoke(detail, New Object() {1, 1})
+                ' The Translation tab asks a bank value for each currency the master allows.
+                Dim model As CommonTemplateTextDetail = Member(Of CommonTemplateTextDetail)(detail, "_dataModel")
+                For Each setting As TranslatorSetting In model.TranslatorSettings
+                    setting.BankValue = "USD"
+                Next
+
+                Click(detail, "btnPreview")
+                preview = DefaultForm("frmPreview")
+                Dim previewControl As Control = Ctl(Of Control)(preview, "UcCommonTemplatePreview1")
+                Dim fileFormat As ZALVALIX.MAGIC.FileFormat.BaseFileFormat = Member(Of ZALVALIX.MAGIC.FileFormat.BaseFileFormat)(previewControl, "_objPreview")
+                Assert.True(fileFormat IsNot Nothing, String.Join(" / ", answers.Seen))
+                Assert.Equal(2, fileFormat.PreviewDataTable.Rows.Count)
+                Assert.Equal("0012345", CStr(fileFormat.PreviewDataTable.Rows(0)("Account No")))
+                ' From the template editor the preview is for looking only.
+                Assert.False(Ctl(Of Button)(previewControl, "btnConvert").Visible)
+                Assert.False(Ctl(Of Button)(previewControl, "btnConsolidate").Visible)
+            Finally
+                If preview IsNot Nothing Then preview.Dispose()
                 frm.Dispose()
             End Try
         End Using
