@@ -133,8 +133,18 @@ Public Class FileFormatTests
         Return t.Preview
     End Function
 
-    ''' <summary>Runs GenerateFile into the temporary folder and returns the lines written.</summary>
-    Private Function Generate(ByVal t As Template) As String()
+    ''' <summary>DoConvert on the previewed table, as the preview screen's Convert does.</summary>
+    Private Sub Convert(ByVal t As Template)
+        Dim list As New MasterTemplateList With {.TemplateName = t.Format.Replace(" ", "") & "Test", .OutputFormat = t.Format, .IsFixed = t.Fixed}
+        t.Preview.DoConvert(t.DataModel, list)
+    End Sub
+
+    ''' <summary>
+    ''' Converts (unless done already), runs GenerateFile into the temporary folder and returns the
+    ''' lines written.
+    ''' </summary>
+    Private Function Generate(ByVal t As Template, Optional ByVal convertFirst As Boolean = True) As String()
+        If convertFirst Then Convert(t)
         Dim output As String = Path.Combine(_folder, "output.txt")
         t.Preview.SaveLocation = _folder
         t.Preview.OutputFileName = output
@@ -332,10 +342,11 @@ Public Class FileFormatTests
             "ID=2;Record Type-P=P;Beneficiary Name=Somchai;Account No.=1234567890;Bank Code=002;Branch Code=0001;Bank Charge=OUR;Service Type=01;Gross Amount=50.25", _
             "ID=2;Record Type-I=I;Invoice No.=INV2;Invoice Date=02122026;Invoice Amount=50.25;Net Amount=50.25")
         Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+        Convert(t)
         preview.IsCheckedSumAmount = True
         preview.GenerateConsolidatedData(New List(Of String) From {"Beneficiary Name"}, New List(Of String), New List(Of String))
         Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
-        Dim lines As String() = Generate(t)
+        Dim lines As String() = Generate(t, False)
         ' The two payments to one beneficiary become one payment of the summed amount, followed by
         ' the invoices of both.
         Assert.Equal(New String() {"F2", "", "", "", "P,Somchai,1234567890,002,0001,OUR,01,150.25,,,,,", _
@@ -407,6 +418,7 @@ Public Class FileFormatTests
             t.Encrypt = True
             RunPreview(t, "Settlement Account No=1234USD890;Value Date=" & Today.ToString("ddMMyyyy") & ";Payment Type/Sector Selection=International;Currency=USD;" & _
                           "Remittance Amount=150.5;Beneficiary Account No=9876543210;Bene Name=John Doe;Bene Country=Singapore;Bene SWIFT BIC=ABCDSGSGXXX;Bank Charges=OUR")
+            Convert(t)
             Dim output As String = Path.Combine(_folder, "GCMSP20261215120000.txt")
             t.Preview.OutputFileName = output
             Assert.True(t.Preview.GenerateFile("tester", "source.xls", output, t.Master))
