@@ -567,7 +567,7 @@ Public Class frmConvertCommonTransactionExcel
             ' were. Preview later stops on the same check with a message.
             If _masterTemplateList.OutputFormat Is Nothing Then Exit Sub
 
-            If ZALVALIX.MAGIC.Common.ConversionModule.DisableValueDateControl(_masterTemplateList.OutputFormat) = True Then
+            If ConversionModule.DisableValueDateControl(_masterTemplateList.OutputFormat) = True Then
                 ValueDatePicker.Enabled = False
                 UseValueDateCheckBox.Enabled = False
                 UseValueDateCheckBox.Checked = False
@@ -576,7 +576,7 @@ Public Class frmConvertCommonTransactionExcel
                 UseValueDateCheckBox.Enabled = True
                 ' The checkbox starts from the master template's setting, but the picker is
                 ' enabled regardless of that state.
-                UseValueDateCheckBox.Checked = ZALVALIX.MAGIC.Common.ConversionModule.ValueDateChecked(_masterTemplateList)
+                UseValueDateCheckBox.Checked = ConversionModule.ValueDateChecked(_masterTemplateList)
             End If
 
         Catch ex As Exception

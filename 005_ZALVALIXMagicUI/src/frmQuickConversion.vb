@@ -36,9 +36,9 @@ Public Class frmQuickConversion
                 ' taken to mean the file is in the new format, so it is read again as
                 ' QuickConversionConfigMaster. Any other exception goes to the outer handler and
                 ' the buttons are left unset.
-                GBLConfigurationMaster = ConfigurationMaster.ReadConfigurationFromFile(AppDomain.CurrentDomain.BaseDirectory & "\magic.xml")
+                GBLConfigurationMaster = ConfigurationMaster.ReadConfigurationFromFile(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "magic.xml"))
             Catch ex As InvalidOperationException
-                GBLNEWConfigurationMaster = QuickConversionConfigMaster.ReadConfigurationFromFile(AppDomain.CurrentDomain.BaseDirectory & "\magic.xml")
+                GBLNEWConfigurationMaster = QuickConversionConfigMaster.ReadConfigurationFromFile(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "magic.xml"))
             Catch ex As Exception
                 Throw ex
             End Try

@@ -64,7 +64,7 @@ Public Class frmQuickConversionConfigurationEditor
 
                 ' The global configuration is always re-read from magic.xml in the application
                 ' folder, even when the file just saved was picked elsewhere.
-                GBLConfigurationMaster = ConfigurationMaster.ReadConfigurationFromFile(System.AppDomain.CurrentDomain.BaseDirectory & "\magic.xml")
+                GBLConfigurationMaster = ConfigurationMaster.ReadConfigurationFromFile(Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, "magic.xml"))
 
                 memoryStream.Close()
                 MessageBox.Show("Data is saved")

@@ -138,9 +138,8 @@ Public Class ucQuickConversionEditorDetail
         If result = Windows.Forms.DialogResult.OK Then
 
             fileName = OpenFileDialog1.FileName
-            ' Only the file name is kept, for example "C:\t\a.mct" gives "a.mct". With no
-            ' backslash, LastIndexOf gives -1, so the whole string is kept.
-            Me.txtCommonTemplate.Text = fileName.Substring(fileName.LastIndexOf("\") + 1)
+            ' Only the file name is kept, for example "C:\t\a.mct" gives "a.mct".
+            Me.txtCommonTemplate.Text = Path.GetFileName(fileName)
         End If
     End Sub
 

@@ -249,18 +249,18 @@ Imports System.Data.OleDb
     ''' Writes the output and logs the export only when the conversion produced no message at all,
     ''' and returns True in that case.
     ''' </summary>
-    Public Function ImportFile(ByVal user As String, ByVal dfilename As String, ByVal sourcefilename As String, _
+    Public Function UnstructuredFileConverter(ByVal user As String, ByVal dfilename As String, ByVal sourcefilename As String, _
                                ByVal outputfilepath As String, ByVal fileformat As String, _
                                ByVal delimitertext As String, ByVal txtqualifier As String) As Boolean
         Dim dtable As New DataTable
         Dim errortext As String
-        ImportFile = False
+        UnstructuredFileConverter = False
         errortext = ""
         dtable = FileConverter(dfilename, sourcefilename, errortext)
         If errortext = "" Then
             OutputfileCreation(dfilename, dtable, outputfilepath, fileformat, delimitertext, txtqualifier)
 
-            ImportFile = True
+            UnstructuredFileConverter = True
             ' The logged count is the number of output rows.
             HelperModule.Log_ConvertSourceFile(user, sourcefilename,
                                 outputfilepath, dtable.Rows.Count.ToString, Nothing)
@@ -499,7 +499,7 @@ Imports System.Data.OleDb
 
         xmlDataTable = New DataTable
 
-        ' A definition without columns returns an empty table and an error message, so ImportFile
+        ' A definition without columns returns an empty table and an error message, so UnstructuredFileConverter
         ' writes nothing.
         If xmlCol.Rows.Count = 0 Then
             errlog = "No column is defined." & vbNewLine
@@ -948,7 +948,7 @@ Imports System.Data.OleDb
                                     Else
                                         ' Non-numeric text is kept as it is. It is logged against
                                         ' the output row number it will get (Count + 1), not the
-                                        ' source line number. Any logged message makes ImportFile
+                                        ' source line number. Any logged message makes UnstructuredFileConverter
                                         ' skip the export.
                                         errlog = errlog & "Line " & (xmlDataTable.Rows.Count + 1).ToString & " Column '" & colName & "' should be numeric." & vbNewLine
                                         startLinestring = startLinestring.ToString
