@@ -527,9 +527,16 @@ Imports System.Data.OleDb
                 Dim tmpexcelDataTable As DataTable = ReadWorkSheet2(sourcefilename, errlogtxt)
                 errlog = errlog & errlogtxt
                 textfile = Nothing
+                ' A workbook that does not open gives Nothing, with "Invalid source file." logged.
+                If tmpexcelDataTable Is Nothing Then Return xmlDataTable
                 DelimitedAndExcelFileConverter(textfile, tmpexcelDataTable, xmlId, xmlCK, xmlDataTable, errlog)
         End Select
 
+        ' A source in which no line matches an identifier gives no rows; it is reported so that
+        ' nothing empty is written.
+        If xmlDataTable.Rows.Count = 0 And errlog = "" Then
+            errlog = "No line of the source file matches an identifier." & vbNewLine
+        End If
 
         FileConverter = xmlDataTable
 
@@ -2017,7 +2024,7 @@ Imports System.Data.OleDb
                             ' Drops the five-character prefix and the final character, so
                             ' "<LINE3,2>" leaves "3,2".
                             startidstring1 = Mid(startidstring1, 6, (startidstring1.Length - 6))
-                            idLineArr = Split(startidstring1, ",")
+                            idLineArr = Strings.Split(startidstring1, ",")
 
                             If i = 0 Then
                                 Try
@@ -2480,7 +2487,7 @@ Imports System.Data.OleDb
                 ' Otherwise, MultiLineEnd from its 12th character on is a comma-separated list of
                 ' IDNo values that end the block. Lines matching other identifiers that are not in
                 ' the list are still appended.
-                multilineEndarr = Split(Mid(multilineEnd, 12, (multilineEnd.Length - 10)), ",")
+                multilineEndarr = Strings.Split(Mid(multilineEnd, 12, (multilineEnd.Length - 10)), ",")
 
                 If multilineEndarr.Length = 0 Then
                     multilineEndarr(0) = Mid(multilineEnd, 12, (multilineEnd.Length - 10))
