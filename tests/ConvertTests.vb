@@ -37,10 +37,15 @@ Public Class ConvertTests
             Return Seen.Exists(Function(s) s.IndexOf(part, StringComparison.OrdinalIgnoreCase) >= 0)
         End Function
 
+        ''' <summary>Asserts that a window showed the text, listing what was shown otherwise.</summary>
+        Public Sub AssertSaw(ByVal part As String)
+            Assert.True(SawText(part), "No window showed '" & part & "'. Shown: " & String.Join(" // ", Seen))
+        End Sub
+
         Private Sub Tick(ByVal sender As Object, ByVal e As EventArgs) Handles _timer.Tick
             For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
                 If Not f.Modal OrElse _handled.Contains(f) Then Continue For
-                Dim text As String = f.Text & " | " & String.Join(" | ", AllControls(f).Where(Function(c) Not TypeOf c Is Button).Select(Function(c) c.Text))
+                Dim text As String = f.Text & " | " & MessageBoxText(f) & String.Join(" | ", AllControls(f).Where(Function(c) Not TypeOf c Is Button).Select(Function(c) c.Text))
                 Dim press As String = _answer(text)
                 Dim buttons = AllControls(f).OfType(Of Button)().ToList()
                 Dim btn = buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "").Equals(press, StringComparison.OrdinalIgnoreCase))
@@ -55,6 +60,12 @@ Public Class ConvertTests
                 Exit For
             Next
         End Sub
+
+        ''' <summary>Mono's MessageBox draws its text itself and keeps it in a private field.</summary>
+        Private Shared Function MessageBoxText(ByVal f As Form) As String
+            Dim field As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
+            Return If(field Is Nothing, "", CStr(field.GetValue(f)) & " | ")
+        End Function
 
         Public Sub Dispose() Implements IDisposable.Dispose
             _timer.Stop()
@@ -74,6 +85,12 @@ Public Class ConvertTests
     Friend Shared Function Ctl(Of T As Control)(ByVal parent As Control, ByVal name As String) As T
         Return CType(parent.Controls.Find(name, True)(0), T)
     End Function
+
+    ''' <summary>Closes a form shown without a message loop, so that My.Forms makes a new one next time.</summary>
+    Friend Shared Sub CloseForm(ByVal f As Form)
+        f.Close()
+        f.Dispose()
+    End Sub
 
     Friend Shared Sub CallPrivate(ByVal target As Object, ByVal method As String, ParamArray args As Object())
         target.GetType().GetMethod(method, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(target, args)
@@ -119,11 +136,33 @@ Public Class ConvertTests
 
 #Region "Quick Conversion configuration (magic.xml)"
 
-    Private Shared ReadOnly MagicXml As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "magic.xml")
+    ''' <summary>
+    ''' magic.xml beside the program, as the editor names it (BaseDirectory followed by the name).
+    ''' Under the test runner BaseDirectory has no closing separator, so the Quick Conversion window
+    ''' (Path.Combine) names another file there: both are written and removed.
+    ''' </summary>
+    Private Shared ReadOnly MagicXml As String = AppDomain.CurrentDomain.BaseDirectory & "magic.xml"
+    Private Shared ReadOnly MagicXmlPaths As String() = {MagicXml, Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "magic.xml")}
+
+    Private Shared Sub WriteMagicXml(Of T)(ByVal config As T)
+        Using ms As New MemoryStream
+            Call New Xml.Serialization.XmlSerializer(GetType(T)).Serialize(ms, config)
+            For Each p As String In MagicXmlPaths
+                File.WriteAllText(p, HelperModule.AESEncrypt(System.Text.Encoding.UTF8.GetString(ms.ToArray())))
+            Next
+        End Using
+    End Sub
+
+    Private Shared Sub DeleteMagicXml()
+        For Each p As String In MagicXmlPaths
+            File.Delete(p)
+        Next
+    End Sub
 
     Private Shared Function OpenEditor() As Form
+        ' The menu opens it as an MDI child of frmMain; frmMain stays behind its licence check here,
+        ' so the form is shown on its own.
         Dim editor As Form = DefaultForm("frmQucikConversionEditor")
-        editor.MdiParent = DefaultForm("frmMain")
         editor.Show()
         Return editor
     End Function
@@ -152,12 +191,12 @@ Public Class ConvertTests
 
     <Fact>
     Public Sub ConfigurationEditor_SavesListsAndDeletesSetups()
-        File.Delete(MagicXml)
-        Using answers As New DialogAnswerer(Function(t) If(t.Contains("delete this setup"), "Yes", "OK"))
+        DeleteMagicXml()
+        Using answers As New DialogAnswerer(Function(t) If(t.Contains("delete this setup"), "Yes", If(t.Contains("want to save"), "No", "OK")))
             Dim editor As Form = OpenEditor()
             Try
                 ' A new user has no magic.xml yet: the list says so and stays empty.
-                Assert.True(answers.SawText("magic.xml"))
+                answers.AssertSaw("magic.xml")
                 Assert.Empty(ListedLabels(editor))
 
                 AddSetup(editor, "Payroll", "Setup1")
@@ -170,7 +209,7 @@ Public Class ConvertTests
 
                 ' A label already used (in any case) is refused, and nothing is added.
                 AddSetup(editor, "PAYROLL", "Setup3")
-                Assert.True(answers.SawText("already existed"))
+                answers.AssertSaw("already existed")
                 Ctl(Of Button)(editor, "btnCancel").PerformClick()
                 Assert.Equal(2, SavedSetups().SetupList.Count)
 
@@ -180,12 +219,12 @@ Public Class ConvertTests
                 Ctl(Of Button)(editor, "btnView").PerformClick()
                 Assert.Equal("Payroll", Ctl(Of TextBox)(editor, "txtQCLable").Text)
                 Ctl(Of Button)(editor, "btnDelete").PerformClick()
-                Assert.True(answers.SawText("deleted successfully"))
+                answers.AssertSaw("deleted successfully")
                 Assert.Equal({"Vendors"}, ListedLabels(editor))
                 Assert.Equal({"Vendors"}, SavedSetups().SetupList.Select(Function(s) s.QcItem.TemplateName))
             Finally
-                editor.Close()
-                File.Delete(MagicXml)
+                CloseForm(editor)
+                DeleteMagicXml()
             End Try
         End Using
     End Sub
@@ -198,10 +237,7 @@ Public Class ConvertTests
         old.Setup1.SourceFormat = "TXT"
         old.Setup3.TemplateName = "Old Vendors"
         old.Setup3.SourceFormat = "Excel"
-        Using ms As New MemoryStream
-            Call New Xml.Serialization.XmlSerializer(GetType(ConfigurationMaster)).Serialize(ms, old)
-            File.WriteAllText(MagicXml, HelperModule.AESEncrypt(System.Text.Encoding.UTF8.GetString(ms.ToArray())))
-        End Using
+        WriteMagicXml(old)
         Using answers As New DialogAnswerer(Function(t) "OK")
             Dim editor As Form = OpenEditor()
             Dim quick As Form = DefaultForm("frmQuickConversion")
@@ -211,7 +247,6 @@ Public Class ConvertTests
                 Assert.Equal("Setup3", grid.Rows.Cast(Of DataGridViewRow).Last().Cells.Cast(Of DataGridViewCell).Select(Function(c) CStr(c.Value)).First(Function(v) v IsNot Nothing AndAlso v.StartsWith("Setup")))
 
                 ' The Quick Conversion window fills its buttons from the same old file.
-                quick.MdiParent = DefaultForm("frmMain")
                 quick.Show()
                 Assert.Equal("Old Payroll", Ctl(Of Button)(quick, "btnSetup1").Text)
                 Assert.True(Ctl(Of Button)(quick, "btnSetup1").Enabled)
@@ -219,9 +254,9 @@ Public Class ConvertTests
                 Assert.Equal("Old Vendors", Ctl(Of Button)(quick, "btnSetup3").Text)
                 Assert.Empty(answers.Seen)
             Finally
-                quick.Close()
-                editor.Close()
-                File.Delete(MagicXml)
+                CloseForm(quick)
+                CloseForm(editor)
+                DeleteMagicXml()
             End Try
         End Using
     End Sub

@@ -55,7 +55,6 @@ Partial Class ucQuickConversionEditorList
         Me.QuickConvSettingDatagridView.AutoGenerateColumns = False
         Me.QuickConvSettingDatagridView.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.DisableResizing
         Me.QuickConvSettingDatagridView.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.dgvtxtQCLabel, Me.CommonTemplateName, Me.SourceFormat, Me.dgvtxtQCButton})
-        Me.QuickConvSettingDatagridView.DataSource = Me.QuickConversionCollectionBindingSource
         Me.QuickConvSettingDatagridView.Location = New System.Drawing.Point(0, 0)
         Me.QuickConvSettingDatagridView.MultiSelect = False
         Me.QuickConvSettingDatagridView.Name = "QuickConvSettingDatagridView"

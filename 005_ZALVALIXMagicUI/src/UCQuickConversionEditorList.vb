@@ -9,7 +9,7 @@ Imports System.Text
 Public Class ucQuickConversionEditorList
     Dim lstQuickConversion As New QuickConversionListCollection
     Dim bsQCView As New BindingSource
-    Public _configurationMaster As QuickConversionConfigMaster
+    Public _configurationMaster As New QuickConversionConfigMaster
     Private Shared _msgReader As New System.Resources.ResourceManager("ZALVALIX.MAGIC.Common.Resources", GetType(ZALVALIX.MAGIC.Common.ZALVALIXExceptionManager).Assembly)
 #Region "Form Methods"
     Private Sub ucQuickConversionEditorList_Load(sender As Object, e As EventArgs) Handles Me.Load
@@ -163,9 +163,11 @@ Public Class ucQuickConversionEditorList
 
         ' Binding runs even after a caught error, so the grid shows whatever rows were added,
         ' possibly none.
-        QuickConvSettingDatagridView.DataSource = QuickConversionCollectionBindingSource
-
+        ' The source is given its list before the grid is bound to it, so that the grid's columns
+        ' find their properties (Mono binds the columns only when the grid's DataSource is set).
         QuickConversionCollectionBindingSource.DataSource = lstQuickConversion.DefaultView
+
+        QuickConvSettingDatagridView.DataSource = QuickConversionCollectionBindingSource
 
         QuickConversionCollectionBindingSource.RaiseListChangedEvents = True
         QuickConversionCollectionBindingSource.ResetBindings(False)

@@ -1,11 +1,21 @@
 Public Class frmQucikConversionEditor
 
     ''' <summary>
-    ''' The form opens in list mode once the list control loads.
+    ''' The form opens in list mode once the list control loads. The login mode is shown from the
+    ''' list's configuration here, after the list has read magic.xml (under Mono the form's Load
+    ''' comes before its controls' Load).
     ''' </summary>
     Private Sub UcQuickConversionEditorList1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UcQuickConversionEditorList1.Load
 
         ShowView()
+        If UcQuickConversionEditorList1._configurationMaster.LoginMode = True Then
+            rbAutoLoginOff.Checked = True
+            rbAutoLoginOn.Checked = False
+
+        Else
+            rbAutoLoginOff.Checked = False
+            rbAutoLoginOn.Checked = True
+        End If
     End Sub
 
     Sub ShowView()
@@ -39,15 +49,6 @@ Public Class frmQucikConversionEditor
     Private Sub frmQucikConversionEditor_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         UcQuickConversionEditorDetail1.ContainerForm = Me
         UcQuickConversionEditorList1.ContainerForm = Me
-
-        If UcQuickConversionEditorList1._configurationMaster.LoginMode = True Then
-            rbAutoLoginOff.Checked = True
-            rbAutoLoginOn.Checked = False
-
-        Else
-            rbAutoLoginOff.Checked = False
-            rbAutoLoginOn.Checked = True
-        End If
 
     End Sub
 
