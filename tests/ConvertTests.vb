@@ -1,3 +1,4 @@
+Imports System.Data
 Imports System.IO
 Imports System.Reflection
 Imports System.Windows.Forms
@@ -50,7 +51,7 @@ Public Class ConvertTests
                 Dim buttons = AllControls(f).OfType(Of Button)().ToList()
                 Dim btn = buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "").Equals(press, StringComparison.OrdinalIgnoreCase))
                 If btn Is Nothing Then btn = buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "") = "OK")
-                Seen.Add(text)
+                Seen.Add(text) : Console.Error.WriteLine("DIALOG: " & text)
                 _handled.Add(f)
                 If btn IsNot Nothing Then
                     btn.PerformClick()
@@ -112,7 +113,13 @@ Public Class ConvertTests
     End Sub
 
     ''' <summary>A folder tree standing in for C:\ZALVALIX\..., set once before any module reads it.</summary>
-    Friend Shared ReadOnly Root As String = InitRoot()
+    Friend Shared ReadOnly Property Root As String
+        Get
+            If _root Is Nothing Then _root = InitRoot()
+            Return _root
+        End Get
+    End Property
+    Private Shared _root As String
 
     Private Shared Function InitRoot() As String
         Dim r As String = Path.Combine(Path.GetTempPath(), "uiconvert-tests-" & Process.GetCurrentProcess().Id)
@@ -129,8 +136,199 @@ Public Class ConvertTests
         Next
         Directory.CreateDirectory(Path.Combine(r, "Intermediary"))
         SetSetting("IntermediateFile", Path.Combine(r, "Intermediary", "MDTOutput.txt"))
+        ' The folders the modules took from My.Settings, and those frmMain's InitAppSettings hands on.
+        CommonTemplateModule.CommonTemplateTextFolder = Path.Combine(r, "common")
+        CommonTemplateModule.CommonTemplateExcelFolder = Path.Combine(r, "common excel")
+        CommonTemplateModule.SwiftFolder = Path.Combine(r, "SWIFT")
+        Dim masterModule As Type = UiAssembly.GetType("ZALVALIX.Magic.UI.MasterTemplateModule")
+        masterModule.GetField("MasterTemplateViewFolder").SetValue(Nothing, Path.Combine(r, "master") & Path.DirectorySeparatorChar)
+        masterModule.GetField("MasterTemplateViewDraftFolder").SetValue(Nothing, Path.Combine(r, "master", "draft") & Path.DirectorySeparatorChar)
+        MasterTemplateSharedFunction._masterTemplateViewFolder = Path.Combine(r, "master") & Path.DirectorySeparatorChar
+        MasterTemplateSharedFunction._masterTemplateViewDraftFolder = Path.Combine(r, "master", "draft") & Path.DirectorySeparatorChar
+        MasterTemplateSharedFunction._masterTemplateFileExtension = HelperModule.GetMasterTemplateFileExtension
+        SaveGcmsMaster(r)
         Return r
     End Function
+
+#End Region
+
+#Region "Templates"
+
+    Friend Const Master As String = "GCMS Test"
+
+    ''' <summary>The fields of a GCMS master template: name, data type, length, default value.</summary>
+    Private Shared ReadOnly GcmsFields As String()() = {
+        ({"Settlement Account No", "Text", "34", ""}), ({"Value Date", "DateTime", "8", ""}),
+        ({"Customer Reference", "Text", "16", ""}), ({"Sector Selection", "Text", "20", ""}),
+        ({"Currency", "Text", "3", "USD,SGD"}), ({"Remittance Amount", "Number", "15", ""}),
+        ({"Exchange Method", "Text", "4", ""}), ({"Contract Number", "Text", "16", ""}),
+        ({"Intermediary Bank/Branch", "Text", "35", ""}), ({"Intermediary Bank Master Code", "Text", "11", ""}),
+        ({"Beneficiary Bank", "Text", "35", ""}), ({"Beneficiary Bank Master Code", "Text", "11", ""}),
+        ({"Beneficiary A/C No", "Text", "34", ""}), ({"Beneficiary Name", "Text", "35", ""}),
+        ({"Message To Beneficiary", "Text", "140", ""}), ({"Purpose of Remittance", "Text", "35", ""}),
+        ({"Information To Remitting Bank", "Text", "140", ""}), ({"Bank Charges", "Text", "3", ""}),
+        ({"Charges Account Number", "Text", "34", ""}), ({"Consolidate Field", "Text", "35", ""})}
+
+    ''' <summary>Source field mapped to each bank field by the test templates.</summary>
+    Friend Shared ReadOnly Mapping As New Dictionary(Of String, String) From {
+        {"Settlement Account No", "Account"}, {"Currency", "Currency"}, {"Remittance Amount", "Amount"},
+        {"Customer Reference", "Reference"}, {"Beneficiary Name", "Beneficiary"}, {"Bank Charges", "Charges"}}
+
+    Private Shared Sub SaveGcmsMaster(ByVal r As String)
+        Dim masterTemplate As New MasterTemplateNonFixed
+        masterTemplate.TemplateName = Master
+        masterTemplate.Description = "GCMS output"
+        masterTemplate.OutputFormat = "GCMS"
+        masterTemplate.CustomerOutputExtension = "txt"
+        masterTemplate.TemplateStatus = True
+        For Each f As String() In GcmsFields
+            Dim detail As New MasterTemplateNonFixedDetail
+            detail.FieldName = f(0)
+            detail.DataType = f(1)
+            detail.DataLength = CInt(f(2))
+            detail.DefaultValue = f(3)
+            detail.DateFormat = If(f(1) = "DateTime", "YYYYMMDD", "")
+            detail.Detail = "Yes"
+            masterTemplate.MasterTemplateNonFixedDetailCollection.Add(detail)
+        Next
+        masterTemplate.SaveToFile2(Path.Combine(r, "master", Master & HelperModule.GetMasterTemplateFileExtension))
+    End Sub
+
+    ''' <summary>Fills a common template's fields from the source names and maps them to GCMS.</summary>
+    Friend Shared Sub MapToGcms(ByVal template As ICommonTemplate, ByVal sourceFields As String())
+        For Each name As String In sourceFields
+            Dim source As New MapSourceField
+            source.SourceFieldName = name
+            template.MapSourceFields.Add(source)
+        Next
+        For Each f As String() In GcmsFields
+            Dim bank As New MapBankField
+            bank.BankField = f(0)
+            bank.DataType = f(1)
+            bank.DataLength = CInt(f(2))
+            bank.DateFormat = If(f(1) = "DateTime", "YYYYMMDD", "")
+            bank.Detail = "Yes"
+            If Mapping.ContainsKey(f(0)) AndAlso sourceFields.Contains(Mapping(f(0))) Then
+                Dim mapped As New MapSourceField
+                mapped.SourceFieldName = Mapping(f(0))
+                bank.MappedSourceFields.Add(mapped)
+            End If
+            template.MapBankFields.Add(bank)
+        Next
+    End Sub
+
+    Friend Shared Function SaveTextTemplate(ByVal name As String, Optional ByVal definitionFile As String = "") As CommonTemplateTextDetail
+        Dim template As New CommonTemplateTextDetail
+        template.CommonTemplateName = name
+        template.OutputTemplateName = Master
+        template.IsEnabled = True
+        template.DelimiterCharacter = ","
+        template.EnclosureCharacter = "None"
+        template.TransactionStartRowNumber = "1"
+        template.DecimalSeparator = "."
+        template.ThousandSeparator = "No Separator"
+        template.DateSeparator = "No Space"
+        template.DateType = "YYYYMMDD"
+        template.IsAmountInDollars = True
+        template.DefinitionFileName = definitionFile
+        MapToGcms(template, {"Account", "Currency", "Amount", "Reference", "Beneficiary", "Charges"})
+        template.SaveToFile2(Path.Combine(Root, "common", name & HelperModule.GetCommonTemplateFileExtension))
+        Return template
+    End Function
+
+    ''' <summary>Two payments that pass GCMS validation, one line each.</summary>
+    Friend Shared Function WriteTextSource(ByVal name As String) As String
+        Dim file As String = Path.Combine(Root, name)
+        IO.File.WriteAllLines(file, {"1234567890USD,USD,100.50,REF001,JOHN TAN,BEN", "2234567890USD,USD,250.00,REF002,MARY LIM,BEN"})
+        Return file
+    End Function
+
+    Friend Shared Function ConvertedFiles(ByVal folder As String) As String()
+        Return Directory.GetFiles(folder).Where(Function(f) Not f.EndsWith("HASH.txt")).ToArray()
+    End Function
+
+#End Region
+
+#Region "Convert Common Transaction (Text)"
+
+    Private Shared Function LogFile(ByVal name As String) As String
+        Return Path.Combine(Application.StartupPath, name)
+    End Function
+
+    ''' <summary>Opens the Text conversion screen and fills it as a user would.</summary>
+    Private Shared Function OpenTextScreen(ByVal template As String, ByVal source As String, ByVal saveLocation As String) As Form
+        Dim screen As Form = DefaultForm("frmConvertCommonTransactionText")
+        screen.Show()
+        FillTextScreen(screen, template, source, saveLocation)
+        Return screen
+    End Function
+
+    ''' <summary>Leaving the template box clears the source file and value date, so all are filled again.</summary>
+    Private Shared Sub FillTextScreen(ByVal screen As Form, ByVal template As String, ByVal source As String, ByVal saveLocation As String)
+        Dim combo = Ctl(Of ComboBox)(screen, "CommonTemplateComboBox")
+        combo.SelectedValue = template
+        CallPrivate(screen, "CommonTemplateComboBox_LostFocus", combo, EventArgs.Empty)
+        Ctl(Of TextBox)(screen, "SourceFileTextBox").Text = source
+        Ctl(Of TextBox)(screen, "SaveLocationTextBox").Text = saveLocation
+        Ctl(Of CheckBox)(screen, "ValueDateCheckBox").Checked = True
+        Ctl(Of DateTimePicker)(screen, "ValueDatePicker").Value = Date.Today
+    End Sub
+
+    ''' <summary>Preview, then Convert in the preview (not consolidated, generated file name).</summary>
+    Private Shared Sub PreviewAndConvert(ByVal screen As Form, ByVal previewButton As String)
+        Ctl(Of Button)(screen, previewButton).PerformClick()
+        Dim preview As Form = DefaultForm("frmPreview")
+        Dim uc = preview.Controls.Find("UcCommonTemplatePreview1", True)(0)
+        CallPrivate(uc, "btnConvert_Click", uc, EventArgs.Empty)
+    End Sub
+
+    Private Shared Function ConvertAnswers(ByVal text As String) As String
+        If text.Contains("consolidate the data") Then Return "No"
+        If text.Contains("already been converted") Then Return "No"
+        Return "OK"
+    End Function
+
+    <Fact>
+    Public Sub TextConversion_WritesOutputConvertLogAndActivityLog()
+        Dim template As String = "Text Payments"
+        SaveTextTemplate(template)
+        Dim source As String = WriteTextSource("payments.txt")
+        Dim output As String = Path.Combine(Root, "text-out")
+        Directory.CreateDirectory(output)
+        File.Delete(LogFile("ConvertCommon.log"))
+        Using answers As New DialogAnswerer(AddressOf ConvertAnswers)
+            Dim screen As Form = OpenTextScreen(template, source, output)
+            Try
+                PreviewAndConvert(screen, "btnPreview")
+                answers.AssertSaw("successfully done")
+                Dim written As String() = ConvertedFiles(output)
+                Assert.Single(written)
+                Dim lines As String() = File.ReadAllLines(written(0))
+                Assert.Contains(lines, Function(l) l.Contains("1234567890USD") AndAlso l.Contains("100.50"))
+                Assert.Contains(lines, Function(l) l.Contains("2234567890USD") AndAlso l.Contains("250.00"))
+                ' The convert log beside the program names the source; the activity log the output.
+                Dim logged As DataTable = HelperModule.ReadConvertLog(Application.StartupPath, LogFile("ConvertCommon.log"))
+                Assert.Contains(logged.Rows.Cast(Of DataRow), Function(r) CStr(r("FileName")) = source)
+                Assert.Contains(Path.GetFileName(written(0)), HelperModule.ReadActivityLog(Date.Now.ToString("yyyyMMdd", HelperModule.enUSCulture) & ".log", False, "BKMASTER"))
+
+                ' The same source again: the user is asked, says No, and nothing more is written.
+                FillTextScreen(screen, template, source, output)
+                PreviewAndConvert(screen, "btnPreview")
+                answers.AssertSaw("already been converted")
+                Assert.Single(ConvertedFiles(output))
+
+                ' No source file chosen: Preview names the missing field and stops.
+                Ctl(Of TextBox)(screen, "SourceFileTextBox").Text = ""
+                answers.Seen.Clear()
+                Ctl(Of Button)(screen, "btnPreview").PerformClick()
+                answers.AssertSaw("Source File Name")
+            Finally
+                CloseForm(screen)
+                CloseForm(DefaultForm("frmPreview"))
+                File.Delete(LogFile("ConvertCommon.log"))
+            End Try
+        End Using
+    End Sub
 
 #End Region
 
