@@ -330,6 +330,40 @@ Public Class ConvertTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub GcmsHashing_ShowsTheSourceHashAndWritesTheOutputHash()
+        Dim template As String = "Hashed Payments"
+        SaveTextTemplate(template)
+        Dim source As String = WriteTextSource("hashed.txt")
+        Dim output As String = Path.Combine(Root, "hash-out")
+        Directory.CreateDirectory(output)
+        Dim sourceHash As String = HelperModule.ComputeHashAsHexString(File.ReadAllBytes(source), "SHA512")
+        Dim answerHash As String = "Cancel"
+        SetSetting("GCMSHashing", "True")
+        Using answers As New DialogAnswerer(Function(t) If(t.StartsWith("Source Hash Value"), answerHash, ConvertAnswers(t)))
+            Dim screen As Form = OpenTextScreen(template, source, output)
+            Try
+                ' Cancel in the hash view stops before the preview.
+                Ctl(Of Button)(screen, "btnPreview").PerformClick()
+                answers.AssertSaw(sourceHash)
+                Assert.Empty(Directory.GetFiles(output))
+
+                answerHash = "Proceed"
+                FillTextScreen(screen, template, source, output)
+                PreviewAndConvert(screen, "btnPreview")
+                answers.AssertSaw("Output Hash File")
+                Dim written As String = Assert.Single(ConvertedFiles(output))
+                Dim hashFile As String = Path.Combine(output, Path.GetFileNameWithoutExtension(written) & "HASH.txt")
+                Assert.Equal(HelperModule.ComputeHashAsHexString(File.ReadAllText(written), "SHA512"), File.ReadAllText(hashFile).Trim())
+            Finally
+                SetSetting("GCMSHashing", "False")
+                CloseForm(screen)
+                CloseForm(DefaultForm("frmPreview"))
+                File.Delete(LogFile("ConvertCommon.log"))
+            End Try
+        End Using
+    End Sub
+
 #End Region
 
 #Region "Quick Conversion configuration (magic.xml)"
