@@ -366,6 +366,95 @@ Public Class ConvertTests
 
 #End Region
 
+#Region "Convert Common Transaction (Excel)"
+
+    ''' <summary>A workbook with the sheet Payments: a header row and two payments.</summary>
+    Private Const PaymentsXlsx As String =
+        "UEsDBBQAAAAIAKwqj11uYbgN/gAAAC0CAAATAAAAW0NvbnRlbnRfVHlwZXNdLnhtbK2RzU7DMBCEX8XytYqdckAIJe2BnyNwKA+w" &
+        "2JvEiv/kdUv69jhp4YAKXDit7JnZb2Q328lZdsBEJviWr0XNGXoVtPF9y193j9UNZ5TBa7DBY8uPSHy7aXbHiMRK1lPLh5zjrZSk" &
+        "BnRAIkT0RelCcpDLMfUyghqhR3lV19dSBZ/R5yrPO/imuccO9jazh6lcn3oktMTZ3ck4s1oOMVqjIBddHrz+RqnOBFGSi4cGE2lV" &
+        "DFxeJMzKz4Bz7rk8TDIa2Quk/ASuuORk5XtI41sIo/h9yYWWoeuMQh3U3pWIoJgQNA2I2VmxTOHA+NXf/MVMchnrfy7ytf+zh1y+" &
+        "e/MBUEsDBBQAAAAIAKwqj12Y2uuLrgAAACcBAAALAAAAX3JlbHMvLnJlbHONz8EOgjAMBuBXWXqXgQdjDIOLMeFq8AHmVgYB1mWb" &
+        "Cm/vjmI8eGz69/vTsl7miT3Rh4GsgCLLgaFVpAdrBNzay+4ILERptZzIooAVA9RVecVJxnQS+sEFlgwbBPQxuhPnQfU4y5CRQ5s2" &
+        "HflZxjR6w51UozTI93l+4P7TgK3JGi3AN7oA1q4O/7Gp6waFZ1KPGW38UfGVSLL0BqOAZeIv8uOdaMwSCrwq+ebB6g1QSwMEFAAA" &
+        "AAgArCqPXSZIMZK9AAAAHQEAAA8AAAB4bC93b3JrYm9vay54bWyNj8tuwkAMRX9l5D1M6AJVURI2CIldF+0HuBmHjMjYkT0U+PsO" &
+        "rz0rv3Su7202lzS5P1KLwi2slhU44l5C5EMLP9+7xSc4y8gBJ2Fq4UoGm645ix5/RY6u4GwtjDnPtffWj5TQljITl8sgmjCXUQ/e" &
+        "ZiUMNhLlNPmPqlr7hJHhoVDrOxoyDLGnrfSnRJwfIkoT5mLexjgbdM39gz2rY0zF9Bdeb4CVKLftPpSk4LSOpdF9WIHvGv8C/Stb" &
+        "9w9QSwMEFAAAAAgArCqPXVr9gmuxAAAAKAEAABoAAAB4bC9fcmVscy93b3JrYm9vay54bWwucmVsc43PyQrCQAwG4FcZcrdpPYhI" &
+        "p15E6FXqAwzTdKGdhcm49O0dPIgFD55C8pMvpDw+zSzuFHh0VkKR5SDIateOtpdwbc6bPQiOyrZqdpYkLMRwrMoLzSqmFR5GzyIZ" &
+        "liUMMfoDIuuBjOLMebIp6VwwKqY29OiVnlRPuM3zHYZvA9amqFsJoW4LEM3i6R/bdd2o6eT0zZCNP07gw4WJB6KYUBV6ihI+I8Z3" &
+        "KbKkAlYlrj6sXlBLAwQUAAAACACsKo9dodlWVU8BAABwBAAAGAAAAHhsL3dvcmtzaGVldHMvc2hlZXQxLnhtbIWUXU/DIBSG/wrh" &
+        "3kI7N6dpu3RfUeNqso8LL0l3thJbWIA59+9li2k04egdHHh4D08C6eizbcgHGCu1ymgccUpAVXor1T6jm/X8ZkiJdUJtRaMVZPQM" &
+        "lo7y9KTNu60BHPG8shmtnTs8MGarGlphI30A5Vd22rTC+anZM3swILZXqG1YwvmAtUIqmqfX2lQ4kadGn4jxffhqdRkUMSUuo1I1" &
+        "UsHKGV+XNk9dXlSVPiqXMpen7FJi1TcyxpDJ0Rh/t3OAmaAxLZIyxYgl7OASAwFohkFjULCTlRQm1N0cvVEtzB7sb4R5h53IpBOZ" &
+        "IGfESe+2P7gb3vPNahrSiYHh7RM0h/Ooz0MmMWI5m3MehzRixPPrY0nWRRlyiDHjWfmHv17nr4fwyX/+MBDxh+b0ecSD/jDi6i8J" &
+        "+cOIRbF8Iy9Pi5A/jEH8sR+PmnW/Rf4FUEsBAhQDFAAAAAgArCqPXW5huA3+AAAALQIAABMAAAAAAAAAAAAAAIABAAAAAFtDb250" &
+        "ZW50X1R5cGVzXS54bWxQSwECFAMUAAAACACsKo9dmNrri64AAAAnAQAACwAAAAAAAAAAAAAAgAEvAQAAX3JlbHMvLnJlbHNQSwEC" &
+        "FAMUAAAACACsKo9dJkgxkr0AAAAdAQAADwAAAAAAAAAAAAAAgAEGAgAAeGwvd29ya2Jvb2sueG1sUEsBAhQDFAAAAAgArCqPXVr9" &
+        "gmuxAAAAKAEAABoAAAAAAAAAAAAAAIAB8AIAAHhsL19yZWxzL3dvcmtib29rLnhtbC5yZWxzUEsBAhQDFAAAAAgArCqPXaHZVlVP" &
+        "AQAAcAQAABgAAAAAAAAAAAAAAIAB2QMAAHhsL3dvcmtzaGVldHMvc2hlZXQxLnhtbFBLBQYAAAAABQAFAEUBAABeBQAAAAA="
+
+    Friend Shared Function SaveExcelTemplate(ByVal name As String) As CommonTemplateExcelDetail
+        Dim template As New CommonTemplateExcelDetail
+        template.CommonTemplateName = name
+        template.OutputTemplate = Master
+        template.IsEnabled = True
+        template.WorksheetName = "Payments"
+        template.StartColumn = "A"
+        template.EndColumn = "F"
+        template.HeaderAtRow = "1"
+        template.TransactionStartingRow = "2"
+        template.HeaderAsFieldName = True
+        template.DecimalSeparator = "."
+        template.ThousandSeparator = "No Separator"
+        template.DateSeparator = "No Space"
+        template.DateType = "YYYYMMDD"
+        template.IsAmountInDollars = True
+        MapToGcms(template, {"Account", "Currency", "Amount", "Reference", "Beneficiary", "Charges"})
+        template.SaveToFile2(Path.Combine(Root, "common excel", name & HelperModule.GetCommonTemplateFileExtension))
+        Return template
+    End Function
+
+    <Fact>
+    Public Sub ExcelConversion_ConvertsTheWorksheetThroughTheExcelStandIn()
+        Dim template As String = "Excel Payments"
+        SaveExcelTemplate(template)
+        Dim source As String = Path.Combine(Root, "payments.xlsx")
+        File.WriteAllBytes(source, Convert.FromBase64String(PaymentsXlsx))
+        Dim output As String = Path.Combine(Root, "excel-out")
+        Directory.CreateDirectory(output)
+        Using answers As New DialogAnswerer(AddressOf ConvertAnswers)
+            Dim screen As Form = DefaultForm("frmConvertCommonTransactionExcel")
+            screen.Show()
+            Try
+                ' No source file chosen: Preview names the missing field.
+                Dim combo = Ctl(Of ComboBox)(screen, "CommonTemplateNameComboBox")
+                combo.SelectedValue = template
+                CallPrivate(screen, "CommonTemplateNameComboBox_LostFocus", combo, EventArgs.Empty)
+                Ctl(Of Button)(screen, "btnPreview").PerformClick()
+                answers.AssertSaw("Source File")
+
+                Ctl(Of TextBox)(screen, "SourceFileNameTextBox").Text = source
+                CallPrivate(screen, "PopulateWorksheetNames")
+                Ctl(Of TextBox)(screen, "SaveLocationTextBox").Text = output
+                Ctl(Of CheckBox)(screen, "UseValueDateCheckBox").Checked = True
+                Ctl(Of DateTimePicker)(screen, "ValueDatePicker").Value = Date.Today
+                PreviewAndConvert(screen, "btnPreview")
+                answers.AssertSaw("successfully done")
+                Dim lines As String() = File.ReadAllLines(Assert.Single(ConvertedFiles(output)))
+                Assert.Contains(lines, Function(l) l.Contains("1234567890USD") AndAlso l.Contains("JOHN TAN"))
+                Assert.Contains(lines, Function(l) l.Contains("2234567890USD") AndAlso l.Contains("MARY LIM"))
+                Assert.DoesNotContain(lines, Function(l) l.Contains("Beneficiary"))
+            Finally
+                CloseForm(screen)
+                CloseForm(DefaultForm("frmPreview"))
+                File.Delete(LogFile("ConvertCommon.log"))
+            End Try
+        End Using
+    End Sub
+
+#End Region
+
 #Region "Quick Conversion configuration (magic.xml)"
 
     ''' <summary>
