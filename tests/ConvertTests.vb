@@ -194,8 +194,14 @@ Public Class ConvertTests
         masterTemplate.SaveToFile2(Path.Combine(r, "master", Master & HelperModule.GetMasterTemplateFileExtension))
     End Sub
 
+    ''' <summary>Source fields of a SWIFT template mapped to the same bank fields.</summary>
+    Friend Shared ReadOnly SwiftMapping As New Dictionary(Of String, String) From {
+        {"Settlement Account No", "50K-1"}, {"Currency", "32A-2"}, {"Remittance Amount", "32A-3"},
+        {"Customer Reference", "20-1"}, {"Beneficiary Name", "59-2"}, {"Bank Charges", "71A-1"}}
+
     ''' <summary>Fills a common template's fields from the source names and maps them to GCMS.</summary>
-    Friend Shared Sub MapToGcms(ByVal template As ICommonTemplate, ByVal sourceFields As String())
+    Friend Shared Sub MapToGcms(ByVal template As ICommonTemplate, ByVal sourceFields As String(), Optional ByVal map As Dictionary(Of String, String) = Nothing)
+        If map Is Nothing Then map = Mapping
         For Each name As String In sourceFields
             Dim source As New MapSourceField
             source.SourceFieldName = name
@@ -208,9 +214,9 @@ Public Class ConvertTests
             bank.DataLength = CInt(f(2))
             bank.DateFormat = If(f(1) = "DateTime", "YYYYMMDD", "")
             bank.Detail = "Yes"
-            If Mapping.ContainsKey(f(0)) AndAlso sourceFields.Contains(Mapping(f(0))) Then
+            If map.ContainsKey(f(0)) AndAlso sourceFields.Contains(map(f(0))) Then
                 Dim mapped As New MapSourceField
-                mapped.SourceFieldName = Mapping(f(0))
+                mapped.SourceFieldName = map(f(0))
                 bank.MappedSourceFields.Add(mapped)
             End If
             template.MapBankFields.Add(bank)
@@ -449,6 +455,78 @@ Public Class ConvertTests
                 CloseForm(screen)
                 CloseForm(DefaultForm("frmPreview"))
                 File.Delete(LogFile("ConvertCommon.log"))
+            End Try
+        End Using
+    End Sub
+
+#End Region
+
+#Region "Convert Common Transaction (SWIFT)"
+
+    Friend Shared Function SaveSwiftTemplate(ByVal name As String) As SwiftTemplate
+        Dim template As New SwiftTemplate
+        template.SwiftTemplateName = name
+        template.OutputTemplateName = Master
+        template.IsEnabled = True
+        template.DecimalSeparator = ","
+        template.ThousandSeparator = "No Separator"
+        template.DateSeparator = "No Space"
+        template.DateType = "YYMMDD"
+        template.IsAmountInDollars = True
+        MapToGcms(template, SwiftMapping.Values.ToArray(), SwiftMapping)
+        template.SaveToFile2(Path.Combine(Root, "SWIFT", name & HelperModule.GetCommonTemplateFileExtension))
+        Return template
+    End Function
+
+    ''' <summary>An MT file of two messages, each ended by a line "-".</summary>
+    Friend Shared Function WriteSwiftSource(ByVal name As String) As String
+        Dim file As String = Path.Combine(Root, name)
+        IO.File.WriteAllText(file, String.Join(vbCrLf, {
+            ":20:REF001", ":32A:261215USD100,50", ":50K:/1234567890USD", ":59:/BEN0001", "JOHN TAN", ":71A:BEN", "-",
+            ":20:REF002", ":32A:261215USD250,00", ":50K:/2234567890USD", ":59:/BEN0002", "MARY LIM", ":71A:BEN", "-"}) & vbCrLf)
+        Return file
+    End Function
+
+    <Fact>
+    Public Sub SwiftConversion_ConvertsAnMtFile()
+        Dim template As String = "MT Payments"
+        SaveSwiftTemplate(template)
+        Dim source As String = WriteSwiftSource("payments.mt")
+        Dim notSwift As String = WriteTextSource("not-mt.txt")
+        Dim output As String = Path.Combine(Root, "swift-out")
+        Directory.CreateDirectory(output)
+        File.Delete(LogFile("ConvertSWIFT.log"))
+        Using answers As New DialogAnswerer(AddressOf ConvertAnswers)
+            Dim screen As Form = DefaultForm("frmConvertCommonTransactionSWIFT")
+            screen.Show()
+            Try
+                Dim fill = Sub(file As String)
+                               Dim combo = Ctl(Of ComboBox)(screen, "SWIFTTemplateComboBox")
+                               combo.SelectedValue = template
+                               CallPrivate(screen, "SWIFTTemplateComboBox_LostFocus", combo, EventArgs.Empty)
+                               Ctl(Of TextBox)(screen, "SWIFTFileTextBox").Text = file
+                               Ctl(Of TextBox)(screen, "SaveLocationTextBox").Text = output
+                               Ctl(Of CheckBox)(screen, "ValueDateCheckBox").Checked = True
+                               Ctl(Of DateTimePicker)(screen, "ValueDatePicker").Value = Date.Today
+                           End Sub
+                ' A file that is no MT message is refused at preview.
+                fill(notSwift)
+                Ctl(Of Button)(screen, "btnPreview").PerformClick()
+                answers.AssertSaw("not a valid SWIFT file")
+                Assert.Empty(Directory.GetFiles(output))
+
+                fill(source)
+                PreviewAndConvert(screen, "btnPreview")
+                answers.AssertSaw("successfully done")
+                Dim lines As String() = File.ReadAllLines(Assert.Single(ConvertedFiles(output)))
+                Assert.Contains(lines, Function(l) l.Contains("1234567890USD") AndAlso l.Contains("100.50") AndAlso l.Contains("REF001"))
+                Assert.Contains(lines, Function(l) l.Contains("2234567890USD") AndAlso l.Contains("250.00") AndAlso l.Contains("MARY LIM"))
+                Dim logged As DataTable = HelperModule.ReadConvertLog(Application.StartupPath, LogFile("ConvertSWIFT.log"))
+                Assert.Contains(logged.Rows.Cast(Of DataRow), Function(r) CStr(r("FileName")) = source)
+            Finally
+                CloseForm(screen)
+                CloseForm(DefaultForm("frmPreview"))
+                File.Delete(LogFile("ConvertSWIFT.log"))
             End Try
         End Using
     End Sub
