@@ -223,6 +223,10 @@ Public Class ConvertTests
         Next
     End Sub
 
+    ''' <summary>
+    ''' A Text template of comma-separated payments; with a definition file, it reads the
+    ''' converter's intermediate file instead: a header line, then ";"-ended fields in double quotes.
+    ''' </summary>
     Friend Shared Function SaveTextTemplate(ByVal name As String, Optional ByVal definitionFile As String = "") As CommonTemplateTextDetail
         Dim template As New CommonTemplateTextDetail
         template.CommonTemplateName = name
@@ -237,6 +241,14 @@ Public Class ConvertTests
         template.DateType = "YYYYMMDD"
         template.IsAmountInDollars = True
         template.DefinitionFileName = definitionFile
+        If definitionFile <> "" Then
+            template.DelimiterCharacter = ";"
+            template.EnclosureCharacter = "Double Quote"
+            template.TransactionStartRowNumber = "2"
+            MapToGcms(template, {"Account", "Currency", "Amount", "Reference", "Beneficiary", "Charges", "End"})
+            template.SaveToFile2(Path.Combine(Root, "common", name & HelperModule.GetCommonTemplateFileExtension))
+            Return template
+        End If
         MapToGcms(template, {"Account", "Currency", "Amount", "Reference", "Beneficiary", "Charges"})
         template.SaveToFile2(Path.Combine(Root, "common", name & HelperModule.GetCommonTemplateFileExtension))
         Return template
@@ -363,6 +375,74 @@ Public Class ConvertTests
                 Assert.Equal(HelperModule.ComputeHashAsHexString(File.ReadAllText(written), "SHA512"), File.ReadAllText(hashFile).Trim())
             Finally
                 SetSetting("GCMSHashing", "False")
+                CloseForm(screen)
+                CloseForm(DefaultForm("frmPreview"))
+                File.Delete(LogFile("ConvertCommon.log"))
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A definition file that takes the payments out of a fixed-width report: lines starting
+    ''' "PAY", one column per field by start (0-based) and length.
+    ''' </summary>
+    Private Shared Function SaveDefinition(ByVal name As String) As String
+        Dim converter As New UnstructuredFileConverter.UnstructuredFileConverter
+        converter.SourceFileType = "F"
+        Dim id As New UnstructuredFileConverter.Identifier
+        id.IDNo = "ID1"
+        id.IDString = "PAY"
+        id.IDType = "D"
+        id.LineOffset = "0"
+        converter.IdentifierCollection.Add(id)
+        For Each c As String() In {({"Account", "4", "13"}), ({"Currency", "18", "3"}), ({"Amount", "22", "8"}),
+                                   ({"Reference", "31", "6"}), ({"Beneficiary", "38", "10"}), ({"Charges", "49", "3"})}
+            Dim col As New UnstructuredFileConverter.Column
+            col.ColName = c(0)
+            col.IDNo = "ID1"
+            col.Start = c(1)
+            col.ColLength = c(2)
+            col.Repeat = "0"
+            col.ColDataType = "T"
+            col.ColNo = "0"
+            col.DataFormat = "Trim"
+            col.ColLineNo = "0"
+            col.DelimColNo = "0"
+            col.MultiLineEnd = ""
+            col.Delimiter = ""
+            col.TextQualifier = ""
+            converter.ColumnCollection.Add(col)
+        Next
+        Dim definition As String = Path.Combine(Root, "Definition", name & ".mdt")
+        converter.DefinitionFile = definition
+        converter.SaveToFile(definition)
+        Return definition
+    End Function
+
+    <Fact>
+    Public Sub TextConversion_ATemplateWithADefinitionFileGoesThroughTheUnstructuredConverter()
+        Dim template As String = "Report Payments"
+        SaveTextTemplate(template, SaveDefinition("payments-report"))
+        Dim source As String = Path.Combine(Root, "payments-report.txt")
+        File.WriteAllLines(source, {"REPORT OF PAYMENTS 15/12/2026",
+                                    String.Format("PAY {0,-13} {1,-3} {2,-8} {3,-6} {4,-10} {5,-3}", "1234567890USD", "USD", "100.50", "REF001", "JOHN TAN", "BEN"),
+                                    "  page 1",
+                                    String.Format("PAY {0,-13} {1,-3} {2,-8} {3,-6} {4,-10} {5,-3}", "2234567890USD", "USD", "250.00", "REF002", "MARY LIM", "BEN")})
+        Dim output As String = Path.Combine(Root, "report-out")
+        Directory.CreateDirectory(output)
+        Using answers As New DialogAnswerer(AddressOf ConvertAnswers)
+            Dim screen As Form = OpenTextScreen(template, source, output)
+            Try
+                Assert.EndsWith("payments-report.mdt", Ctl(Of TextBox)(screen, "txtDefinitionFile").Text)
+                PreviewAndConvert(screen, "btnPreview")
+                answers.AssertSaw("successfully done")
+                ' The converter wrote the intermediate file the template reads.
+                Assert.Contains("""JOHN TAN"";", File.ReadAllText(Path.Combine(Root, "Intermediary", "MDTOutput.txt")))
+                Dim lines As String() = File.ReadAllLines(Assert.Single(ConvertedFiles(output)))
+                Assert.Equal(2, lines.Count(Function(l) l.Contains("USD")))
+                Assert.Contains(lines, Function(l) l.Contains("1234567890USD") AndAlso l.Contains("JOHN TAN"))
+                Assert.Contains(lines, Function(l) l.Contains("2234567890USD") AndAlso l.Contains("250.00"))
+            Finally
                 CloseForm(screen)
                 CloseForm(DefaultForm("frmPreview"))
                 File.Delete(LogFile("ConvertCommon.log"))
