@@ -51,7 +51,7 @@ Public Class ConvertTests
                 Dim buttons = AllControls(f).OfType(Of Button)().ToList()
                 Dim btn = buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "").Equals(press, StringComparison.OrdinalIgnoreCase))
                 If btn Is Nothing Then btn = buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "") = "OK")
-                Seen.Add(text) : Console.Error.WriteLine("DIALOG: " & text)
+                Seen.Add(text)
                 _handled.Add(f)
                 If btn IsNot Nothing Then
                     btn.PerformClick()
@@ -91,6 +91,7 @@ Public Class ConvertTests
     Friend Shared Sub CloseForm(ByVal f As Form)
         f.Close()
         f.Dispose()
+        Application.DoEvents()
     End Sub
 
     Friend Shared Sub CallPrivate(ByVal target As Object, ByVal method As String, ParamArray args As Object())
@@ -607,6 +608,64 @@ Public Class ConvertTests
                 CloseForm(screen)
                 CloseForm(DefaultForm("frmPreview"))
                 File.Delete(LogFile("ConvertSWIFT.log"))
+            End Try
+        End Using
+    End Sub
+
+#End Region
+
+#Region "Quick Conversion window"
+
+    Private Shared Function QuickSetup(ByVal button As String, ByVal label As String, ByVal template As String, ByVal source As String, ByVal saveLocation As String) As QCSetup
+        Dim setup As New QCSetup
+        setup.SetupButton = button
+        setup.QcItem.TemplateName = label
+        setup.QcItem.CommonTemplateName = template & ".mct"
+        setup.QcItem.SourceFormat = "TXT"
+        setup.QcItem.SourceFileName = source
+        setup.QcItem.SaveLocation = saveLocation
+        setup.QcItem.OutputFileName = "quick_payments"
+        setup.QcItem.RemoveRowsFromEnd = "0"
+        setup.QcItem.TransactionEndsRow = "0"
+        setup.QcItem.ValueDateCheck = True
+        setup.QcItem.ValueDate = "0"
+        Return setup
+    End Function
+
+    <Fact>
+    Public Sub QuickConversion_RunsTheConversionOfAConfiguredButton()
+        Dim template As String = "Quick Payments"
+        SaveTextTemplate(template)
+        Dim source As String = WriteTextSource("quick.txt")
+        Dim output As String = Path.Combine(Root, "quick-out")
+        Directory.CreateDirectory(output)
+        Dim config As New QuickConversionConfigMaster
+        config.SetupList.Add(QuickSetup("Setup1", "Daily Payments", template, source, output))
+        config.SetupList.Add(QuickSetup("Setup2", "Missing Template", "No Such Template", source, output))
+        WriteMagicXml(config)
+        Using answers As New DialogAnswerer(Function(t) If(t.Contains("non-working day"), "Yes", ConvertAnswers(t)))
+            ' COMMON users get this window at sign-in.
+            Dim quick As Form = DefaultForm("frmQuickConversion")
+            quick.Show()
+            Try
+                Assert.Equal("Daily Payments", Ctl(Of Button)(quick, "btnSetup1").Text)
+                Assert.False(Ctl(Of Button)(quick, "btnSetup3").Enabled)
+
+                ' A setup whose common template does not exist is refused before any conversion.
+                Ctl(Of Button)(quick, "btnSetup2").PerformClick()
+                answers.AssertSaw("Common Template does not exist")
+                Assert.Empty(Directory.GetFiles(output))
+
+                Ctl(Of Button)(quick, "btnSetup1").PerformClick()
+                answers.AssertSaw("successfully done")
+                Dim lines As String() = File.ReadAllLines(Path.Combine(output, "quick_payments.txt"))
+                Assert.Contains(lines, Function(l) l.Contains("1234567890USD") AndAlso l.Contains("100.50"))
+                Assert.Contains(lines, Function(l) l.Contains("2234567890USD") AndAlso l.Contains("250.00"))
+            Finally
+                CloseForm(quick)
+                CloseForm(DefaultForm("frmPreview"))
+                DeleteMagicXml()
+                File.Delete(LogFile("ConvertCommon.log"))
             End Try
         End Using
     End Sub
