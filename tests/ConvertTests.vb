@@ -670,6 +670,40 @@ Public Class ConvertTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub QuickConversion_ConsolidatesByTheConfiguredFieldsInAnyCase()
+        Dim template As String = "Quick Consolidated"
+        SaveTextTemplate(template)
+        Dim source As String = Path.Combine(Root, "quick-same-account.txt")
+        File.WriteAllLines(source, {"1234567890USD,USD,100.50,REF001,JOHN TAN,BEN", "1234567890USD,USD,250.00,REF001,JOHN TAN,BEN"})
+        Dim output As String = Path.Combine(Root, "quick-consolidated")
+        Directory.CreateDirectory(output)
+        Dim config As New QuickConversionConfigMaster
+        Dim setup As QCSetup = QuickSetup("Setup1", "Consolidated Payments", template, source, output)
+        setup.QcItem.ConsolidateData = True
+        setup.QcItem.ConsolidateGroupFields = "settlement account no, customer reference"
+        setup.QcItem.ConsolidationAmount = True
+        setup.QcItem.ConsolidationPaymentMode = "+"
+        config.SetupList.Add(setup)
+        WriteMagicXml(config)
+        Using answers As New DialogAnswerer(Function(t) If(t.Contains("non-working day"), "Yes", ConvertAnswers(t)))
+            Dim quick As Form = DefaultForm("frmQuickConversion")
+            quick.Show()
+            Try
+                Ctl(Of Button)(quick, "btnSetup1").PerformClick()
+                answers.AssertSaw("successfully done")
+                Dim lines As String() = File.ReadAllLines(Path.Combine(output, "quick_payments.txt"))
+                Assert.Equal(1, lines.Count(Function(l) l.Contains("1234567890USD")))
+                Assert.Contains(lines, Function(l) l.Contains("350.50"))
+            Finally
+                CloseForm(quick)
+                CloseForm(DefaultForm("frmPreview"))
+                DeleteMagicXml()
+                File.Delete(LogFile("ConvertCommon.log"))
+            End Try
+        End Using
+    End Sub
+
 #End Region
 
 #Region "Quick Conversion configuration (magic.xml)"

@@ -535,22 +535,22 @@ Public Class frmQuickConversion
                 Exit Sub
             End If
 
-            For i As Integer = 0 To _GroupListByFields.Count - 1
-                If _GroupListByFields(i).Trim.Length Then
+            For Each itm As String In _GroupListByFields
+                If itm.Trim.Length Then
                     For Each col As String In _objPreview.TblBankFields.Keys
-                        If col.ToUpper = _GroupListByFields(i).ToUpper Then
-                            _GroupListByFields(i) = col
+                        If col.ToUpper = itm.ToUpper Then
+                            itm = col
                         End If
                     Next
                 End If
             Next
 
-            For i As Integer = 0 To _GroupListByRefField.Count - 1
-                If _GroupListByRefField(i).Trim.Length Then
+            For Each itm As String In _GroupListByRefField
+                If itm.Trim.Length Then
 
                     For Each col As String In _objPreview.TblBankFields.Keys
-                        If col.ToUpper = _GroupListByRefField(i).ToUpper Then
-                            _GroupListByRefField(i) = col
+                        If col.ToUpper = itm.ToUpper Then
+                            itm = col
                         End If
                     Next
                 End If
