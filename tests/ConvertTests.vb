@@ -14,8 +14,17 @@ Imports ZALVALIX.Magic.UI
 ''' </summary>
 <Collection("WinForms")>
 Public Class ConvertTests
+    Implements IClassFixture(Of ConvertTests.TempFolder)
 
 #Region "Helpers"
+
+    ''' <summary>Removes the test folder tree once the class has run.</summary>
+    Public Class TempFolder
+        Implements IDisposable
+        Public Sub Dispose() Implements IDisposable.Dispose
+            If _root IsNot Nothing AndAlso Directory.Exists(_root) Then Directory.Delete(_root, True)
+        End Sub
+    End Class
 
     ''' <summary>
     ''' Answers every modal window the code under test opens (MessageBox, InputBox, ErrorWindow,
