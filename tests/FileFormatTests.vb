@@ -9,8 +9,10 @@ Imports ZALVALIX.MAGIC.FileFormat
 ''' <summary>
 ''' Output formats of part 006: a master template saved in a temporary master template folder and a
 ''' common template over a small source table go through BaseFileFormat.CreateFileFormat,
-''' DoPreview and GenerateFile, as the conversion screens join them.
+''' DoPreview, DoConvert and GenerateFile, as the conversion screens join them. The master template
+''' folder is a Shared setting, so tests that set it run in one collection.
 ''' </summary>
+<Collection("MasterTemplateFolder")>
 Public Class FileFormatTests
     Implements IDisposable
 
@@ -412,6 +414,7 @@ Public Class FileFormatTests
         Run("chmod", "700 """ & keys & """")
         Run("gpg", "--batch --homedir """ & keys & """ --pinentry-mode loopback --passphrase """" --quick-gen-key mygiro_normal default default never")
         Run("ln", "-s /usr/bin/gpg """ & Path.Combine(keys, "gpg") & """")
+        Dim setting As String = BaseFileFormat.GIROENGnu147
         BaseFileFormat.GIROENGnu147 = Path.Combine(keys, "gpg")
         Try
             Dim t As Template = Build("GCMSPlus", False, GCMSPlusFields)
@@ -425,6 +428,7 @@ Public Class FileFormatTests
             Assert.StartsWith("-----BEGIN PGP MESSAGE-----", File.ReadAllText(output))
             Assert.StartsWith("1234USD890,", Run("gpg", "--batch --homedir """ & keys & """ --decrypt """ & output & """"))
         Finally
+            BaseFileFormat.GIROENGnu147 = setting
             Run("gpgconf", "--homedir """ & keys & """ --kill gpg-agent")
         End Try
     End Sub
