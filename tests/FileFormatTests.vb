@@ -217,7 +217,7 @@ Public Class FileFormatTests
     <Fact>
     Public Sub EPS_PreviewAndGenerateFile_WritesHeaderDetailAndTrailerRecords()
         Dim t As Template = Build("EPS", True, EPSFields)
-        Dim valueDate As String = Today.ToString("ddMMyy")
+        Dim valueDate As String = NextWeekday().ToString("ddMMyy")
         Dim preview As BaseFileFormat = RunPreview(t, "Reel Sequence=01;Financial Institution=WBC;Customer Name=ACME PTY LTD;APCA ID=123456;Description of file=PAYROLL;Value Date=" & valueDate & ";" & _
                                                       "BSB=062000;ACNO=12345678;Transaction Code=50;Amount=150.50;Beneficiary=JOHN CITIZEN;Lodgement Reference=SALARY;" & _
                                                       "Settlement Account BSB=062001;Settlement Account=87654321;Remitter=ACME;WHT=00000000;Filler 1=999-999")
@@ -388,7 +388,7 @@ Public Class FileFormatTests
     <Fact>
     Public Sub FixedWidthFormat_MissingMandatoryAndTooLongFields_AreValidationErrors()
         Dim t As Template = Build("EPS", True, EPSFields)
-        Dim preview As BaseFileFormat = RunPreview(t, "Reel Sequence=01;Financial Institution=WBC;Customer Name=ACME PTY LTD;APCA ID=123456;Description of file=PAYROLL;Value Date=" & Today.ToString("ddMMyy") & ";" & _
+        Dim preview As BaseFileFormat = RunPreview(t, "Reel Sequence=01;Financial Institution=WBC;Customer Name=ACME PTY LTD;APCA ID=123456;Description of file=PAYROLL;Value Date=" & NextWeekday().ToString("ddMMyy") & ";" & _
                                                       "BSB=062000;ACNO=12345678;Transaction Code=50;Amount=150.50;Beneficiary=JOHN CITIZEN;Lodgement Reference=SALARY;" & _
                                                       "Settlement Account BSB=062001;Settlement Account=87654321;Remitter=;WHT=000000001;Filler 1=999-999")
         Assert.Equal(New String() {"WHT", "Remitter"}, ErrorColumns(preview))
