@@ -9,8 +9,10 @@ Imports ZALVALIX.MAGIC.FileFormat
 ''' <summary>
 ''' Output formats of part 006: a master template saved in a temporary master template folder and a
 ''' common template over a small source table go through BaseFileFormat.CreateFileFormat,
-''' DoPreview and GenerateFile, as the conversion screens join them.
+''' DoPreview, DoConvert and GenerateFile, as the conversion screens join them. The master template
+''' folder is a Shared setting, so tests that set it run in one collection.
 ''' </summary>
+<Collection("MasterTemplateFolder")>
 Public Class FileFormatTests
     Implements IDisposable
 
@@ -215,7 +217,7 @@ Public Class FileFormatTests
     <Fact>
     Public Sub EPS_PreviewAndGenerateFile_WritesHeaderDetailAndTrailerRecords()
         Dim t As Template = Build("EPS", True, EPSFields)
-        Dim valueDate As String = Today.ToString("ddMMyy")
+        Dim valueDate As String = NextWeekday().ToString("ddMMyy")
         Dim preview As BaseFileFormat = RunPreview(t, "Reel Sequence=01;Financial Institution=WBC;Customer Name=ACME PTY LTD;APCA ID=123456;Description of file=PAYROLL;Value Date=" & valueDate & ";" & _
                                                       "BSB=062000;ACNO=12345678;Transaction Code=50;Amount=150.50;Beneficiary=JOHN CITIZEN;Lodgement Reference=SALARY;" & _
                                                       "Settlement Account BSB=062001;Settlement Account=87654321;Remitter=ACME;WHT=00000000;Filler 1=999-999")
@@ -386,7 +388,7 @@ Public Class FileFormatTests
     <Fact>
     Public Sub FixedWidthFormat_MissingMandatoryAndTooLongFields_AreValidationErrors()
         Dim t As Template = Build("EPS", True, EPSFields)
-        Dim preview As BaseFileFormat = RunPreview(t, "Reel Sequence=01;Financial Institution=WBC;Customer Name=ACME PTY LTD;APCA ID=123456;Description of file=PAYROLL;Value Date=" & Today.ToString("ddMMyy") & ";" & _
+        Dim preview As BaseFileFormat = RunPreview(t, "Reel Sequence=01;Financial Institution=WBC;Customer Name=ACME PTY LTD;APCA ID=123456;Description of file=PAYROLL;Value Date=" & NextWeekday().ToString("ddMMyy") & ";" & _
                                                       "BSB=062000;ACNO=12345678;Transaction Code=50;Amount=150.50;Beneficiary=JOHN CITIZEN;Lodgement Reference=SALARY;" & _
                                                       "Settlement Account BSB=062001;Settlement Account=87654321;Remitter=;WHT=000000001;Filler 1=999-999")
         Assert.Equal(New String() {"WHT", "Remitter"}, ErrorColumns(preview))
@@ -412,6 +414,7 @@ Public Class FileFormatTests
         Run("chmod", "700 """ & keys & """")
         Run("gpg", "--batch --homedir """ & keys & """ --pinentry-mode loopback --passphrase """" --quick-gen-key mygiro_normal default default never")
         Run("ln", "-s /usr/bin/gpg """ & Path.Combine(keys, "gpg") & """")
+        Dim setting As String = BaseFileFormat.GIROENGnu147
         BaseFileFormat.GIROENGnu147 = Path.Combine(keys, "gpg")
         Try
             Dim t As Template = Build("GCMSPlus", False, GCMSPlusFields)
@@ -425,6 +428,7 @@ Public Class FileFormatTests
             Assert.StartsWith("-----BEGIN PGP MESSAGE-----", File.ReadAllText(output))
             Assert.StartsWith("1234USD890,", Run("gpg", "--batch --homedir """ & keys & """ --decrypt """ & output & """"))
         Finally
+            BaseFileFormat.GIROENGnu147 = setting
             Run("gpgconf", "--homedir """ & keys & """ --kill gpg-agent")
         End Try
     End Sub
