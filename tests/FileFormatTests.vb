@@ -9,8 +9,10 @@ Imports ZALVALIX.MAGIC.FileFormat
 ''' <summary>
 ''' Output formats of part 006: a master template saved in a temporary master template folder and a
 ''' common template over a small source table go through BaseFileFormat.CreateFileFormat,
-''' DoPreview and GenerateFile, as the conversion screens join them.
+''' DoPreview, DoConvert and GenerateFile, as the conversion screens join them. The master template
+''' folder is a Shared setting, so tests that set it run in one collection.
 ''' </summary>
+<Collection("MasterTemplateFolder")>
 Public Class FileFormatTests
     Implements IDisposable
 
@@ -133,8 +135,18 @@ Public Class FileFormatTests
         Return t.Preview
     End Function
 
-    ''' <summary>Runs GenerateFile into the temporary folder and returns the lines written.</summary>
-    Private Function Generate(ByVal t As Template) As String()
+    ''' <summary>DoConvert on the previewed table, as the preview screen's Convert does.</summary>
+    Private Sub Convert(ByVal t As Template)
+        Dim list As New MasterTemplateList With {.TemplateName = t.Format.Replace(" ", "") & "Test", .OutputFormat = t.Format, .IsFixed = t.Fixed}
+        t.Preview.DoConvert(t.DataModel, list)
+    End Sub
+
+    ''' <summary>
+    ''' Converts (unless done already), runs GenerateFile into the temporary folder and returns the
+    ''' lines written.
+    ''' </summary>
+    Private Function Generate(ByVal t As Template, Optional ByVal convertFirst As Boolean = True) As String()
+        If convertFirst Then Convert(t)
         Dim output As String = Path.Combine(_folder, "output.txt")
         t.Preview.SaveLocation = _folder
         t.Preview.OutputFileName = output
@@ -205,7 +217,7 @@ Public Class FileFormatTests
     <Fact>
     Public Sub EPS_PreviewAndGenerateFile_WritesHeaderDetailAndTrailerRecords()
         Dim t As Template = Build("EPS", True, EPSFields)
-        Dim valueDate As String = Today.ToString("ddMMyy")
+        Dim valueDate As String = NextWeekday().ToString("ddMMyy")
         Dim preview As BaseFileFormat = RunPreview(t, "Reel Sequence=01;Financial Institution=WBC;Customer Name=ACME PTY LTD;APCA ID=123456;Description of file=PAYROLL;Value Date=" & valueDate & ";" & _
                                                       "BSB=062000;ACNO=12345678;Transaction Code=50;Amount=150.50;Beneficiary=JOHN CITIZEN;Lodgement Reference=SALARY;" & _
                                                       "Settlement Account BSB=062001;Settlement Account=87654321;Remitter=ACME;WHT=00000000;Filler 1=999-999")
@@ -332,10 +344,11 @@ Public Class FileFormatTests
             "ID=2;Record Type-P=P;Beneficiary Name=Somchai;Account No.=1234567890;Bank Code=002;Branch Code=0001;Bank Charge=OUR;Service Type=01;Gross Amount=50.25", _
             "ID=2;Record Type-I=I;Invoice No.=INV2;Invoice Date=02122026;Invoice Amount=50.25;Net Amount=50.25")
         Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+        Convert(t)
         preview.IsCheckedSumAmount = True
         preview.GenerateConsolidatedData(New List(Of String) From {"Beneficiary Name"}, New List(Of String), New List(Of String))
         Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
-        Dim lines As String() = Generate(t)
+        Dim lines As String() = Generate(t, False)
         ' The two payments to one beneficiary become one payment of the summed amount, followed by
         ' the invoices of both.
         Assert.Equal(New String() {"F2", "", "", "", "P,Somchai,1234567890,002,0001,OUR,01,150.25,,,,,", _
@@ -375,7 +388,7 @@ Public Class FileFormatTests
     <Fact>
     Public Sub FixedWidthFormat_MissingMandatoryAndTooLongFields_AreValidationErrors()
         Dim t As Template = Build("EPS", True, EPSFields)
-        Dim preview As BaseFileFormat = RunPreview(t, "Reel Sequence=01;Financial Institution=WBC;Customer Name=ACME PTY LTD;APCA ID=123456;Description of file=PAYROLL;Value Date=" & Today.ToString("ddMMyy") & ";" & _
+        Dim preview As BaseFileFormat = RunPreview(t, "Reel Sequence=01;Financial Institution=WBC;Customer Name=ACME PTY LTD;APCA ID=123456;Description of file=PAYROLL;Value Date=" & NextWeekday().ToString("ddMMyy") & ";" & _
                                                       "BSB=062000;ACNO=12345678;Transaction Code=50;Amount=150.50;Beneficiary=JOHN CITIZEN;Lodgement Reference=SALARY;" & _
                                                       "Settlement Account BSB=062001;Settlement Account=87654321;Remitter=;WHT=000000001;Filler 1=999-999")
         Assert.Equal(New String() {"WHT", "Remitter"}, ErrorColumns(preview))
@@ -401,18 +414,21 @@ Public Class FileFormatTests
         Run("chmod", "700 """ & keys & """")
         Run("gpg", "--batch --homedir """ & keys & """ --pinentry-mode loopback --passphrase """" --quick-gen-key mygiro_normal default default never")
         Run("ln", "-s /usr/bin/gpg """ & Path.Combine(keys, "gpg") & """")
+        Dim setting As String = BaseFileFormat.GIROENGnu147
         BaseFileFormat.GIROENGnu147 = Path.Combine(keys, "gpg")
         Try
             Dim t As Template = Build("GCMSPlus", False, GCMSPlusFields)
             t.Encrypt = True
             RunPreview(t, "Settlement Account No=1234USD890;Value Date=" & Today.ToString("ddMMyyyy") & ";Payment Type/Sector Selection=International;Currency=USD;" & _
                           "Remittance Amount=150.5;Beneficiary Account No=9876543210;Bene Name=John Doe;Bene Country=Singapore;Bene SWIFT BIC=ABCDSGSGXXX;Bank Charges=OUR")
+            Convert(t)
             Dim output As String = Path.Combine(_folder, "GCMSP20261215120000.txt")
             t.Preview.OutputFileName = output
             Assert.True(t.Preview.GenerateFile("tester", "source.xls", output, t.Master))
             Assert.StartsWith("-----BEGIN PGP MESSAGE-----", File.ReadAllText(output))
             Assert.StartsWith("1234USD890,", Run("gpg", "--batch --homedir """ & keys & """ --decrypt """ & output & """"))
         Finally
+            BaseFileFormat.GIROENGnu147 = setting
             Run("gpgconf", "--homedir """ & keys & """ --kill gpg-agent")
         End Try
     End Sub
