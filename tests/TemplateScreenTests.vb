@@ -243,6 +243,8 @@ Public Class TemplateScreenTests
             b.WriteValue()
         Next
         Application.DoEvents()
+        Dim bs As BindingSource = CType(cbo.DataSource, BindingSource)
+        Assert.Equal(master, CType(bs.Current, MasterTemplateList).TemplateName)
     End Sub
 
     ''' <summary>Picks an entry of a combo as the user does, and leaves it.</summary>
@@ -271,6 +273,7 @@ Public Class TemplateScreenTests
         Type(Ctl(Of TextBox)(detail, "TemplateNameTextBox"), name)
         Type(Ctl(Of TextBox)(detail, "DescriptionTextBox"), "Payroll")
         Type(Ctl(Of TextBox)(detail, "CustomerOutputExtensionTextBox"), "txt")
+        Pick(detail, "OutputFormatCombo", "CWS")
         Dim bs As BindingSource = Member(Of BindingSource)(detail, "MasterTemplateNonFixedCollectionBindingSource")
         Dim objE As MasterTemplateNonFixed = CType(bs.Current, MasterTemplateNonFixed)
         Dim row As New MasterTemplateNonFixedDetail
@@ -381,6 +384,7 @@ Public Class TemplateScreenTests
                 Type(Ctl(Of TextBox)(detail, "TemplateNameTextBox"), name)
                 Type(Ctl(Of TextBox)(detail, "DescriptionTextBox"), "Giro")
                 Type(Ctl(Of TextBox)(detail, "CustomerOutputExtensionTextBox"), "txt")
+                Pick(detail, "OutputFormatCombo", "EPS")
                 Dim bs As BindingSource = Member(Of BindingSource)(detail, "MasterTemplateFixedCollectionBindingSource")
                 Dim objE As MasterTemplateFixed = CType(bs.Current, MasterTemplateFixed)
                 Assert.True(objE.NewLine)
