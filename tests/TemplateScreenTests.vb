@@ -441,6 +441,11 @@ Public Class TemplateScreenTests
                 Dim detail As Control = Ctl(Of Control)(frm, "UcSwiftTemplate1")
                 Click(view, "btnNew")
                 Assert.True(detail.Visible)
+                ' Without a name (or a master template) nothing is saved.
+                Click(detail, "btnSaveAsDraft")
+                Dim msgs As New System.Resources.ResourceManager("ZALVALIX.MAGIC.Common.Resources", GetType(ZALVALIXExceptionManager).Assembly)
+                Assert.True(answers.SawText(msgs.GetString("E10000036")), String.Join(" / ", answers.Seen))
+                Assert.True(detail.Visible)
                 Type(Ctl(Of TextBox)(detail, "txtSwiftTemplateName"), name)
                 ChooseMaster(detail, "cboOutputTemplate", master)
                 Dim sourceBox As TextBox = Ctl(Of TextBox)(detail, "txtSourceFileName")
@@ -604,6 +609,57 @@ Public Class TemplateScreenTests
                 Assert.False(Ctl(Of Button)(previewControl, "btnConsolidate").Visible)
             Finally
                 If preview IsNot Nothing Then preview.Dispose()
+                frm.Dispose()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TextTemplate_FromFixedWidthSample_CutWhereTheUserMarksIt()
+        Dim master As String = MakeMasterTemplate("CWS", "Beneficiary Name", "Amount")
+        Dim sample As String = Path.Combine(Root, Unique("fixed") & ".txt")
+        File.WriteAllLines(sample, {"Name      Amount  ", "John Smith00100.00", "Mary Jones00250.50"})
+        Dim name As String = Unique("FW")
+        Using answers As New ModalAnswerer(Function(t) "Yes")
+            Dim frm = OpenForm(Of frmCommonTemplateText)()
+            Try
+                Dim view As Control = Ctl(Of Control)(frm, "UcCommonTemplateTextView1")
+                Dim detail As Control = Ctl(Of Control)(frm, "UcCommonTemplateTextDetail1")
+                Click(view, "btnNew")
+                Type(Ctl(Of TextBox)(detail, "txtCommonTemplateName"), name)
+                ChooseMaster(detail, "cboOutputTemplate", master)
+                DropFile(detail, "txtSourceFileName_DragDrop", Ctl(Of TextBox)(detail, "txtSourceFileName"), sample)
+                Dim fixedWidth As CheckBox = Ctl(Of CheckBox)(detail, "chkFixedWidth")
+                fixedWidth.Checked = True
+                For Each b As Binding In fixedWidth.DataBindings
+                    b.WriteValue()
+                Next
+                Pick(detail, "cboDelimiter", ";")
+                Pick(detail, "cboDecimalSep", ".")
+                Pick(detail, "cboThousandSep", ",")
+                Pick(detail, "cboDateSep", "No Space")
+                Pick(detail, "cboDateType", "DDMMYYYY")
+                Type(Ctl(Of TextBox)(detail, "txtHeaderRowNo"), "1")
+                Type(Ctl(Of TextBox)(detail, "txtTransactionStartRow"), "2")
+                Type(Ctl(Of TextBox)(detail, "txtSampleRow"), "2")
+                Click(detail, "btnRetrieve")
+                ' The user marks where the fields end with ";" in the sample row.
+                Dim sampleRow As TextBox = Ctl(Of TextBox)(detail, "txtSampleRowData")
+                Assert.Equal("John Smith00100.00", sampleRow.Text)
+                Type(sampleRow, "John Smith;00100.00")
+                Click(detail, "btnSeparate")
+                Dim model As CommonTemplateTextDetail = Member(Of CommonTemplateTextDetail)(detail, "_dataModel")
+                Assert.True(model.MapSourceFields.Count = 2, String.Join(" / ", answers.Seen))
+                Assert.Equal("00100.00", model.MapSourceFields(1).SourceFieldValue)
+                Dim doMapping As MethodInfo = detail.GetType().GetMethod("DoMapping", BindingFlags.Instance Or BindingFlags.NonPublic)
+                doMapping.Invoke(detail, New Object() {0, 0})
+                doMapping.Invoke(detail, New Object() {1, 1})
+
+                Click(detail, "btnSaveAsDraft")
+                Dim draft As String = Path.Combine(CommonTemplateModule.CommonTemplateTextDraftFolder, name & HelperModule.GetCommonTemplateFileExtension)
+                Assert.True(File.Exists(draft), String.Join(" / ", answers.Seen))
+                Assert.True(CommonTemplateTextDetail.LoadFromFile2(draft).IsFixedWidthFile)
+            Finally
                 frm.Dispose()
             End Try
         End Using
