@@ -192,9 +192,9 @@ Public Class TemplateScreenTests
     End Sub
 
     ''' <summary>The common template names a view grid lists, read through the list it is bound to.</summary>
-    Private Shared Function ListedTemplates(ByVal grid As DataGridView) As List(Of String)
+    Private Shared Function ListedTemplates(ByVal grid As DataGridView, Optional ByVal nameProperty As String = "CommonTemplate") As List(Of String)
         Dim bs As BindingSource = CType(grid.DataSource, BindingSource)
-        Return bs.List.Cast(Of Object).Select(Function(o) CStr(CallByName(o, "CommonTemplate", CallType.Get))).ToList()
+        Return bs.List.Cast(Of Object).Select(Function(o) CStr(CallByName(o, nameProperty, CallType.Get))).ToList()
     End Function
 
     Private Shared Sub ShowTab(ByVal view As Control, ByVal index As Integer)
@@ -464,6 +464,7 @@ Public Class TemplateScreenTests
                 Assert.True(File.Exists(draft), String.Join(" / ", answers.Seen))
                 Assert.True(view.Visible)
                 Assert.Equal(master, SwiftTemplate.LoadFromFile2(draft).OutputTemplateName)
+                Assert.Contains(name, ListedTemplates(Member(Of DataGridView)(view, "dgvDraft"), "SwiftTemplate"))
             Finally
                 frm.Dispose()
             End Try
@@ -710,6 +711,7 @@ Public Class TemplateScreenTests
                 Assert.True(File.Exists(draft), String.Join(" / ", answers.Seen))
                 Assert.True(view.Visible)
                 Assert.Equal(master, New CommonTemplateExcelDetail().LoadFromFile2(draft).OutputTemplate)
+                Assert.Contains(name, ListedTemplates(Member(Of DataGridView)(view, "dgvDraft")))
             Finally
                 frm.Dispose()
             End Try
