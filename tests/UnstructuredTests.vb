@@ -72,7 +72,7 @@ Public Class UnstructuredTests
         Return table.Rows.Cast(Of DataRow)().Select(Function(r) String.Join("|", r.ItemArray.Select(Function(o) o.ToString))).ToArray()
     End Function
 
-    Private Function FixedWidthBatch(ByVal repeat As String) As UnstructuredFileConverter.UnstructuredFileConverter
+    Friend Shared Function FixedWidthBatch(ByVal repeat As String) As UnstructuredFileConverter.UnstructuredFileConverter
         Dim converter As New UnstructuredFileConverter.UnstructuredFileConverter
         converter.SourceFileType = "F"
         converter.IdentifierCollection.Add(NewIdentifier("ID1", "HDR", "H", "0"))
@@ -490,6 +490,39 @@ Public Class UnstructuredScreenTests
         Dim table As DataTable = New UnstructuredFileConverter.UnstructuredFileConverter().Preview(editor.GetTargetFile(), source, errlog)
         Assert.Equal("", errlog)
         Assert.Equal(New String() {"1|DTL|ACC001|100.5", "2|DTL|ACC002|200"}, Rows(table))
+    End Sub
+
+    ''' <summary>
+    ''' Preview as frmMA5000 opens it: frmMA5002 lists the rows the converter extracts, and shows
+    ''' the report for a source in which no line matches an identifier.
+    ''' </summary>
+    <Fact>
+    Public Sub Preview_ScreenShowsTheExtractedRowsOrTheReport()
+        Dim source As String = WriteSource("preview.txt", "HDR BATCH01 20260101", "DTL ACC001 00100.50", "DTL ACC002 00200.00", "TRL 002")
+        Dim other As String = WriteSource("other.txt", "XYZ 1", "XYZ 2")
+        Dim definition As String = Path.Combine(_dir, "preview.mdt")
+        UnstructuredTests.FixedWidthBatch("1").SaveToFile(definition)
+
+        For Each sourceFile As String In New String() {source, other}
+            Dim preview As New frmMA5002
+            _forms.Add(preview)
+            preview.UserID = "BKMASTER"
+            preview.lblConvertMessage = New Label
+            preview.DefinitionFile = definition
+            preview.SourceFile = sourceFile
+            preview.Show()
+            Application.DoEvents()
+
+            If sourceFile = source Then
+                Assert.Equal("2", Part(Of TextBox)(preview, "TotalRecordsTextBox").Text)
+                Assert.Equal("0", Part(Of TextBox)(preview, "ErrorRecordTextBox").Text)
+                Assert.Equal("ACC002", Part(Of DataGridView)(preview, "OutputDataGirdView").Rows(1).Cells("Account").Value)
+            Else
+                Assert.Equal("0", Part(Of TextBox)(preview, "TotalRecordsTextBox").Text)
+                Assert.Contains("No line of the source file matches an identifier.", Part(Of TextBox)(preview, "ErrogLogTextBox").Text)
+            End If
+        Next
+        Assert.Empty(_modalTexts)
     End Sub
 
 End Class
