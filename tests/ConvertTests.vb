@@ -131,22 +131,34 @@ Public Class ConvertTests
     End Property
     Private Shared _root As String
 
-    Private Shared Function InitRoot() As String
-        Dim r As String = Path.Combine(Path.GetTempPath(), "uiconvert-tests-" & Process.GetCurrentProcess().Id)
-        Dim folders As New Dictionary(Of String, String) From {
+    Private Shared ReadOnly Folders As New Dictionary(Of String, String) From {
             {"MasterTemplateViewFolder", "master"}, {"MasterTemplateViewDraftFolder", Path.Combine("master", "draft")},
             {"CommonTemplateTextFolder", "common"}, {"CommonTemplateTextDraftFolder", Path.Combine("common", "draft")},
             {"CommonTemplateExcelFolder", "common excel"}, {"CommonTemplateExcelDraftFolder", Path.Combine("common excel", "draft")},
             {"SwiftFolder", "SWIFT"}, {"SwiftDraftFolder", Path.Combine("SWIFT", "Draft")},
             {"ConvertCommonFolder", "Converted Common"}, {"ConvertSWIFTFolder", "Converted SWIFT"},
             {"DefinitionFileFolder", "Definition"}, {"SampleSourceFolder", "Sample source"}}
-        For Each kv In folders
+
+    Private Shared Function InitRoot() As String
+        Dim r As String = Path.Combine(Path.GetTempPath(), "uiconvert-tests-" & Process.GetCurrentProcess().Id)
+        For Each kv In Folders
             Directory.CreateDirectory(Path.Combine(r, kv.Value))
-            SetSetting(kv.Key, Path.Combine(r, kv.Value))
         Next
         Directory.CreateDirectory(Path.Combine(r, "Intermediary"))
+        ApplyFolders(r)
+        SaveGcmsMaster(r)
+        Return r
+    End Function
+
+    ''' <summary>
+    ''' Points the settings, the modules that took them and what frmMain's InitAppSettings hands on
+    ''' at the test folders; again before each test, as other tests point them elsewhere.
+    ''' </summary>
+    Private Shared Sub ApplyFolders(ByVal r As String)
+        For Each kv In Folders
+            SetSetting(kv.Key, Path.Combine(r, kv.Value))
+        Next
         SetSetting("IntermediateFile", Path.Combine(r, "Intermediary", "MDTOutput.txt"))
-        ' The folders the modules took from My.Settings, and those frmMain's InitAppSettings hands on.
         CommonTemplateModule.CommonTemplateTextFolder = Path.Combine(r, "common")
         CommonTemplateModule.CommonTemplateExcelFolder = Path.Combine(r, "common excel")
         CommonTemplateModule.SwiftFolder = Path.Combine(r, "SWIFT")
@@ -156,9 +168,11 @@ Public Class ConvertTests
         MasterTemplateSharedFunction._masterTemplateViewFolder = Path.Combine(r, "master") & Path.DirectorySeparatorChar
         MasterTemplateSharedFunction._masterTemplateViewDraftFolder = Path.Combine(r, "master", "draft") & Path.DirectorySeparatorChar
         MasterTemplateSharedFunction._masterTemplateFileExtension = HelperModule.GetMasterTemplateFileExtension
-        SaveGcmsMaster(r)
-        Return r
-    End Function
+    End Sub
+
+    Public Sub New()
+        ApplyFolders(Root)
+    End Sub
 
 #End Region
 
