@@ -359,6 +359,14 @@ Public Class ConvertTests
                 answers.AssertSaw("already been converted")
                 Assert.Single(ConvertedFiles(output))
 
+                ' Data the GCMS master refuses (Bank Charges not BEN, OUR or SHA) is not converted.
+                Dim refused As String = Path.Combine(Root, "refused.txt")
+                File.WriteAllLines(refused, {"1234567890USD,USD,100.50,REF003,JOHN TAN,XYZ", "2234567890USD,USD,250.00,REF004,MARY LIM,BEN"})
+                FillTextScreen(screen, template, refused, output)
+                PreviewAndConvert(screen, "btnPreview")
+                answers.AssertSaw("cannot be converted as there are errors")
+                Assert.Single(ConvertedFiles(output))
+
                 ' No source file chosen: Preview names the missing field and stops.
                 Ctl(Of TextBox)(screen, "SourceFileTextBox").Text = ""
                 answers.Seen.Clear()
