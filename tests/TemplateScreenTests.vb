@@ -142,12 +142,30 @@ Public Class TemplateScreenTests
         Next
         Directory.CreateDirectory(Path.Combine(r, "Intermediary"))
         SetSetting("IntermediateFile", Path.Combine(r, "Intermediary", "MDTOutput.txt"))
-        ' What frmMain's InitAppSettings hands to the template code after the licence check.
-        MasterTemplateSharedFunction._masterTemplateFileExtension = ModuleField("ZALVALIX.Magic.UI.MasterTemplateModule", "MasterTemplateFileExtension")
-        MasterTemplateSharedFunction._masterTemplateViewDraftFolder = ModuleField("ZALVALIX.Magic.UI.MasterTemplateModule", "MasterTemplateViewDraftFolder")
-        MasterTemplateSharedFunction._masterTemplateViewFolder = ModuleField("ZALVALIX.Magic.UI.MasterTemplateModule", "MasterTemplateViewFolder")
         Return r
     End Function
+
+    ''' <summary>
+    ''' Before each test: the modules that read the settings and what frmMain's InitAppSettings hands
+    ''' to the template code after the licence check point at the test folders again, as other test
+    ''' classes point the shared master template folder elsewhere.
+    ''' </summary>
+    Public Sub New()
+        Dim master As String = Path.Combine(Root, "master") & Path.DirectorySeparatorChar
+        Dim draft As String = Path.Combine(Root, "master", "draft") & Path.DirectorySeparatorChar
+        Dim masterModule As Type = UiAssembly.GetType("ZALVALIX.Magic.UI.MasterTemplateModule")
+        masterModule.GetField("MasterTemplateViewFolder").SetValue(Nothing, master)
+        masterModule.GetField("MasterTemplateViewDraftFolder").SetValue(Nothing, draft)
+        CommonTemplateModule.CommonTemplateTextFolder = Path.Combine(Root, "common")
+        CommonTemplateModule.CommonTemplateTextDraftFolder = Path.Combine(Root, "common", "draft")
+        CommonTemplateModule.CommonTemplateExcelFolder = Path.Combine(Root, "common excel")
+        CommonTemplateModule.CommonTemplateExcelDraftFolder = Path.Combine(Root, "common excel", "draft")
+        CommonTemplateModule.SwiftFolder = Path.Combine(Root, "SWIFT")
+        CommonTemplateModule.SwiftDraftFolder = Path.Combine(Root, "SWIFT", "Draft")
+        MasterTemplateSharedFunction._masterTemplateFileExtension = HelperModule.GetMasterTemplateFileExtension
+        MasterTemplateSharedFunction._masterTemplateViewDraftFolder = draft
+        MasterTemplateSharedFunction._masterTemplateViewFolder = master
+    End Sub
 
     Private Shared ReadOnly Property MasterFolder As String
         Get
