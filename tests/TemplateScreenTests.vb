@@ -117,10 +117,6 @@ Public Class TemplateScreenTests
         settings(name) = value
     End Sub
 
-    Private Shared Function ModuleField(ByVal moduleName As String, ByVal name As String) As String
-        Return CStr(UiAssembly.GetType(moduleName).GetField(name).GetValue(Nothing))
-    End Function
-
     ''' <summary>
     ''' The folder tree standing in for C:\ZALVALIX\... The layout is the one ConvertTests uses, so
     ''' whichever test class reaches the modules first, both see the same folders.
@@ -169,15 +165,13 @@ Public Class TemplateScreenTests
 
     Private Shared ReadOnly Property MasterFolder As String
         Get
-            Dim unused = Root
-            Return ModuleField("ZALVALIX.Magic.UI.MasterTemplateModule", "MasterTemplateViewFolder")
+            Return Path.Combine(Root, "master")
         End Get
     End Property
 
     Private Shared ReadOnly Property MasterDraftFolder As String
         Get
-            Dim unused = Root
-            Return ModuleField("ZALVALIX.Magic.UI.MasterTemplateModule", "MasterTemplateViewDraftFolder")
+            Return Path.Combine(Root, "master", "draft")
         End Get
     End Property
 
