@@ -357,7 +357,7 @@ Public Class TemplateScreenTests
     End Sub
 
     <Fact>
-    Public Sub NonFixedMasterTemplate_EmptyNameOrTakenNameIsRefused()
+    Public Sub NonFixedMasterTemplate_EmptyTakenOrInvalidNameIsRefused()
         Dim name As String = Unique("NFT")
         Using answers As New ModalAnswerer(Function(t) "No")
             Dim frm = OpenForm(Of frmMasterTemplateNonFixedBase)()
@@ -377,6 +377,13 @@ Public Class TemplateScreenTests
                 Click(detail, "btnSave")
                 Assert.True(answers.SawText("Template Name already exists"))
                 File.Delete(MasterFile(MasterDraftFolder, name))
+
+                ' So is a name with a character a file name cannot take.
+                Type(Ctl(Of TextBox)(detail, "TemplateNameTextBox"), "Pay/roll")
+                Click(detail, "btnDraft")
+                Dim msgs As New System.Resources.ResourceManager("ZALVALIX.MAGIC.Common.Resources", GetType(ZALVALIXExceptionManager).Assembly)
+                Assert.True(answers.SawText(String.Format(msgs.GetString("E01000010"), "Template Name")), String.Join(" / ", answers.Seen))
+                Assert.Empty(Directory.GetFiles(MasterDraftFolder, "Pay*"))
                 Click(detail, "btnCancel")
             Finally
                 frm.Dispose()
