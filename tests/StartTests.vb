@@ -335,6 +335,9 @@ Public Class UiStartFixture
         Dim folder As String = Path.Combine(Path.GetTempPath(), "uistart-magicdb-" & Process.GetCurrentProcess().Id.ToString())
         Directory.CreateDirectory(folder)
         UiStart.SetSetting("MagicDB", folder)
+        ' Should other tests have read it already (the conversion preview reads frmExcel2DB's),
+        ' the other screens follow that reading, so that all of them open the same database.
+        UiStart.SetSetting("MagicDB", Path.GetDirectoryName(frmExcel2DB.DatabasePath))
     End Sub
 End Class
 
