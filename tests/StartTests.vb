@@ -307,6 +307,19 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub TheViewsFindTheUiMessagesUnderTheNameTheyRead()
+        ' ucSwiftView and ucCommonTemplateTextView read "ZALVALIX.MAGIC.UI.Resources" from the
+        ' assembly of CommonTemplateModule; My.Resources reads "ZALVALIX.Magic.UI.Resources".
+        Dim asm As Assembly = GetType(frmMain).Assembly
+        Dim viewMessages As New Resources.ResourceManager("ZALVALIX.MAGIC.UI.Resources", GetType(ZALVALIX.MAGIC.CommonTemplate.CommonTemplateModule).Assembly)
+        Assert.Equal("The master template of the selected template cannot be found.", viewMessages.GetString("E02000020"))
+        Assert.Equal("Please select a SWIFT template from the list first.", viewMessages.GetString("E020000101"))
+        Dim myResources As New Resources.ResourceManager("ZALVALIX.Magic.UI.Resources", asm)
+        Assert.NotNull(myResources.GetObject("Main_GCMSMT"))
+        Assert.NotNull(myResources.GetObject("magic_icon"))
+    End Sub
+
+    <Fact>
     Public Sub FormsWithAnIconConstructFromTheirResources()
         For Each name As String In {"frmLogin", "frmAbout", "frmLogActivityAdmin", "frmLogActivitySuper", "frmExcel2DB", "frmLookupDataReport",
                                     "frmQuickConversion", "frmQuickConversionConfigurationEditor", "frmConvertCommonTransactionExcel",
