@@ -234,6 +234,9 @@ Public Class StartTests
         Dim login As frmLogin = LoginForm()
         UiStart.Find(Of TextBox)(login, "UsernameTextBox").Text = "super"
         Dim main As frmMain = UiStart.DefaultForm(Of frmMain)("frmMain")
+        ' A magic.xml left by other tests could sign in automatically when the login shows.
+        Dim magicFile As String = AppDomain.CurrentDomain.BaseDirectory & "magic.xml"
+        If File.Exists(magicFile) Then File.Move(magicFile, magicFile & ".away")
         Try
             Using box As New UiStartModalAnswerer("Cancel")
                 UiStart.Run(main, "LogoutToolStripMenuItem_Click", Nothing, EventArgs.Empty)
@@ -250,6 +253,7 @@ Public Class StartTests
         Finally
             login.Hide()
             main.Dispose()
+            If File.Exists(magicFile & ".away") Then File.Move(magicFile & ".away", magicFile)
         End Try
     End Sub
 
