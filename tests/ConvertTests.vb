@@ -14,7 +14,7 @@ Imports ZALVALIX.Magic.UI
 ''' </summary>
 <Collection("WinForms")>
 Public Class ConvertTests
-    Implements IClassFixture(Of ConvertTests.TempFolder)
+    Implements IClassFixture(Of ConvertTests.TempFolder), IDisposable
 
 #Region "Helpers"
 
@@ -172,6 +172,10 @@ Public Class ConvertTests
 
     Public Sub New()
         ApplyFolders(Root)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        UiStart.DisposeDefaultForms()
     End Sub
 
 #End Region

@@ -183,6 +183,7 @@ Public Class GCMSMTScreenTests
         For Each f As Form In _forms
             f.Dispose()
         Next
+        UiStart.DisposeDefaultForms()
     End Sub
 
     Private Function Folder(ByVal ParamArray parts() As String) As String

@@ -12,6 +12,7 @@ Imports ZALVALIX.Magic.UI
 ''' </summary>
 <Collection("UiStart")>
 Public Class StartTests
+    Implements IDisposable
 
     Private Shared ReadOnly LogFolder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Log")
 
@@ -39,6 +40,10 @@ Public Class StartTests
         Next
         Return found
     End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        UiStart.DisposeDefaultForms()
+    End Sub
 
     <Fact>
     Public Sub SignInAsEachUserTrimsTheMenuByRole()
@@ -373,6 +378,19 @@ Friend Module UiStart
         Dim forms As Object = myProject.GetProperty("Forms", AnyMember).GetValue(Nothing)
         Return CType(forms.GetType().GetProperty(name, AnyMember).GetValue(forms), T)
     End Function
+
+    ''' <summary>
+    ''' Disposes the default instances (My.Forms) this thread made, so that the next test gets new
+    ''' ones: a hidden frmMain leaves its MDI children (frmQuickConversion ...) behind when disposed.
+    ''' </summary>
+    Public Sub DisposeDefaultForms()
+        Dim myProject As Type = GetType(frmMain).Assembly.GetType("ZALVALIX.Magic.UI.My.MyProject")
+        Dim forms As Object = myProject.GetProperty("Forms", AnyMember).GetValue(Nothing)
+        For Each field As FieldInfo In forms.GetType().GetFields(AnyMember)
+            Dim form As Form = TryCast(field.GetValue(forms), Form)
+            If form IsNot Nothing Then form.Dispose()
+        Next
+    End Sub
 
     Public Function Find(Of T As Control)(ByVal parent As Control, ByVal name As String) As T
         Return CType(parent.Controls.Find(name, True).Single(), T)

@@ -15,6 +15,7 @@ Imports ZALVALIX.Magic.UI
 ''' </summary>
 <Collection("WinForms")>
 Public Class TemplateScreenTests
+    Implements IDisposable
 
 #Region "Helpers"
 
@@ -161,6 +162,10 @@ Public Class TemplateScreenTests
         MasterTemplateSharedFunction._masterTemplateFileExtension = HelperModule.GetMasterTemplateFileExtension
         MasterTemplateSharedFunction._masterTemplateViewDraftFolder = draft
         MasterTemplateSharedFunction._masterTemplateViewFolder = master
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        UiStart.DisposeDefaultForms()
     End Sub
 
     Private Shared ReadOnly Property MasterFolder As String

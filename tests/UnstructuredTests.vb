@@ -317,6 +317,7 @@ Public Class UnstructuredScreenTests
         For Each f As Form In _forms
             f.Dispose()
         Next
+        UiStart.DisposeDefaultForms()
     End Sub
 
     Private Shared Function Part(Of T)(ByVal target As Object, ByVal name As String) As T

@@ -10,6 +10,7 @@ Imports ZALVALIX.Magic.UI
 ''' </summary>
 <Collection("UiStart")>
 Public Class UtilityTests
+    Implements IDisposable
 
     Private Shared ReadOnly Messages As New Resources.ResourceManager("ZALVALIX.MAGIC.Common.Resources", GetType(ZALVALIXExceptionManager).Assembly)
     Private Shared ReadOnly Workbook As String
@@ -22,6 +23,10 @@ Public Class UtilityTests
             dir = dir.Parent
         Loop
         Workbook = Path.Combine(dir.FullName, "data", "utility", "lookup.xlsx")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        UiStart.DisposeDefaultForms()
     End Sub
 
     Private Shared Function Query(ByVal sql As String) As String
