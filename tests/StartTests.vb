@@ -5,6 +5,9 @@ Imports Xunit
 Imports ZALVALIX.MAGIC.Common
 Imports ZALVALIX.Magic.UI
 
+' The UI classes share default forms, settings and files beside the program: one test at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' The program's start: sign-in, the Function and Help menus of frmMain. The tests begin behind
 ''' the licence check: frmMain is created through its default instance as frmLogin does, never
@@ -348,18 +351,43 @@ Public Class UiStartCollection
     Implements ICollectionFixture(Of UiStartFixture)
 End Class
 
+<CollectionDefinition("WinForms", DisableParallelization:=True)>
+Public Class WinFormsCollection
+    Implements ICollectionFixture(Of UiStartFixture)
+End Class
+
 ''' <summary>
-''' Before the first test of the collection: the database folder (MagicDB) of this run, which
-''' each screen reads once.
+''' Before the first test of each UI collection: the database folder (MagicDB) of this run, which
+''' each screen reads once, and a watch that closes a modal window no test answers.
 ''' </summary>
 Public Class UiStartFixture
+    Private Shared _watch As Threading.Timer
+    Private Shared _lastModals As New List(Of Form)
+
     Public Sub New()
+        If _watch Is Nothing Then _watch = New Threading.Timer(AddressOf CloseUnansweredModals, Nothing, 5000, 5000)
         Dim folder As String = Path.Combine(Path.GetTempPath(), "uistart-magicdb-" & Process.GetCurrentProcess().Id.ToString())
         Directory.CreateDirectory(folder)
         UiStart.SetSetting("MagicDB", folder)
         ' Should other tests have read it already (the conversion preview reads frmExcel2DB's),
         ' the other screens follow that reading, so that all of them open the same database.
         UiStart.SetSetting("MagicDB", Path.GetDirectoryName(frmExcel2DB.DatabasePath))
+    End Sub
+
+    ''' <summary>
+    ''' A modal window still open five seconds later is closed, so that its test fails instead of
+    ''' hanging the run.
+    ''' </summary>
+    Private Shared Sub CloseUnansweredModals(ByVal state As Object)
+        Try
+            Dim modals As List(Of Form) = Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
+            For Each f As Form In modals.Intersect(_lastModals)
+                f.BeginInvoke(New MethodInvoker(AddressOf f.Close))
+            Next
+            _lastModals = modals
+        Catch ex As Exception
+            ' The list changed while it was read: the next turn looks again.
+        End Try
     End Sub
 End Class
 
