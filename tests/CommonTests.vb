@@ -93,6 +93,10 @@ Public Class CommonTests
         Assert.False(File.Exists(Path.Combine(archive, olderThanTwoYears)))
         Assert.True(File.Exists(Path.Combine(archive, twoYearsAgo)))
         Assert.True(File.Exists(Path.Combine(archive, olderThanYear)))
+        ' Leaves no log of another day behind for the other tests.
+        File.Delete(Path.Combine(LogFolder, yearAgo))
+        File.Delete(Path.Combine(archive, olderThanYear))
+        File.Delete(Path.Combine(archive, twoYearsAgo))
     End Sub
 
     <Fact>
