@@ -310,45 +310,45 @@ Public Class frmLookupDataReport
         ' Nothing is written without a table and at least one report column, so a previously saved
         ' file stays as it was. The current choice is saved, not the one last printed.
         If Not IsNothingOrEmptyString(cbTables.SelectedItem()) And lbReportColumns.Items.Count > 0 Then
-            lookupData = New LookupReportItem
-            lookupData.Table = cbTables.SelectedItem.ToString
-            lookupData.Column1 = lbReportColumns.Items(0)
+                lookupData = New LookupReportItem
+                lookupData.Table = cbTables.SelectedItem.ToString
+                lookupData.Column1 = lbReportColumns.Items(0)
 
-            If Not (lbReportColumns.Items.Count < 2) Then
-                lookupData.Column2 = lbReportColumns.Items(1)
-            End If
+                If Not (lbReportColumns.Items.Count < 2) Then
+                    lookupData.Column2 = lbReportColumns.Items(1)
+                End If
 
-            If Not (lbReportColumns.Items.Count < 3) Then
-                lookupData.Column3 = lbReportColumns.Items(2)
-            End If
+                If Not (lbReportColumns.Items.Count < 3) Then
+                    lookupData.Column3 = lbReportColumns.Items(2)
+                End If
 
-            If Not (lbReportColumns.Items.Count < 4) Then
-                lookupData.Column4 = lbReportColumns.Items(3)
-            End If
+                If Not (lbReportColumns.Items.Count < 4) Then
+                    lookupData.Column4 = lbReportColumns.Items(3)
+                End If
 
-            If Not (lbReportColumns.Items.Count < 5) Then
-                lookupData.Column5 = lbReportColumns.Items(4)
-            End If
+                If Not (lbReportColumns.Items.Count < 5) Then
+                    lookupData.Column5 = lbReportColumns.Items(4)
+                End If
 
-            If Not (lbReportColumns.Items.Count < 6) Then
-                lookupData.Column6 = lbReportColumns.Items(5)
-            End If
+                If Not (lbReportColumns.Items.Count < 6) Then
+                    lookupData.Column6 = lbReportColumns.Items(5)
+                End If
 
-            If Not (lbReportColumns.Items.Count < 7) Then
-                lookupData.Column7 = lbReportColumns.Items(6)
-            End If
+                If Not (lbReportColumns.Items.Count < 7) Then
+                    lookupData.Column7 = lbReportColumns.Items(6)
+                End If
 
-            If Not (lbReportColumns.Items.Count < 8) Then
-                lookupData.Column8 = lbReportColumns.Items(7)
-            End If
+                If Not (lbReportColumns.Items.Count < 8) Then
+                    lookupData.Column8 = lbReportColumns.Items(7)
+                End If
 
-            If Not (lbReportColumns.Items.Count < 9) Then
-                lookupData.Column9 = lbReportColumns.Items(8)
-            End If
+                If Not (lbReportColumns.Items.Count < 9) Then
+                    lookupData.Column9 = lbReportColumns.Items(8)
+                End If
 
-            If lbReportColumns.Items.Count = 10 Then
-                lookupData.Column10 = lbReportColumns.Items(9)
-            End If
+                If lbReportColumns.Items.Count = 10 Then
+                    lookupData.Column10 = lbReportColumns.Items(9)
+                End If
 
             WriteLookupDataToFile(lookupData)
         Else
