@@ -486,6 +486,40 @@ Public Class ConvertTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub PreviewAndConsolidate_SumsThePaymentsOfOneBeneficiary()
+        Dim template As String = "Consolidated Payments"
+        SaveTextTemplate(template)
+        Dim source As String = Path.Combine(Root, "one-beneficiary.txt")
+        File.WriteAllLines(source, {"1234567890USD,USD,100.50,REF001,JOHN TAN,BEN", "1234567890USD,USD,250.00,REF002,JOHN TAN,BEN", "2234567890USD,USD,70.00,REF003,MARY LIM,BEN"})
+        Using answers As New DialogAnswerer(AddressOf ConvertAnswers)
+            Dim screen As Form = OpenTextScreen(template, source, Root)
+            Dim preview As Form = DefaultForm("frmPreview")
+            Try
+                Ctl(Of Button)(screen, "btnPreview").PerformClick()
+                ' The preview's MDI parent, frmMain, stays hidden behind its licence check: the preview is shown on its own.
+                preview.MdiParent = Nothing
+                preview.Show()
+                Ctl(Of Button)(preview, "btnConsolidate").PerformClick()
+                Dim consolidate As Control = Ctl(Of Control)(DefaultForm("frmConsolidate"), "UcCommonTemplateConlidate1")
+                Dim groupBy = Ctl(Of DataGridView)(consolidate, "dgvGroupBy")
+                Assert.Equal("Consolidate Field", groupBy.Item(1, 0).Value)
+                groupBy.Item(1, 0).Value = "Beneficiary Name"
+                CallPrivate(consolidate, "btnConsolidate_Click", consolidate, EventArgs.Empty)
+                Dim rows = Ctl(Of DataGridView)(preview, "dgvPreview").Rows.Cast(Of DataGridViewRow).ToList()
+                Assert.Equal(2, rows.Count)
+                Dim john As DataGridViewRow = Assert.Single(rows, Function(r) CStr(r.Cells("Beneficiary Name").Value) = "JOHN TAN")
+                Assert.Equal(350.5D, CDec(john.Cells("Remittance Amount").Value))
+                Assert.Equal("2", Ctl(Of Label)(preview, "labelValueConsolidatedRecords").Text)
+                Assert.Empty(answers.Seen)
+            Finally
+                CloseForm(screen)
+                CloseForm(preview)
+                CloseForm(DefaultForm("frmConsolidate"))
+            End Try
+        End Using
+    End Sub
+
 #End Region
 
 #Region "Convert Common Transaction (Excel)"
