@@ -376,6 +376,84 @@ Public Class FileFormatTests
                                    "0100,00001,00001,RTGS,150.5,,9876543210,John Doe,,,ABCD0001" & New String(","c, 33)}, lines)
     End Sub
 
+    Private Const IndiaNACHFields As String = "File Type-H:4!HN|Customer ID:8*!HN|Settlement A/C No.:19*!HN|Value Date:8*!HN@DDMMYYYY|No. of Record:5!HN|Currency-H:3!HN|Total Amount:18!HN|" & _
+        "Credit Type:1!HN|Utility Code:18!HN|Utility Name:40!HN|Confidential Flag:1!HN|Confidential Password:20!HN|File Type-D:4|Entry Number:5|Transaction Type:4|IFSC/MICR:11*|" & _
+        "Destination Bank:35|Destination Branch:35|Currency-D:3=INR|Transaction Amount:18*|Debtor A/C No:35*|Debtor Name:40*|Debtor Address:35*|Debtor Email ID:150|Customer Reference:35|" & _
+        "UMRN:20*|Message to Debtor:35|Commission Charge To:3|File Type-I:4|Invoice Sequence No:5|Invoice No:20|Invoice Date:8@DDMMYYYY|Invoice Description:35|Invoice Amount:18|" & _
+        "TDS Amount:18|Discount Amount:18|Net Amount:18|Reserve 1:35|Reserve 2:35|Branch Code:3!N|Consolidate Field:35!N|File Splitting Record Limit:5!N=2"
+
+    ''' <summary>The header line and the Debtor A/C No of each detail line of an output part.</summary>
+    Private Function NACHPart(ByVal name As String) As String()
+        Dim lines As String() = File.ReadAllLines(Path.Combine(_folder, name))
+        Return New String() {lines(0)}.Concat(lines.Where(Function(l) l.StartsWith("DBT1|")).Select(Function(l) l.Split("|"c)(8))).ToArray
+    End Function
+
+    <Fact>
+    Public Sub GenerateFile_WithFileSplitting_WritesNumberedPartFiles()
+        ' IndiaNACH splits at the template's File Splitting Record Limit: 5 entries, 2 a part.
+        Dim t As Template = Build("IndiaNACH", False, IndiaNACHFields)
+        Dim valueDate As String = NextWeekday().ToString("ddMMyyyy")
+        Dim rows As New List(Of String)
+        For i As Integer = 1 To 5
+            rows.Add(IIf(i = 1, "Customer ID=12345678;Settlement A/C No.=12345678;Value Date=" & valueDate & ";Credit Type=1;Utility Code=NACH00000000012345;Utility Name=ACME;Confidential Flag=0;", "") & _
+                     "IFSC/MICR=ABCD0123456;Currency-D=INR;Transaction Amount=" & (i * 100).ToString & ";Debtor A/C No=1000" & i & ";Debtor Name=DEBTOR " & i & ";Debtor Address=MUMBAI;UMRN=UMRN000000000000000" & i)
+        Next
+        Dim limit As Integer = IndiaNACHFormat.FileSplittingLimit
+        Try
+            Dim preview As BaseFileFormat = RunPreview(t, rows.ToArray)
+            Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+            Convert(t)
+            Dim output As String = Path.Combine(_folder, "output.txt")
+            t.Preview.OutputFileName = output
+            Assert.True(t.Preview.GenerateFile("tester", "source.xls", output, t.Master))
+            Assert.Equal(New String() {"output_1.txt", "output_2.txt", "output_3.txt"}, Directory.GetFiles(_folder, "output*").Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray)
+            ' Each part's header carries its own record count and total.
+            Dim header As String = "CLCT|12345678|12345678|" & valueDate & "|{0}|INR|{1}|1|NACH00000000012345|ACME|0|"
+            Assert.Equal(New String() {String.Format(header, "00002", "300.00"), "10001", "10002"}, NACHPart("output_1.txt"))
+            Assert.Equal(New String() {String.Format(header, "00002", "700.00"), "10003", "10004"}, NACHPart("output_2.txt"))
+            Assert.Equal(New String() {String.Format(header, "00001", "500.00"), "10005"}, NACHPart("output_3.txt"))
+        Finally
+            IndiaNACHFormat.FileSplittingLimit = limit
+        End Try
+
+        ' GCMS Plus splits in the UI's ConversionModule, 1000 rows a part: 2000 rows give two parts.
+        ' DoConvert is left out, as it takes minutes on 2000 rows under Mono; it keeps the rows.
+        t = Build("GCMSPlus", False, GCMSPlusFields)
+        rows.Clear()
+        For i As Integer = 1 To 2000
+            rows.Add("Settlement Account No=1234USD890;Value Date=" & Today.ToString("ddMMyyyy") & ";Customer Reference=REF" & i & ";Payment Type/Sector Selection=International;Currency=USD;" & _
+                     "Remittance Amount=150.5;Beneficiary Account No=9876543210;Bene Name=John Doe;Bene Country=Singapore;Bene SWIFT BIC=ABCDSGSGXXX;Bank Charges=OUR")
+        Next
+        Prepare(t, rows.ToArray)
+        CType(t.Master, MasterTemplateNonFixed).CustomerOutputExtension = "txt"
+        CType(t.Master, MasterTemplateNonFixed).SaveToFile2(Path.Combine(_folder, "GCMSPlusTest.mtf"))
+        DoPreview(t)
+        Dim masterModule As Type = ConvertTests.UiAssembly.GetType("ZALVALIX.Magic.UI.MasterTemplateModule")
+        Dim folder As Object = masterModule.GetField("MasterTemplateViewFolder").GetValue(Nothing)
+        Dim extension As Object = masterModule.GetField("MasterTemplateFileExtension").GetValue(Nothing)
+        masterModule.GetField("MasterTemplateViewFolder").SetValue(Nothing, _folder & Path.DirectorySeparatorChar)
+        masterModule.GetField("MasterTemplateFileExtension").SetValue(Nothing, ".mtf")
+        t.Preview.SaveLocation = _folder
+        t.Preview.OutputFileName = "PAY"
+        t.Preview.SourceFileName = Path.Combine(_folder, "GCMSPlusTest.mtf")
+        Dim list As New MasterTemplateList With {.TemplateName = "GCMSPlusTest", .OutputFormat = "GCMSPlus", .IsFixed = False}
+        Try
+            Using answers As New ConvertTests.DialogAnswerer(Function(text) If(text.Contains("Do you want to proceed"), "Yes", "OK"))
+                Dim generateFile As MethodInfo = ConvertTests.UiAssembly.GetType("ZALVALIX.Magic.UI.ConversionModule").GetMethod("GenerateFile")
+                Assert.True(CBool(generateFile.Invoke(Nothing, New Object() {t.DataModel, list, True, t.Preview})))
+                answers.AssertSaw("will be split into several files")
+            End Using
+        Finally
+            GCMSPlusFormat.SplitFile = False
+            masterModule.GetField("MasterTemplateViewFolder").SetValue(Nothing, folder)
+            masterModule.GetField("MasterTemplateFileExtension").SetValue(Nothing, extension)
+        End Try
+        Assert.Equal(New String() {"PAY_1.txt", "PAY_2.txt"}, Directory.GetFiles(_folder, "PAY*").Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray)
+        Dim part2 As String() = File.ReadAllLines(Path.Combine(_folder, "PAY_2.txt"))
+        Assert.Equal(1000, File.ReadAllLines(Path.Combine(_folder, "PAY_1.txt")).Length)
+        Assert.Equal(New String() {"REF1001", "REF2000"}, {part2(0).Split(","c)(2), part2(999).Split(","c)(2)})
+    End Sub
+
     <Fact>
     Public Sub DelimitedFormat_MissingMandatoryAndTooLongFields_AreValidationErrors()
         Dim t As Template = Build("GCMS", False, GCMSFields)

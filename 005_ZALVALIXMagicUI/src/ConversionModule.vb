@@ -722,10 +722,10 @@ Module ConversionModule
                 If fileName <> String.Empty Then
                     If ObjMasterTemplateList.OutputFormat.Equals(GCMSPlusFormat.OutputFormatString) AndAlso GCMSPlusFormat.SplitFile Then
                         Dim fileInfo As StringBuilder
-                        ' One file is written per 1000 rows, plus one more. For example, 2500 rows
-                        ' gives NumFiles 2, so files _1, _2 and _3 are written. Math.Floor returns
-                        ' a Double that is narrowed to Short.
-                        Dim NumFiles As Short = Math.Floor(ObjPreview.PreviewDataTable.Rows.Count / 1000)
+                        ' One file is written per 1000 rows or part of them. For example, 2500 rows
+                        ' gives NumFiles 2, so files _1, _2 and _3 are written, and 2000 rows only _1
+                        ' and _2. Math.Floor returns a Double that is narrowed to Short.
+                        Dim NumFiles As Short = Math.Floor((ObjPreview.PreviewDataTable.Rows.Count - 1) / 1000)
                         Dim CurrentFileCount As Short = 0
 
                         For CurrentFileCount = 0 To NumFiles
@@ -761,7 +761,7 @@ Module ConversionModule
                         Dim fileInfo As StringBuilder
                         ' The same numbering as the GCMS Plus split above, with 5000 rows per
                         ' file. For example, 12000 rows writes files _1, _2 and _3.
-                        Dim NumFiles As Short = Math.Floor(ObjPreview.PreviewDataTable.Rows.Count / 5000)
+                        Dim NumFiles As Short = Math.Floor((ObjPreview.PreviewDataTable.Rows.Count - 1) / 5000)
                         Dim CurrentFileCount As Short = 0
 
                         For CurrentFileCount = 0 To NumFiles
@@ -785,7 +785,7 @@ Module ConversionModule
                         Dim fileInfo As StringBuilder
                         ' The same numbering as the GCMS Plus split above, with 5000 rows per
                         ' file.
-                        Dim NumFiles As Short = Math.Floor(ObjPreview.PreviewDataTable.Rows.Count / 5000)
+                        Dim NumFiles As Short = Math.Floor((ObjPreview.PreviewDataTable.Rows.Count - 1) / 5000)
                         Dim CurrentFileCount As Short = 0
 
                         For CurrentFileCount = 0 To NumFiles
