@@ -1639,7 +1639,7 @@ Public Class IndiaNACHFormat
 
         ' Line breaks are removed so the header is a single line ahead of the body.
         If Not String.IsNullOrEmpty(_Header.IndexOf(Environment.NewLine).ToString) Then
-            _Header = _Header.Replace(Environment.NewLine, "")
+            _Header = _Header.Replace(vbCrLf, "")
         End If
 
         If _Header.EndsWith("|") Then
