@@ -26,76 +26,6 @@ Public Class ConvertTests
         End Sub
     End Class
 
-    ''' <summary>
-    ''' Answers every modal window the code under test opens (MessageBox, InputBox, ErrorWindow,
-    ''' frmGCMSHashingView ...) by pressing the button that the answer function names, and keeps the
-    ''' text each one showed. A WinForms timer fires inside the modal loop.
-    ''' </summary>
-    Friend Class DialogAnswerer
-        Implements IDisposable
-        Private WithEvents _timer As New Timer With {.Interval = 50}
-        Private ReadOnly _answer As Func(Of String, String)
-        Private ReadOnly _handled As New List(Of Form)
-        Public ReadOnly Seen As New List(Of String)
-
-        Public Sub New(ByVal answer As Func(Of String, String))
-            _answer = answer
-            _timer.Start()
-        End Sub
-
-        Public Function SawText(ByVal part As String) As Boolean
-            Return Seen.Exists(Function(s) s.IndexOf(part, StringComparison.OrdinalIgnoreCase) >= 0)
-        End Function
-
-        ''' <summary>Asserts that a window showed the text, listing what was shown otherwise.</summary>
-        Public Sub AssertSaw(ByVal part As String)
-            Assert.True(SawText(part), "No window showed '" & part & "'. Shown: " & String.Join(" // ", Seen))
-        End Sub
-
-        Private Sub Tick(ByVal sender As Object, ByVal e As EventArgs) Handles _timer.Tick
-            For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                If Not f.Modal OrElse _handled.Contains(f) Then Continue For
-                Dim text As String = f.Text & " | " & MessageBoxText(f) & String.Join(" | ", AllControls(f).Where(Function(c) Not TypeOf c Is Button).Select(Function(c) c.Text))
-                Dim press As String = _answer(text)
-                Dim buttons = AllControls(f).OfType(Of Button)().ToList()
-                Dim btn = buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "").Equals(press, StringComparison.OrdinalIgnoreCase))
-                If btn Is Nothing Then btn = buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "") = "OK")
-                Seen.Add(text)
-                _handled.Add(f)
-                If btn IsNot Nothing Then
-                    btn.PerformClick()
-                Else
-                    f.Close()
-                End If
-                Exit For
-            Next
-        End Sub
-
-        ''' <summary>Mono's MessageBox draws its text itself and keeps it in a private field.</summary>
-        Private Shared Function MessageBoxText(ByVal f As Form) As String
-            Dim field As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
-            Return If(field Is Nothing, "", CStr(field.GetValue(f)) & " | ")
-        End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            _timer.Stop()
-            _timer.Dispose()
-        End Sub
-    End Class
-
-    Friend Shared Function AllControls(ByVal parent As Control) As List(Of Control)
-        Dim result As New List(Of Control)
-        For Each c As Control In parent.Controls
-            result.Add(c)
-            result.AddRange(AllControls(c))
-        Next
-        Return result
-    End Function
-
-    Friend Shared Function Ctl(Of T As Control)(ByVal parent As Control, ByVal name As String) As T
-        Return CType(parent.Controls.Find(name, True)(0), T)
-    End Function
-
     ''' <summary>Closes a form shown without a message loop, so that My.Forms makes a new one next time.</summary>
     Friend Shared Sub CloseForm(ByVal f As Form)
         f.Close()
@@ -103,24 +33,7 @@ Public Class ConvertTests
         Application.DoEvents()
     End Sub
 
-    Friend Shared Sub CallPrivate(ByVal target As Object, ByVal method As String, ParamArray args As Object())
-        target.GetType().GetMethod(method, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(target, args)
-    End Sub
-
     Friend Shared ReadOnly UiAssembly As Assembly = GetType(frmQuickConversion).Assembly
-
-    ''' <summary>The default instance (My.Forms) of a UI form, which the menu handlers use.</summary>
-    Friend Shared Function DefaultForm(ByVal name As String) As Form
-        Dim myProject As Type = UiAssembly.GetType("ZALVALIX.Magic.UI.My.MyProject")
-        Dim forms As Object = myProject.GetProperty("Forms", BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(Nothing, Nothing)
-        Return CType(forms.GetType().GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(forms, Nothing), Form)
-    End Function
-
-    Friend Shared Sub SetSetting(ByVal name As String, ByVal value As Object)
-        Dim settingsType As Type = UiAssembly.GetType("ZALVALIX.Magic.UI.My.MySettings")
-        Dim settings As Object = settingsType.GetProperty("Default", BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(Nothing, Nothing)
-        settings(name) = value
-    End Sub
 
     ''' <summary>A folder tree standing in for C:\ZALVALIX\..., set once before any module reads it.</summary>
     Friend Shared ReadOnly Property Root As String
@@ -311,21 +224,21 @@ Public Class ConvertTests
 
     ''' <summary>Leaving the template box clears the source file and value date, so all are filled again.</summary>
     Private Shared Sub FillTextScreen(ByVal screen As Form, ByVal template As String, ByVal source As String, ByVal saveLocation As String)
-        Dim combo = Ctl(Of ComboBox)(screen, "CommonTemplateComboBox")
+        Dim combo = Find(Of ComboBox)(screen, "CommonTemplateComboBox")
         combo.SelectedValue = template
-        CallPrivate(screen, "CommonTemplateComboBox_LostFocus", combo, EventArgs.Empty)
-        Ctl(Of TextBox)(screen, "SourceFileTextBox").Text = source
-        Ctl(Of TextBox)(screen, "SaveLocationTextBox").Text = saveLocation
-        Ctl(Of CheckBox)(screen, "ValueDateCheckBox").Checked = True
-        Ctl(Of DateTimePicker)(screen, "ValueDatePicker").Value = Date.Today
+        UiStart.Run(screen, "CommonTemplateComboBox_LostFocus", combo, EventArgs.Empty)
+        Find(Of TextBox)(screen, "SourceFileTextBox").Text = source
+        Find(Of TextBox)(screen, "SaveLocationTextBox").Text = saveLocation
+        Find(Of CheckBox)(screen, "ValueDateCheckBox").Checked = True
+        Find(Of DateTimePicker)(screen, "ValueDatePicker").Value = Date.Today
     End Sub
 
     ''' <summary>Preview, then Convert in the preview (not consolidated, generated file name).</summary>
     Private Shared Sub PreviewAndConvert(ByVal screen As Form, ByVal previewButton As String)
-        Ctl(Of Button)(screen, previewButton).PerformClick()
+        Find(Of Button)(screen, previewButton).PerformClick()
         Dim preview As Form = DefaultForm("frmPreview")
         Dim uc = preview.Controls.Find("UcCommonTemplatePreview1", True)(0)
-        CallPrivate(uc, "btnConvert_Click", uc, EventArgs.Empty)
+        UiStart.Run(uc, "btnConvert_Click", uc, EventArgs.Empty)
     End Sub
 
     Private Shared Function ConvertAnswers(ByVal text As String) As String
@@ -342,7 +255,7 @@ Public Class ConvertTests
         Dim output As String = Path.Combine(Root, "text-out")
         Directory.CreateDirectory(output)
         File.Delete(LogFile("ConvertCommon.log"))
-        Using answers As New DialogAnswerer(AddressOf ConvertAnswers)
+        Using answers As New ModalAnswerer(AddressOf ConvertAnswers)
             Dim screen As Form = OpenTextScreen(template, source, output)
             Try
                 PreviewAndConvert(screen, "btnPreview")
@@ -372,9 +285,9 @@ Public Class ConvertTests
                 Assert.Single(ConvertedFiles(output))
 
                 ' No source file chosen: Preview names the missing field and stops.
-                Ctl(Of TextBox)(screen, "SourceFileTextBox").Text = ""
+                Find(Of TextBox)(screen, "SourceFileTextBox").Text = ""
                 answers.Seen.Clear()
-                Ctl(Of Button)(screen, "btnPreview").PerformClick()
+                Find(Of Button)(screen, "btnPreview").PerformClick()
                 answers.AssertSaw("Source File Name")
             Finally
                 CloseForm(screen)
@@ -394,11 +307,11 @@ Public Class ConvertTests
         Dim sourceHash As String = HelperModule.ComputeHashAsHexString(File.ReadAllBytes(source), "SHA512")
         Dim answerHash As String = "Cancel"
         SetSetting("GCMSHashing", "True")
-        Using answers As New DialogAnswerer(Function(t) If(t.StartsWith("Source Hash Value"), answerHash, ConvertAnswers(t)))
+        Using answers As New ModalAnswerer(Function(t) If(t.StartsWith("Source Hash Value"), answerHash, ConvertAnswers(t)))
             Dim screen As Form = OpenTextScreen(template, source, output)
             Try
                 ' Cancel in the hash view stops before the preview.
-                Ctl(Of Button)(screen, "btnPreview").PerformClick()
+                Find(Of Button)(screen, "btnPreview").PerformClick()
                 answers.AssertSaw(sourceHash)
                 Assert.Empty(Directory.GetFiles(output))
 
@@ -466,10 +379,10 @@ Public Class ConvertTests
                                     String.Format("PAY {0,-13} {1,-3} {2,-8} {3,-6} {4,-10} {5,-3}", "2234567890USD", "USD", "250.00", "REF002", "MARY LIM", "BEN")})
         Dim output As String = Path.Combine(Root, "report-out")
         Directory.CreateDirectory(output)
-        Using answers As New DialogAnswerer(AddressOf ConvertAnswers)
+        Using answers As New ModalAnswerer(AddressOf ConvertAnswers)
             Dim screen As Form = OpenTextScreen(template, source, output)
             Try
-                Assert.EndsWith("payments-report.mdt", Ctl(Of TextBox)(screen, "txtDefinitionFile").Text)
+                Assert.EndsWith("payments-report.mdt", Find(Of TextBox)(screen, "txtDefinitionFile").Text)
                 PreviewAndConvert(screen, "btnPreview")
                 answers.AssertSaw("successfully done")
                 ' The converter wrote the intermediate file the template reads.
@@ -492,25 +405,25 @@ Public Class ConvertTests
         SaveTextTemplate(template)
         Dim source As String = Path.Combine(Root, "one-beneficiary.txt")
         File.WriteAllLines(source, {"1234567890USD,USD,100.50,REF001,JOHN TAN,BEN", "1234567890USD,USD,250.00,REF002,JOHN TAN,BEN", "2234567890USD,USD,70.00,REF003,MARY LIM,BEN"})
-        Using answers As New DialogAnswerer(AddressOf ConvertAnswers)
+        Using answers As New ModalAnswerer(AddressOf ConvertAnswers)
             Dim screen As Form = OpenTextScreen(template, source, Root)
             Dim preview As Form = DefaultForm("frmPreview")
             Try
-                Ctl(Of Button)(screen, "btnPreview").PerformClick()
+                Find(Of Button)(screen, "btnPreview").PerformClick()
                 ' The preview's MDI parent, frmMain, stays hidden behind its licence check: the preview is shown on its own.
                 preview.MdiParent = Nothing
                 preview.Show()
-                Ctl(Of Button)(preview, "btnConsolidate").PerformClick()
-                Dim consolidate As Control = Ctl(Of Control)(DefaultForm("frmConsolidate"), "UcCommonTemplateConlidate1")
-                Dim groupBy = Ctl(Of DataGridView)(consolidate, "dgvGroupBy")
+                Find(Of Button)(preview, "btnConsolidate").PerformClick()
+                Dim consolidate As Control = Find(Of Control)(DefaultForm("frmConsolidate"), "UcCommonTemplateConlidate1")
+                Dim groupBy = Find(Of DataGridView)(consolidate, "dgvGroupBy")
                 Assert.Equal("Consolidate Field", groupBy.Item(1, 0).Value)
                 groupBy.Item(1, 0).Value = "Beneficiary Name"
-                CallPrivate(consolidate, "btnConsolidate_Click", consolidate, EventArgs.Empty)
-                Dim rows = Ctl(Of DataGridView)(preview, "dgvPreview").Rows.Cast(Of DataGridViewRow).ToList()
+                UiStart.Run(consolidate, "btnConsolidate_Click", consolidate, EventArgs.Empty)
+                Dim rows = Find(Of DataGridView)(preview, "dgvPreview").Rows.Cast(Of DataGridViewRow).ToList()
                 Assert.Equal(2, rows.Count)
                 Dim john As DataGridViewRow = Assert.Single(rows, Function(r) CStr(r.Cells("Beneficiary Name").Value) = "JOHN TAN")
                 Assert.Equal(350.5D, CDec(john.Cells("Remittance Amount").Value))
-                Assert.Equal("2", Ctl(Of Label)(preview, "labelValueConsolidatedRecords").Text)
+                Assert.Equal("2", Find(Of Label)(preview, "labelValueConsolidatedRecords").Text)
                 Assert.Empty(answers.Seen)
             Finally
                 CloseForm(screen)
@@ -579,22 +492,22 @@ Public Class ConvertTests
         File.WriteAllBytes(source, Convert.FromBase64String(PaymentsXlsx))
         Dim output As String = Path.Combine(Root, "excel-out")
         Directory.CreateDirectory(output)
-        Using answers As New DialogAnswerer(AddressOf ConvertAnswers)
+        Using answers As New ModalAnswerer(AddressOf ConvertAnswers)
             Dim screen As Form = DefaultForm("frmConvertCommonTransactionExcel")
             screen.Show()
             Try
                 ' No source file chosen: Preview names the missing field.
-                Dim combo = Ctl(Of ComboBox)(screen, "CommonTemplateNameComboBox")
+                Dim combo = Find(Of ComboBox)(screen, "CommonTemplateNameComboBox")
                 combo.SelectedValue = template
-                CallPrivate(screen, "CommonTemplateNameComboBox_LostFocus", combo, EventArgs.Empty)
-                Ctl(Of Button)(screen, "btnPreview").PerformClick()
+                UiStart.Run(screen, "CommonTemplateNameComboBox_LostFocus", combo, EventArgs.Empty)
+                Find(Of Button)(screen, "btnPreview").PerformClick()
                 answers.AssertSaw("Source File")
 
-                Ctl(Of TextBox)(screen, "SourceFileNameTextBox").Text = source
-                CallPrivate(screen, "PopulateWorksheetNames")
-                Ctl(Of TextBox)(screen, "SaveLocationTextBox").Text = output
-                Ctl(Of CheckBox)(screen, "UseValueDateCheckBox").Checked = True
-                Ctl(Of DateTimePicker)(screen, "ValueDatePicker").Value = Date.Today
+                Find(Of TextBox)(screen, "SourceFileNameTextBox").Text = source
+                UiStart.Run(screen, "PopulateWorksheetNames")
+                Find(Of TextBox)(screen, "SaveLocationTextBox").Text = output
+                Find(Of CheckBox)(screen, "UseValueDateCheckBox").Checked = True
+                Find(Of DateTimePicker)(screen, "ValueDatePicker").Value = Date.Today
                 PreviewAndConvert(screen, "btnPreview")
                 answers.AssertSaw("successfully done")
                 Dim lines As String() = File.ReadAllLines(Assert.Single(ConvertedFiles(output)))
@@ -646,22 +559,22 @@ Public Class ConvertTests
         Dim output As String = Path.Combine(Root, "swift-out")
         Directory.CreateDirectory(output)
         File.Delete(LogFile("ConvertSWIFT.log"))
-        Using answers As New DialogAnswerer(AddressOf ConvertAnswers)
+        Using answers As New ModalAnswerer(AddressOf ConvertAnswers)
             Dim screen As Form = DefaultForm("frmConvertCommonTransactionSWIFT")
             screen.Show()
             Try
                 Dim fill = Sub(file As String)
-                               Dim combo = Ctl(Of ComboBox)(screen, "SWIFTTemplateComboBox")
+                               Dim combo = Find(Of ComboBox)(screen, "SWIFTTemplateComboBox")
                                combo.SelectedValue = template
-                               CallPrivate(screen, "SWIFTTemplateComboBox_LostFocus", combo, EventArgs.Empty)
-                               Ctl(Of TextBox)(screen, "SWIFTFileTextBox").Text = file
-                               Ctl(Of TextBox)(screen, "SaveLocationTextBox").Text = output
-                               Ctl(Of CheckBox)(screen, "ValueDateCheckBox").Checked = True
-                               Ctl(Of DateTimePicker)(screen, "ValueDatePicker").Value = Date.Today
+                               UiStart.Run(screen, "SWIFTTemplateComboBox_LostFocus", combo, EventArgs.Empty)
+                               Find(Of TextBox)(screen, "SWIFTFileTextBox").Text = file
+                               Find(Of TextBox)(screen, "SaveLocationTextBox").Text = output
+                               Find(Of CheckBox)(screen, "ValueDateCheckBox").Checked = True
+                               Find(Of DateTimePicker)(screen, "ValueDatePicker").Value = Date.Today
                            End Sub
                 ' A file that is no MT message is refused at preview.
                 fill(notSwift)
-                Ctl(Of Button)(screen, "btnPreview").PerformClick()
+                Find(Of Button)(screen, "btnPreview").PerformClick()
                 answers.AssertSaw("not a valid SWIFT file")
                 Assert.Empty(Directory.GetFiles(output))
 
@@ -712,20 +625,20 @@ Public Class ConvertTests
         config.SetupList.Add(QuickSetup("Setup1", "Daily Payments", template, source, output))
         config.SetupList.Add(QuickSetup("Setup2", "Missing Template", "No Such Template", source, output))
         WriteMagicXml(config)
-        Using answers As New DialogAnswerer(Function(t) If(t.Contains("non-working day"), "Yes", ConvertAnswers(t)))
+        Using answers As New ModalAnswerer(Function(t) If(t.Contains("non-working day"), "Yes", ConvertAnswers(t)))
             ' COMMON users get this window at sign-in.
             Dim quick As Form = DefaultForm("frmQuickConversion")
             quick.Show()
             Try
-                Assert.Equal("Daily Payments", Ctl(Of Button)(quick, "btnSetup1").Text)
-                Assert.False(Ctl(Of Button)(quick, "btnSetup3").Enabled)
+                Assert.Equal("Daily Payments", Find(Of Button)(quick, "btnSetup1").Text)
+                Assert.False(Find(Of Button)(quick, "btnSetup3").Enabled)
 
                 ' A setup whose common template does not exist is refused before any conversion.
-                Ctl(Of Button)(quick, "btnSetup2").PerformClick()
+                Find(Of Button)(quick, "btnSetup2").PerformClick()
                 answers.AssertSaw("Common Template does not exist")
                 Assert.Empty(Directory.GetFiles(output))
 
-                Ctl(Of Button)(quick, "btnSetup1").PerformClick()
+                Find(Of Button)(quick, "btnSetup1").PerformClick()
                 answers.AssertSaw("successfully done")
                 Dim lines As String() = File.ReadAllLines(Path.Combine(output, "quick_payments.txt"))
                 Assert.Contains(lines, Function(l) l.Contains("1234567890USD") AndAlso l.Contains("100.50"))
@@ -755,11 +668,11 @@ Public Class ConvertTests
         setup.QcItem.ConsolidationPaymentMode = "+"
         config.SetupList.Add(setup)
         WriteMagicXml(config)
-        Using answers As New DialogAnswerer(Function(t) If(t.Contains("non-working day"), "Yes", ConvertAnswers(t)))
+        Using answers As New ModalAnswerer(Function(t) If(t.Contains("non-working day"), "Yes", ConvertAnswers(t)))
             Dim quick As Form = DefaultForm("frmQuickConversion")
             quick.Show()
             Try
-                Ctl(Of Button)(quick, "btnSetup1").PerformClick()
+                Find(Of Button)(quick, "btnSetup1").PerformClick()
                 answers.AssertSaw("successfully done")
                 Dim lines As String() = File.ReadAllLines(Path.Combine(output, "quick_payments.txt"))
                 Assert.Equal(1, lines.Count(Function(l) l.Contains("1234567890USD")))
@@ -809,18 +722,18 @@ Public Class ConvertTests
     End Function
 
     Private Shared Function ListedLabels(ByVal editor As Form) As List(Of String)
-        Dim grid = Ctl(Of DataGridView)(editor, "QuickConvSettingDatagridView")
+        Dim grid = Find(Of DataGridView)(editor, "QuickConvSettingDatagridView")
         Return grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(0).Value)).ToList()
     End Function
 
     Private Shared Sub AddSetup(ByVal editor As Form, ByVal label As String, ByVal button As String)
-        Ctl(Of Button)(editor, "btnNew").PerformClick()
-        Ctl(Of TextBox)(editor, "txtQCLable").Text = label
-        Ctl(Of ComboBox)(editor, "cboQCButton").SelectedItem = button
-        Ctl(Of TextBox)(editor, "txtCommonTemplate").Text = label & ".mct"
-        Ctl(Of RadioButton)(editor, "rbSourceTypeText").Checked = True
-        Ctl(Of TextBox)(editor, "txtSaveLocation").Text = Root
-        Ctl(Of Button)(editor, "btnSave").PerformClick()
+        Find(Of Button)(editor, "btnNew").PerformClick()
+        Find(Of TextBox)(editor, "txtQCLable").Text = label
+        Find(Of ComboBox)(editor, "cboQCButton").SelectedItem = button
+        Find(Of TextBox)(editor, "txtCommonTemplate").Text = label & ".mct"
+        Find(Of RadioButton)(editor, "rbSourceTypeText").Checked = True
+        Find(Of TextBox)(editor, "txtSaveLocation").Text = Root
+        Find(Of Button)(editor, "btnSave").PerformClick()
     End Sub
 
     Private Shared Function SavedSetups() As QuickConversionConfigMaster
@@ -833,7 +746,7 @@ Public Class ConvertTests
     <Fact>
     Public Sub ConfigurationEditor_SavesListsAndDeletesSetups()
         DeleteMagicXml()
-        Using answers As New DialogAnswerer(Function(t) If(t.Contains("delete this setup"), "Yes", If(t.Contains("want to save"), "No", "OK")))
+        Using answers As New ModalAnswerer(Function(t) If(t.Contains("delete this setup"), "Yes", If(t.Contains("want to save"), "No", "OK")))
             Dim editor As Form = OpenEditor()
             Try
                 ' A new user has no magic.xml yet: the list says so and stays empty.
@@ -851,15 +764,15 @@ Public Class ConvertTests
                 ' A label already used (in any case) is refused, and nothing is added.
                 AddSetup(editor, "PAYROLL", "Setup3")
                 answers.AssertSaw("already existed")
-                Ctl(Of Button)(editor, "btnCancel").PerformClick()
+                Find(Of Button)(editor, "btnCancel").PerformClick()
                 Assert.Equal(2, SavedSetups().SetupList.Count)
 
                 ' View the first setup and delete it.
-                Dim grid = Ctl(Of DataGridView)(editor, "QuickConvSettingDatagridView")
+                Dim grid = Find(Of DataGridView)(editor, "QuickConvSettingDatagridView")
                 grid.Rows(0).Selected = True
-                Ctl(Of Button)(editor, "btnView").PerformClick()
-                Assert.Equal("Payroll", Ctl(Of TextBox)(editor, "txtQCLable").Text)
-                Ctl(Of Button)(editor, "btnDelete").PerformClick()
+                Find(Of Button)(editor, "btnView").PerformClick()
+                Assert.Equal("Payroll", Find(Of TextBox)(editor, "txtQCLable").Text)
+                Find(Of Button)(editor, "btnDelete").PerformClick()
                 answers.AssertSaw("deleted successfully")
                 Assert.Equal({"Vendors"}, ListedLabels(editor))
                 Assert.Equal({"Vendors"}, SavedSetups().SetupList.Select(Function(s) s.QcItem.TemplateName))
@@ -879,20 +792,20 @@ Public Class ConvertTests
         old.Setup3.TemplateName = "Old Vendors"
         old.Setup3.SourceFormat = "Excel"
         WriteMagicXml(old)
-        Using answers As New DialogAnswerer(Function(t) "OK")
+        Using answers As New ModalAnswerer(Function(t) "OK")
             Dim editor As Form = OpenEditor()
             Dim quick As Form = DefaultForm("frmQuickConversion")
             Try
                 Assert.Equal({"Old Payroll", "Old Vendors"}, ListedLabels(editor))
-                Dim grid = Ctl(Of DataGridView)(editor, "QuickConvSettingDatagridView")
+                Dim grid = Find(Of DataGridView)(editor, "QuickConvSettingDatagridView")
                 Assert.Equal("Setup3", grid.Rows.Cast(Of DataGridViewRow).Last().Cells.Cast(Of DataGridViewCell).Select(Function(c) CStr(c.Value)).First(Function(v) v IsNot Nothing AndAlso v.StartsWith("Setup")))
 
                 ' The Quick Conversion window fills its buttons from the same old file.
                 quick.Show()
-                Assert.Equal("Old Payroll", Ctl(Of Button)(quick, "btnSetup1").Text)
-                Assert.True(Ctl(Of Button)(quick, "btnSetup1").Enabled)
-                Assert.False(Ctl(Of Button)(quick, "btnSetup2").Enabled)
-                Assert.Equal("Old Vendors", Ctl(Of Button)(quick, "btnSetup3").Text)
+                Assert.Equal("Old Payroll", Find(Of Button)(quick, "btnSetup1").Text)
+                Assert.True(Find(Of Button)(quick, "btnSetup1").Enabled)
+                Assert.False(Find(Of Button)(quick, "btnSetup2").Enabled)
+                Assert.Equal("Old Vendors", Find(Of Button)(quick, "btnSetup3").Text)
                 Assert.Empty(answers.Seen)
             Finally
                 CloseForm(quick)

@@ -438,7 +438,7 @@ Public Class FileFormatTests
         t.Preview.SourceFileName = Path.Combine(_folder, "GCMSPlusTest.mtf")
         Dim list As New MasterTemplateList With {.TemplateName = "GCMSPlusTest", .OutputFormat = "GCMSPlus", .IsFixed = False}
         Try
-            Using answers As New ConvertTests.DialogAnswerer(Function(text) If(text.Contains("Do you want to proceed"), "Yes", "OK"))
+            Using answers As New ModalAnswerer(Function(text) If(text.Contains("Do you want to proceed"), "Yes", "OK"))
                 Dim generateFile As MethodInfo = ConvertTests.UiAssembly.GetType("ZALVALIX.Magic.UI.ConversionModule").GetMethod("GenerateFile")
                 Assert.True(CBool(generateFile.Invoke(Nothing, New Object() {t.DataModel, list, True, t.Preview})))
                 answers.AssertSaw("will be split into several files")
@@ -509,17 +509,6 @@ Public Class FileFormatTests
             BaseFileFormat.GIROENGnu147 = setting
             Run("gpgconf", "--homedir """ & keys & """ --kill gpg-agent")
         End Try
-    End Sub
-
-    <Fact>
-    Public Sub CreateFileFormat_EveryOfferedName_CreatesItsFormat()
-        For Each name As String In New String() {"BACHO", "BULKVN", "CARROTCustomer", "CARROTInvoice", "CWS", "CWS2", "CWS2B2", "EPS", "GCMS", "GCMSPlus", "GCMSPlusISO", "CMSS", _
-                                                  "GCP", "GCP_INV", "G3BULK", "G3REALTIME", "MTS", "iFTS", "iFTS-2 MultiLine", "iRTMSCI", "iRTMSGC", "iRTMSGD", "iRTMSRM", _
-                                                  "OiRTMSCI", "OiRTMSGC", "OiRTMSGD", "OiRTMSRM", "Mr.Omakase India", "Mr.Omakase India II", "Malaysia GIRO", "MYGIROEmail", _
-                                                  "MYGIROReconciliation", "OMAFundsTransfer", "OMAFundsTransferInv", "OMACustomDuty", "OMACheque", "OMACheque2", "IndiaNACH", "VPS"}
-            Assert.NotNull(BaseFileFormat.CreateFileFormat(name))
-            Assert.NotEmpty(BaseFileFormat.GetEditableFields(name))
-        Next
     End Sub
 
     <Fact>

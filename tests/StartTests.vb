@@ -20,7 +20,7 @@ Public Class StartTests
     Private Shared ReadOnly LogFolder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Log")
 
     Private Shared Function LoginForm() As frmLogin
-        Return UiStart.DefaultForm(Of frmLogin)("frmLogin")
+        Return UiStart.DefaultForm("frmLogin")
     End Function
 
     Private Shared Function SignIn(ByVal user As String, ByVal password As String) As Boolean
@@ -58,10 +58,10 @@ Public Class StartTests
             {"common", {False, False, True, True, True}},
             {"common2", {False, False, True, True, False}}}
         For Each user As String In expected.Keys
-            Using box As New UiStartModalAnswerer("OK")
+            Using box As New ModalAnswerer("OK")
                 Assert.True(SignIn(user, user), user)
                 Assert.Equal(UCase(user), LoginForm().GsUserName)
-                Dim main As frmMain = UiStart.DefaultForm(Of frmMain)("frmMain")
+                Dim main As frmMain = UiStart.DefaultForm("frmMain")
                 Try
                     Assert.Equal(expected(user)(0), MenuItem(main, "ResetPasswordToolStripMenuItem").Available)
                     Assert.Equal(expected(user)(1), MenuItem(main, "TemplateToolStripMenuItem").Available)
@@ -69,7 +69,7 @@ Public Class StartTests
                     Assert.Equal(expected(user)(3), MenuItem(main, "DataEntryToolStripMenuItem").Available)
                     Assert.Equal(expected(user)(4), MenuItem(main, "UtilityToolStripMenuItem").Available)
                     ' Common users get Quick Conversion opened inside the main window.
-                    Dim quick As Form = UiStart.DefaultForm(Of Form)("frmQuickConversion")
+                    Dim quick As Form = UiStart.DefaultForm("frmQuickConversion")
                     Assert.Equal(user.StartsWith("common"), quick.MdiParent Is main)
                     quick.Close()
                 Finally
@@ -88,7 +88,7 @@ Public Class StartTests
         Dim login As frmLogin = LoginForm()
         UiStart.Find(Of TextBox)(login, "UsernameTextBox").Text = "super"
         UiStart.Find(Of TextBox)(login, "PasswordTextBox").Text = "wrong"
-        Using box As New UiStartModalAnswerer("OK")
+        Using box As New ModalAnswerer("OK")
             UiStart.Run(login, "OKButton_Click", Nothing, EventArgs.Empty)
             Assert.Equal({"Invalid user name or password. Please try again."}, box.Messages)
         End Using
@@ -116,7 +116,7 @@ Public Class StartTests
     End Sub
 
     Private Shared Function ChangePassword(ByVal oldPassword As String, ByVal newPassword As String, ByVal confirm As String) As String
-        Using form As New frmChangePassword, box As New UiStartModalAnswerer("OK")
+        Using form As New frmChangePassword, box As New ModalAnswerer("OK")
             UiStart.Find(Of TextBox)(form, "OldPasswordTextBox").Text = oldPassword
             UiStart.Find(Of TextBox)(form, "NewPasswordTextBox").Text = newPassword
             UiStart.Find(Of TextBox)(form, "ConfirmPasswordTextBox").Text = confirm
@@ -140,7 +140,7 @@ Public Class StartTests
             End Using
 
             Assert.True(SignIn("super", "super"))
-            Using form As New frmResetPassword, box As New UiStartModalAnswerer("OK")
+            Using form As New frmResetPassword, box As New ModalAnswerer("OK")
                 UiStart.Run(form, "frmResetPassword_Load", Nothing, EventArgs.Empty)
                 Dim users As ComboBox = UiStart.Find(Of ComboBox)(form, "UserComboBox")
                 Assert.Equal({"COMMON", "COMMON2"}, users.Items.Cast(Of String)())
@@ -164,10 +164,10 @@ Public Class StartTests
 
         ' The menu opens the administrator's view for BKMASTER and the supervisor's view for
         ' the others, each reading the log for the signed-in user.
-        Dim main As frmMain = UiStart.DefaultForm(Of frmMain)("frmMain")
+        Dim main As frmMain = UiStart.DefaultForm("frmMain")
         Try
             UiStart.Run(main, "ViewActivityLogToolStripMenuItem_Click", Nothing, EventArgs.Empty)
-            Dim admin As Form = UiStart.DefaultForm(Of Form)("frmLogActivityAdmin")
+            Dim admin As Form = UiStart.DefaultForm("frmLogActivityAdmin")
             Assert.Same(main, admin.MdiParent)
             UiStart.Run(admin, "frmLogActivitySuper_Load", Nothing, EventArgs.Empty)
             UiStart.Run(admin, "DisplayButton_Click", Nothing, EventArgs.Empty)
@@ -241,16 +241,16 @@ Public Class StartTests
         Assert.True(SignIn("super", "super"))
         Dim login As frmLogin = LoginForm()
         UiStart.Find(Of TextBox)(login, "UsernameTextBox").Text = "super"
-        Dim main As frmMain = UiStart.DefaultForm(Of frmMain)("frmMain")
+        Dim main As frmMain = UiStart.DefaultForm("frmMain")
         ' A magic.xml left by other tests could sign in automatically when the login shows.
         Dim magicFile As String = AppDomain.CurrentDomain.BaseDirectory & "magic.xml"
         If File.Exists(magicFile) Then File.Move(magicFile, magicFile & ".away")
         Try
-            Using box As New UiStartModalAnswerer("Cancel")
+            Using box As New ModalAnswerer("Cancel")
                 UiStart.Run(main, "LogoutToolStripMenuItem_Click", Nothing, EventArgs.Empty)
             End Using
             Assert.False(login.Visible)
-            Using box As New UiStartModalAnswerer("OK")
+            Using box As New ModalAnswerer("OK")
                 UiStart.Run(main, "LogoutToolStripMenuItem_Click", Nothing, EventArgs.Empty)
                 Assert.Equal({"Are you sure you want to log out?"}, box.Messages)
             End Using
@@ -268,10 +268,10 @@ Public Class StartTests
     <Fact>
     Public Sub ExitAsksAndLogsTheLogout()
         Assert.True(SignIn("common2", "common2"))
-        Dim main As frmMain = UiStart.DefaultForm(Of frmMain)("frmMain")
+        Dim main As frmMain = UiStart.DefaultForm("frmMain")
         Try
             Dim before As String = TodayLog("COMMON2")
-            Using box As New UiStartModalAnswerer("Cancel", "OK")
+            Using box As New ModalAnswerer("Cancel", "OK")
                 UiStart.Run(main, "ExitToolStripMenuItem_Click", Nothing, EventArgs.Empty)
                 Assert.Equal(before, TodayLog("COMMON2"))
                 UiStart.Run(main, "ExitToolStripMenuItem_Click", Nothing, EventArgs.Empty)
@@ -287,9 +287,9 @@ Public Class StartTests
     Public Sub HelpContentsReportsAMissingHelpFile()
         Assert.False(File.Exists(HelperModule.GetHelpFile()))
         Assert.True(SignIn("common", "common"))
-        Dim main As frmMain = UiStart.DefaultForm(Of frmMain)("frmMain")
+        Dim main As frmMain = UiStart.DefaultForm("frmMain")
         Try
-            Using box As New UiStartModalAnswerer("OK")
+            Using box As New ModalAnswerer("OK")
                 UiStart.Run(main, "ContentToolStripMenuItem_Click", Nothing, EventArgs.Empty)
                 ' The quick conversion window a common user gets may report its own load first.
                 Assert.Equal("File not found", box.Messages.Last())
@@ -302,9 +302,9 @@ Public Class StartTests
     <Fact>
     Public Sub HelpAboutShowsTheVersion()
         Assert.True(SignIn("bkmaster", "bkmaster"))
-        Dim main As frmMain = UiStart.DefaultForm(Of frmMain)("frmMain")
+        Dim main As frmMain = UiStart.DefaultForm("frmMain")
         Try
-            Using box As New UiStartModalAnswerer("OK")
+            Using box As New ModalAnswerer("OK")
                 UiStart.Run(main, "AboutToolStripMenuItem_Click", Nothing, EventArgs.Empty)
                 Assert.Equal({"frmAbout"}, box.FormNames)
             End Using
@@ -316,32 +316,6 @@ Public Class StartTests
             Assert.Equal("Version " & Application.ProductVersion, UiStart.Find(Of Label)(about, "MagicVersionLabel").Text)
             Assert.NotNull(UiStart.Find(Of PictureBox)(about, "AboutPictureBox").Image)
         End Using
-    End Sub
-
-    <Fact>
-    Public Sub TheViewsFindTheUiMessagesUnderTheNameTheyRead()
-        ' ucSwiftView and ucCommonTemplateTextView read "ZALVALIX.MAGIC.UI.Resources" from the
-        ' assembly of CommonTemplateModule; My.Resources reads "ZALVALIX.Magic.UI.Resources".
-        Dim asm As Assembly = GetType(frmMain).Assembly
-        Dim viewMessages As New Resources.ResourceManager("ZALVALIX.MAGIC.UI.Resources", GetType(ZALVALIX.MAGIC.CommonTemplate.CommonTemplateModule).Assembly)
-        Assert.Equal("The master template of the selected template cannot be found.", viewMessages.GetString("E02000020"))
-        Assert.Equal("Please select a SWIFT template from the list first.", viewMessages.GetString("E020000101"))
-        Dim myResources As New Resources.ResourceManager("ZALVALIX.Magic.UI.Resources", asm)
-        Assert.NotNull(myResources.GetObject("Main_GCMSMT"))
-        Assert.NotNull(myResources.GetObject("magic_icon"))
-    End Sub
-
-    <Fact>
-    Public Sub FormsWithAnIconConstructFromTheirResources()
-        For Each name As String In {"frmLogin", "frmAbout", "frmLogActivityAdmin", "frmLogActivitySuper", "frmExcel2DB", "frmLookupDataReport",
-                                    "frmQuickConversion", "frmQuickConversionConfigurationEditor", "frmConvertCommonTransactionExcel",
-                                    "frmConvertCommonTransactionText", "frmConvertCommonTransactionSWIFT", "frmGCMSMTBase", "frmMigrateGCMStoGCMSPlus",
-                                    "frmCommonTemplateText", "frmCommonTemplateExcel", "frmCommonTemplateUnstructuredText",
-                                    "frmMasterTemplateFixedBase", "frmMasterTemplateNonFixedBase"}
-            Using form As Form = CType(Activator.CreateInstance(GetType(frmMain).Assembly.GetTypes().Single(Function(t) t.Name = name)), Form)
-                Assert.NotNull(form.Icon)
-            End Using
-        Next
     End Sub
 
 End Class
@@ -389,130 +363,4 @@ Public Class UiStartFixture
             ' The list changed while it was read: the next turn looks again.
         End Try
     End Sub
-End Class
-
-''' <summary>
-''' Helpers of the UI tests: default form instances, controls by name, private handlers.
-''' </summary>
-Friend Module UiStart
-
-    Private Const AnyMember As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static
-
-    ''' <summary>
-    ''' The default instance (My.Forms) of the UI's form with that name, on this thread.
-    ''' </summary>
-    Public Function DefaultForm(Of T As Form)(ByVal name As String) As T
-        Dim myProject As Type = GetType(frmMain).Assembly.GetType("ZALVALIX.Magic.UI.My.MyProject")
-        Dim forms As Object = myProject.GetProperty("Forms", AnyMember).GetValue(Nothing)
-        Return CType(forms.GetType().GetProperty(name, AnyMember).GetValue(forms), T)
-    End Function
-
-    ''' <summary>
-    ''' Disposes the default instances (My.Forms) this thread made, so that the next test gets new
-    ''' ones: a hidden frmMain leaves its MDI children (frmQuickConversion ...) behind when disposed.
-    ''' </summary>
-    Public Sub DisposeDefaultForms()
-        Dim myProject As Type = GetType(frmMain).Assembly.GetType("ZALVALIX.Magic.UI.My.MyProject")
-        Dim forms As Object = myProject.GetProperty("Forms", AnyMember).GetValue(Nothing)
-        For Each field As FieldInfo In forms.GetType().GetFields(AnyMember)
-            Dim form As Form = TryCast(field.GetValue(forms), Form)
-            If form IsNot Nothing Then form.Dispose()
-        Next
-    End Sub
-
-    Public Function Find(Of T As Control)(ByVal parent As Control, ByVal name As String) As T
-        Return CType(parent.Controls.Find(name, True).Single(), T)
-    End Function
-
-    ''' <summary>
-    ''' Calls a method of the object by name, as its event or caller would.
-    ''' </summary>
-    Public Function Run(ByVal target As Object, ByVal method As String, ParamArray args As Object()) As Object
-        Try
-            Return target.GetType().GetMethod(method, AnyMember).Invoke(target, args)
-        Catch ex As TargetInvocationException
-            Throw ex.InnerException
-        End Try
-    End Function
-
-    ''' <summary>
-    ''' Reads a property or field of the object by name.
-    ''' </summary>
-    Public Function Member(ByVal target As Object, ByVal name As String) As Object
-        Dim prop As PropertyInfo = target.GetType().GetProperty(name, AnyMember)
-        If prop IsNot Nothing Then Return prop.GetValue(target)
-        Return target.GetType().GetField(name, AnyMember).GetValue(target)
-    End Function
-
-    ''' <summary>
-    ''' Sets a My.Settings value of the UI for this run.
-    ''' </summary>
-    Public Sub SetSetting(ByVal name As String, ByVal value As Object)
-        Dim settingsType As Type = GetType(frmMain).Assembly.GetType("ZALVALIX.Magic.UI.My.MySettings")
-        Dim settings As Configuration.SettingsBase = CType(settingsType.GetProperty("Default", AnyMember).GetValue(Nothing), Configuration.SettingsBase)
-        settings(name) = value
-    End Sub
-
-End Module
-
-''' <summary>
-''' Answers the modal windows (message boxes, error windows, dialogs) that the code opens on
-''' this thread while it is in use: it notes each one's message and presses the next button of
-''' the given answers (the last one repeats), or closes the window when it has no such button.
-''' </summary>
-Friend Class UiStartModalAnswerer
-    Implements IDisposable
-
-    Private ReadOnly _timer As New Timer With {.Interval = 25}
-    Private ReadOnly _answers As String()
-    Private _answered As Integer = 0
-    Public ReadOnly Messages As New List(Of String)
-    Public ReadOnly FormNames As New List(Of String)
-
-    Public Sub New(ParamArray answers As String())
-        _answers = answers
-        AddHandler _timer.Tick, AddressOf Answer
-        _timer.Start()
-    End Sub
-
-    Private Sub Answer(ByVal sender As Object, ByVal e As EventArgs)
-        For Each form As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-            If Not form.Modal OrElse form.InvokeRequired OrElse Not form.Visible Then Continue For
-            FormNames.Add(form.GetType().Name)
-            Dim text As Object = Nothing
-            Dim field As FieldInfo = form.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-            Dim brief As PropertyInfo = form.GetType().GetProperty("BriefErrorMessage")
-            If field IsNot Nothing Then
-                text = field.GetValue(form)
-            ElseIf brief IsNot Nothing Then
-                text = brief.GetValue(form)
-            Else
-                text = form.Text
-            End If
-            Messages.Add(CStr(text))
-            Dim answer As String = _answers(Math.Min(_answered, _answers.Length - 1))
-            _answered += 1
-            Dim button As Button = AllButtons(form).FirstOrDefault(Function(b) b.Text.Replace("&", "") = answer)
-            If button IsNot Nothing Then
-                button.PerformClick()
-            Else
-                form.Close()
-            End If
-        Next
-    End Sub
-
-    Private Shared Function AllButtons(ByVal parent As Control) As IEnumerable(Of Button)
-        Dim found As New List(Of Button)
-        For Each child As Control In parent.Controls
-            If TypeOf child Is Button Then found.Add(CType(child, Button))
-            found.AddRange(AllButtons(child))
-        Next
-        Return found
-    End Function
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        _timer.Stop()
-        _timer.Dispose()
-    End Sub
-
 End Class

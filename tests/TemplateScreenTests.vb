@@ -19,68 +19,6 @@ Public Class TemplateScreenTests
 
 #Region "Helpers"
 
-    ''' <summary>
-    ''' Presses a button on each modal window the code opens and keeps the text it showed. The
-    ''' answer function gets that text and names the button ("Yes", "No", "OK" ...).
-    ''' </summary>
-    Private Class ModalAnswerer
-        Implements IDisposable
-        Private WithEvents _timer As New Timer With {.Interval = 40}
-        Private ReadOnly _answer As Func(Of String, String)
-        Private ReadOnly _handled As New List(Of Form)
-        Public ReadOnly Seen As New List(Of String)
-
-        Public Sub New(Optional ByVal answer As Func(Of String, String) = Nothing)
-            _answer = If(answer, Function(t) "OK")
-            _timer.Start()
-        End Sub
-
-        Public Function SawText(ByVal part As String) As Boolean
-            Return Seen.Exists(Function(s) s.IndexOf(part, StringComparison.OrdinalIgnoreCase) >= 0)
-        End Function
-
-        Private Sub Tick(ByVal sender As Object, ByVal e As EventArgs) Handles _timer.Tick
-            For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                If Not f.Modal OrElse _handled.Contains(f) Then Continue For
-                Dim text As String = f.Text & " | " & String.Join(" | ", AllControls(f).Where(Function(c) Not TypeOf c Is Button).Select(Function(c) c.Text))
-                If TypeOf f Is ErrorWindow Then text &= " | " & CType(f, ErrorWindow).BriefErrorMessage
-                ' Mono's MessageBox draws its text itself and keeps it in a field.
-                Dim msg As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
-                If msg IsNot Nothing Then text &= " | " & CStr(msg.GetValue(f))
-                Dim press As String = _answer(text)
-                Dim buttons = AllControls(f).OfType(Of Button)().ToList()
-                Dim btn = buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "").Equals(press, StringComparison.OrdinalIgnoreCase))
-                If btn Is Nothing Then btn = buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "") = "OK")
-                Seen.Add(text)
-                _handled.Add(f)
-                If btn IsNot Nothing AndAlso Not TypeOf f Is ErrorWindow Then
-                    btn.PerformClick()
-                Else
-                    f.Close()
-                End If
-                Exit For
-            Next
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            _timer.Stop()
-            _timer.Dispose()
-        End Sub
-    End Class
-
-    Private Shared Function AllControls(ByVal parent As Control) As List(Of Control)
-        Dim result As New List(Of Control)
-        For Each c As Control In parent.Controls
-            result.Add(c)
-            result.AddRange(AllControls(c))
-        Next
-        Return result
-    End Function
-
-    Private Shared Function Ctl(Of T As Control)(ByVal parent As Control, ByVal name As String) As T
-        Return CType(parent.Controls.Find(name, True)(0), T)
-    End Function
-
     ''' <summary>A designer component (BindingSource ...) or other member the screen keeps to itself.</summary>
     Private Shared Function Member(Of T)(ByVal target As Object, ByVal name As String) As T
         Const flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
@@ -96,7 +34,7 @@ Public Class TemplateScreenTests
     End Function
 
     Private Shared Sub Click(ByVal parent As Control, ByVal button As String)
-        Dim b As Button = Ctl(Of Button)(parent, button)
+        Dim b As Button = Find(Of Button)(parent, button)
         Assert.True(b.Enabled, button & " is disabled")
         b.PerformClick()
         Application.DoEvents()
@@ -111,12 +49,6 @@ Public Class TemplateScreenTests
     End Sub
 
     Private Shared ReadOnly UiAssembly As Assembly = GetType(frmMasterTemplateNonFixedBase).Assembly
-
-    Private Shared Sub SetSetting(ByVal name As String, ByVal value As Object)
-        Dim settingsType As Type = UiAssembly.GetType("ZALVALIX.Magic.UI.My.MySettings")
-        Dim settings As Object = settingsType.GetProperty("Default", BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(Nothing, Nothing)
-        settings(name) = value
-    End Sub
 
     ''' <summary>
     ''' The folder tree standing in for C:\ZALVALIX\... The layout is the one ConvertTests uses, so
@@ -215,7 +147,7 @@ Public Class TemplateScreenTests
     End Function
 
     Private Shared Sub ShowTab(ByVal view As Control, ByVal index As Integer)
-        Ctl(Of TabControl)(view, "TabControl1").SelectedIndex = index
+        Find(Of TabControl)(view, "TabControl1").SelectedIndex = index
         Application.DoEvents()
     End Sub
 
@@ -252,7 +184,7 @@ Public Class TemplateScreenTests
 
     ''' <summary>Picks the master template in the editor's output template combo.</summary>
     Private Shared Sub ChooseMaster(ByVal detail As Control, ByVal combo As String, ByVal master As String)
-        Dim cbo As ComboBox = Ctl(Of ComboBox)(detail, combo)
+        Dim cbo As ComboBox = Find(Of ComboBox)(detail, combo)
         Dim names = cbo.Items.Cast(Of MasterTemplateList).Select(Function(m) m.TemplateName).ToList()
         Assert.Contains(master, names)
         cbo.SelectedIndex = names.IndexOf(master)
@@ -266,7 +198,7 @@ Public Class TemplateScreenTests
 
     ''' <summary>Picks an entry of a combo as the user does, and leaves it.</summary>
     Private Shared Sub Pick(ByVal screen As Control, ByVal combo As String, ByVal value As String)
-        Dim cbo As ComboBox = Ctl(Of ComboBox)(screen, combo)
+        Dim cbo As ComboBox = Find(Of ComboBox)(screen, combo)
         cbo.SelectedIndex = cbo.FindStringExact(value)
         Assert.True(cbo.SelectedIndex >= 0, combo & " has no " & value)
         For Each b As Binding In cbo.DataBindings
@@ -287,9 +219,9 @@ Public Class TemplateScreenTests
 
     ''' <summary>Fills the header and one detail row of a new non-fixed master template.</summary>
     Private Shared Sub FillNonFixed(ByVal detail As Control, ByVal name As String)
-        Type(Ctl(Of TextBox)(detail, "TemplateNameTextBox"), name)
-        Type(Ctl(Of TextBox)(detail, "DescriptionTextBox"), "Payroll")
-        Type(Ctl(Of TextBox)(detail, "CustomerOutputExtensionTextBox"), "txt")
+        Type(Find(Of TextBox)(detail, "TemplateNameTextBox"), name)
+        Type(Find(Of TextBox)(detail, "DescriptionTextBox"), "Payroll")
+        Type(Find(Of TextBox)(detail, "CustomerOutputExtensionTextBox"), "txt")
         Pick(detail, "OutputFormatCombo", "CWS")
         Dim bs As BindingSource = Member(Of BindingSource)(detail, "MasterTemplateNonFixedCollectionBindingSource")
         Dim objE As MasterTemplateNonFixed = CType(bs.Current, MasterTemplateNonFixed)
@@ -307,8 +239,8 @@ Public Class TemplateScreenTests
         Using answers As New ModalAnswerer()
             Dim frm = OpenForm(Of frmMasterTemplateNonFixedBase)()
             Try
-                Dim view As Control = Ctl(Of Control)(frm, "ucMTNonFixedView1")
-                Dim detail As Control = Ctl(Of Control)(frm, "ucMTNonFixedDetail1")
+                Dim view As Control = Find(Of Control)(frm, "ucMTNonFixedView1")
+                Dim detail As Control = Find(Of Control)(frm, "ucMTNonFixedDetail1")
                 Dim viewGrid = Member(Of DataGridView)(view, "MasterTemplateListCollectionDataGridView")
                 Dim draftGrid = Member(Of DataGridView)(view, "MasterTemplateListCollectionDraftDataGridView")
 
@@ -326,9 +258,9 @@ Public Class TemplateScreenTests
                 ShowTab(view, 1)
                 SelectRow(draftGrid, name)
                 Click(view, "btnEditDraft")
-                Assert.Equal(name, Ctl(Of TextBox)(detail, "TemplateNameTextBox").Text)
-                Assert.False(Ctl(Of TextBox)(detail, "TemplateNameTextBox").Enabled, CStr(Member(Of Object)(detail, "RecordState")) & String.Join("/", answers.Seen))
-                Type(Ctl(Of TextBox)(detail, "DescriptionTextBox"), "Monthly payroll")
+                Assert.Equal(name, Find(Of TextBox)(detail, "TemplateNameTextBox").Text)
+                Assert.False(Find(Of TextBox)(detail, "TemplateNameTextBox").Enabled, CStr(Member(Of Object)(detail, "RecordState")) & String.Join("/", answers.Seen))
+                Type(Find(Of TextBox)(detail, "DescriptionTextBox"), "Monthly payroll")
                 Click(detail, "btnSave")
                 Assert.True(File.Exists(MasterFile(MasterFolder, name)))
                 Assert.False(File.Exists(MasterFile(MasterDraftFolder, name)))
@@ -342,17 +274,17 @@ Public Class TemplateScreenTests
                 ' Duplicate: the copy gets " Copy" appended and is saved beside it.
                 SelectRow(viewGrid, name)
                 Click(view, "btnDuplicate")
-                Assert.Equal(name & " Copy", Ctl(Of TextBox)(detail, "TemplateNameTextBox").Text)
+                Assert.Equal(name & " Copy", Find(Of TextBox)(detail, "TemplateNameTextBox").Text)
                 Click(detail, "btnSave")
                 Assert.True(File.Exists(MasterFile(MasterFolder, name & " Copy")))
 
                 ' View: read only, only Edit is offered; Cancel goes back to the list.
                 SelectRow(viewGrid, name)
                 Click(view, "btnView")
-                Assert.False(Ctl(Of Button)(detail, "btnSave").Enabled)
-                Assert.False(Ctl(Of Button)(detail, "btnDraft").Enabled)
-                Assert.True(Ctl(Of Button)(detail, "btnModify").Enabled)
-                Assert.True(Ctl(Of DataGridView)(detail, "MasterTemplateNonFixedDetailCollectionDataGridView").ReadOnly)
+                Assert.False(Find(Of Button)(detail, "btnSave").Enabled)
+                Assert.False(Find(Of Button)(detail, "btnDraft").Enabled)
+                Assert.True(Find(Of Button)(detail, "btnModify").Enabled)
+                Assert.True(Find(Of DataGridView)(detail, "MasterTemplateNonFixedDetailCollectionDataGridView").ReadOnly)
                 Click(detail, "btnCancel")
                 Assert.True(view.Visible)
             Finally
@@ -367,8 +299,8 @@ Public Class TemplateScreenTests
         Using answers As New ModalAnswerer(Function(t) "No")
             Dim frm = OpenForm(Of frmMasterTemplateNonFixedBase)()
             Try
-                Dim view As Control = Ctl(Of Control)(frm, "ucMTNonFixedView1")
-                Dim detail As Control = Ctl(Of Control)(frm, "ucMTNonFixedDetail1")
+                Dim view As Control = Find(Of Control)(frm, "ucMTNonFixedView1")
+                Dim detail As Control = Find(Of Control)(frm, "ucMTNonFixedDetail1")
                 Click(view, "btnAdd")
                 FillNonFixed(detail, "")
                 Click(detail, "btnDraft")
@@ -378,13 +310,13 @@ Public Class TemplateScreenTests
 
                 ' A name already on disk is refused too.
                 File.WriteAllText(MasterFile(MasterDraftFolder, name), "")
-                Type(Ctl(Of TextBox)(detail, "TemplateNameTextBox"), name)
+                Type(Find(Of TextBox)(detail, "TemplateNameTextBox"), name)
                 Click(detail, "btnSave")
                 Assert.True(answers.SawText("Template Name already exists"))
                 File.Delete(MasterFile(MasterDraftFolder, name))
 
                 ' So is a name with a character a file name cannot take.
-                Type(Ctl(Of TextBox)(detail, "TemplateNameTextBox"), "Pay/roll")
+                Type(Find(Of TextBox)(detail, "TemplateNameTextBox"), "Pay/roll")
                 Click(detail, "btnDraft")
                 Dim msgs As New System.Resources.ResourceManager("ZALVALIX.MAGIC.Common.Resources", GetType(ZALVALIXExceptionManager).Assembly)
                 Assert.True(answers.SawText(String.Format(msgs.GetString("E01000010"), "Template Name")), String.Join(" / ", answers.Seen))
@@ -402,12 +334,12 @@ Public Class TemplateScreenTests
         Using answers As New ModalAnswerer(Function(t) If(t.Contains("Do you want to save"), "No", "OK"))
             Dim frm = OpenForm(Of frmMasterTemplateFixedBase)()
             Try
-                Dim view As Control = Ctl(Of Control)(frm, "ucMTFixedView1")
-                Dim detail As Control = Ctl(Of Control)(frm, "ucMTFixedDetail1")
+                Dim view As Control = Find(Of Control)(frm, "ucMTFixedView1")
+                Dim detail As Control = Find(Of Control)(frm, "ucMTFixedDetail1")
                 Click(view, "btnAdd")
-                Type(Ctl(Of TextBox)(detail, "TemplateNameTextBox"), name)
-                Type(Ctl(Of TextBox)(detail, "DescriptionTextBox"), "Giro")
-                Type(Ctl(Of TextBox)(detail, "CustomerOutputExtensionTextBox"), "txt")
+                Type(Find(Of TextBox)(detail, "TemplateNameTextBox"), name)
+                Type(Find(Of TextBox)(detail, "DescriptionTextBox"), "Giro")
+                Type(Find(Of TextBox)(detail, "CustomerOutputExtensionTextBox"), "txt")
                 Pick(detail, "OutputFormatCombo", "EPS")
                 Dim bs As BindingSource = Member(Of BindingSource)(detail, "MasterTemplateFixedCollectionBindingSource")
                 Dim objE As MasterTemplateFixed = CType(bs.Current, MasterTemplateFixed)
@@ -428,20 +360,20 @@ Public Class TemplateScreenTests
                 ' Edit keeps the name locked; View leaves only Edit enabled.
                 SelectRow(viewGrid, name)
                 Click(view, "btnEdit")
-                Assert.False(Ctl(Of TextBox)(detail, "TemplateNameTextBox").Enabled)
-                Assert.True(Ctl(Of Button)(detail, "btnSave").Enabled)
+                Assert.False(Find(Of TextBox)(detail, "TemplateNameTextBox").Enabled)
+                Assert.True(Find(Of Button)(detail, "btnSave").Enabled)
                 ' A change left unsaved is asked about on Cancel; No drops it and goes back.
-                Type(Ctl(Of TextBox)(detail, "DescriptionTextBox"), "Changed")
+                Type(Find(Of TextBox)(detail, "DescriptionTextBox"), "Changed")
                 Click(detail, "btnCancel")
                 Assert.True(answers.SawText("Do you want to save"))
                 Assert.True(view.Visible)
                 Assert.Equal("Giro", New MasterTemplateFixed().LoadFromFile2(MasterFile(MasterFolder, name)).Description)
                 SelectRow(viewGrid, name)
                 Click(view, "btnView")
-                Assert.False(Ctl(Of Button)(detail, "btnSave").Enabled)
-                Assert.True(Ctl(Of Button)(detail, "btnModify").Enabled)
+                Assert.False(Find(Of Button)(detail, "btnSave").Enabled)
+                Assert.True(Find(Of Button)(detail, "btnModify").Enabled)
                 Click(detail, "btnModify")
-                Assert.True(Ctl(Of Button)(detail, "btnSave").Enabled)
+                Assert.True(Find(Of Button)(detail, "btnSave").Enabled)
             Finally
                 frm.Dispose()
             End Try
@@ -461,8 +393,8 @@ Public Class TemplateScreenTests
         Using answers As New ModalAnswerer(Function(t) "Yes")
             Dim frm = OpenForm(Of frmSwiftTemplate)()
             Try
-                Dim view As Control = Ctl(Of Control)(frm, "UcSwiftView1")
-                Dim detail As Control = Ctl(Of Control)(frm, "UcSwiftTemplate1")
+                Dim view As Control = Find(Of Control)(frm, "UcSwiftView1")
+                Dim detail As Control = Find(Of Control)(frm, "UcSwiftTemplate1")
                 Click(view, "btnNew")
                 Assert.True(detail.Visible)
                 ' Without a name (or a master template) nothing is saved.
@@ -470,9 +402,9 @@ Public Class TemplateScreenTests
                 Dim msgs As New System.Resources.ResourceManager("ZALVALIX.MAGIC.Common.Resources", GetType(ZALVALIXExceptionManager).Assembly)
                 Assert.True(answers.SawText(msgs.GetString("E10000036")), String.Join(" / ", answers.Seen))
                 Assert.True(detail.Visible)
-                Type(Ctl(Of TextBox)(detail, "txtSwiftTemplateName"), name)
+                Type(Find(Of TextBox)(detail, "txtSwiftTemplateName"), name)
                 ChooseMaster(detail, "cboOutputTemplate", master)
-                Dim sourceBox As TextBox = Ctl(Of TextBox)(detail, "txtSourceFileName")
+                Dim sourceBox As TextBox = Find(Of TextBox)(detail, "txtSourceFileName")
                 DropFile(detail, "txtSourceFileName_DragDrop", sourceBox, mt)
                 Dim model As SwiftTemplate = Member(Of SwiftTemplate)(detail, "_dataModel")
                 Assert.Equal(mt, sourceBox.Text)
@@ -508,13 +440,13 @@ Public Class TemplateScreenTests
         Using answers As New ModalAnswerer(Function(t) "Yes")
             Dim frm = OpenForm(Of frmCommonTemplateText)()
             Try
-                Dim view As Control = Ctl(Of Control)(frm, "UcCommonTemplateTextView1")
-                Dim detail As Control = Ctl(Of Control)(frm, "UcCommonTemplateTextDetail1")
+                Dim view As Control = Find(Of Control)(frm, "UcCommonTemplateTextView1")
+                Dim detail As Control = Find(Of Control)(frm, "UcCommonTemplateTextDetail1")
                 Click(view, "btnNew")
                 Assert.True(detail.Visible)
-                Type(Ctl(Of TextBox)(detail, "txtCommonTemplateName"), name)
+                Type(Find(Of TextBox)(detail, "txtCommonTemplateName"), name)
                 ChooseMaster(detail, "cboOutputTemplate", master)
-                Dim sourceBox As TextBox = Ctl(Of TextBox)(detail, "txtSourceFileName")
+                Dim sourceBox As TextBox = Find(Of TextBox)(detail, "txtSourceFileName")
                 DropFile(detail, "txtSourceFileName_DragDrop", sourceBox, sample)
                 Assert.Equal(sample, sourceBox.Text)
                 Pick(detail, "cboDelimiter", ",")
@@ -523,12 +455,12 @@ Public Class TemplateScreenTests
                 Pick(detail, "cboThousandSep", ",")
                 Pick(detail, "cboDateSep", "No Space")
                 Pick(detail, "cboDateType", "DDMMYYYY")
-                Type(Ctl(Of TextBox)(detail, "txtHeaderRowNo"), "1")
-                Type(Ctl(Of TextBox)(detail, "txtTransactionStartRow"), "2")
-                Type(Ctl(Of TextBox)(detail, "txtSampleRow"), "2")
+                Type(Find(Of TextBox)(detail, "txtHeaderRowNo"), "1")
+                Type(Find(Of TextBox)(detail, "txtTransactionStartRow"), "2")
+                Type(Find(Of TextBox)(detail, "txtSampleRow"), "2")
 
                 Click(detail, "btnRetrieve")
-                Assert.Equal("John Smith,100.00", Ctl(Of TextBox)(detail, "txtSampleRowData").Text)
+                Assert.Equal("John Smith,100.00", Find(Of TextBox)(detail, "txtSampleRowData").Text)
                 Click(detail, "btnSeparate")
                 Dim model As CommonTemplateTextDetail = Member(Of CommonTemplateTextDetail)(detail, "_dataModel")
                 Assert.True(model.MapSourceFields.Count = 2, String.Join(" / ", answers.Seen))
@@ -554,7 +486,7 @@ Public Class TemplateScreenTests
                 Assert.Contains(name, ListedTemplates(draftGrid))
                 SelectRow(draftGrid, name)
                 Click(view, "btnEditDraft")
-                Dim enabled As CheckBox = Ctl(Of CheckBox)(detail, "chkEnable")
+                Dim enabled As CheckBox = Find(Of CheckBox)(detail, "chkEnable")
                 enabled.Checked = False
                 For Each b As Binding In enabled.DataBindings
                     b.WriteValue()
@@ -580,7 +512,7 @@ Public Class TemplateScreenTests
                 ' View opens it read only.
                 SelectRow(viewGrid, name)
                 Click(view, "btnView")
-                Assert.False(Ctl(Of Button)(detail, "btnSave").Enabled)
+                Assert.False(Find(Of Button)(detail, "btnSave").Enabled)
             Finally
                 frm.Dispose()
             End Try
@@ -596,21 +528,21 @@ Public Class TemplateScreenTests
             Dim frm = OpenForm(Of frmCommonTemplateText)()
             Dim preview As Form = Nothing
             Try
-                Dim view As Control = Ctl(Of Control)(frm, "UcCommonTemplateTextView1")
-                Dim detail As Control = Ctl(Of Control)(frm, "UcCommonTemplateTextDetail1")
+                Dim view As Control = Find(Of Control)(frm, "UcCommonTemplateTextView1")
+                Dim detail As Control = Find(Of Control)(frm, "UcCommonTemplateTextDetail1")
                 Click(view, "btnNew")
-                Type(Ctl(Of TextBox)(detail, "txtCommonTemplateName"), Unique("PV"))
+                Type(Find(Of TextBox)(detail, "txtCommonTemplateName"), Unique("PV"))
                 ChooseMaster(detail, "cboOutputTemplate", master)
-                DropFile(detail, "txtSourceFileName_DragDrop", Ctl(Of TextBox)(detail, "txtSourceFileName"), sample)
+                DropFile(detail, "txtSourceFileName_DragDrop", Find(Of TextBox)(detail, "txtSourceFileName"), sample)
                 Pick(detail, "cboDelimiter", ",")
                 Pick(detail, "cboEnclosureChar", "None")
                 Pick(detail, "cboDecimalSep", ".")
                 Pick(detail, "cboThousandSep", ",")
                 Pick(detail, "cboDateSep", "No Space")
                 Pick(detail, "cboDateType", "DDMMYYYY")
-                Type(Ctl(Of TextBox)(detail, "txtHeaderRowNo"), "1")
-                Type(Ctl(Of TextBox)(detail, "txtTransactionStartRow"), "2")
-                Type(Ctl(Of TextBox)(detail, "txtSampleRow"), "2")
+                Type(Find(Of TextBox)(detail, "txtHeaderRowNo"), "1")
+                Type(Find(Of TextBox)(detail, "txtTransactionStartRow"), "2")
+                Type(Find(Of TextBox)(detail, "txtSampleRow"), "2")
                 Click(detail, "btnRetrieve")
                 Click(detail, "btnSeparate")
                 Dim doMapping As MethodInfo = detail.GetType().GetMethod("DoMapping", BindingFlags.Instance Or BindingFlags.NonPublic)
@@ -624,14 +556,14 @@ Public Class TemplateScreenTests
 
                 Click(detail, "btnPreview")
                 preview = DefaultForm("frmPreview")
-                Dim previewControl As Control = Ctl(Of Control)(preview, "UcCommonTemplatePreview1")
+                Dim previewControl As Control = Find(Of Control)(preview, "UcCommonTemplatePreview1")
                 Dim fileFormat As ZALVALIX.MAGIC.FileFormat.BaseFileFormat = Member(Of ZALVALIX.MAGIC.FileFormat.BaseFileFormat)(previewControl, "_objPreview")
                 Assert.True(fileFormat IsNot Nothing, String.Join(" / ", answers.Seen))
                 Assert.Equal(2, fileFormat.PreviewDataTable.Rows.Count)
                 Assert.Equal("0012345", CStr(fileFormat.PreviewDataTable.Rows(0)("Account No")))
                 ' From the template editor the preview is for looking only.
-                Assert.False(Ctl(Of Button)(previewControl, "btnConvert").Visible)
-                Assert.False(Ctl(Of Button)(previewControl, "btnConsolidate").Visible)
+                Assert.False(Find(Of Button)(previewControl, "btnConvert").Visible)
+                Assert.False(Find(Of Button)(previewControl, "btnConsolidate").Visible)
             Finally
                 If preview IsNot Nothing Then preview.Dispose()
                 frm.Dispose()
@@ -648,13 +580,13 @@ Public Class TemplateScreenTests
         Using answers As New ModalAnswerer(Function(t) "Yes")
             Dim frm = OpenForm(Of frmCommonTemplateText)()
             Try
-                Dim view As Control = Ctl(Of Control)(frm, "UcCommonTemplateTextView1")
-                Dim detail As Control = Ctl(Of Control)(frm, "UcCommonTemplateTextDetail1")
+                Dim view As Control = Find(Of Control)(frm, "UcCommonTemplateTextView1")
+                Dim detail As Control = Find(Of Control)(frm, "UcCommonTemplateTextDetail1")
                 Click(view, "btnNew")
-                Type(Ctl(Of TextBox)(detail, "txtCommonTemplateName"), name)
+                Type(Find(Of TextBox)(detail, "txtCommonTemplateName"), name)
                 ChooseMaster(detail, "cboOutputTemplate", master)
-                DropFile(detail, "txtSourceFileName_DragDrop", Ctl(Of TextBox)(detail, "txtSourceFileName"), sample)
-                Dim fixedWidth As CheckBox = Ctl(Of CheckBox)(detail, "chkFixedWidth")
+                DropFile(detail, "txtSourceFileName_DragDrop", Find(Of TextBox)(detail, "txtSourceFileName"), sample)
+                Dim fixedWidth As CheckBox = Find(Of CheckBox)(detail, "chkFixedWidth")
                 fixedWidth.Checked = True
                 For Each b As Binding In fixedWidth.DataBindings
                     b.WriteValue()
@@ -664,12 +596,12 @@ Public Class TemplateScreenTests
                 Pick(detail, "cboThousandSep", ",")
                 Pick(detail, "cboDateSep", "No Space")
                 Pick(detail, "cboDateType", "DDMMYYYY")
-                Type(Ctl(Of TextBox)(detail, "txtHeaderRowNo"), "1")
-                Type(Ctl(Of TextBox)(detail, "txtTransactionStartRow"), "2")
-                Type(Ctl(Of TextBox)(detail, "txtSampleRow"), "2")
+                Type(Find(Of TextBox)(detail, "txtHeaderRowNo"), "1")
+                Type(Find(Of TextBox)(detail, "txtTransactionStartRow"), "2")
+                Type(Find(Of TextBox)(detail, "txtSampleRow"), "2")
                 Click(detail, "btnRetrieve")
                 ' The user marks where the fields end with ";" in the sample row.
-                Dim sampleRow As TextBox = Ctl(Of TextBox)(detail, "txtSampleRowData")
+                Dim sampleRow As TextBox = Find(Of TextBox)(detail, "txtSampleRowData")
                 Assert.Equal("John Smith00100.00", sampleRow.Text)
                 Type(sampleRow, "John Smith;00100.00")
                 Click(detail, "btnSeparate")
@@ -706,22 +638,22 @@ Public Class TemplateScreenTests
         Using answers As New ModalAnswerer(Function(t) "Yes")
             Dim frm = OpenForm(Of frmCommonTemplateExcel)()
             Try
-                Dim view As Control = Ctl(Of Control)(frm, "UcCommonTemplateExcelView1")
-                Dim detail As Control = Ctl(Of Control)(frm, "UcCommonTemplateExcelDetail1")
+                Dim view As Control = Find(Of Control)(frm, "UcCommonTemplateExcelView1")
+                Dim detail As Control = Find(Of Control)(frm, "UcCommonTemplateExcelDetail1")
                 Click(view, "btnNew")
                 Assert.True(detail.Visible)
-                Type(Ctl(Of TextBox)(detail, "txtTemplateName"), name)
+                Type(Find(Of TextBox)(detail, "txtTemplateName"), name)
                 ChooseMaster(detail, "cboOutputTemplate", master)
-                Dim sourceBox As TextBox = Ctl(Of TextBox)(detail, "txtSource")
+                Dim sourceBox As TextBox = Find(Of TextBox)(detail, "txtSource")
                 DropFile(detail, "txtSource_DragDrop", sourceBox, book)
                 Dim model As CommonTemplateExcelDetail = Member(Of CommonTemplateExcelDetail)(detail, "_dataModel")
                 Assert.Equal(book, model.SampleSourceFile)
                 Pick(detail, "cboWorksheet", "Payees")
-                Type(Ctl(Of TextBox)(detail, "txtStartCol"), "A")
-                Type(Ctl(Of TextBox)(detail, "txtEndCol"), "B")
-                Type(Ctl(Of TextBox)(detail, "txtHeaderAtRow"), "1")
-                Type(Ctl(Of TextBox)(detail, "txtTransactionStartRow"), "2")
-                Type(Ctl(Of TextBox)(detail, "txtSampleRowNo"), "2")
+                Type(Find(Of TextBox)(detail, "txtStartCol"), "A")
+                Type(Find(Of TextBox)(detail, "txtEndCol"), "B")
+                Type(Find(Of TextBox)(detail, "txtHeaderAtRow"), "1")
+                Type(Find(Of TextBox)(detail, "txtTransactionStartRow"), "2")
+                Type(Find(Of TextBox)(detail, "txtSampleRowNo"), "2")
 
                 Click(detail, "btnRetrieve")
                 Assert.True(model.MapSourceFields.Count = 2, String.Join(" / ", answers.Seen))
@@ -745,13 +677,6 @@ Public Class TemplateScreenTests
 #End Region
 
 #Region "Unstructure Text"
-
-    ''' <summary>The default instance (My.Forms) of a UI form, which the screens open one another by.</summary>
-    Private Shared Function DefaultForm(ByVal name As String) As Form
-        Dim myProject As Type = UiAssembly.GetType("ZALVALIX.Magic.UI.My.MyProject")
-        Dim forms As Object = myProject.GetProperty("Forms", BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(Nothing, Nothing)
-        Return CType(forms.GetType().GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(forms, Nothing), Form)
-    End Function
 
     <Fact>
     Public Sub UnstructuredText_ConvertsSourceByDefinitionAndOpensTextTemplate()
@@ -789,9 +714,9 @@ Public Class TemplateScreenTests
             Try
                 ' An intermediary file that already has content is refused.
                 File.WriteAllText(intermediate, "old")
-                Ctl(Of TextBox)(frm, "textSourceFile").Text = source
-                Ctl(Of TextBox)(frm, "textDefinitionFile").Text = definitionFile
-                Ctl(Of TextBox)(frm, "textIntermediaryFile").Text = intermediate
+                Find(Of TextBox)(frm, "textSourceFile").Text = source
+                Find(Of TextBox)(frm, "textDefinitionFile").Text = definitionFile
+                Find(Of TextBox)(frm, "textIntermediaryFile").Text = intermediate
                 Click(frm, "btnProceed")
                 Assert.True(frm.Visible)
                 File.Delete(intermediate)
@@ -804,12 +729,12 @@ Public Class TemplateScreenTests
 
                 ' The Text template editor opens on a new template for the intermediate file.
                 textForm = DefaultForm("frmCommonTemplateText")
-                Dim detail As Control = Ctl(Of Control)(textForm, "UcCommonTemplateTextDetail1")
+                Dim detail As Control = Find(Of Control)(textForm, "UcCommonTemplateTextDetail1")
                 Assert.True(detail.Visible)
                 Dim model As CommonTemplateTextDetail = Member(Of CommonTemplateTextDetail)(detail, "_dataModel")
                 Assert.Equal(intermediate, model.SourceFileName)
                 Assert.Equal(definitionFile, model.DefinitionFileName)
-                Assert.Equal(intermediate, Ctl(Of TextBox)(detail, "txtSourceFileName").Text)
+                Assert.Equal(intermediate, Find(Of TextBox)(detail, "txtSourceFileName").Text)
             Finally
                 If textForm IsNot Nothing Then textForm.Dispose()
                 frm.Dispose()

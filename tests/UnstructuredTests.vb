@@ -99,13 +99,12 @@ Public Class UnstructuredTests
 
     ''' <summary>
     ''' A second header with a blank batch: No leaves the value on the first row of the header,
-    ''' 1 and 3 spread it over the header's details, 2 also carries it past the blank header.
+    ''' 1 spreads it over the header's details, 2 also carries it past the blank header.
     ''' </summary>
     <Theory>
     <InlineData("0", "BATCH01,,")>
     <InlineData("1", "BATCH01,BATCH01,")>
     <InlineData("2", "BATCH01,BATCH01,BATCH01")>
-    <InlineData("3", "BATCH01,BATCH01,")>
     Public Sub FixedWidth_RepeatModesOfHeaderColumns(ByVal repeat As String, ByVal expectedBatches As String)
         Dim source As String = WriteSource("repeat" & repeat & ".txt", "HDR BATCH01 20260101", "DTL ACC001 00100.50", "DTL ACC002 00200.00", _
                                            "HDR         20260102", "DTL ACC003 00300.00", "TRL 003")

@@ -38,7 +38,7 @@ Public Class UtilityTests
     ''' form, the sheet, columns and table chosen, and Transfer pressed.
     ''' </summary>
     Private Shared Function Import(ByVal sheet As String, ByVal endColumn As String, ByVal table As String, ParamArray answers As String()) As List(Of String)
-        Using form As New frmExcel2DB, box As New UiStartModalAnswerer(answers)
+        Using form As New frmExcel2DB, box As New ModalAnswerer(answers)
             form.Show()
             Dim drop As New DataObject(DataFormats.FileDrop, New String() {Workbook})
             UiStart.Run(form, "SourceFileTextBox_DragDrop", Nothing, New DragEventArgs(drop, 0, 0, 0, DragDropEffects.All, DragDropEffects.All))
@@ -79,7 +79,7 @@ Public Class UtilityTests
     <Fact>
     Public Sub ViewModifyAddAndDeleteRows()
         Assert.Equal("Import has been completed successfully!", Import("Banks", "C", "Table4", "Yes", "OK").Last())
-        Using view As New frmViewFromDB, box As New UiStartModalAnswerer("Yes", "OK")
+        Using view As New frmViewFromDB, box As New ModalAnswerer("Yes", "OK")
             view.Show()
             Dim viewTable As Control = UiStart.Find(Of Control)(view, "UcViewDBTable1")
             UiStart.Find(Of ComboBox)(viewTable, "TableComboBox").SelectedItem = "Table4"
@@ -116,7 +116,7 @@ Public Class UtilityTests
         Dim saved As String = AppDomain.CurrentDomain.BaseDirectory & "LookupReportData.xml"
         Dim original As String = If(File.Exists(saved), File.ReadAllText(saved), Nothing)
         Try
-            Using report As New frmLookupDataReport, box As New UiStartModalAnswerer("OK")
+            Using report As New frmLookupDataReport, box As New ModalAnswerer("OK")
                 report.Show()
                 ' The choice kept from an earlier session is replaced by a new one.
                 UiStart.Find(Of ComboBox)(report, "cbTables").SelectedItem = ""
@@ -130,7 +130,7 @@ Public Class UtilityTests
                 Next
                 UiStart.Run(report, "btnPrint_Click", Nothing, EventArgs.Empty)
 
-                Dim viewer As Form = UiStart.DefaultForm(Of Form)("frmReportViewer")
+                Dim viewer As Form = UiStart.DefaultForm("frmReportViewer")
                 Dim local As Object = UiStart.Member(UiStart.Member(viewer, "ReportViewer1"), "LocalReport")
                 Assert.Equal("ZALVALIX.Magic.UI.rptLookupData.rdlc", UiStart.Member(local, "ReportEmbeddedResource"))
                 Dim source As Object = CType(UiStart.Member(local, "DataSources"), IEnumerable).Cast(Of Object)().Single()
@@ -185,7 +185,7 @@ Public Class UtilityTests
         Dim moved As String = frmExcel2DB.DatabasePath & ".away"
         File.Move(frmExcel2DB.DatabasePath, moved)
         Try
-            Using view As New frmViewFromDB, box As New UiStartModalAnswerer("OK")
+            Using view As New frmViewFromDB, box As New ModalAnswerer("OK")
                 view.Show()
                 Dim modify As Control = UiStart.Find(Of Control)(view, "UcModifyDBTable1")
                 UiStart.Run(modify, "EditData", "Table1")
