@@ -15,11 +15,11 @@ Partial Public Class GCPInvoiceFormat
         'pgp encryption
         Dim KeyGenDir = System.IO.Path.GetDirectoryName(GiroGPG)
         Dim argRcp = ""
-        ' INDIA encrypts to its key with --always-trust; every other country, as in GCPFormat,
-        ' to the mygiro_normal key.
+        ' INDIA encrypts to its key with --always-trust and MALAYSIA to its own key. Any other
+        ' country leaves --homedir as the only argument.
         If keyType.Equals("INDIA", StringComparison.CurrentCultureIgnoreCase) Then
             argRcp = " --output " + """" + argOutputFile + """" + " -er OmakaseIndiaNew --always-trust --armor " + """" + argInputFile + """"
-        Else
+        ElseIf keyType.Equals("MALAYSIA", StringComparison.CurrentCultureIgnoreCase) Then
             argRcp = " --output " + """" + argOutputFile + """" + " -er mygiro_normal  --armor " + """" + argInputFile + """"
         End If
         argRcp = "--homedir " + """" + KeyGenDir + """" + argRcp
