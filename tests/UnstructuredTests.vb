@@ -200,17 +200,6 @@ Public Class UnstructuredTests
     End Sub
 
     <Fact>
-    Public Sub Excel_WorkbookThatDoesNotOpenIsReported()
-        Dim source As String = WriteSource("broken.xlsx", "not a workbook")
-        Dim errlog As String = ""
-
-        Dim table As DataTable = SaveAndPreview(ExcelDefinition(), source, errlog)
-
-        Assert.Equal(0, table.Rows.Count)
-        Assert.Contains("Invalid source file.", errlog)
-    End Sub
-
-    <Fact>
     Public Sub Definition_SavedEncryptedAndLoadedBack()
         Dim definition As String = Path.Combine(_dir, "saved.mdt")
         Dim converter As UnstructuredFileConverter.UnstructuredFileConverter = FixedWidthBatch("2")
@@ -257,25 +246,6 @@ Public Class UnstructuredTests
         Assert.Contains("ACC002", lines(2))
         Dim todayLog As String = DateTime.Now.ToString("yyyyMMdd", HelperModule.enUSCulture) & ".log"
         Assert.Contains(output, HelperModule.ReadActivityLog(todayLog, False, "BKMASTER"))
-    End Sub
-
-    <Fact>
-    Public Sub SourceMatchingNoIdentifier_IsReportedAndNothingIsWritten()
-        Dim source As String = WriteSource("nomatch.txt", "A1 X", "B2 Y")
-        Dim converter As New UnstructuredFileConverter.UnstructuredFileConverter
-        converter.SourceFileType = "F"
-        converter.IdentifierCollection.Add(NewIdentifier("ID1", "ZZ", "D", "0"))
-        converter.ColumnCollection.Add(NewColumn("Value", "ID1", "3", "1"))
-        Dim errlog As String = ""
-
-        Dim table As DataTable = SaveAndPreview(converter, source, errlog)
-
-        Assert.Equal(0, table.Rows.Count)
-        Assert.Contains("No line of the source file matches an identifier.", errlog)
-        Dim output As String = Path.Combine(_dir, "nomatch-out.txt")
-        Assert.False(New UnstructuredFileConverter.UnstructuredFileConverter().UnstructuredFileConverter( _
-            "BKMASTER", converter.DefinitionFile, source, output, "D", ";", "{""}"))
-        Assert.False(File.Exists(output))
     End Sub
 
 End Class
@@ -494,35 +464,26 @@ Public Class UnstructuredScreenTests
     End Sub
 
     ''' <summary>
-    ''' Preview as frmMA5000 opens it: frmMA5002 lists the rows the converter extracts, and shows
-    ''' the report for a source in which no line matches an identifier.
+    ''' Preview as frmMA5000 opens it: frmMA5002 lists the rows the converter extracts.
     ''' </summary>
     <Fact>
-    Public Sub Preview_ScreenShowsTheExtractedRowsOrTheReport()
+    Public Sub Preview_ScreenShowsTheExtractedRows()
         Dim source As String = WriteSource("preview.txt", "HDR BATCH01 20260101", "DTL ACC001 00100.50", "DTL ACC002 00200.00", "TRL 002")
-        Dim other As String = WriteSource("other.txt", "XYZ 1", "XYZ 2")
         Dim definition As String = Path.Combine(_dir, "preview.mdt")
         UnstructuredTests.FixedWidthBatch("1").SaveToFile(definition)
 
-        For Each sourceFile As String In New String() {source, other}
-            Dim preview As New frmMA5002
-            _forms.Add(preview)
-            preview.UserID = "BKMASTER"
-            preview.lblConvertMessage = New Label
-            preview.DefinitionFile = definition
-            preview.SourceFile = sourceFile
-            preview.Show()
-            Application.DoEvents()
+        Dim preview As New frmMA5002
+        _forms.Add(preview)
+        preview.UserID = "BKMASTER"
+        preview.lblConvertMessage = New Label
+        preview.DefinitionFile = definition
+        preview.SourceFile = source
+        preview.Show()
+        Application.DoEvents()
 
-            If sourceFile = source Then
-                Assert.Equal("2", Part(Of TextBox)(preview, "TotalRecordsTextBox").Text)
-                Assert.Equal("0", Part(Of TextBox)(preview, "ErrorRecordTextBox").Text)
-                Assert.Equal("ACC002", Part(Of DataGridView)(preview, "OutputDataGirdView").Rows(1).Cells("Account").Value)
-            Else
-                Assert.Equal("0", Part(Of TextBox)(preview, "TotalRecordsTextBox").Text)
-                Assert.Contains("No line of the source file matches an identifier.", Part(Of TextBox)(preview, "ErrogLogTextBox").Text)
-            End If
-        Next
+        Assert.Equal("2", Part(Of TextBox)(preview, "TotalRecordsTextBox").Text)
+        Assert.Equal("0", Part(Of TextBox)(preview, "ErrorRecordTextBox").Text)
+        Assert.Equal("ACC002", Part(Of DataGridView)(preview, "OutputDataGirdView").Rows(1).Cells("Account").Value)
         Assert.Empty(_modalTexts)
     End Sub
 

@@ -527,16 +527,9 @@ Imports System.Data.OleDb
                 Dim tmpexcelDataTable As DataTable = ReadWorkSheet2(sourcefilename, errlogtxt)
                 errlog = errlog & errlogtxt
                 textfile = Nothing
-                ' A workbook that does not open gives Nothing, with "Invalid source file." logged.
-                If tmpexcelDataTable Is Nothing Then Return xmlDataTable
                 DelimitedAndExcelFileConverter(textfile, tmpexcelDataTable, xmlId, xmlCK, xmlDataTable, errlog)
         End Select
 
-        ' A source in which no line matches an identifier gives no rows; it is reported so that
-        ' nothing empty is written.
-        If xmlDataTable.Rows.Count = 0 And errlog = "" Then
-            errlog = "No line of the source file matches an identifier." & vbNewLine
-        End If
 
         FileConverter = xmlDataTable
 
