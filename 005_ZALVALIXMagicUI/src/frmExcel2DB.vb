@@ -547,8 +547,9 @@ Public Class frmExcel2DB
             If Not proceedTransfer Then
                 Return
             Else
-                ' Delete data records in the database table (if any), inside the transaction: a
-                ' second connection (DeleteTableData) would wait on this one's lock.
+                ' Delete data records in the database table (if any)
+                Call DeleteTableData()
+
                 sqlceCmd.Transaction = sqlceTrans
 
                 sqlceCmd.CommandText = "DELETE from " & strTableName

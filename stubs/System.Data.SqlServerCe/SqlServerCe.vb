@@ -138,12 +138,13 @@ Namespace System.Data.SqlServerCe
             Return New SqlCeCommand() With {.Connection = Me}
         End Function
 
+        ''' <summary>
+        ''' As in SQL Server Compact, the transaction takes no lock until a command carries it:
+        ''' SQLite's transaction begins when one is given it, so that commands on other
+        ''' connections before then do not wait on this one.
+        ''' </summary>
         Public Function BeginTransaction() As SqlCeTransaction
-            Try
-                Return New SqlCeTransaction(Me, Inner.BeginTransaction())
-            Catch ex As SqliteException
-                Throw New SqlCeException(ex.Message, ex)
-            End Try
+            Return New SqlCeTransaction(Me)
         End Function
 
         Public Sub Dispose() Implements IDisposable.Dispose
@@ -154,13 +155,26 @@ Namespace System.Data.SqlServerCe
 
     Public Class SqlCeTransaction
 
-        Friend ReadOnly Inner As SqliteTransaction
+        Private _inner As SqliteTransaction
         Private ReadOnly _connection As SqlCeConnection
 
-        Friend Sub New(ByVal connection As SqlCeConnection, ByVal inner As SqliteTransaction)
+        Friend Sub New(ByVal connection As SqlCeConnection)
             _connection = connection
-            Me.Inner = inner
         End Sub
+
+        ''' <summary>
+        ''' SQLite's transaction, begun on the first call.
+        ''' </summary>
+        Friend ReadOnly Property Inner As SqliteTransaction
+            Get
+                Try
+                    If _inner Is Nothing Then _inner = _connection.Inner.BeginTransaction()
+                Catch ex As SqliteException
+                    Throw New SqlCeException(ex.Message, ex)
+                End Try
+                Return _inner
+            End Get
+        End Property
 
         Public ReadOnly Property Connection As SqlCeConnection
             Get
@@ -170,7 +184,7 @@ Namespace System.Data.SqlServerCe
 
         Public Sub Commit()
             Try
-                Inner.Commit()
+                If _inner IsNot Nothing Then _inner.Commit()
             Catch ex As SqliteException
                 Throw New SqlCeException(ex.Message, ex)
             End Try
@@ -178,7 +192,7 @@ Namespace System.Data.SqlServerCe
 
         Public Sub Rollback()
             Try
-                Inner.Rollback()
+                If _inner IsNot Nothing Then _inner.Rollback()
             Catch ex As SqliteException
                 Throw New SqlCeException(ex.Message, ex)
             End Try
