@@ -32,13 +32,6 @@ Public Class CalculatedField
     Private _curOperand3 As String
     Private _oldOperand3 As String
     Private _oriOperand3 As String
-    Private _curCreatedBy As String
-    Private _curCreatedDate As DateTime
-
-    Private _curModifiedBy As String
-    Private _curModifiedDate As DateTime
-    Private _oriModifiedBy As String
-    Private _oriModifiedDate As DateTime
 #End Region
 
     Public Sub New()
@@ -116,36 +109,6 @@ Public Class CalculatedField
             End If
         End Set
     End Property
-    Public ReadOnly Property CreatedBy() As String
-        Get
-            Return _curCreatedBy
-        End Get
-    End Property
-    Public ReadOnly Property CreatedDate() As DateTime
-        Get
-            Return _curCreatedDate
-        End Get
-    End Property
-    Public ReadOnly Property ModifiedBy() As String
-        Get
-            Return _curModifiedBy
-        End Get
-    End Property
-    Public ReadOnly Property ModifiedDate() As DateTime
-        Get
-            Return _curModifiedDate
-        End Get
-    End Property
-    Public ReadOnly Property OriginalModifiedBy() As String
-        Get
-            Return _oriModifiedBy
-        End Get
-    End Property
-    Public ReadOnly Property OriginalModifiedDate() As DateTime
-        Get
-            Return _oriModifiedDate
-        End Get
-    End Property
     Public Overrides Sub ApplyEdit()
         _oriBankFieldName = _curBankFieldName
         _oriOperand1 = _curOperand1
@@ -221,54 +184,6 @@ Public Class CalculatedField
         WriteXmlElement(writer, "_curOperand3", Me._curOperand3)
         WriteXmlElement(writer, "_oldOperand3", Me._oldOperand3)
         WriteXmlElement(writer, "_oriOperand3", Me._oriOperand3)
-    End Sub
-
-    Public Sub SaveToFile(ByVal filename As String)
-        If MyBase.IsChild Then
-            Throw New Exception("Unable to save child object")
-        End If
-
-        Dim serializer As New XmlSerializer(GetType(CalculatedField))
-        Dim fs As System.IO.FileStream = System.IO.File.Open(filename, System.IO.FileMode.Create)
-        serializer.Serialize(fs, Me)
-        fs.Close()
-    End Sub
-
-    Public Sub LoadFromFile(ByVal filename As String)
-        If MyBase.IsChild Then
-            Throw New Exception("Unable to load child object")
-        End If
-
-        Dim tmpSession As CalculatedField
-        Dim serializer As New XmlSerializer(GetType(CalculatedField))
-        Dim fs As System.IO.FileStream = System.IO.File.Open(filename, System.IO.FileMode.Open)
-        tmpSession = DirectCast(serializer.Deserialize(fs), CalculatedField)
-        fs.Close()
-        Clone(tmpSession)
-        Validate()
-    End Sub
-
-    Protected Overrides Sub Clone(ByVal obj As ZALVALIX.MAGIC.Common.BusinessBase)
-        MyBase.Clone(obj)
-        Dim tmp As CalculatedField = DirectCast(obj, CalculatedField)
-        _curBankFieldName = tmp._curBankFieldName
-        _oldBankFieldName = tmp._oldBankFieldName
-        _oriBankFieldName = tmp._oriBankFieldName
-        _curOperand1 = tmp._curOperand1
-        _oldOperand1 = tmp._oldOperand1
-        _oriOperand1 = tmp._oriOperand1
-        _curOperator1 = tmp._curOperator1
-        _oldOperator1 = tmp._oldOperator1
-        _oriOperator1 = tmp._oriOperator1
-        _curOperand2 = tmp._curOperand2
-        _oldOperand2 = tmp._oldOperand2
-        _oriOperand2 = tmp._oriOperand2
-        _curOperator2 = tmp._curOperator2
-        _oldOperator2 = tmp._oldOperator2
-        _oriOperator2 = tmp._oriOperator2
-        _curOperand3 = tmp._curOperand3
-        _oldOperand3 = tmp._oldOperand3
-        _oriOperand3 = tmp._oriOperand3
     End Sub
 
     ''' <summary>
@@ -349,16 +264,6 @@ End Class
 Public Class CalculatedFieldCollection
     Inherits BusinessBaseCollection(Of CalculatedField)
     Implements IXmlSerializable
-
-#Region "Business Logic"
-    Private _bndListView As New ZALVALIX.MAGIC.Common.BindingListView(Of CalculatedField)(Me)
-    Public ReadOnly Property DefaultView() As BindingListView(Of CalculatedField)
-        Get
-            Return _bndListView
-        End Get
-    End Property
-
-#End Region
 
 #Region "XML"
     Friend Function GetSchema() As XmlSchema Implements IXmlSerializable.GetSchema

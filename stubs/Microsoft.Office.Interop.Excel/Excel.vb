@@ -1,7 +1,7 @@
 ' Stand-in for Microsoft.Office.Interop.Excel (Excel's automation library; Excel itself is not on
 ' this machine). Workbooks.Open reads the whole .xls/.xlsx file through the NuGet package
 ' ExcelDataReader; sheets, ranges and cells then give the values Excel would: text as String,
-' numbers as Double, dates as DateTime from Value (as Double from Value2), empty cells as Nothing.
+' numbers as Double, dates as DateTime, empty cells as Nothing.
 Imports System.IO
 Imports System.Runtime.InteropServices
 Imports ExcelDataReader
@@ -10,8 +10,6 @@ Namespace Microsoft.Office.Interop.Excel
 
     Public Enum XlRangeValueDataType
         xlRangeValueDefault = 10
-        xlRangeValueXMLSpreadsheet = 11
-        xlRangeValueMSPersistXML = 12
     End Enum
 
     Public Class Application
@@ -71,7 +69,6 @@ Namespace Microsoft.Office.Interop.Excel
 
         Friend Sub New(ByVal owner As Workbooks, ByVal fileName As String)
             _owner = owner
-            Me.FullName = fileName
             Using stream As New FileStream(fileName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
                 Using reader As IExcelDataReader = ExcelReaderFactory.CreateReader(stream)
                     Do
@@ -88,8 +85,6 @@ Namespace Microsoft.Office.Interop.Excel
                 End Using
             End Using
         End Sub
-
-        Friend ReadOnly Property FullName As String
 
         Public ReadOnly Property Sheets As Sheets
             Get
@@ -155,7 +150,7 @@ Namespace Microsoft.Office.Interop.Excel
             _cells = cells
         End Sub
 
-        Public Property Name As String
+        Public ReadOnly Property Name As String
 
         ''' <summary>
         ''' The 1-based value of one cell, Nothing when empty.
@@ -305,43 +300,28 @@ Namespace Microsoft.Office.Interop.Excel
         ''' </summary>
         Public ReadOnly Property Value(Optional ByVal RangeValueDataType As Object = Nothing) As Object
             Get
-                Return GetValues(False)
+                Return GetValues()
             End Get
         End Property
 
-        ''' <summary>
-        ''' As Value, but dates come as Double serial numbers.
-        ''' </summary>
-        Public ReadOnly Property Value2 As Object
-            Get
-                Return GetValues(True)
-            End Get
-        End Property
-
-        Private Function GetValues(ByVal asValue2 As Boolean) As Object
+        Private Function GetValues() As Object
             If Row = LastRow AndAlso Column = LastColumn Then
-                Return ToExcelValue(_sheet.CellValue(Row, Column), asValue2)
+                Return ToExcelValue(_sheet.CellValue(Row, Column))
             End If
             Dim values(,) As Object = DirectCast(Array.CreateInstance(GetType(Object), New Integer() {LastRow - Row + 1, LastColumn - Column + 1}, New Integer() {1, 1}), Object(,))
             For r As Integer = Row To LastRow
                 For c As Integer = Column To LastColumn
-                    values(r - Row + 1, c - Column + 1) = ToExcelValue(_sheet.CellValue(r, c), asValue2)
+                    values(r - Row + 1, c - Column + 1) = ToExcelValue(_sheet.CellValue(r, c))
                 Next
             Next
             Return values
         End Function
 
-        ' Excel keeps numbers as Double; Value2 also gives dates and times as Double.
-        Private Shared Function ToExcelValue(ByVal value As Object, ByVal asValue2 As Boolean) As Object
+        ' Excel keeps numbers as Double; a time is a date.
+        Private Shared Function ToExcelValue(ByVal value As Object) As Object
             If value Is Nothing Then Return Nothing
-            If TypeOf value Is DateTime Then
-                If asValue2 Then Return DirectCast(value, DateTime).ToOADate()
-                Return value
-            End If
             If TypeOf value Is TimeSpan Then
-                Dim days As Double = DirectCast(value, TimeSpan).TotalDays
-                If asValue2 Then Return days
-                Return DateTime.FromOADate(days)
+                Return DateTime.FromOADate(DirectCast(value, TimeSpan).TotalDays)
             End If
             If TypeOf value Is Integer OrElse TypeOf value Is Long OrElse TypeOf value Is Short OrElse
                TypeOf value Is Single OrElse TypeOf value Is Decimal OrElse TypeOf value Is Byte Then

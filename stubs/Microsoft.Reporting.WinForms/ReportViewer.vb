@@ -71,23 +71,12 @@ Namespace Microsoft.Reporting.WinForms
         Public Property Name As String
         Public Property Value As Object
 
-        Public Sub New()
-        End Sub
-
-        Public Sub New(ByVal name As String, ByVal value As Object)
-            Me.Name = name
-            Me.Value = value
-        End Sub
-
     End Class
 
     Public Class ReportParameter
 
         Public Property Name As String
         Public ReadOnly Property Values As New List(Of String)
-
-        Public Sub New()
-        End Sub
 
         Public Sub New(ByVal name As String, ByVal value As String)
             Me.Name = name
