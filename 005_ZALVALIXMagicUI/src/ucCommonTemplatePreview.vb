@@ -244,12 +244,12 @@ Public Class ucCommonTemplatePreview
             Dim fieldName As String = ""
             ' Only the first validation error is examined, because of the Exit For below. The
             ' field name is the text between its first and last apostrophe, e.g. "Field: 'Customer
-            ' Reference' ..." gives Customer Reference. A description with no apostrophe makes
-            ' Substring receive a length of -1 and throw.
+            ' Reference' ..." gives Customer Reference. A description without two apostrophes
+            ' (the settlement-account checks) names no field.
             For Each err As FileFormatError In _objPreview.ValidationErrors
                 Dim fieldStartIndex As Integer = err.Description.IndexOf("'")
                 Dim fieldEndIndex As Integer = err.Description.LastIndexOf("'")
-                fieldName = err.Description.Substring(fieldStartIndex + 1, fieldEndIndex - fieldStartIndex - 1)
+                If fieldEndIndex > fieldStartIndex Then fieldName = err.Description.Substring(fieldStartIndex + 1, fieldEndIndex - fieldStartIndex - 1)
                 If fieldName = "Destination Bank" Or fieldName = "Destination Branch" Or fieldName = "Customer Reference" _
                     Or fieldName = "Message to Debtor" Or fieldName = "Message to Beneficiary" Then
                     ' AutoTrimData only offers truncation when a "maximum length" error exists.
