@@ -43,7 +43,7 @@ Namespace My
             End Get
         End Property
         
-        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.DefaultSettingValueAttribute("C:\ZALVALIX\ZALVALIX-MAGIC\Converted Common")>  _
         Public Property ConvertCommonFolder() As String
@@ -55,7 +55,7 @@ Namespace My
             End Set
         End Property
         
-        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.DefaultSettingValueAttribute("C:\ZALVALIX\ZALVALIX-MAGIC\Converted SWIFT")>  _
         Public Property ConvertSWIFTFolder() As String
