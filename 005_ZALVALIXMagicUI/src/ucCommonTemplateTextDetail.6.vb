@@ -285,7 +285,7 @@ Partial Public Class ucCommonTemplateTextDetail
 
 
             End If
-            ValidateCommonTemplateName()
+            If Not ValidateCommonTemplateName() Then Return False
 
             ' DO NOT ALLOW SAVE IF DUPLICATE NAME EXISTS
             If txtCommonTemplateName.Enabled = True And (File.Exists(Path.Combine(CommonTemplateTextDraftFolder, txtCommonTemplateName.Text) & CommonTemplateFileExtension) Or File.Exists(Path.Combine(CommonTemplateTextFolder, txtCommonTemplateName.Text) & CommonTemplateFileExtension)) Then
