@@ -84,7 +84,7 @@ Public Class frmExcel2DB
         Dim isProceed As Boolean = True
         Try
             If Not File.Exists(SourceFileTextBox.Text.Trim()) Then
-                Dim fileNotFound As String = MsgReader.GetString("E00040010")
+                Throw New MagicException(MsgReader.GetString("E00040010"))
             End If
 
             'Validate all control to refresh errorprovider message
