@@ -361,4 +361,20 @@ Public Class GCMSMTScreenTests
         Assert.Contains(_modalTexts, Function(t) t.Contains("Remittance Amount is required."))
     End Sub
 
+    <Fact>
+    Public Sub Exit_ClosesTheScreenAfterATransactionWasKeyed()
+        Dim screen As frmGCMSMTBase = OpenScreen()
+        ' Shown, as Mono validates on close only then; OpenScreen did the work of Load.
+        GetType(Form).GetEvent("Load").RemoveEventHandler(screen, [Delegate].CreateDelegate(GetType(EventHandler), screen, "frmGCMSMTBase_Load"))
+        screen.Show()
+        Part(Of Button)(MainMenu(screen), "btnMainCreate").PerformClick()
+        EnterTransaction(screen, "REF001", "100.00")
+        Part(Of Button)(TransList(screen), "btnSave").PerformClick()
+        Part(Of Button)(TransList(screen), "btnBack").PerformClick()
+
+        Part(Of Button)(MainMenu(screen), "btnMainExit").PerformClick()
+
+        Assert.True(screen.IsDisposed, String.Join(" // ", _modalTexts))
+    End Sub
+
 End Class

@@ -85,6 +85,10 @@ Partial Public Class ucGCMSMTTransDetail
         BeneficiaryAccNoAndNameComboBox.ValueMember = "AccountNoAndName"
         BeneficiaryAccNoAndNameComboBox.DataSource = PBeneficiaryCustDTBindingSource
 
+        ' With nothing selected, a combo gives back Nothing, not DBNull, to its String property.
+        For Each combo As ComboBox In New ComboBox() {TemplateIDComboBox, SettlementAccNoAndNameComboBox, SectorSelectionComboBox, CurrencyComboBox, ExchangeMethodComboBox, IntermediaryBankAndBranchComboBox, BeneficiaryBankAndBranchComboBox, BeneficiaryAccNoAndNameComboBox, BankChargesComboBox, ChargesAccNoAndNameComboBox}
+            combo.DataBindings("SelectedValue").DataSourceNullValue = Nothing
+        Next
     End Sub
 
     ''' <summary>
