@@ -448,6 +448,20 @@ Public Class UnstructuredScreenTests
     End Sub
 
     <Fact>
+    Public Sub FixedWidthDefinition_NewColumnAfterTheIdentifierWasRenamed()
+        Dim editor As frmMA5003 = OpenEditor(NewDraft(WriteSource("renamed.txt", "DTL ACC001 00100.50")), Nothing)
+        Part(Of Button)(editor, "btnNewIdentifier").PerformClick()
+        Part(Of TextBox)(Part(Of Object)(editor, "UcTextEditor1"), "patternTextBox").Text = "DTL"
+        Part(Of TextBox)(Part(Of Object)(editor, "UcIdentifierProperty1"), "IdNoTextBox").Text = "DETAIL"
+
+        Part(Of Button)(editor, "btnNewColumn").PerformClick()
+
+        Assert.Equal("DETAIL", editor.unstructuredFileConverter.ColumnCollection.Single().IDNo)
+        Assert.True(editor.CloseEditing())
+        Assert.Empty(_modalTexts)
+    End Sub
+
+    <Fact>
     Public Sub DelimitedDefinition_GridEditorMakesTheColumns()
         Dim source As String = WriteSource("transfers.csv", "DTL,ACC001,100.50", "DTL,ACC002,200")
         Dim converter As UnstructuredFileConverter.UnstructuredFileConverter = NewDraft(source, "Delimited File")

@@ -364,7 +364,10 @@ Public Class frmMA5003
     End Sub
 
     Public Sub CreateNewColumn(ByVal idNo As String)
+        ' CloseEditing may rename the identifier: the column takes its name after that.
+        Dim owner As Identifier = FindIdentifier(idNo)
         If Not CloseEditing() Then Exit Sub
+        If owner IsNot Nothing Then idNo = owner.IDNo
 
         Dim bColumn As New Column
         With bColumn
