@@ -385,6 +385,28 @@ Public Class ConvertTests
     End Sub
 
     <Fact>
+    Public Sub TextConversion_AShortSettlementAccountIsRefusedWithTheErrorsMessage()
+        Dim template As String = "Short Account"
+        SaveTextTemplate(template)
+        Dim source As String = Path.Combine(Root, "short-account.txt")
+        File.WriteAllLines(source, {"12345,USD,100.50,REF005,JOHN TAN,BEN"})
+        Dim output As String = Path.Combine(Root, "short-out")
+        Directory.CreateDirectory(output)
+        Using answers As New DialogAnswerer(AddressOf ConvertAnswers)
+            Dim screen As Form = OpenTextScreen(template, source, output)
+            Try
+                PreviewAndConvert(screen, "btnPreview")
+                answers.AssertSaw("cannot be converted as there are errors")
+                Assert.Empty(Directory.GetFiles(output))
+            Finally
+                CloseForm(screen)
+                CloseForm(DefaultForm("frmPreview"))
+                File.Delete(LogFile("ConvertCommon.log"))
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub GcmsHashing_ShowsTheSourceHashAndWritesTheOutputHash()
         Dim template As String = "Hashed Payments"
         SaveTextTemplate(template)
