@@ -588,6 +588,28 @@ Public Class TemplateScreenTests
     End Sub
 
     <Fact>
+    Public Sub TextTemplate_NameWithSlashIsRefusedOnSaveAsDraft()
+        Dim master As String = MakeMasterTemplate("CWS", "Beneficiary Name", "Amount")
+        Using answers As New ModalAnswerer(Function(t) "OK")
+            Dim frm = OpenForm(Of frmCommonTemplateText)()
+            Try
+                Dim detail As Control = Ctl(Of Control)(frm, "UcCommonTemplateTextDetail1")
+                Click(Ctl(Of Control)(frm, "UcCommonTemplateTextView1"), "btnNew")
+                Type(Ctl(Of TextBox)(detail, "txtCommonTemplateName"), "Pay/roll")
+                ChooseMaster(detail, "cboOutputTemplate", master)
+
+                Click(detail, "btnSaveAsDraft")
+
+                Assert.True(answers.SawText("Common Template Name cannot contain special characters"), String.Join(" / ", answers.Seen))
+                Assert.True(detail.Visible)
+                Assert.Empty(Directory.GetFiles(CommonTemplateModule.CommonTemplateTextDraftFolder, "Pay*", SearchOption.AllDirectories))
+            Finally
+                frm.Dispose()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TextTemplate_PreviewShowsTheMappedSampleRows()
         Dim master As String = MakeMasterTemplate("CARROTCustomer", "Account No", "Currency", "Reconciliation Pattern ID", "Alias")
         Dim sample As String = Path.Combine(Root, Unique("payees") & ".txt")
