@@ -305,7 +305,7 @@ Public Class ConvertTests
         File.WriteAllLines(source, {"12345,USD,100.50,REF005,JOHN TAN,BEN"})
         Dim output As String = Path.Combine(Root, "short-out")
         Directory.CreateDirectory(output)
-        Using answers As New DialogAnswerer(AddressOf ConvertAnswers)
+        Using answers As New ModalAnswerer(AddressOf ConvertAnswers)
             Dim screen As Form = OpenTextScreen(template, source, output)
             Try
                 PreviewAndConvert(screen, "btnPreview")

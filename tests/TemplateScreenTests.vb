@@ -525,9 +525,9 @@ Public Class TemplateScreenTests
         Using answers As New ModalAnswerer(Function(t) "OK")
             Dim frm = OpenForm(Of frmCommonTemplateText)()
             Try
-                Dim detail As Control = Ctl(Of Control)(frm, "UcCommonTemplateTextDetail1")
-                Click(Ctl(Of Control)(frm, "UcCommonTemplateTextView1"), "btnNew")
-                Type(Ctl(Of TextBox)(detail, "txtCommonTemplateName"), "Pay/roll")
+                Dim detail As Control = Find(Of Control)(frm, "UcCommonTemplateTextDetail1")
+                Click(Find(Of Control)(frm, "UcCommonTemplateTextView1"), "btnNew")
+                Type(Find(Of TextBox)(detail, "txtCommonTemplateName"), "Pay/roll")
                 ChooseMaster(detail, "cboOutputTemplate", master)
 
                 Click(detail, "btnSaveAsDraft")
