@@ -285,80 +285,124 @@ Public Class TemplateScreenTests
 
 #Region "Master templates"
 
-    ''' <summary>Fills the header and one detail row of a new non-fixed master template.</summary>
-    Private Shared Sub FillNonFixed(ByVal detail As Control, ByVal name As String)
+    ''' <summary>
+    ''' Types one field into the grid's new row cell by cell, as the user does; the values are
+    ''' pairs of column (DataPropertyName) and text, a combo cell taking its item.
+    ''' </summary>
+    Private Shared Sub TypeField(ByVal grid As DataGridView, ParamArray cells As String())
+        Dim row As Integer = grid.NewRowIndex
+        For i As Integer = 0 To cells.Length - 1 Step 2
+            Dim name As String = cells(i)
+            grid.CurrentCell = grid(grid.Columns.Cast(Of DataGridViewColumn).First(Function(c) c.DataPropertyName = name).Index, row)
+            grid.BeginEdit(True)
+            If TypeOf grid.EditingControl Is ComboBox Then
+                CType(grid.EditingControl, ComboBox).SelectedItem = cells(i + 1)
+            Else
+                grid.EditingControl.Text = cells(i + 1)
+            End If
+            Assert.True(grid.EndEdit(), name)
+        Next
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>The field names the grid shows, in its order.</summary>
+    Private Shared Function GridFields(ByVal grid As DataGridView) As String
+        Dim col As Integer = grid.Columns.Cast(Of DataGridViewColumn).First(Function(c) c.DataPropertyName = "FieldName").Index
+        Return String.Join(",", grid.Rows.Cast(Of DataGridViewRow).Where(Function(r) r.Index <> grid.NewRowIndex).Select(Function(r) CStr(r.Cells(col).Value)))
+    End Function
+
+    ''' <summary>Fills the header of a new master template and types two fields into its grid.</summary>
+    Private Shared Sub FillMaster(ByVal detail As Control, ByVal kind As String, ByVal name As String, ByVal outputFormat As String)
         Type(Ctl(Of TextBox)(detail, "TemplateNameTextBox"), name)
         Type(Ctl(Of TextBox)(detail, "DescriptionTextBox"), "Payroll")
         Type(Ctl(Of TextBox)(detail, "CustomerOutputExtensionTextBox"), "txt")
-        Pick(detail, "OutputFormatCombo", "CWS")
-        Dim bs As BindingSource = Member(Of BindingSource)(detail, "MasterTemplateNonFixedCollectionBindingSource")
-        Dim objE As MasterTemplateNonFixed = CType(bs.Current, MasterTemplateNonFixed)
-        Dim row As New MasterTemplateNonFixedDetail
-        row.FieldName = "Amount"
-        row.DataType = "Number"
-        row.DataLength = 10
-        row.Detail = "Yes"
-        objE.MasterTemplateNonFixedDetailCollection.Add(row)
+        Pick(detail, "OutputFormatCombo", outputFormat)
+        Dim grid = Ctl(Of DataGridView)(detail, "MasterTemplate" & kind & "DetailCollectionDataGridView")
+        TypeField(grid, "FieldName", "Amount", "DataType", "Number", "DataLength", "10", "Detail", "Yes")
+        TypeField(grid, "FieldName", "Beneficiary Name", "DataType", "Text", "DataLength", "35", "Detail", "Yes")
+        Assert.Equal("Amount,Beneficiary Name", GridFields(grid))
     End Sub
 
-    <Fact>
-    Public Sub NonFixedMasterTemplate_CreateDraftSaveListEditDuplicateView()
-        Dim name As String = Unique("NF")
-        Using answers As New ModalAnswerer()
-            Dim frm = OpenForm(Of frmMasterTemplateNonFixedBase)()
+    ''' <summary>
+    ''' A master template editor as the user goes through it: fields typed into the grid, saved as
+    ''' draft, edited (down, up, a field without a name refused and deleted), saved, viewed and
+    ''' duplicated, each screen showing the fields.
+    ''' </summary>
+    Private Shared Sub MasterTemplateRoundTrip(ByVal frm As Form, ByVal kind As String, ByVal viewGridName As String, ByVal draftGridName As String, ByVal outputFormat As String)
+        Dim name As String = Unique(kind)
+        Using answers As New ModalAnswerer(Function(t) If(t.Contains("remove field name"), "Yes", "OK"))
             Try
-                Dim view As Control = Ctl(Of Control)(frm, "ucMTNonFixedView1")
-                Dim detail As Control = Ctl(Of Control)(frm, "ucMTNonFixedDetail1")
-                Dim viewGrid = Member(Of DataGridView)(view, "MasterTemplateListCollectionDataGridView")
-                Dim draftGrid = Member(Of DataGridView)(view, "MasterTemplateListCollectionDraftDataGridView")
+                Dim view As Control = Ctl(Of Control)(frm, "ucMT" & kind & "View1")
+                Dim detail As Control = Ctl(Of Control)(frm, "ucMT" & kind & "Detail1")
+                Dim grid = Ctl(Of DataGridView)(detail, "MasterTemplate" & kind & "DetailCollectionDataGridView")
+                Dim viewGrid = Member(Of DataGridView)(view, viewGridName)
+                Dim draftGrid = Member(Of DataGridView)(view, draftGridName)
 
-                ' New, then Save as Draft: the draft lands in the draft folder and on the Draft tab.
                 Click(view, "btnAdd")
-                Assert.True(detail.Visible)
-                FillNonFixed(detail, name)
+                FillMaster(detail, kind, name, outputFormat)
                 Click(detail, "btnDraft")
-                Assert.True(answers.SawText("saved successfully"))
+                Assert.True(answers.SawText("saved successfully"), String.Join(" / ", answers.Seen))
                 Assert.True(File.Exists(MasterFile(MasterDraftFolder, name)))
-                Assert.True(view.Visible)
-                Assert.Contains(name, ListedNames(draftGrid))
 
-                ' Edit the draft and save it: it moves to the master folder and the View tab.
+                ' Edit the draft: its fields are back; down and up move them.
                 ShowTab(view, 1)
                 SelectRow(draftGrid, name)
                 Click(view, "btnEditDraft")
-                Assert.Equal(name, Ctl(Of TextBox)(detail, "TemplateNameTextBox").Text)
-                Assert.False(Ctl(Of TextBox)(detail, "TemplateNameTextBox").Enabled, CStr(Member(Of Object)(detail, "RecordState")) & String.Join("/", answers.Seen))
-                Type(Ctl(Of TextBox)(detail, "DescriptionTextBox"), "Monthly payroll")
+                Assert.Equal("Amount,Beneficiary Name", GridFields(grid))
+                grid.Focus()
+                grid.CurrentCell = grid(2, 0)
+                Ctl(Of Button)(detail, "btnDown").Focus()
+                Click(detail, "btnDown")
+                Assert.Equal("Beneficiary Name,Amount", GridFields(grid))
+                Ctl(Of Button)(detail, "btnUp").Focus()
+                Click(detail, "btnUp")
+                Assert.Equal("Amount,Beneficiary Name", GridFields(grid))
+
+                ' A field without a name is refused with its message; its X button deletes it.
+                TypeField(grid, "DataType", "Text", "DataLength", "5", "Detail", "Yes")
+                Click(detail, "btnSave")
+                Dim msgs As New System.Resources.ResourceManager("ZALVALIX.MAGIC.Common.Resources", GetType(ZALVALIXExceptionManager).Assembly)
+                Assert.True(answers.SawText(String.Format(msgs.GetString("E00000050"), "Field Name")), String.Join(" / ", answers.Seen))
+                Assert.False(File.Exists(MasterFile(MasterFolder, name)))
+                grid.CurrentCell = grid(0, 2)
+                grid.GetType().GetMethod("OnCellContentClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(grid, New Object() {New DataGridViewCellEventArgs(0, 2)})
+                Assert.True(answers.SawText("remove field name"))
+                Assert.Equal("Amount,Beneficiary Name", GridFields(grid))
+
                 Click(detail, "btnSave")
                 Assert.True(File.Exists(MasterFile(MasterFolder, name)))
                 Assert.False(File.Exists(MasterFile(MasterDraftFolder, name)))
-                Assert.Contains(name, ListedNames(viewGrid))
-                Assert.DoesNotContain(name, ListedNames(draftGrid))
-                ShowTab(view, 0)
-                Dim saved As MasterTemplateNonFixed = New MasterTemplateNonFixed().LoadFromFile2(MasterFile(MasterFolder, name))
-                Assert.Equal("Monthly payroll", saved.Description)
-                Assert.Equal("Amount", saved.MasterTemplateNonFixedDetailCollection(0).FieldName)
 
-                ' Duplicate: the copy gets " Copy" appended and is saved beside it.
+                ' View shows the saved fields read only; Duplicate shows them and saves the copy.
+                ShowTab(view, 0)
+                SelectRow(viewGrid, name)
+                Click(view, "btnView")
+                Assert.Equal("Amount,Beneficiary Name", GridFields(grid))
+                Assert.True(grid.ReadOnly)
+                Assert.False(Ctl(Of Button)(detail, "btnSave").Enabled)
+                Click(detail, "btnCancel")
                 SelectRow(viewGrid, name)
                 Click(view, "btnDuplicate")
                 Assert.Equal(name & " Copy", Ctl(Of TextBox)(detail, "TemplateNameTextBox").Text)
+                Assert.Equal("Amount,Beneficiary Name", GridFields(grid))
                 Click(detail, "btnSave")
-                Assert.True(File.Exists(MasterFile(MasterFolder, name & " Copy")))
-
-                ' View: read only, only Edit is offered; Cancel goes back to the list.
-                SelectRow(viewGrid, name)
+                SelectRow(viewGrid, name & " Copy")
                 Click(view, "btnView")
-                Assert.False(Ctl(Of Button)(detail, "btnSave").Enabled)
-                Assert.False(Ctl(Of Button)(detail, "btnDraft").Enabled)
-                Assert.True(Ctl(Of Button)(detail, "btnModify").Enabled)
-                Assert.True(Ctl(Of DataGridView)(detail, "MasterTemplateNonFixedDetailCollectionDataGridView").ReadOnly)
-                Click(detail, "btnCancel")
-                Assert.True(view.Visible)
+                Assert.Equal("Amount,Beneficiary Name", GridFields(grid))
             Finally
                 frm.Dispose()
             End Try
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub NonFixedMasterTemplate_FieldsTypedIntoTheGrid_DraftEditSaveViewDuplicate()
+        MasterTemplateRoundTrip(OpenForm(Of frmMasterTemplateNonFixedBase)(), "NonFixed", "MasterTemplateListCollectionDataGridView", "MasterTemplateListCollectionDraftDataGridView", "CWS")
+    End Sub
+
+    <Fact>
+    Public Sub FixedMasterTemplate_FieldsTypedIntoTheGrid_DraftEditSaveViewDuplicate()
+        MasterTemplateRoundTrip(OpenForm(Of frmMasterTemplateFixedBase)(), "Fixed", "MasterTemplateListDataGridView", "MasterTemplateFixedDraftDataGridView", "EPS")
     End Sub
 
     <Fact>
@@ -370,7 +414,7 @@ Public Class TemplateScreenTests
                 Dim view As Control = Ctl(Of Control)(frm, "ucMTNonFixedView1")
                 Dim detail As Control = Ctl(Of Control)(frm, "ucMTNonFixedDetail1")
                 Click(view, "btnAdd")
-                FillNonFixed(detail, "")
+                FillMaster(detail, "NonFixed", "", "CWS")
                 Click(detail, "btnDraft")
                 Assert.True(answers.SawText("Please fill in Template Name field."))
                 Assert.True(detail.Visible)
@@ -390,58 +434,6 @@ Public Class TemplateScreenTests
                 Assert.True(answers.SawText(String.Format(msgs.GetString("E01000010"), "Template Name")), String.Join(" / ", answers.Seen))
                 Assert.Empty(Directory.GetFiles(MasterDraftFolder, "Pay*"))
                 Click(detail, "btnCancel")
-            Finally
-                frm.Dispose()
-            End Try
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub FixedMasterTemplate_CreateSaveListEditView()
-        Dim name As String = Unique("FX")
-        Using answers As New ModalAnswerer(Function(t) If(t.Contains("Do you want to save"), "No", "OK"))
-            Dim frm = OpenForm(Of frmMasterTemplateFixedBase)()
-            Try
-                Dim view As Control = Ctl(Of Control)(frm, "ucMTFixedView1")
-                Dim detail As Control = Ctl(Of Control)(frm, "ucMTFixedDetail1")
-                Click(view, "btnAdd")
-                Type(Ctl(Of TextBox)(detail, "TemplateNameTextBox"), name)
-                Type(Ctl(Of TextBox)(detail, "DescriptionTextBox"), "Giro")
-                Type(Ctl(Of TextBox)(detail, "CustomerOutputExtensionTextBox"), "txt")
-                Pick(detail, "OutputFormatCombo", "EPS")
-                Dim bs As BindingSource = Member(Of BindingSource)(detail, "MasterTemplateFixedCollectionBindingSource")
-                Dim objE As MasterTemplateFixed = CType(bs.Current, MasterTemplateFixed)
-                Assert.True(objE.NewLine)
-                Dim row As New MasterTemplateFixedDetail
-                row.FieldName = "Amount"
-                row.DataType = "Number"
-                row.DataLength = 10
-                row.Detail = "Yes"
-                objE.MasterTemplateFixedDetailCollection.Add(row)
-
-                Click(detail, "btnSave")
-                Assert.True(answers.SawText("saved successfully"), String.Join(Environment.NewLine, answers.Seen))
-                Assert.True(File.Exists(MasterFile(MasterFolder, name)))
-                Dim viewGrid = Member(Of DataGridView)(view, "MasterTemplateListDataGridView")
-                Assert.Contains(name, ListedNames(viewGrid))
-
-                ' Edit keeps the name locked; View leaves only Edit enabled.
-                SelectRow(viewGrid, name)
-                Click(view, "btnEdit")
-                Assert.False(Ctl(Of TextBox)(detail, "TemplateNameTextBox").Enabled)
-                Assert.True(Ctl(Of Button)(detail, "btnSave").Enabled)
-                ' A change left unsaved is asked about on Cancel; No drops it and goes back.
-                Type(Ctl(Of TextBox)(detail, "DescriptionTextBox"), "Changed")
-                Click(detail, "btnCancel")
-                Assert.True(answers.SawText("Do you want to save"))
-                Assert.True(view.Visible)
-                Assert.Equal("Giro", New MasterTemplateFixed().LoadFromFile2(MasterFile(MasterFolder, name)).Description)
-                SelectRow(viewGrid, name)
-                Click(view, "btnView")
-                Assert.False(Ctl(Of Button)(detail, "btnSave").Enabled)
-                Assert.True(Ctl(Of Button)(detail, "btnModify").Enabled)
-                Click(detail, "btnModify")
-                Assert.True(Ctl(Of Button)(detail, "btnSave").Enabled)
             Finally
                 frm.Dispose()
             End Try

@@ -81,7 +81,7 @@ Public Class MasterTemplateNonFixedDetailCollection
 #Region "Collection List Changed"
 
     Protected Overrides Sub OnListChanged(ByVal e As ListChangedEventArgs)
-
+        MyBase.OnListChanged(e)
     End Sub
 
 #End Region

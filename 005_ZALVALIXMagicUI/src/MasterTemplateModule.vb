@@ -42,8 +42,8 @@ Module MasterTemplateModule
         If iSelectedRow <> -1 Then            'if selection exists
 
 
-            ' Snapshot of the moving row. Nothing or empty cells become "", and every value is
-            ' written back as a string.
+            ' Snapshot of the moving row for top and bottom. Nothing or empty cells become "", and
+            ' every value is written back as a string.
             Dim sTmp(DataGridView.Columns.Count - 1) As String
             For j As Integer = 0 To DataGridView.Columns.Count - 1
                 If IsNothingOrEmptyString(DataGridView.Rows(iSelectedRow).Cells(j).Value) Then
@@ -66,8 +66,11 @@ Module MasterTemplateModule
             If ((range = mode.up And iSelectedRow > 0) Or (range = mode.down And iSelectedRow + 1 < DataGridView.Rows.Count - 1)) Then
                 'move by 1 step
                 For col As Integer = 0 To DataGridView.Columns.Count - 1
+                    ' The cell's own value moves, not its text: Mono's grid hands a bound cell's
+                    ' value to the field unconverted, and a text fails on a number field.
+                    Dim value As Object = DataGridView.Rows(iSelectedRow).Cells(col).Value
                     DataGridView.Rows(iSelectedRow).Cells(col).Value = DataGridView.Rows(iNewRow).Cells(col).Value
-                    DataGridView.Rows(iNewRow).Cells(col).Value = sTmp(col)
+                    DataGridView.Rows(iNewRow).Cells(col).Value = value
                 Next
 
                 toSelect(DataGridView, iNewRow)

@@ -62,6 +62,11 @@ Public Class ucMasterTemplateFixedDetail
 
         ' Rebinds from the designer's type placeholder to the live one-item list.
         MasterTemplateFixedCollectionBindingSource.DataSource = lstMaster
+        ' Mono drops the designer's DataMember, so the field grid bound its columns to the template;
+        ' it is bound again once its source holds fields (AddNew and the others put the template's in).
+        MasterTemplateFixedDetailCollectionBindingSource.DataSource = GetType(MasterTemplateFixedDetail)
+        MasterTemplateFixedDetailCollectionDataGridView.DataSource = Nothing
+        MasterTemplateFixedDetailCollectionDataGridView.DataSource = MasterTemplateFixedDetailCollectionBindingSource
 
         ' Cells enter edit as soon as they get focus, so EditingControlShowing fires on every
         ' move.
@@ -252,6 +257,19 @@ Public Class ucMasterTemplateFixedDetail
             Else
                 RemoveHandler tb.KeyPress, AddressOf IntegerTextBox_KeyPress
             End If
+        End If
+
+    End Sub
+
+    Private Sub MasterTemplateFixedDetailCollectionDataGridView_CellEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles MasterTemplateFixedDetailCollectionDataGridView.CellEnter
+
+        ' Mono's grid, adding from its own new row, adds two fields and drops the typing: the
+        ' field is added here and the cell moved onto it, with the new row off meanwhile.
+        If e.RowIndex = MasterTemplateFixedDetailCollectionDataGridView.NewRowIndex AndAlso Type.GetType("Mono.Runtime") IsNot Nothing Then
+            MasterTemplateFixedDetailCollectionDataGridView.AllowUserToAddRows = False
+            MasterTemplateFixedDetailCollectionBindingSource.AddNew()
+            MasterTemplateFixedDetailCollectionDataGridView.CurrentCell = MasterTemplateFixedDetailCollectionDataGridView.Item(e.ColumnIndex, e.RowIndex)
+            MasterTemplateFixedDetailCollectionDataGridView.AllowUserToAddRows = True
         End If
 
     End Sub
@@ -454,6 +472,7 @@ Public Class ucMasterTemplateFixedDetail
 
             Dim objE As MasterTemplateFixed = New MasterTemplateFixed().LoadFromFile2(fileName)
             lstMaster.Add(objE)
+            MasterTemplateFixedDetailCollectionBindingSource.DataSource = objE.MasterTemplateFixedDetailCollection
 
             ' Append the text to designate copy. Then validate
             objE.TemplateName &= " Copy"
@@ -488,6 +507,7 @@ Public Class ucMasterTemplateFixedDetail
 
             Dim objE As MasterTemplateFixed = New MasterTemplateFixed().LoadFromFile2(fileName)
             lstMaster.Add(objE)
+            MasterTemplateFixedDetailCollectionBindingSource.DataSource = objE.MasterTemplateFixedDetailCollection
 
             objE.Validate()
 
@@ -514,6 +534,7 @@ Public Class ucMasterTemplateFixedDetail
 
             Dim objE As MasterTemplateFixed = New MasterTemplateFixed().LoadFromFile2(fileName)
             lstMaster.Add(objE)
+            MasterTemplateFixedDetailCollectionBindingSource.DataSource = objE.MasterTemplateFixedDetailCollection
 
             objE.Validate()
 
@@ -554,6 +575,7 @@ Public Class ucMasterTemplateFixedDetail
         MasterTemplateFixedDetailCollectionDataGridView.AllowUserToAddRows = False
         lstMaster.Clear()
         lstMaster.Add(objE)
+        MasterTemplateFixedDetailCollectionBindingSource.DataSource = objE.MasterTemplateFixedDetailCollection
 
         ' Set button state
         ButtonState(_recordState)

@@ -90,6 +90,11 @@ Public Class ucMasterTemplateNonFixedDetail
 
         ' Rebinds from the designer's type placeholder to the live one-item list.
         MasterTemplateNonFixedCollectionBindingSource.DataSource = lstMaster
+        ' Mono drops the designer's DataMember, so the field grid bound its columns to the template;
+        ' it is bound again once its source holds fields (AddNew and the others put the template's in).
+        MasterTemplateNonFixedDetailCollectionBindingSource.DataSource = GetType(MasterTemplateNonFixedDetail)
+        MasterTemplateNonFixedDetailCollectionDataGridView.DataSource = Nothing
+        MasterTemplateNonFixedDetailCollectionDataGridView.DataSource = MasterTemplateNonFixedDetailCollectionBindingSource
 
         ' Cells enter edit as soon as they get focus, so EditingControlShowing fires on every
         ' move.
@@ -284,6 +289,19 @@ Public Class ucMasterTemplateNonFixedDetail
 
     End Sub
 
+    Private Sub MasterTemplateNonFixedDetailCollectionDataGridView_CellEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles MasterTemplateNonFixedDetailCollectionDataGridView.CellEnter
+
+        ' Mono's grid, adding from its own new row, adds two fields and drops the typing: the
+        ' field is added here and the cell moved onto it, with the new row off meanwhile.
+        If e.RowIndex = MasterTemplateNonFixedDetailCollectionDataGridView.NewRowIndex AndAlso Type.GetType("Mono.Runtime") IsNot Nothing Then
+            MasterTemplateNonFixedDetailCollectionDataGridView.AllowUserToAddRows = False
+            MasterTemplateNonFixedDetailCollectionBindingSource.AddNew()
+            MasterTemplateNonFixedDetailCollectionDataGridView.CurrentCell = MasterTemplateNonFixedDetailCollectionDataGridView.Item(e.ColumnIndex, e.RowIndex)
+            MasterTemplateNonFixedDetailCollectionDataGridView.AllowUserToAddRows = True
+        End If
+
+    End Sub
+
 
 #End Region
 
@@ -455,6 +473,7 @@ Public Class ucMasterTemplateNonFixedDetail
 
             Dim objE As MasterTemplateNonFixed = New MasterTemplateNonFixed().LoadFromFile2(fileName)
             lstMaster.Add(objE)
+            MasterTemplateNonFixedDetailCollectionBindingSource.DataSource = objE.MasterTemplateNonFixedDetailCollection
 
             ' Append the text to designate copy. Then validate
             objE.TemplateName &= " Copy"
@@ -489,6 +508,7 @@ Public Class ucMasterTemplateNonFixedDetail
 
             Dim objE As MasterTemplateNonFixed = New MasterTemplateNonFixed().LoadFromFile2(fileName)
             lstMaster.Add(objE)
+            MasterTemplateNonFixedDetailCollectionBindingSource.DataSource = objE.MasterTemplateNonFixedDetailCollection
 
             objE.Validate()
 
@@ -515,6 +535,7 @@ Public Class ucMasterTemplateNonFixedDetail
 
             Dim objE As MasterTemplateNonFixed = New MasterTemplateNonFixed().LoadFromFile2(fileName)
             lstMaster.Add(objE)
+            MasterTemplateNonFixedDetailCollectionBindingSource.DataSource = objE.MasterTemplateNonFixedDetailCollection
 
             objE.Validate()
 
@@ -554,6 +575,7 @@ Public Class ucMasterTemplateNonFixedDetail
         MasterTemplateNonFixedDetailCollectionDataGridView.AllowUserToAddRows = False
         lstMaster.Clear()
         lstMaster.Add(objE)
+        MasterTemplateNonFixedDetailCollectionBindingSource.DataSource = objE.MasterTemplateNonFixedDetailCollection
 
         ' Set button state
         ButtonState(_recordState)
