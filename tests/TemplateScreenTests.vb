@@ -452,6 +452,48 @@ Public Class TemplateScreenTests
 
 #Region "SWIFT templates"
 
+    ''' <summary>
+    ''' Drags a source field onto a bank field in the Map tab of a Text or SWIFT editor: the source
+    ''' grid's MouseDown starts the drag with the row under the mouse, and the drop lands on the
+    ''' bank field's row.
+    ''' </summary>
+    Private Shared Sub DragToBank(ByVal detail As Control, ByVal sourceField As String, ByVal bankField As String)
+        Ctl(Of TabControl)(detail, "tabDetail").SelectedIndex = 1
+        Application.DoEvents()
+        Dim source As DataGridView = Ctl(Of DataGridView)(detail, "dgvSource")
+        Dim bank As DataGridView = Ctl(Of DataGridView)(detail, "dgvBank")
+        Dim from As DataGridViewRow = source.Rows.Cast(Of DataGridViewRow).First(Function(r) sourceField.Equals(r.Cells(1).Value))
+        Dim onto As DataGridViewRow = bank.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(0).Value).EndsWith("]" & bankField))
+        Dim pressed As Drawing.Rectangle = source.GetRowDisplayRectangle(from.Index, False)
+        Dim data As New DataObject(String.Format("SourceFields;{0}", source.HitTest(pressed.X + 5, pressed.Y + 5).RowIndex))
+        Dim target As Drawing.Rectangle = bank.GetRowDisplayRectangle(onto.Index, False)
+        Dim drop As Drawing.Point = bank.PointToScreen(New Drawing.Point(target.X + 5, target.Y + 5))
+        Dim raise As MethodInfo = GetType(Control).GetMethod("OnDragDrop", BindingFlags.Instance Or BindingFlags.NonPublic)
+        raise.Invoke(bank, New Object() {New DragEventArgs(data, 0, drop.X, drop.Y, DragDropEffects.Copy, DragDropEffects.Copy)})
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>Types the source and bank value of a bank field into its row of the Translation grid.</summary>
+    Private Shared Sub TypeTranslation(ByVal detail As Control, ByVal bankField As String, ByVal sourceValue As String, ByVal bankValue As String)
+        Ctl(Of TabControl)(detail, "tabDetail").SelectedIndex = 2
+        Application.DoEvents()
+        Dim grid As DataGridView = Ctl(Of DataGridView)(detail, "dgvTranslator")
+        Dim row As DataGridViewRow = grid.Rows.Cast(Of DataGridViewRow).First(Function(r) bankField.Equals(r.Cells(1).Value))
+        For Each typed As Tuple(Of Integer, String) In {Tuple.Create(2, sourceValue), Tuple.Create(3, bankValue)}
+            grid.CurrentCell = row.Cells(typed.Item1)
+            grid.BeginEdit(True)
+            grid.EditingControl.Text = typed.Item2
+            grid.EndEdit()
+        Next
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>What Edit or View shows: each bank field with its mapped fields, then each translation.</summary>
+    Private Shared Function ShownMapping(ByVal detail As Control) As String
+        Dim rows = Function(grid As String, cells As Integer()) String.Join(" / ", Ctl(Of DataGridView)(detail, grid).Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).Select(Function(r) String.Join(" ", cells.Select(Function(i) CStr(r.Cells(i).FormattedValue)))))
+        Return rows("dgvBank", {0, 1}) & " | " & rows("dgvTranslator", {1, 2, 3})
+    End Function
+
     <Fact>
     Public Sub SwiftTemplate_FromSampleMtFile_SeparatesFieldsAndSavesDraft()
         Dim master As String = MakeMasterTemplate("CWS", "Transaction Reference", "Amount", "Beneficiary Name")
@@ -501,9 +543,9 @@ Public Class TemplateScreenTests
 
     <Fact>
     Public Sub TextTemplate_FromDelimitedSample_MapsSavesListsEnablesAndDisables()
-        Dim master As String = MakeMasterTemplate("CWS", "Beneficiary Name", "Amount")
+        Dim master As String = MakeMasterTemplate("CWS", "Beneficiary Name", "Amount", "Currency")
         Dim sample As String = Path.Combine(Root, Unique("payees") & ".txt")
-        File.WriteAllLines(sample, {"Name,Amount", "John Smith,100.00", "Mary Jones,250.50"})
+        File.WriteAllLines(sample, {"Name,Amount,Currency", "John Smith,100.00,Dollar", "Mary Jones,250.50,Dollar"})
         Dim name As String = Unique("TX")
         Using answers As New ModalAnswerer(Function(t) "Yes")
             Dim frm = OpenForm(Of frmCommonTemplateText)()
@@ -528,16 +570,18 @@ Public Class TemplateScreenTests
                 Type(Ctl(Of TextBox)(detail, "txtSampleRow"), "2")
 
                 Click(detail, "btnRetrieve")
-                Assert.Equal("John Smith,100.00", Ctl(Of TextBox)(detail, "txtSampleRowData").Text)
+                Assert.Equal("John Smith,100.00,Dollar", Ctl(Of TextBox)(detail, "txtSampleRowData").Text)
                 Click(detail, "btnSeparate")
                 Dim model As CommonTemplateTextDetail = Member(Of CommonTemplateTextDetail)(detail, "_dataModel")
-                Assert.True(model.MapSourceFields.Count = 2, String.Join(" / ", answers.Seen))
-                Assert.Equal(2, model.MapBankFields.Count)
+                Assert.True(model.MapSourceFields.Count = 3, String.Join(" / ", answers.Seen))
+                Assert.Equal(3, model.MapBankFields.Count)
 
-                ' Drag each source field onto its bank field.
-                Dim doMapping As MethodInfo = detail.GetType().GetMethod("DoMapping", BindingFlags.Instance Or BindingFlags.NonPublic)
-                doMapping.Invoke(detail, New Object() {0, 0})
-                doMapping.Invoke(detail, New Object() {1, 1})
+                DragToBank(detail, "Field 1", "Beneficiary Name")
+                DragToBank(detail, "Field 2", "Amount")
+                DragToBank(detail, "Field 3", "Currency")
+                TypeTranslation(detail, "Currency", "Dollar", "USD-2")
+                Dim shown As String = ShownMapping(detail)
+                Assert.Equal("[O][D]Beneficiary Name Field 1 / [O][D]Amount Field 2 / [O][D]Currency Field 3 | Currency Dollar USD-2", shown)
 
                 Click(detail, "btnSaveAsDraft")
                 Dim draft As String = Path.Combine(CommonTemplateModule.CommonTemplateTextDraftFolder, name & HelperModule.GetCommonTemplateFileExtension)
@@ -545,7 +589,8 @@ Public Class TemplateScreenTests
                 Assert.True(view.Visible)
                 Dim saved As CommonTemplateTextDetail = CommonTemplateTextDetail.LoadFromFile2(draft)
                 Assert.Equal(master, saved.OutputTemplateName)
-                Assert.Equal(2, saved.MapBankFields.Count)
+                Assert.Equal("Field 2", saved.MapBankFields(1).MappedSourceFields(0).SourceFieldName)
+                Assert.Equal("USD-2", saved.TranslatorSettings.Cast(Of TranslatorSetting).Single(Function(t) t.CustomerValue = "Dollar").BankValue)
 
                 ' Edit the draft, untick Enabled and save: it moves to the View tab as disabled,
                 ' and the convert screens no longer offer it.
@@ -554,6 +599,7 @@ Public Class TemplateScreenTests
                 Assert.Contains(name, ListedTemplates(draftGrid))
                 SelectRow(draftGrid, name)
                 Click(view, "btnEditDraft")
+                Assert.Equal(shown, ShownMapping(detail))
                 Dim enabled As CheckBox = Ctl(Of CheckBox)(detail, "chkEnable")
                 enabled.Checked = False
                 For Each b As Binding In enabled.DataBindings
@@ -581,6 +627,7 @@ Public Class TemplateScreenTests
                 SelectRow(viewGrid, name)
                 Click(view, "btnView")
                 Assert.False(Ctl(Of Button)(detail, "btnSave").Enabled)
+                Assert.Equal(shown, ShownMapping(detail))
             Finally
                 frm.Dispose()
             End Try

@@ -502,6 +502,18 @@ Partial Public Class ucCommonTemplateTextDetail
         objRowsourceFields = New MapSourceFieldCollection()
         objLookupSourceFields = New MapBankFieldCollection
 
+        ' The Map and Translation grids show the current template's own lists.
+        bindingSrcMapSourceFieldCollection.DataSource = _dataModel.MapSourceFields
+        bindingSrcMapBankFieldCollection.DataSource = _dataModel.MapBankFields
+        bindingSrcTranslatorSettingCollection.DataSource = _dataModel.TranslatorSettings
+        bindingSrcTanslateBankField.DataSource = _dataModel.MapBankFields
+        dgvSource.DataMember = ""
+        dgvSource.DataSource = bindingSrcMapSourceFieldCollection
+        dgvBank.DataMember = ""
+        dgvBank.DataSource = bindingSrcMapBankFieldCollection
+        dgvTranslator.DataMember = ""
+        dgvTranslator.DataSource = bindingSrcTranslatorSettingCollection
+
 
         ' With record types, only P-Field entries are offered. They are copied into one new
         ' collection that all five binding sources share, so edits to these copies do not reach
