@@ -495,8 +495,8 @@ Public Class TemplateScreenTests
     End Function
 
     <Fact>
-    Public Sub SwiftTemplate_FromSampleMtFile_SeparatesFieldsAndSavesDraft()
-        Dim master As String = MakeMasterTemplate("CWS", "Transaction Reference", "Amount", "Beneficiary Name")
+    Public Sub SwiftTemplate_FromSampleMtFile_MapsTranslatesSavesEditsAndViews()
+        Dim master As String = MakeMasterTemplate("CWS", "Transaction Reference", "Amount", "Currency")
         Dim mt As String = Path.Combine(Root, Unique("sample") & ".txt")
         File.WriteAllLines(mt, {":20:REF0001", ":32A:091231USD1000,00", ":50:ORDERING CUSTOMER", ":59:/123456789", "BENEFICIARY NAME", ":71A:OUR", "-"})
         Dim name As String = Unique("SW")
@@ -525,12 +525,33 @@ Public Class TemplateScreenTests
                 Assert.True(model.MapSourceFields.Count > 0, String.Join(" / ", answers.Seen))
                 Assert.Equal(3, model.MapBankFields.Count)
 
+                DragToBank(detail, "20-1", "Transaction Reference")
+                DragToBank(detail, "32A-3", "Amount")
+                DragToBank(detail, "32A-2", "Currency")
+                TypeTranslation(detail, "Currency", "USD", "USD-2")
+                Dim shown As String = ShownMapping(detail)
+                Assert.Equal("[O][D]Transaction Reference 20-1 / [O][D]Amount 32A-3 / [O][D]Currency 32A-2 | Currency USD USD-2", shown)
+
                 Click(detail, "btnSaveAsDraft")
                 Dim draft As String = Path.Combine(CommonTemplateModule.SwiftDraftFolder, name & HelperModule.GetCommonTemplateFileExtension)
                 Assert.True(File.Exists(draft), String.Join(" / ", answers.Seen))
                 Assert.True(view.Visible)
                 Assert.Equal(master, SwiftTemplate.LoadFromFile2(draft).OutputTemplateName)
-                Assert.Contains(name, ListedTemplates(Member(Of DataGridView)(view, "dgvDraft"), "SwiftTemplate"))
+                Dim draftGrid As DataGridView = Member(Of DataGridView)(view, "dgvDraft")
+                Assert.Contains(name, ListedTemplates(draftGrid, "SwiftTemplate"))
+
+                ' Edit the draft and save it; Edit and View show the mapping and the translation.
+                SelectRow(draftGrid, name)
+                Click(view, "btnEditDraft")
+                Assert.Equal(shown, ShownMapping(detail))
+                Click(detail, "btnSave")
+                Dim final As String = Path.Combine(CommonTemplateModule.SwiftFolder, name & HelperModule.GetCommonTemplateFileExtension)
+                Assert.True(File.Exists(final), String.Join(" / ", answers.Seen))
+                Assert.Equal("USD-2", SwiftTemplate.LoadFromFile2(final).TranslatorSettings.Cast(Of TranslatorSetting).Single(Function(t) t.CustomerValue = "USD").BankValue)
+                Dim viewGrid As DataGridView = Member(Of DataGridView)(view, "dgvView")
+                SelectRow(viewGrid, name)
+                Click(view, "btnView")
+                Assert.Equal(shown, ShownMapping(detail))
             Finally
                 frm.Dispose()
             End Try

@@ -10,11 +10,24 @@ Partial Public Class ucSwiftTemplate
 
 #Region "PRIVATE METHODS - GUI"
     ''' <summary>
-    ''' Fills the three duplicate-reference pickers from the current source fields. Returns without
-    ''' changes when no template is loaded.
+    ''' Points the Map and Translation grids at the current template's lists and fills the three
+    ''' duplicate-reference pickers from its source fields. Returns without changes when no
+    ''' template is loaded.
     ''' </summary>
     Public Sub populateReferenceFields()
         If _dataModel Is Nothing Then Return
+
+        ' The Map and Translation grids show the current template's own lists.
+        bindingSrcMapSourceFieldCollection.DataSource = _dataModel.MapSourceFields
+        bindingSrcMapBankFieldCollection.DataSource = _dataModel.MapBankFields
+        bindingSrcTranslatorSettingCollection.DataSource = _dataModel.TranslatorSettings
+        bindingSrcTanslateBankField.DataSource = _dataModel.MapBankFields
+        dgvSource.DataMember = ""
+        dgvSource.DataSource = bindingSrcMapSourceFieldCollection
+        dgvBank.DataMember = ""
+        dgvBank.DataSource = bindingSrcMapBankFieldCollection
+        dgvTranslator.DataMember = ""
+        dgvTranslator.DataSource = bindingSrcTranslatorSettingCollection
 
         cboDuplicateTxnRefField1.Items.Clear()
         cboDuplicateTxnRefField2.Items.Clear()
