@@ -473,14 +473,17 @@ Public Class TemplateScreenTests
         Application.DoEvents()
     End Sub
 
-    ''' <summary>Types the source and bank value of a bank field into its row of the Translation grid.</summary>
-    Private Shared Sub TypeTranslation(ByVal detail As Control, ByVal bankField As String, ByVal sourceValue As String, ByVal bankValue As String)
+    ''' <summary>
+    ''' Types the source and bank value of a bank field into its row of the Translation grid, or into
+    ''' the new row, where the bank field is picked first.
+    ''' </summary>
+    Private Shared Sub TypeTranslation(ByVal detail As Control, ByVal bankField As String, ByVal sourceValue As String, ByVal bankValue As String, Optional ByVal newRow As Boolean = False)
         Ctl(Of TabControl)(detail, "tabDetail").SelectedIndex = 2
         Application.DoEvents()
         Dim grid As DataGridView = Ctl(Of DataGridView)(detail, "dgvTranslator")
-        Dim row As DataGridViewRow = grid.Rows.Cast(Of DataGridViewRow).First(Function(r) bankField.Equals(r.Cells(1).Value))
-        For Each typed As Tuple(Of Integer, String) In {Tuple.Create(2, sourceValue), Tuple.Create(3, bankValue)}
-            grid.CurrentCell = row.Cells(typed.Item1)
+        Dim row As Integer = If(newRow, grid.NewRowIndex, grid.Rows.Cast(Of DataGridViewRow).First(Function(r) bankField.Equals(r.Cells(1).Value)).Index)
+        For Each typed As Tuple(Of Integer, String) In {Tuple.Create(1, bankField), Tuple.Create(2, sourceValue), Tuple.Create(3, bankValue)}.Skip(If(newRow, 0, 1))
+            grid.CurrentCell = grid(typed.Item1, row)
             grid.BeginEdit(True)
             grid.EditingControl.Text = typed.Item2
             grid.EndEdit()
@@ -601,8 +604,9 @@ Public Class TemplateScreenTests
                 DragToBank(detail, "Field 2", "Amount")
                 DragToBank(detail, "Field 3", "Currency")
                 TypeTranslation(detail, "Currency", "Dollar", "USD-2")
+                TypeTranslation(detail, "Currency", "Singapore", "SGD-2", newRow:=True)
                 Dim shown As String = ShownMapping(detail)
-                Assert.Equal("[O][D]Beneficiary Name Field 1 / [O][D]Amount Field 2 / [O][D]Currency Field 3 | Currency Dollar USD-2", shown)
+                Assert.Equal("[O][D]Beneficiary Name Field 1 / [O][D]Amount Field 2 / [O][D]Currency Field 3 | Currency Dollar USD-2 / Currency Singapore SGD-2", shown)
 
                 Click(detail, "btnSaveAsDraft")
                 Dim draft As String = Path.Combine(CommonTemplateModule.CommonTemplateTextDraftFolder, name & HelperModule.GetCommonTemplateFileExtension)
@@ -681,14 +685,10 @@ Public Class TemplateScreenTests
                 Type(Ctl(Of TextBox)(detail, "txtSampleRow"), "2")
                 Click(detail, "btnRetrieve")
                 Click(detail, "btnSeparate")
-                Dim doMapping As MethodInfo = detail.GetType().GetMethod("DoMapping", BindingFlags.Instance Or BindingFlags.NonPublic)
-                doMapping.Invoke(detail, New Object() {0, 0})
-                doMapping.Invoke(detail, New Object() {1, 1})
+                DragToBank(detail, "Field 1", "Account No")
+                DragToBank(detail, "Field 2", "Currency")
                 ' The Translation tab asks a bank value for each currency the master allows.
-                Dim model As CommonTemplateTextDetail = Member(Of CommonTemplateTextDetail)(detail, "_dataModel")
-                For Each setting As TranslatorSetting In model.TranslatorSettings
-                    setting.BankValue = "USD"
-                Next
+                TypeTranslation(detail, "Currency", "USD", "USD-2")
 
                 Click(detail, "btnPreview")
                 preview = DefaultForm("frmPreview")
@@ -744,14 +744,15 @@ Public Class TemplateScreenTests
                 Dim model As CommonTemplateTextDetail = Member(Of CommonTemplateTextDetail)(detail, "_dataModel")
                 Assert.True(model.MapSourceFields.Count = 2, String.Join(" / ", answers.Seen))
                 Assert.Equal("00100.00", model.MapSourceFields(1).SourceFieldValue)
-                Dim doMapping As MethodInfo = detail.GetType().GetMethod("DoMapping", BindingFlags.Instance Or BindingFlags.NonPublic)
-                doMapping.Invoke(detail, New Object() {0, 0})
-                doMapping.Invoke(detail, New Object() {1, 1})
+                DragToBank(detail, "Field 1", "Beneficiary Name")
+                DragToBank(detail, "Field 2", "Amount")
 
                 Click(detail, "btnSaveAsDraft")
                 Dim draft As String = Path.Combine(CommonTemplateModule.CommonTemplateTextDraftFolder, name & HelperModule.GetCommonTemplateFileExtension)
                 Assert.True(File.Exists(draft), String.Join(" / ", answers.Seen))
-                Assert.True(CommonTemplateTextDetail.LoadFromFile2(draft).IsFixedWidthFile)
+                Dim saved As CommonTemplateTextDetail = CommonTemplateTextDetail.LoadFromFile2(draft)
+                Assert.True(saved.IsFixedWidthFile)
+                Assert.Equal("Field 2", saved.MapBankFields(1).MappedSourceFields(0).SourceFieldName)
             Finally
                 frm.Dispose()
             End Try

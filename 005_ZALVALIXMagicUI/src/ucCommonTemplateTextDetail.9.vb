@@ -513,7 +513,10 @@ Partial Public Class ucCommonTemplateTextDetail
                 _dataModel.TranslatorSettings.Add(defaultTranslation)
             Next
             bindingSrcTranslatorSettingCollection.RaiseListChangedEvents = True
+            ' Off meanwhile: Mono's grid would take its new row for the first setting and add one.
+            dgvTranslator.AllowUserToAddRows = False
             bindingSrcTranslatorSettingCollection.ResetBindings(False)
+            dgvTranslator.AllowUserToAddRows = True
 
 
             _dataModel.SetDefaultTranslation()

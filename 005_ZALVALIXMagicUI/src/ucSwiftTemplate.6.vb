@@ -417,7 +417,10 @@ Partial Public Class ucSwiftTemplate
             Next
 
             bindingSrcTranslatorSettingCollection.RaiseListChangedEvents = True
+            ' Off meanwhile: Mono's grid would take its new row for the first setting and add one.
+            dgvTranslator.AllowUserToAddRows = False
             bindingSrcTranslatorSettingCollection.ResetBindings(False)
+            dgvTranslator.AllowUserToAddRows = True
             _dataModel.SetDefaultTranslation()
 
         Catch ex As Exception
