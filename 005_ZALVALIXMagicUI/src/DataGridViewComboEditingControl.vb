@@ -79,6 +79,8 @@ Public Class DataGridViewComboCell
         Dim comboEditingControl As DataGridViewComboEditingControl = TryCast(Me.DataGridView.EditingControl, DataGridViewComboEditingControl)
 
         If comboEditingControl IsNot Nothing Then
+            ' Mono hands the control its grid only after this, and the text set below needs it.
+            comboEditingControl.EditingControlDataGridView = Me.DataGridView
             ' DropDown lets the user type a value that is not in the list.
             comboEditingControl.DropDownStyle = ComboBoxStyle.DropDown
             If initialFormattedValue IsNot Nothing Then

@@ -208,6 +208,7 @@ Partial Public Class ucCommonTemplateExcelDetail
             End If
 
             _dataModel.SampleSourceFile = OpenFileDialog1.FileName
+            bsDetailCollection.ResetBindings(False)
 
             ' Earlier error marks on the source and worksheet boxes are cleared before the new
             ' file is read.

@@ -263,6 +263,22 @@ Partial Public Class ucCommonTemplateExcelDetail
         End Try
     End Sub
 
+    Private Sub dgvTranslator_CellEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgvTranslator.CellEnter
+
+        ' Mono's grid, adding from its own new row, adds two settings and drops the typing: the
+        ' setting is added here and the cell moved onto it, with the new row off meanwhile. The
+        ' settings list raises no change events, so the grid is reset to show the new setting.
+        ' Only the user enters it with the grid in focus; Mono also moves there when it binds.
+        If e.RowIndex = dgvTranslator.NewRowIndex AndAlso dgvTranslator.ContainsFocus AndAlso Type.GetType("Mono.Runtime") IsNot Nothing Then
+            dgvTranslator.AllowUserToAddRows = False
+            bsTranslatorCollection.AddNew()
+            bsTranslatorCollection.ResetBindings(False)
+            dgvTranslator.CurrentCell = dgvTranslator.Item(e.ColumnIndex, e.RowIndex)
+            dgvTranslator.AllowUserToAddRows = True
+        End If
+
+    End Sub
+
     Private Sub dgvTranslator_EditingControlShowing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewEditingControlShowingEventArgs) Handles dgvTranslator.EditingControlShowing
         ' Items are added only when the editor is a combo and column 1 of the current row holds a
         ' bank field name; otherwise the editor is left as it is.
@@ -478,6 +494,7 @@ Partial Public Class ucCommonTemplateExcelDetail
 
             If _dataModel IsNot Nothing AndAlso path <> "" Then         'Restrict Drag n Drop function only after selecting an Input Format
                 _dataModel.SampleSourceFile = path
+                bsDetailCollection.ResetBindings(False)
                 ' The sample path is stored before the worksheet list loads, so if loading fails
                 ' the new path is kept but no mapping refresh runs.
                 If PopulateWorksheetNames() = False Then Exit Sub

@@ -322,6 +322,7 @@ Partial Public Class ucCommonTemplateExcelDetail
             Me.rdoDollars.Checked = True
             Me.rdoFilterAND.Checked = True
             Me.rdoAdviceForEveryRow.Checked = True
+            Me.chkEnable.Checked = True
             _dataModel.IsEnabled = True
 
             Me.cboOutputTemplate.SelectedIndex = -1
@@ -553,7 +554,9 @@ Partial Public Class ucCommonTemplateExcelDetail
             End If
 
             ' Change events are paused while settings are added, so the translator grid refreshes
-            ' only once at the end instead of once per field.
+            ' only once at the end instead of once per field. Its new row is off meanwhile: Mono's
+            ' grid would make it current before it reads the added settings.
+            dgvTranslator.AllowUserToAddRows = False
             bsTranslatorCollection.RaiseListChangedEvents = False
             'create translator settings for map bank fields with default value
             For Each mapBankField In _dataModel.MapBankFields
@@ -569,6 +572,7 @@ Partial Public Class ucCommonTemplateExcelDetail
             Next
             bsTranslatorCollection.RaiseListChangedEvents = True
             bsTranslatorCollection.ResetBindings(False)
+            dgvTranslator.AllowUserToAddRows = True
 
             _dataModel.SetDefaultTranslation()
         Catch Ex As Exception
@@ -657,13 +661,47 @@ Partial Public Class ucCommonTemplateExcelDetail
 
     End Sub
     ''' <summary>
-    ''' Points the filter, lookup and calculation source-field lists at the model. It does nothing
-    ''' when no model is loaded.
+    ''' The setting grids show the template's own lists, which raise no change events: a reset of
+    ''' the template (after a setting is deleted or moved) is passed on to them, with their new rows
+    ''' off meanwhile, since Mono's grid would make them current.
+    ''' </summary>
+    Private Sub bsDetailCollection_ListChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ListChangedEventArgs) Handles bsDetailCollection.ListChanged
+        If e.ListChangedType <> System.ComponentModel.ListChangedType.Reset Then Exit Sub
+        For Each grid As DataGridView In New DataGridView() {dgvFilter, dgvEditable, dgvTranslator, dgvLookup, dgvCalc, dgvStrManip}
+            grid.AllowUserToAddRows = False
+            CType(grid.DataSource, BindingSource).ResetBindings(False)
+            grid.AllowUserToAddRows = True
+        Next
+    End Sub
+    ''' <summary>
+    ''' Points the map, translation, worksheet, setting, filter, lookup and calculation lists at the
+    ''' model. It does nothing when no model is loaded.
     ''' </summary>
     Private Sub setDataSourceToBindingSource()
 
 
         If Me._dataModel Is Nothing Then Exit Sub
+
+        ' The grids and the worksheet list show the current model's own lists. The grids' new rows
+        ' are off meanwhile: Mono's grid would make them current while the old list goes.
+        Dim settingGrids() As DataGridView = {dgvFilter, dgvEditable, dgvTranslator, dgvLookup, dgvCalc, dgvStrManip}
+        For Each grid As DataGridView In settingGrids
+            grid.AllowUserToAddRows = False
+        Next
+        Me.bsMapSourceCollection.DataSource = _dataModel.MapSourceFields
+        Me.bsMapBankCollection.DataSource = _dataModel.MapBankFields
+        Me.bsTranslatorCollection.DataSource = _dataModel.TranslatorSettings
+        Me.bsTranslateBankField.DataSource = _dataModel.MapBankFields
+        Me.bsWorksheetCollection.DataSource = _dataModel.Worksheets
+        Me.bsRowFilterCollection.DataSource = _dataModel.Filters
+        Me.bsEditableCollection.DataSource = _dataModel.EditableSettings
+        Me.bsLookupCollection.DataSource = _dataModel.LookupSettings
+        Me.bsCalcCollection.DataSource = _dataModel.CalculatedFields
+        Me.bsStrManipCollection.DataSource = _dataModel.StringManipulations
+        Me.bsStrManipBankField.DataSource = _dataModel.MapBankFields
+        For Each grid As DataGridView In settingGrids
+            grid.AllowUserToAddRows = True
+        Next
 
         Dim mapSourceField As New MapSourceFieldCollection
         Dim mapBankField As New MapBankFieldCollection
