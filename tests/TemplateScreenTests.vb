@@ -694,48 +694,127 @@ Public Class TemplateScreenTests
 
 #Region "Excel common templates"
 
-    ''' <summary>A workbook with one worksheet "Payees": a header row and two payments.</summary>
-    Private Const PayeesXlsx As String = "UEsDBBQAAAAIAB0rj11uYbgN/gAAAC0CAAATAAAAW0NvbnRlbnRfVHlwZXNdLnhtbK2RzU7DMBCEX8XytYqdckAIJe2BnyNwKA+w2JvEiv/kdUv69jhp4YAKXDit7JnZb2Q328lZdsBEJviWr0XNGXoVtPF9y193j9UNZ5TBa7DBY8uPSHy7aXbHiMRK1lPLh5zjrZSkBnRAIkT0RelCcpDLMfUyghqhR3lV19dSBZ/R5yrPO/imuccO9jazh6lcn3oktMTZ3ck4s1oOMVqjIBddHrz+RqnOBFGSi4cGE2lVDFxeJMzKz4Bz7rk8TDIa2Quk/ASuuORk5XtI41sIo/h9yYWWoeuMQh3U3pWIoJgQNA2I2VmxTOHA+NXf/MVMchnrfy7ytf+zh1y+e/MBUEsDBBQAAAAIAB0rj12Y2uuLrgAAACcBAAALAAAAX3JlbHMvLnJlbHONz8EOgjAMBuBXWXqXgQdjDIOLMeFq8AHmVgYB1mWbCm/vjmI8eGz69/vTsl7miT3Rh4GsgCLLgaFVpAdrBNzay+4ILERptZzIooAVA9RVecVJxnQS+sEFlgwbBPQxuhPnQfU4y5CRQ5s2HflZxjR6w51UozTI93l+4P7TgK3JGi3AN7oA1q4O/7Gp6waFZ1KPGW38UfGVSLL0BqOAZeIv8uOdaMwSCrwq+ebB6g1QSwMEFAAAAAgAHSuPXc7FysO8AAAAGwEAAA8AAAB4bC93b3JrYm9vay54bWyNj01uwkAMha8y8h4mdIGqKAkbVCk7FuUAbsYhIzJ2ZA8Ubt8RlD0r/+k9f6/Z3dLsrqQWhVvYrCtwxIOEyKcWjt9fq09wlpEDzsLUwp0Mdl3zK3r+ETm7ImdrYcp5qb23YaKEtpaFuFxG0YS5jHrytihhsIkop9l/VNXWJ4wMT4da3/GQcYwD7WW4JOL8NFGaMRd4m+Ji0DWPD/ZfHWMq0Ae8U+F2j10fSk5wWsfSaB824LvGv2T+laz7A1BLAwQUAAAACAAdK49dWv2Ca7EAAAAoAQAAGgAAAHhsL19yZWxzL3dvcmtib29rLnhtbC5yZWxzjc/JCsJADAbgVxlyt2k9iEinXkToVeoDDNN0oZ2Fybj07R08iAUPnkLyky+kPD7NLO4UeHRWQpHlIMhq1462l3Btzps9CI7Ktmp2liQsxHCsygvNKqYVHkbPIhmWJQwx+gMi64GM4sx5sinpXDAqpjb06JWeVE+4zfMdhm8D1qaoWwmhbgsQzeLpH9t13ajp5PTNkI0/TuDDhYkHophQFXqKEj4jxncpsqQCViWuPqxeUEsDBBQAAAAIAB0rj11r1KNW8QAAANoBAAAYAAAAeGwvd29ya3NoZWV0cy9zaGVldDEueG1sdZHRSsQwEEV/JeTdTtqyIpJmWREfFvRl9QNCGzfBZlKSsev+vWmRotK+zdzMPTfMyP2X79loYnIBG14WgjODbegcnhv+9vp0c8dZIo2d7gOahl9N4nslLyF+JGsMsezH1HBLNNwDpNYar1MRBoP55T1Erym38QxpiEZ3s8n3UAlxC1475ErO2qMmrWQMFxbzP7LaTsWh5Iwa7rB3aE4Us+6SkqRetDcSSEmYemh/5h+25g8+fCL9dUBOWyKrJbLaQByDRXbyjuxa8OQfVSmEhHEFXy/4egP/rOOVHfOS0xq+nvHVThS7fwHwa32w3EV9A1BLAQIUAxQAAAAIAB0rj11uYbgN/gAAAC0CAAATAAAAAAAAAAAAAACAAQAAAABbQ29udGVudF9UeXBlc10ueG1sUEsBAhQDFAAAAAgAHSuPXZja64uuAAAAJwEAAAsAAAAAAAAAAAAAAIABLwEAAF9yZWxzLy5yZWxzUEsBAhQDFAAAAAgAHSuPXc7FysO8AAAAGwEAAA8AAAAAAAAAAAAAAIABBgIAAHhsL3dvcmtib29rLnhtbFBLAQIUAxQAAAAIAB0rj11a/YJrsQAAACgBAAAaAAAAAAAAAAAAAACAAe8CAAB4bC9fcmVscy93b3JrYm9vay54bWwucmVsc1BLAQIUAxQAAAAIAB0rj11r1KNW8QAAANoBAAAYAAAAAAAAAAAAAACAAdgDAAB4bC93b3Jrc2hlZXRzL3NoZWV0MS54bWxQSwUGAAAAAAUABQBFAQAA/wQAAAAA"
+    ''' <summary>A workbook of two worksheets: "Accounts", then "Payees" with a header row and two payments.</summary>
+    Private Const PayeesXlsx As String =
+        "UEsDBBQAAAAIAAA4j10gOnD8BAEAALUCAAATAAAAW0NvbnRlbnRfVHlwZXNdLnhtbLWSzU7DMBCEX8XytYqd9oAQStIDP0fgUB5g" &
+        "cTaJFf/J65b07XHSigMqICQ4reyZ2W9kudpO1rADRtLe1XwtSs7QKd9q19f8ZfdQXHNGCVwLxjus+RGJb5tqdwxILGcd1XxIKdxI" &
+        "SWpACyR8QJeVzkcLKR9jLwOoEXqUm7K8ksq7hC4Vad7Bm+oOO9ibxO6nfH3qEdEQZ7cn48yqOYRgtIKUdXlw7SdKcSaInFw8NOhA" &
+        "q2zg8iJhVr4GnHNP+WGibpE9Q0yPYLNLTka++Ti+ej+K75dcaOm7TitsvdrbHBEUIkJLA2KyRixTWNBu9TN/MZNcxvqPi3zs/2WP" &
+        "zX/3kMu3a94BUEsDBBQAAAAIAAA4j12Y2uuLrgAAACcBAAALAAAAX3JlbHMvLnJlbHONz8EOgjAMBuBXWXqXgQdjDIOLMeFq8AHm" &
+        "VgYB1mWbCm/vjmI8eGz69/vTsl7miT3Rh4GsgCLLgaFVpAdrBNzay+4ILERptZzIooAVA9RVecVJxnQS+sEFlgwbBPQxuhPnQfU4" &
+        "y5CRQ5s2HflZxjR6w51UozTI93l+4P7TgK3JGi3AN7oA1q4O/7Gp6waFZ1KPGW38UfGVSLL0BqOAZeIv8uOdaMwSCrwq+ebB6g1Q" &
+        "SwMEFAAAAAgAADiPXell+X3MAAAASwEAAA8AAAB4bC93b3JrYm9vay54bWyNUE1vwjAM/SuR7yOlhwlVbdGkaRI3DuMHeIlLIxq7" &
+        "igODf08YQ2K3nfz1/N6z2/U5TuZESYNwB8tFBYbYiQ+872D3+fGyAqMZ2eMkTB1cSGHdt9+SDl8iB1PWWTsYc54ba9WNFFEXMhOX" &
+        "ySApYi5l2ludE6HXkSjHydZV9WojBoY7Q5P+wyHDEBy9iztG4nwnSTRhLuZ1DLNC3/4o6G80jLGYfnNOjpy1nHLrbny5FExqQknS" &
+        "xi/B/sVv8UL0jK6f0PUNbR8y9vGJ/gpQSwMEFAAAAAgAADiPXT7clzi6AAAAtQEAABoAAAB4bC9fcmVscy93b3JrYm9vay54bWwu" &
+        "cmVsc72QywrCQAxFf2XI3qbtQkQ6uhHBregHDNP0gZ0Hk/HRv3cQFAtduHIVkktODqm2DzOIGwXunZVQZDkIstrVvW0lnE/7xQoE" &
+        "R2VrNThLEkZi2G6qIw0qphXues8iMSxL6GL0a0TWHRnFmfNkU9K4YFRMbWjRK31RLWGZ50sM3wyYMsWhlhAOdQHiNHr6he2apte0" &
+        "c/pqyMaZE3h34cIdUUxQFVqKEj4jxlcpskQFnJcp/yxTvmVw8u7NE1BLAwQUAAAACAAAOI9dkMRQK78AAAAUAQAAGAAAAHhsL3dv" &
+        "cmtzaGVldHMvc2hlZXQxLnhtbE2PUWrDMAyGr2L0viht6RjDdhmMXmDdAUSiNaa2HGyRbref04fQB4H0Sf8vyZ5+UzQLlxqyONh1" &
+        "PRiWIY9Brg6+L+eXNzBVSUaKWdjBH1c4eXvP5VYnZjVNL9XBpDq/I9Zh4kS1yzNL6/zkkkhbWa5Y58I0PkQp4r7vXzFREPD2wT5J" &
+        "yduS76a0Oxod1uRjB0YdBIlB+EtL46F6q/6SlaJF9RZXgEOLJt4c9pvDmi3+cOy7o8XleRSfFuP2kf8HUEsDBBQAAAAIAAA4j11U" &
+        "OVB8DAEAAHgCAAAYAAAAeGwvd29ya3NoZWV0cy9zaGVldDIueG1sfZLfasMgFIdfRbxfNAkdYxhL17KLwnaT9QEkcY3MP+Fo0+Xt" &
+        "Z8II3Yi98xzP9+PDI9t+G40GCV45W+E8oxhJ27hW2XOFTx+vD08Y+SBsK7SzssKj9HjL2dXBl++kDCjy1le4C6F/JsQ3nTTCZ66X" &
+        "Nt58OjAixBLOxPcgRTtDRpOC0kdihLKYs7l3EEFwBu6KIHrEbjMddjlGocLKamVlHSD2lecs8HdhJCOBMzLVpPmdf0nN74y72LBC" &
+        "7FPE/gIQn2L8y5BouGgWi2aRCDm6zqLaqNCtyU78wHNKGRlulVJppxodnNYC7jiVi1OZSHkTMKJj3KZfcypnp2JDs80/q1TeXSty" &
+        "s1yy/Br+A1BLAQIUAxQAAAAIAAA4j10gOnD8BAEAALUCAAATAAAAAAAAAAAAAACAAQAAAABbQ29udGVudF9UeXBlc10ueG1sUEsB" &
+        "AhQDFAAAAAgAADiPXZja64uuAAAAJwEAAAsAAAAAAAAAAAAAAIABNQEAAF9yZWxzLy5yZWxzUEsBAhQDFAAAAAgAADiPXell+X3M" &
+        "AAAASwEAAA8AAAAAAAAAAAAAAIABDAIAAHhsL3dvcmtib29rLnhtbFBLAQIUAxQAAAAIAAA4j10+3Jc4ugAAALUBAAAaAAAAAAAA" &
+        "AAAAAACAAQUDAAB4bC9fcmVscy93b3JrYm9vay54bWwucmVsc1BLAQIUAxQAAAAIAAA4j12QxFArvwAAABQBAAAYAAAAAAAAAAAA" &
+        "AACAAfcDAAB4bC93b3Jrc2hlZXRzL3NoZWV0MS54bWxQSwECFAMUAAAACAAAOI9dVDlQfAwBAAB4AgAAGAAAAAAAAAAAAAAAgAHs" &
+        "BAAAeGwvd29ya3NoZWV0cy9zaGVldDIueG1sUEsFBgAAAAAGAAYAiwEAAC4GAAAAAA=="
+
+    ''' <summary>Drags the source field of a row of the Map tab onto the bank field of a row.</summary>
+    Private Shared Sub DragOntoBank(ByVal detail As Control, ByVal sourceRow As Integer, ByVal bankRow As Integer)
+        Dim bank As DataGridView = Ctl(Of DataGridView)(detail, "dgvBank")
+        Dim r As Drawing.Rectangle = bank.GetRowDisplayRectangle(bankRow, False)
+        Dim p As Drawing.Point = bank.PointToScreen(New Drawing.Point(r.Left + 5, r.Top + r.Height \ 2))
+        Dim data As New DataObject(String.Format("SourceFields;{0}", sourceRow))
+        detail.GetType().GetMethod("dgvBank_DragDrop", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(detail, New Object() {bank, New DragEventArgs(data, 0, p.X, p.Y, DragDropEffects.Copy, DragDropEffects.Copy)})
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>Types into a cell of a grid as the user does: the cell becomes current, edited and left.</summary>
+    Private Shared Sub TypeCell(ByVal grid As DataGridView, ByVal row As Integer, ByVal column As String, ByVal text As String)
+        grid.CurrentCell = grid.Rows(row).Cells(column)
+        grid.BeginEdit(True)
+        grid.EditingControl.Text = text
+        grid.EndEdit()
+        Application.DoEvents()
+    End Sub
 
     <Fact>
-    Public Sub ExcelTemplate_FromSampleWorkbook_MapsFieldsAndSavesDraft()
-        Dim master As String = MakeMasterTemplate("CWS", "Beneficiary Name", "Amount")
+    Public Sub ExcelTemplate_FromSecondWorksheet_MappedByDragAndTranslated_SavesAndReopens()
+        Dim master As String = MakeMasterTemplate("CWS", "Beneficiary Name", "Amount", "Currency")
         Dim book As String = Path.Combine(Root, Unique("payees") & ".xlsx")
         File.WriteAllBytes(book, Convert.FromBase64String(PayeesXlsx))
         Dim name As String = Unique("XL")
-        Using answers As New ModalAnswerer(Function(t) "Yes")
+        Using answers As New ModalAnswerer(Function(t) If(t.StartsWith("Open"), "Open", "Yes"))
             Dim frm = OpenForm(Of frmCommonTemplateExcel)()
             Try
                 Dim view As Control = Ctl(Of Control)(frm, "UcCommonTemplateExcelView1")
                 Dim detail As Control = Ctl(Of Control)(frm, "UcCommonTemplateExcelDetail1")
+                Dim tabs As TabControl = Ctl(Of TabControl)(detail, "tabDetail")
+                Dim bank As DataGridView = Ctl(Of DataGridView)(detail, "dgvBank")
+                Dim translator As DataGridView = Ctl(Of DataGridView)(detail, "dgvTranslator")
                 Click(view, "btnNew")
-                Assert.True(detail.Visible)
+                Assert.True(Ctl(Of CheckBox)(detail, "chkEnable").Checked)
                 Type(Ctl(Of TextBox)(detail, "txtTemplateName"), name)
                 ChooseMaster(detail, "cboOutputTemplate", master)
-                Dim sourceBox As TextBox = Ctl(Of TextBox)(detail, "txtSource")
-                DropFile(detail, "txtSource_DragDrop", sourceBox, book)
-                Dim model As CommonTemplateExcelDetail = Member(Of CommonTemplateExcelDetail)(detail, "_dataModel")
-                Assert.Equal(book, model.SampleSourceFile)
+                Member(Of OpenFileDialog)(detail, "OpenFileDialog1").FileName = book
+                Click(detail, "btnBrowse")
+                Assert.Equal(book, Ctl(Of TextBox)(detail, "txtSource").Text)
+                Assert.Equal({"Accounts", "Payees"}, Ctl(Of ComboBox)(detail, "cboWorksheet").Items.Cast(Of ExcelWorksheet).Select(Function(w) w.WorksheetName))
                 Pick(detail, "cboWorksheet", "Payees")
                 Type(Ctl(Of TextBox)(detail, "txtStartCol"), "A")
-                Type(Ctl(Of TextBox)(detail, "txtEndCol"), "B")
+                Type(Ctl(Of TextBox)(detail, "txtEndCol"), "C")
                 Type(Ctl(Of TextBox)(detail, "txtHeaderAtRow"), "1")
                 Type(Ctl(Of TextBox)(detail, "txtTransactionStartRow"), "2")
                 Type(Ctl(Of TextBox)(detail, "txtSampleRowNo"), "2")
-
+                Pick(detail, "cboDecimalSep", ".")
+                Pick(detail, "cboThousandSep", "No Separator")
+                Pick(detail, "cboDateType", "YYYYMMDD")
+                Pick(detail, "cboDateSep", "No Space")
                 Click(detail, "btnRetrieve")
-                Assert.True(model.MapSourceFields.Count = 2, String.Join(" / ", answers.Seen))
-                Assert.Equal(2, model.MapBankFields.Count)
-                Dim doMapping As MethodInfo = detail.GetType().GetMethod("DoMapping", BindingFlags.Instance Or BindingFlags.NonPublic)
-                doMapping.Invoke(detail, New Object() {0, 0})
-                doMapping.Invoke(detail, New Object() {1, 1})
+
+                ' Map tab: each source field (Field1 to Field3: name, amount, currency) is dragged onto the bank field of its row.
+                tabs.SelectedIndex = 1
+                Application.DoEvents()
+                Assert.Equal(3, Ctl(Of DataGridView)(detail, "dgvSource").Rows.Count)
+                For i As Integer = 0 To 2
+                    DragOntoBank(detail, i, i)
+                Next
+                Assert.Equal("Field3", CStr(bank.Rows(2).Cells("dgvBankMappedFieldsText").Value))
+
+                ' Translation tab: the Currency row the master template's default made is typed in.
+                tabs.SelectedIndex = 2
+                Application.DoEvents()
+                TypeCell(translator, 0, "dgvTranslatorCustomerValueText", "US Dollar")
+                TypeCell(translator, 0, "dgvTranslatorCellBankValueEditCbo", "USD-2")
 
                 Click(detail, "btnSaveAsDraft")
-                Dim draft As String = Path.Combine(CommonTemplateModule.CommonTemplateExcelDraftFolder, name & HelperModule.GetCommonTemplateFileExtension)
-                Assert.True(File.Exists(draft), String.Join(" / ", answers.Seen))
-                Assert.True(view.Visible)
-                Assert.Equal(master, New CommonTemplateExcelDetail().LoadFromFile2(draft).OutputTemplate)
                 Assert.Contains(name, ListedTemplates(Member(Of DataGridView)(view, "dgvDraft")))
+                Ctl(Of TabControl)(view, "tabPgView").SelectedIndex = 1
+                SelectRow(Member(Of DataGridView)(view, "dgvDraft"), name)
+                Click(view, "btnEditDraft")
+                Click(detail, "btnSave")
+                Dim saved As String = Path.Combine(CommonTemplateModule.CommonTemplateExcelFolder, name & HelperModule.GetCommonTemplateFileExtension)
+                Assert.True(File.Exists(saved), String.Join(" / ", answers.Seen))
+                Assert.True(New CommonTemplateExcelDetail().LoadFromFile2(saved).IsEnabled)
+
+                ' View reopens the saved template with its worksheet, source file, mapping and translation.
+                Ctl(Of TabControl)(view, "tabPgView").SelectedIndex = 0
+                SelectRow(Member(Of DataGridView)(view, "dgvView"), name)
+                Click(view, "btnView")
+                Assert.DoesNotContain(answers.Seen, Function(t) t.Contains("Error"))
+                Assert.Equal("Payees", Ctl(Of ComboBox)(detail, "cboWorksheet").SelectedValue)
+                Assert.Equal(book, Ctl(Of TextBox)(detail, "txtSource").Text)
+                tabs.SelectedIndex = 1
+                Application.DoEvents()
+                Assert.Equal("Field3", CStr(bank.Rows(2).Cells("dgvBankMappedFieldsText").Value))
+                tabs.SelectedIndex = 2
+                Application.DoEvents()
+                Assert.Equal("USD-2", CStr(translator.Rows(0).Cells("dgvTranslatorCellBankValueEditCbo").Value))
             Finally
                 frm.Dispose()
             End Try
