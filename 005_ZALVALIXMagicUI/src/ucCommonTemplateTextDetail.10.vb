@@ -483,17 +483,15 @@ Partial Public Class ucCommonTemplateTextDetail
                 Me.dgvCalculatedFieldsCellCmbBankField.ValueMember = "BankField"
                 Me.dgvCalculatedFieldsCellCmbBankField.DataSource = Me.bindingSrcCalculatedFieldsBankField
             Else
-                ' For every other format, both combos list the bank fields of the current template
-                ' through the MapBankFields member. Each cell stores its choice in BankFieldName.
-                Me.bindingSrcLookupBankField.DataSource = Me.bindingSrcCommonTemplateTextDetailCollection
-                Me.bindingSrcLookupBankField.DataMember = "MapBankFields"
+                ' For every other format, both combos list the bank fields of the current template,
+                ' its own MapBankFields. Each cell stores its choice in BankFieldName.
+                Me.bindingSrcLookupBankField.DataSource = commonTemplate.MapBankFields
                 Me.dgvLookupCellCmbBankField.DisplayMember = "BankField"
                 Me.dgvLookupCellCmbBankField.ValueMember = "BankField"
                 Me.dgvLookupCellCmbBankField.DataPropertyName = "BankFieldName"
                 Me.dgvLookupCellCmbBankField.DataSource = Me.bindingSrcLookupBankField
 
-                Me.bindingSrcCalculatedFieldsBankField.DataSource = Me.bindingSrcCommonTemplateTextDetailCollection
-                Me.bindingSrcCalculatedFieldsBankField.DataMember = "MapBankFields"
+                Me.bindingSrcCalculatedFieldsBankField.DataSource = commonTemplate.MapBankFields
                 Me.dgvCalculatedFieldsCellCmbBankField.DisplayMember = "BankField"
                 Me.dgvCalculatedFieldsCellCmbBankField.ValueMember = "BankField"
                 Me.dgvCalculatedFieldsCellCmbBankField.DataPropertyName = "BankFieldName"

@@ -513,6 +513,23 @@ Partial Public Class ucCommonTemplateTextDetail
         dgvBank.DataSource = bindingSrcMapBankFieldCollection
         dgvTranslator.DataMember = ""
         dgvTranslator.DataSource = bindingSrcTranslatorSettingCollection
+        ' So do the Filter, Editable, Lookup, Calculated and String Manipulation grids and their lists.
+        bindingSrcRowFilterCollection.DataSource = _dataModel.Filters
+        bindingSrcEditableSettingCollection.DataSource = _dataModel.EditableSettings
+        bindingSrcLookupSettingCollection.DataSource = _dataModel.LookupSettings
+        bindingSrcCalculatedFieldCollection.DataSource = _dataModel.CalculatedFields
+        bindingSrcStringManipulationCollection.DataSource = _dataModel.StringManipulations
+        bindingSrcStringManipulationBankField.DataSource = _dataModel.MapBankFields
+        dgvFilterSettings.DataMember = ""
+        dgvFilterSettings.DataSource = bindingSrcRowFilterCollection
+        dgvEditable.DataMember = ""
+        dgvEditable.DataSource = bindingSrcEditableSettingCollection
+        dgvLookup.DataMember = ""
+        dgvLookup.DataSource = bindingSrcLookupSettingCollection
+        dgvCalculated.DataMember = ""
+        dgvCalculated.DataSource = bindingSrcCalculatedFieldCollection
+        dgvStringManipulation.DataMember = ""
+        dgvStringManipulation.DataSource = bindingSrcStringManipulationCollection
 
 
         ' With record types, only P-Field entries are offered. They are copied into one new
@@ -536,18 +553,12 @@ Partial Public Class ucCommonTemplateTextDetail
 
             PopulateReferenceFieldCollection(objRowsourceFields) 'populate the reference field collection
         Else
-            ' Without record types, each list binds through the MapSourceFields member of the
-            ' detail collection, so it follows the current item.
-            bindingSrcRowFilterSourceField.DataSource = bindingSrcCommonTemplateTextDetailCollection
-            bindingSrcRowFilterSourceField.DataMember = "MapSourceFields"
-            bindingSrcLookupSourceField.DataSource = bindingSrcCommonTemplateTextDetailCollection
-            bindingSrcLookupSourceField.DataMember = "MapSourceFields"
-            bindingSrcOperand1SourceField.DataSource = bindingSrcCommonTemplateTextDetailCollection
-            bindingSrcOperand1SourceField.DataMember = "MapSourceFields"
-            bindingSrcOperand2SourceField.DataSource = bindingSrcCommonTemplateTextDetailCollection
-            bindingSrcOperand2SourceField.DataMember = "MapSourceFields"
-            bindingSrcOperand3SourceField.DataSource = bindingSrcCommonTemplateTextDetailCollection
-            bindingSrcOperand3SourceField.DataMember = "MapSourceFields"
+            ' Without record types, each list is the current template's own MapSourceFields.
+            bindingSrcRowFilterSourceField.DataSource = _dataModel.MapSourceFields
+            bindingSrcLookupSourceField.DataSource = _dataModel.MapSourceFields
+            bindingSrcOperand1SourceField.DataSource = _dataModel.MapSourceFields
+            bindingSrcOperand2SourceField.DataSource = _dataModel.MapSourceFields
+            bindingSrcOperand3SourceField.DataSource = _dataModel.MapSourceFields
 
             populateReferenceFields() 'populate the reference field collection
         End If

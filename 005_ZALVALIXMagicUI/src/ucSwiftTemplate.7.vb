@@ -28,6 +28,30 @@ Partial Public Class ucSwiftTemplate
         dgvBank.DataSource = bindingSrcMapBankFieldCollection
         dgvTranslator.DataMember = ""
         dgvTranslator.DataSource = bindingSrcTranslatorSettingCollection
+        ' So do the Filter, Editable, Lookup, Calculated and String Manipulation grids and their lists.
+        bindingSrcRowFilterCollection.DataSource = _dataModel.Filters
+        bindingSrcEditableSettingCollection.DataSource = _dataModel.EditableSettings
+        bindingSrcLookupSettingCollection.DataSource = _dataModel.LookupSettings
+        bindingSrcCalculatedFieldCollection.DataSource = _dataModel.CalculatedFields
+        bindingSrcStringManipulationCollection.DataSource = _dataModel.StringManipulations
+        bindingSrcStringManipulationBankField.DataSource = _dataModel.MapBankFields
+        bindingSrcLookupBankField.DataSource = _dataModel.MapBankFields
+        bindingSrcCalculatedFieldsBankField.DataSource = _dataModel.MapBankFields
+        bindingSrcRowFilterSourceField.DataSource = _dataModel.MapSourceFields
+        bindingSrcLookupSourceField.DataSource = _dataModel.MapSourceFields
+        bindingSrcOperand1SourceField.DataSource = _dataModel.MapSourceFields
+        bindingSrcOperand2SourceField.DataSource = _dataModel.MapSourceFields
+        bindingSrcOperand3SourceField.DataSource = _dataModel.MapSourceFields
+        dgvFilterSettings.DataMember = ""
+        dgvFilterSettings.DataSource = bindingSrcRowFilterCollection
+        dgvEditable.DataMember = ""
+        dgvEditable.DataSource = bindingSrcEditableSettingCollection
+        dgvLookup.DataMember = ""
+        dgvLookup.DataSource = bindingSrcLookupSettingCollection
+        dgvCalculated.DataMember = ""
+        dgvCalculated.DataSource = bindingSrcCalculatedFieldCollection
+        dgvStringManipulation.DataMember = ""
+        dgvStringManipulation.DataSource = bindingSrcStringManipulationCollection
 
         cboDuplicateTxnRefField1.Items.Clear()
         cboDuplicateTxnRefField2.Items.Clear()
