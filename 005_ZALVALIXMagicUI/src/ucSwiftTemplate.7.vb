@@ -301,7 +301,7 @@ Partial Public Class ucSwiftTemplate
     End Sub
 
 
-    Private Sub dgvTranslator_CellEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgvTranslator.CellEnter
+    Private Sub dgvTranslator_CellEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgvTranslator.CellEnter, dgvFilterSettings.CellEnter, dgvEditable.CellEnter, dgvLookup.CellEnter, dgvCalculated.CellEnter, dgvStringManipulation.CellEnter
 
         ' Mono's grid, adding from its own new row, adds two settings and drops the typing: the
         ' setting is added here and the cell moved onto it, with the new row off meanwhile. The
