@@ -222,6 +222,7 @@ Public Class TemplateScreenTests
     ''' pairs of column (DataPropertyName) and text, a combo cell taking its item.
     ''' </summary>
     Private Shared Sub TypeField(ByVal grid As DataGridView, ParamArray cells As String())
+        grid.Focus()
         Dim row As Integer = grid.NewRowIndex
         For i As Integer = 0 To cells.Length - 1 Step 2
             Dim name As String = cells(i)
@@ -366,6 +367,23 @@ Public Class TemplateScreenTests
                 Assert.True(answers.SawText(String.Format(msgs.GetString("E01000010"), "Template Name")), String.Join(" / ", answers.Seen))
                 Assert.Empty(Directory.GetFiles(MasterDraftFolder, "Pay*"))
                 Click(detail, "btnCancel")
+            Finally
+                frm.Dispose()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FixedMasterTemplate_NewWithNoOutputFormat_ClosesOnNo()
+        Using answers As New ModalAnswerer(Function(t) "No")
+            Dim frm = OpenForm(Of frmMasterTemplateFixedBase)()
+            Try
+                Click(Find(Of Control)(frm, "ucMTFixedView1"), "btnAdd")
+                Type(Find(Of TextBox)(frm, "TemplateNameTextBox"), Unique("FX"))
+                frm.Close()
+                Application.DoEvents()
+                Assert.True(answers.SawText("Do you want to save"), String.Join(" / ", answers.Seen))
+                Assert.False(frm.Visible)
             Finally
                 frm.Dispose()
             End Try

@@ -57,4 +57,23 @@ Module GlobalModule
 
     End Function
 
+    'Mono's DataGridView, entering a grid's new row, adds two items and drops the typing: the
+    'grid's CellEnter hands on here, and the item is added through the grid's BindingSource and
+    'the cell moved onto it, with the new row off meanwhile. An edit begun on the row above is
+    'cancelled, else it would be written there, and the list is reset, as not every list raises
+    'change events. Only the user's key or click adds so: Mono also enters the row as it binds,
+    'and a row the list already holds is left to the grid.
+    Public Sub AddFromNewRow(ByVal grid As DataGridView, ByVal e As DataGridViewCellEventArgs)
+        Dim source As BindingSource = CType(grid.DataSource, BindingSource)
+        Dim clicked As Boolean = Control.MouseButtons <> MouseButtons.None AndAlso grid.ClientRectangle.Contains(grid.PointToClient(Control.MousePosition))
+        If e.RowIndex = grid.NewRowIndex AndAlso source.Count = e.RowIndex AndAlso (grid.ContainsFocus OrElse clicked) AndAlso Type.GetType("Mono.Runtime") IsNot Nothing Then
+            grid.AllowUserToAddRows = False
+            grid.CancelEdit()
+            source.AddNew()
+            source.ResetBindings(False)
+            grid.CurrentCell = grid.Item(e.ColumnIndex, e.RowIndex)
+            grid.AllowUserToAddRows = True
+        End If
+    End Sub
+
 End Module

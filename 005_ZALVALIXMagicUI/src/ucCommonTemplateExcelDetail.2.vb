@@ -16,6 +16,11 @@ Partial Public Class ucCommonTemplateExcelDetail
         ' value bound before its list exists can fail to find a matching entry to select.
         PopulateItemList()
 
+        ' With nothing selected, a combo gives back Nothing, not DBNull, to its String property.
+        For Each combo As ComboBox In New ComboBox() {cboWorksheet, cboOutputTemplate, cboRef1, cboRef2, cboRef3}
+            combo.DataBindings("SelectedValue").DataSourceNullValue = Nothing
+        Next
+
         ' The template becomes the root source for the detail controls. If _templateObj is
         ' Nothing, the BindingSource falls back to an empty list and the bound controls show
         ' no record.

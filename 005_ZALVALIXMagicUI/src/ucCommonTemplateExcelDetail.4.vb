@@ -265,19 +265,7 @@ Partial Public Class ucCommonTemplateExcelDetail
 
     Private Sub SettingGrid_CellEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgvFilter.CellEnter, dgvEditable.CellEnter, dgvTranslator.CellEnter, dgvLookup.CellEnter, dgvCalc.CellEnter, dgvStrManip.CellEnter
 
-        ' Mono's grid, adding from its own new row, adds two settings and drops the typing: the
-        ' setting is added here and the cell moved onto it, with the new row off meanwhile. The
-        ' settings lists raise no change events, so the grid is reset to show the new setting.
-        ' Only the user's key or click enters it so; Mono also moves there when it binds.
-        Dim grid As DataGridView = CType(sender, DataGridView)
-        Dim clicked As Boolean = MouseButtons <> MouseButtons.None AndAlso grid.ClientRectangle.Contains(grid.PointToClient(MousePosition))
-        If e.RowIndex = grid.NewRowIndex AndAlso (grid.ContainsFocus OrElse clicked) AndAlso Type.GetType("Mono.Runtime") IsNot Nothing Then
-            grid.AllowUserToAddRows = False
-            CType(grid.DataSource, BindingSource).AddNew()
-            CType(grid.DataSource, BindingSource).ResetBindings(False)
-            grid.CurrentCell = grid.Item(e.ColumnIndex, e.RowIndex)
-            grid.AllowUserToAddRows = True
-        End If
+        AddFromNewRow(CType(sender, DataGridView), e)
 
     End Sub
 

@@ -9,6 +9,8 @@ Partial Public Class ucCommonTemplateTextDetail
 
     Private Sub Form_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         bindingSrcOutputTemplate.DataSource = CommonTemplateModule.AllMasterTemplates
+        ' With nothing selected, the combo gives back Nothing, not DBNull, to its String property.
+        cboOutputTemplate.DataBindings("SelectedValue").DataSourceNullValue = Nothing
         cboDateSep.DataSource = CommonTemplateModule.DateSeparator
         cboDateType.DataSource = CommonTemplateModule.DateType
         cboDecimalSep.DataSource = CommonTemplateModule.DecimalSeparator

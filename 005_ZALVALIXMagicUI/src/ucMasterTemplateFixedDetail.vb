@@ -59,6 +59,8 @@ Public Class ucMasterTemplateFixedDetail
         OutputFormatCombo.DisplayMember = "OutputFormat"
         OutputFormatCombo.ValueMember = "OutputFormat"
 
+        ' With nothing selected, a combo gives back Nothing, not DBNull, to its String property.
+        OutputFormatCombo.DataBindings("SelectedValue").DataSourceNullValue = Nothing
 
         ' Rebinds from the designer's type placeholder to the live one-item list.
         MasterTemplateFixedCollectionBindingSource.DataSource = lstMaster
@@ -263,14 +265,7 @@ Public Class ucMasterTemplateFixedDetail
 
     Private Sub MasterTemplateFixedDetailCollectionDataGridView_CellEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles MasterTemplateFixedDetailCollectionDataGridView.CellEnter
 
-        ' Mono's grid, adding from its own new row, adds two fields and drops the typing: the
-        ' field is added here and the cell moved onto it, with the new row off meanwhile.
-        If e.RowIndex = MasterTemplateFixedDetailCollectionDataGridView.NewRowIndex AndAlso Type.GetType("Mono.Runtime") IsNot Nothing Then
-            MasterTemplateFixedDetailCollectionDataGridView.AllowUserToAddRows = False
-            MasterTemplateFixedDetailCollectionBindingSource.AddNew()
-            MasterTemplateFixedDetailCollectionDataGridView.CurrentCell = MasterTemplateFixedDetailCollectionDataGridView.Item(e.ColumnIndex, e.RowIndex)
-            MasterTemplateFixedDetailCollectionDataGridView.AllowUserToAddRows = True
-        End If
+        AddFromNewRow(CType(sender, DataGridView), e)
 
     End Sub
 

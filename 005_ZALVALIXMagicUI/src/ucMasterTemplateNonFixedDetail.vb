@@ -87,6 +87,8 @@ Public Class ucMasterTemplateNonFixedDetail
         OutputFormatCombo.DisplayMember = "OutputFormat"
         OutputFormatCombo.ValueMember = "OutputFormat"
 
+        ' With nothing selected, a combo gives back Nothing, not DBNull, to its String property.
+        OutputFormatCombo.DataBindings("SelectedValue").DataSourceNullValue = Nothing
 
         ' Rebinds from the designer's type placeholder to the live one-item list.
         MasterTemplateNonFixedCollectionBindingSource.DataSource = lstMaster
@@ -291,14 +293,7 @@ Public Class ucMasterTemplateNonFixedDetail
 
     Private Sub MasterTemplateNonFixedDetailCollectionDataGridView_CellEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles MasterTemplateNonFixedDetailCollectionDataGridView.CellEnter
 
-        ' Mono's grid, adding from its own new row, adds two fields and drops the typing: the
-        ' field is added here and the cell moved onto it, with the new row off meanwhile.
-        If e.RowIndex = MasterTemplateNonFixedDetailCollectionDataGridView.NewRowIndex AndAlso Type.GetType("Mono.Runtime") IsNot Nothing Then
-            MasterTemplateNonFixedDetailCollectionDataGridView.AllowUserToAddRows = False
-            MasterTemplateNonFixedDetailCollectionBindingSource.AddNew()
-            MasterTemplateNonFixedDetailCollectionDataGridView.CurrentCell = MasterTemplateNonFixedDetailCollectionDataGridView.Item(e.ColumnIndex, e.RowIndex)
-            MasterTemplateNonFixedDetailCollectionDataGridView.AllowUserToAddRows = True
-        End If
+        AddFromNewRow(CType(sender, DataGridView), e)
 
     End Sub
 

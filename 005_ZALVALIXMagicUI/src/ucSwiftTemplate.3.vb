@@ -11,6 +11,8 @@ Partial Public Class ucSwiftTemplate
 
     Private Sub Form_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
         bindingSrcOutputTemplate.DataSource = AllMasterTemplates
+        ' With nothing selected, the combo gives back Nothing, not DBNull, to its String property.
+        cboOutputTemplate.DataBindings("SelectedValue").DataSourceNullValue = Nothing
         cboDateType.DataSource = ShortDateType
         cboDecimalSep.DataSource = DecimalSeparator
         dgvCmbFilterOperator.DataSource = CommonTemplateModule.FilterOperator

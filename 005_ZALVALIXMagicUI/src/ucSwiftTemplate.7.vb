@@ -279,19 +279,7 @@ Partial Public Class ucSwiftTemplate
 
     Private Sub dgvTranslator_CellEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgvTranslator.CellEnter
 
-        ' Mono's grid, adding from its own new row, adds two settings and drops the typing: the
-        ' setting is added here and the cell moved onto it, with the new row off meanwhile. The
-        ' list tells the grid of no change itself, and an edit Mono has begun on the row above
-        ' would be written there. A row whose setting the list already holds (the grid is being
-        ' bound) is left to the grid.
-        If e.RowIndex = dgvTranslator.NewRowIndex AndAlso CType(dgvTranslator.DataSource, BindingSource).Count = e.RowIndex AndAlso Type.GetType("Mono.Runtime") IsNot Nothing Then
-            dgvTranslator.AllowUserToAddRows = False
-            dgvTranslator.CancelEdit()
-            bindingSrcTranslatorSettingCollection.AddNew()
-            bindingSrcTranslatorSettingCollection.ResetBindings(False)
-            dgvTranslator.CurrentCell = dgvTranslator.Item(e.ColumnIndex, e.RowIndex)
-            dgvTranslator.AllowUserToAddRows = True
-        End If
+        AddFromNewRow(CType(sender, DataGridView), e)
 
     End Sub
 
