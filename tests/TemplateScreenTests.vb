@@ -757,25 +757,6 @@ Public Class TemplateScreenTests
         "AACAAfcDAAB4bC93b3Jrc2hlZXRzL3NoZWV0MS54bWxQSwECFAMUAAAACAAAOI9dVDlQfAwBAAB4AgAAGAAAAAAAAAAAAAAAgAHs" &
         "BAAAeGwvd29ya3NoZWV0cy9zaGVldDIueG1sUEsFBgAAAAAGAAYAiwEAAC4GAAAAAA=="
 
-    ''' <summary>Drags the source field of a row of the Map tab onto the bank field of a row.</summary>
-    Private Shared Sub DragOntoBank(ByVal detail As Control, ByVal sourceRow As Integer, ByVal bankRow As Integer)
-        Dim bank As DataGridView = Find(Of DataGridView)(detail, "dgvBank")
-        Dim r As Drawing.Rectangle = bank.GetRowDisplayRectangle(bankRow, False)
-        Dim p As Drawing.Point = bank.PointToScreen(New Drawing.Point(r.Left + 5, r.Top + r.Height \ 2))
-        Dim data As New DataObject(String.Format("SourceFields;{0}", sourceRow))
-        detail.GetType().GetMethod("dgvBank_DragDrop", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(detail, New Object() {bank, New DragEventArgs(data, 0, p.X, p.Y, DragDropEffects.Copy, DragDropEffects.Copy)})
-        Application.DoEvents()
-    End Sub
-
-    ''' <summary>Types into a cell of a grid as the user does: the cell becomes current, edited and left.</summary>
-    Private Shared Sub TypeCell(ByVal grid As DataGridView, ByVal row As Integer, ByVal column As String, ByVal text As String)
-        grid.CurrentCell = grid.Rows(row).Cells(column)
-        grid.BeginEdit(True)
-        grid.EditingControl.Text = text
-        grid.EndEdit()
-        Application.DoEvents()
-    End Sub
-
     <Fact>
     Public Sub ExcelTemplate_FromSecondWorksheet_MappedByDragAndTranslated_SavesAndReopens()
         Dim master As String = MakeMasterTemplate("CWS", "Beneficiary Name", "Amount", "Currency")
@@ -810,20 +791,14 @@ Public Class TemplateScreenTests
                 Pick(detail, "cboDateSep", "No Space")
                 Click(detail, "btnRetrieve")
 
-                ' Map tab: each source field (Field1 to Field3: name, amount, currency) is dragged onto the bank field of its row.
-                tabs.SelectedIndex = 1
-                Application.DoEvents()
-                Assert.Equal(3, Find(Of DataGridView)(detail, "dgvSource").Rows.Count)
-                For i As Integer = 0 To 2
-                    DragOntoBank(detail, i, i)
-                Next
+                ' Map tab: each source field (Field1 to Field3: name, amount, currency) is dragged onto its bank field.
+                DragToBank(detail, "Field1", "Beneficiary Name")
+                DragToBank(detail, "Field2", "Amount")
+                DragToBank(detail, "Field3", "Currency")
                 Assert.Equal("Field3", CStr(bank.Rows(2).Cells("dgvBankMappedFieldsText").Value))
 
                 ' Translation tab: the Currency row the master template's default made is typed in.
-                tabs.SelectedIndex = 2
-                Application.DoEvents()
-                TypeCell(translator, 0, "dgvTranslatorCustomerValueText", "US Dollar")
-                TypeCell(translator, 0, "dgvTranslatorCellBankValueEditCbo", "USD-2")
+                TypeTranslation(detail, "Currency", "US Dollar", "USD-2")
 
                 Click(detail, "btnSaveAsDraft")
                 Assert.Contains(name, ListedTemplates(Member(Of DataGridView)(view, "dgvDraft")))
