@@ -229,7 +229,8 @@ Public Class TemplateScreenTests
             grid.CurrentCell = grid(grid.Columns.Cast(Of DataGridViewColumn).First(Function(c) c.DataPropertyName = name).Index, row)
             grid.BeginEdit(True)
             If TypeOf grid.EditingControl Is ComboBox Then
-                CType(grid.EditingControl, ComboBox).SelectedItem = cells(i + 1)
+                Dim combo As ComboBox = CType(grid.EditingControl, ComboBox)
+                combo.SelectedIndex = combo.FindStringExact(cells(i + 1))
             Else
                 grid.EditingControl.Text = cells(i + 1)
             End If
@@ -547,6 +548,11 @@ Public Class TemplateScreenTests
                 DragToBank(detail, "Field 3", "Currency")
                 TypeTranslation(detail, "Currency", "Dollar", "USD-2")
                 TypeTranslation(detail, "Currency", "Singapore", "SGD-2", newRow:=True)
+                ' A filter picked and typed into the Filter grid's new row (Setup tab).
+                Find(Of TabControl)(detail, "tabDetail").SelectedIndex = 0
+                Dim filters As DataGridView = Find(Of DataGridView)(detail, "dgvFilterSettings")
+                TypeField(filters, "FilterField", "Field 2", "FilterType", "Number", "FilterOperator", ">", "FilterValue", "10")
+                Dim shownFilters = Function() String.Join(" / ", filters.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).Select(Function(r) String.Join(" ", r.Cells.Cast(Of DataGridViewCell).Skip(1).Select(Function(c) CStr(c.FormattedValue)))))
                 Dim shown As String = ShownMapping(detail)
                 Assert.Equal("[O][D]Beneficiary Name Field 1 / [O][D]Amount Field 2 / [O][D]Currency Field 3 | Currency Dollar USD-2 / Currency Singapore SGD-2", shown)
 
@@ -567,6 +573,7 @@ Public Class TemplateScreenTests
                 SelectRow(draftGrid, name)
                 Click(view, "btnEditDraft")
                 Assert.Equal(shown, ShownMapping(detail))
+                Assert.Equal("Field 2 Number > 10", shownFilters())
                 Dim enabled As CheckBox = Find(Of CheckBox)(detail, "chkEnable")
                 enabled.Checked = False
                 For Each b As Binding In enabled.DataBindings
