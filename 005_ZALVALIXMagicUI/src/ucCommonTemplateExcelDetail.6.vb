@@ -285,15 +285,13 @@ Partial Public Class ucCommonTemplateExcelDetail
             Else
                 ' For other formats, the combos bind to the live MapBankFields of the current
                 ' detail instead of a filtered copy.
-                Me.bsLookupBankField.DataSource = bsDetailCollection
-                Me.bsLookupBankField.DataMember = "MapBankFields"
+                Me.bsLookupBankField.DataSource = CommonTemplate.MapBankFields
                 Me.dgvLookupBankFieldNameCombo.DisplayMember = "BankField"
                 Me.dgvLookupBankFieldNameCombo.ValueMember = "BankField"
                 Me.dgvLookupBankFieldNameCombo.DataPropertyName = "BankFieldName"
                 Me.dgvLookupBankFieldNameCombo.DataSource = Me.bsLookupBankField
 
-                Me.bsCalcBankField.DataSource = bsDetailCollection
-                Me.bsCalcBankField.DataMember = "MapBankFields"
+                Me.bsCalcBankField.DataSource = CommonTemplate.MapBankFields
                 Me.dgvCalcBankFieldNameCombo.DisplayMember = "BankField"
                 Me.dgvCalcBankFieldNameCombo.ValueMember = "BankField"
                 Me.dgvCalcBankFieldNameCombo.DataPropertyName = "BankFieldName"
@@ -728,18 +726,13 @@ Partial Public Class ucCommonTemplateExcelDetail
 
         Else
 
-            ' Without record types, the lists bind through DataMember to the live MapSourceFields
-            ' of the current detail, so they follow the model as it changes.
-            Me.bsFilterFieldCollection.DataSource = bsDetailCollection
-            Me.bsFilterFieldCollection.DataMember = "MapSourceFields"
-            Me.bsLookupSourceField.DataSource = bsDetailCollection
-            Me.bsLookupSourceField.DataMember = "MapSourceFields"
-            Me.bsCalOperand1SourceField.DataSource = bsDetailCollection
-            Me.bsCalOperand1SourceField.DataMember = "MapSourceFields"
-            Me.bsCalcOperand2SourceField.DataSource = bsDetailCollection
-            Me.bsCalcOperand2SourceField.DataMember = "MapSourceFields"
-            Me.bsCalcOperand3SourceField.DataSource = bsDetailCollection
-            Me.bsCalcOperand3SourceField.DataMember = "MapSourceFields"
+            ' Without record types, the lists are the live MapSourceFields of the current detail,
+            ' so they follow the model as it changes.
+            Me.bsFilterFieldCollection.DataSource = Me._dataModel.MapSourceFields
+            Me.bsLookupSourceField.DataSource = Me._dataModel.MapSourceFields
+            Me.bsCalOperand1SourceField.DataSource = Me._dataModel.MapSourceFields
+            Me.bsCalcOperand2SourceField.DataSource = Me._dataModel.MapSourceFields
+            Me.bsCalcOperand3SourceField.DataSource = Me._dataModel.MapSourceFields
 
             Me.PopulateReferenceFieldCollection(Me._dataModel.MapSourceFields)
 
