@@ -548,6 +548,10 @@ Public Class TemplateScreenTests
                 DragToBank(detail, "Field 3", "Currency")
                 TypeTranslation(detail, "Currency", "Dollar", "USD-2")
                 TypeTranslation(detail, "Currency", "Singapore", "SGD-2", newRow:=True)
+                ' A third one, deleted by its X button, leaves the grid.
+                TypeTranslation(detail, "Currency", "Euro", "EUR-2", newRow:=True)
+                Dim translator As DataGridView = Find(Of DataGridView)(detail, "dgvTranslator")
+                translator.GetType().GetMethod("OnCellContentClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(translator, New Object() {New DataGridViewCellEventArgs(0, 2)})
                 ' A filter picked and typed into the Filter grid's new row (Setup tab).
                 Find(Of TabControl)(detail, "tabDetail").SelectedIndex = 0
                 Dim filters As DataGridView = Find(Of DataGridView)(detail, "dgvFilterSettings")

@@ -76,4 +76,18 @@ Module GlobalModule
         End If
     End Sub
 
+    'The template editors' setting grids show the template's own lists, which raise no change
+    'events: a reset of the template's source (after a setting is deleted or moved) is passed on to
+    'them, with their new rows off meanwhile, since Mono's grid would make them current. A grid
+    'still bound through that source (no template put in yet) is left to it.
+    Public Sub ResetSettingGrids(ByVal e As System.ComponentModel.ListChangedEventArgs, ByVal templateSource As BindingSource, ByVal ParamArray grids() As DataGridView)
+        If e.ListChangedType <> System.ComponentModel.ListChangedType.Reset Then Exit Sub
+        For Each grid As DataGridView In grids
+            If grid.DataSource Is templateSource Then Continue For
+            grid.AllowUserToAddRows = False
+            CType(grid.DataSource, BindingSource).ResetBindings(False)
+            grid.AllowUserToAddRows = True
+        Next
+    End Sub
+
 End Module

@@ -658,18 +658,8 @@ Partial Public Class ucCommonTemplateExcelDetail
         End If
 
     End Sub
-    ''' <summary>
-    ''' The setting grids show the template's own lists, which raise no change events: a reset of
-    ''' the template (after a setting is deleted or moved) is passed on to them, with their new rows
-    ''' off meanwhile, since Mono's grid would make them current.
-    ''' </summary>
     Private Sub bsDetailCollection_ListChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ListChangedEventArgs) Handles bsDetailCollection.ListChanged
-        If e.ListChangedType <> System.ComponentModel.ListChangedType.Reset Then Exit Sub
-        For Each grid As DataGridView In New DataGridView() {dgvFilter, dgvEditable, dgvTranslator, dgvLookup, dgvCalc, dgvStrManip}
-            grid.AllowUserToAddRows = False
-            CType(grid.DataSource, BindingSource).ResetBindings(False)
-            grid.AllowUserToAddRows = True
-        Next
+        ResetSettingGrids(e, bsDetailCollection, dgvFilter, dgvEditable, dgvTranslator, dgvLookup, dgvCalc, dgvStrManip)
     End Sub
     ''' <summary>
     ''' Points the map, translation, worksheet, setting, filter, lookup and calculation lists at the

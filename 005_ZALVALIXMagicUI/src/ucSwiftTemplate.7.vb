@@ -9,19 +9,8 @@ Partial Public Class ucSwiftTemplate
     Inherits ucSwiftTemplateBase
 
 #Region "PRIVATE METHODS - GUI"
-    ''' <summary>
-    ''' The setting grids show the template's own lists, which raise no change events: a reset of
-    ''' the template (after a setting is deleted or moved) is passed on to them, with their new rows
-    ''' off meanwhile, since Mono's grid would make them current.
-    ''' </summary>
     Private Sub bindingSrcSwiftTemplateCollection_ListChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ListChangedEventArgs) Handles bindingSrcSwiftTemplateCollection.ListChanged
-        If e.ListChangedType <> System.ComponentModel.ListChangedType.Reset Then Exit Sub
-        For Each grid As DataGridView In New DataGridView() {dgvFilterSettings, dgvEditable, dgvTranslator, dgvLookup, dgvCalculated, dgvStringManipulation}
-            If grid.DataSource Is sender Then Continue For ' no model put in yet: bound through it
-            grid.AllowUserToAddRows = False
-            CType(grid.DataSource, BindingSource).ResetBindings(False)
-            grid.AllowUserToAddRows = True
-        Next
+        ResetSettingGrids(e, bindingSrcSwiftTemplateCollection, dgvFilterSettings, dgvEditable, dgvTranslator, dgvLookup, dgvCalculated, dgvStringManipulation)
     End Sub
 
     ''' <summary>
