@@ -440,6 +440,20 @@ Public Class TemplateScreenTests
         Return rows("dgvBank", {0, 1}) & " | " & rows("dgvTranslator", {1, 2, 3})
     End Function
 
+    ''' <summary>
+    ''' Cancel from View asks nothing and shows the list; New in the same open screen then shows an
+    ''' empty editor.
+    ''' </summary>
+    Private Shared Sub NewAfterView(ByVal view As Control, ByVal detail As Control, ByVal answers As ModalAnswerer)
+        Dim asked As Integer = answers.Seen.Count
+        Click(detail, "btnCancel")
+        Assert.True(view.Visible, String.Join(" / ", answers.Seen.Skip(asked)))
+        Click(view, "btnNew")
+        Assert.Equal(asked, answers.Seen.Count)
+        Assert.Equal(" | ", ShownMapping(detail))
+        Assert.Equal(0, Find(Of DataGridView)(detail, "dgvFilterSettings").Rows.Cast(Of DataGridViewRow).Count(Function(r) Not r.IsNewRow))
+    End Sub
+
     <Fact>
     Public Sub SwiftTemplate_FromSampleMtFile_MapsTranslatesSavesEditsAndViews()
         Dim master As String = MakeMasterTemplate("CWS", "Transaction Reference", "Amount", "Currency")
@@ -498,6 +512,7 @@ Public Class TemplateScreenTests
                 SelectRow(viewGrid, name)
                 Click(view, "btnView")
                 Assert.Equal(shown, ShownMapping(detail))
+                NewAfterView(view, detail, answers)
             Finally
                 frm.Dispose()
             End Try
@@ -606,6 +621,7 @@ Public Class TemplateScreenTests
                 Click(view, "btnView")
                 Assert.False(Find(Of Button)(detail, "btnSave").Enabled)
                 Assert.Equal(shown, ShownMapping(detail))
+                NewAfterView(view, detail, answers)
             Finally
                 frm.Dispose()
             End Try

@@ -76,6 +76,14 @@ Module GlobalModule
         End If
     End Sub
 
+    'The template editors turn their setting grids' new rows off while they point the grids at
+    'another template's lists: Mono's grid would make a new row current that the list does not have.
+    Public Sub AllowNewRows(ByVal allowed As Boolean, ByVal ParamArray grids() As DataGridView)
+        For Each grid As DataGridView In grids
+            grid.AllowUserToAddRows = allowed
+        Next
+    End Sub
+
     'The template editors' setting grids show the template's own lists, which raise no change
     'events: a reset of the template's source (after a setting is deleted or moved) is passed on to
     'them, with their new rows off meanwhile, since Mono's grid would make them current. A grid

@@ -23,13 +23,9 @@ Partial Public Class ucCommonTemplateExcelDetail
         ' Mono's grids add a row when their new-row placeholder becomes current while the
         ' template list changes, so the placeholders are off while the new template goes in.
         Dim settingGrids() As DataGridView = {dgvFilter, dgvEditable, dgvTranslator, dgvLookup, dgvCalc, dgvStrManip}
-        For Each grid As DataGridView In settingGrids
-            grid.AllowUserToAddRows = False
-        Next
+        AllowNewRows(False, settingGrids)
         _templateObj.Add(_dataModel)
-        For Each grid As DataGridView In settingGrids
-            grid.AllowUserToAddRows = True
-        Next
+        AllowNewRows(True, settingGrids)
         ' FillEditableTable must run after the new model is added to _templateObj and before
         ' InitializeForNewTemplate.
         FillEditableTable()

@@ -673,9 +673,7 @@ Partial Public Class ucCommonTemplateExcelDetail
         ' The grids and the worksheet list show the current model's own lists. The grids' new rows
         ' are off meanwhile: Mono's grid would make them current while the old list goes.
         Dim settingGrids() As DataGridView = {dgvFilter, dgvEditable, dgvTranslator, dgvLookup, dgvCalc, dgvStrManip}
-        For Each grid As DataGridView In settingGrids
-            grid.AllowUserToAddRows = False
-        Next
+        AllowNewRows(False, settingGrids)
         Me.bsMapSourceCollection.DataSource = _dataModel.MapSourceFields
         Me.bsMapBankCollection.DataSource = _dataModel.MapBankFields
         Me.bsTranslatorCollection.DataSource = _dataModel.TranslatorSettings
@@ -687,9 +685,7 @@ Partial Public Class ucCommonTemplateExcelDetail
         Me.bsCalcCollection.DataSource = _dataModel.CalculatedFields
         Me.bsStrManipCollection.DataSource = _dataModel.StringManipulations
         Me.bsStrManipBankField.DataSource = _dataModel.MapBankFields
-        For Each grid As DataGridView In settingGrids
-            grid.AllowUserToAddRows = True
-        Next
+        AllowNewRows(True, settingGrids)
 
         Dim mapSourceField As New MapSourceFieldCollection
         Dim mapBankField As New MapBankFieldCollection

@@ -506,7 +506,10 @@ Partial Public Class ucCommonTemplateTextDetail
         objRowsourceFields = New MapSourceFieldCollection()
         objLookupSourceFields = New MapBankFieldCollection
 
-        ' The Map and Translation grids show the current template's own lists.
+        ' The Map and Translation grids show the current template's own lists. The setting grids'
+        ' new rows are off meanwhile.
+        Dim settingGrids() As DataGridView = {dgvFilterSettings, dgvEditable, dgvTranslator, dgvLookup, dgvCalculated, dgvStringManipulation}
+        AllowNewRows(False, settingGrids)
         bindingSrcMapSourceFieldCollection.DataSource = _dataModel.MapSourceFields
         bindingSrcMapBankFieldCollection.DataSource = _dataModel.MapBankFields
         bindingSrcTranslatorSettingCollection.DataSource = _dataModel.TranslatorSettings
@@ -534,6 +537,7 @@ Partial Public Class ucCommonTemplateTextDetail
         dgvCalculated.DataSource = bindingSrcCalculatedFieldCollection
         dgvStringManipulation.DataMember = ""
         dgvStringManipulation.DataSource = bindingSrcStringManipulationCollection
+        AllowNewRows(True, settingGrids)
 
 
         ' With record types, only P-Field entries are offered. They are copied into one new

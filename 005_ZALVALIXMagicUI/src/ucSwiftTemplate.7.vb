@@ -21,7 +21,10 @@ Partial Public Class ucSwiftTemplate
     Public Sub populateReferenceFields()
         If _dataModel Is Nothing Then Return
 
-        ' The Map and Translation grids show the current template's own lists.
+        ' The Map and Translation grids show the current template's own lists. The setting grids'
+        ' new rows are off meanwhile.
+        Dim settingGrids() As DataGridView = {dgvFilterSettings, dgvEditable, dgvTranslator, dgvLookup, dgvCalculated, dgvStringManipulation}
+        AllowNewRows(False, settingGrids)
         bindingSrcMapSourceFieldCollection.DataSource = _dataModel.MapSourceFields
         bindingSrcMapBankFieldCollection.DataSource = _dataModel.MapBankFields
         bindingSrcTranslatorSettingCollection.DataSource = _dataModel.TranslatorSettings
@@ -56,6 +59,7 @@ Partial Public Class ucSwiftTemplate
         dgvCalculated.DataSource = bindingSrcCalculatedFieldCollection
         dgvStringManipulation.DataMember = ""
         dgvStringManipulation.DataSource = bindingSrcStringManipulationCollection
+        AllowNewRows(True, settingGrids)
 
         cboDuplicateTxnRefField1.Items.Clear()
         cboDuplicateTxnRefField2.Items.Clear()
