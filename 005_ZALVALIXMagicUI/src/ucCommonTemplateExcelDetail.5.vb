@@ -22,10 +22,9 @@ Partial Public Class ucCommonTemplateExcelDetail
         _dataModel = New CommonTemplateExcelDetail
         ' Mono's grids add a row when their new-row placeholder becomes current while the
         ' template list changes, so the placeholders are off while the new template goes in.
-        Dim settingGrids() As DataGridView = {dgvFilter, dgvEditable, dgvTranslator, dgvLookup, dgvCalc, dgvStrManip}
-        AllowNewRows(False, settingGrids)
+        AllowNewRows(False, SettingGrids)
         _templateObj.Add(_dataModel)
-        AllowNewRows(True, settingGrids)
+        AllowNewRows(True, SettingGrids)
         ' FillEditableTable must run after the new model is added to _templateObj and before
         ' InitializeForNewTemplate.
         FillEditableTable()

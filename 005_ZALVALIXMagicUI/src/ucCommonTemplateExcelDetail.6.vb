@@ -658,8 +658,15 @@ Partial Public Class ucCommonTemplateExcelDetail
         End If
 
     End Sub
+    ''' <summary>The grids of the template's settings, whose new rows take items.</summary>
+    Private ReadOnly Property SettingGrids() As DataGridView()
+        Get
+            Return New DataGridView() {dgvFilter, dgvEditable, dgvTranslator, dgvLookup, dgvCalc, dgvStrManip}
+        End Get
+    End Property
+
     Private Sub bsDetailCollection_ListChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ListChangedEventArgs) Handles bsDetailCollection.ListChanged
-        ResetSettingGrids(e, bsDetailCollection, dgvFilter, dgvEditable, dgvTranslator, dgvLookup, dgvCalc, dgvStrManip)
+        ResetSettingGrids(e, bsDetailCollection, SettingGrids)
     End Sub
     ''' <summary>
     ''' Points the map, translation, worksheet, setting, filter, lookup and calculation lists at the
@@ -672,8 +679,7 @@ Partial Public Class ucCommonTemplateExcelDetail
 
         ' The grids and the worksheet list show the current model's own lists. The grids' new rows
         ' are off meanwhile: Mono's grid would make them current while the old list goes.
-        Dim settingGrids() As DataGridView = {dgvFilter, dgvEditable, dgvTranslator, dgvLookup, dgvCalc, dgvStrManip}
-        AllowNewRows(False, settingGrids)
+        AllowNewRows(False, SettingGrids)
         Me.bsMapSourceCollection.DataSource = _dataModel.MapSourceFields
         Me.bsMapBankCollection.DataSource = _dataModel.MapBankFields
         Me.bsTranslatorCollection.DataSource = _dataModel.TranslatorSettings
@@ -685,7 +691,7 @@ Partial Public Class ucCommonTemplateExcelDetail
         Me.bsCalcCollection.DataSource = _dataModel.CalculatedFields
         Me.bsStrManipCollection.DataSource = _dataModel.StringManipulations
         Me.bsStrManipBankField.DataSource = _dataModel.MapBankFields
-        AllowNewRows(True, settingGrids)
+        AllowNewRows(True, SettingGrids)
 
         Dim mapSourceField As New MapSourceFieldCollection
         Dim mapBankField As New MapBankFieldCollection

@@ -493,8 +493,15 @@ Partial Public Class ucCommonTemplateTextDetail
     End Sub
 
 
+    ''' <summary>The grids of the template's settings, whose new rows take items.</summary>
+    Private ReadOnly Property SettingGrids() As DataGridView()
+        Get
+            Return New DataGridView() {dgvFilterSettings, dgvEditable, dgvTranslator, dgvLookup, dgvCalculated, dgvStringManipulation}
+        End Get
+    End Property
+
     Private Sub bindingSrcCommonTemplateTextDetailCollection_ListChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ListChangedEventArgs) Handles bindingSrcCommonTemplateTextDetailCollection.ListChanged
-        ResetSettingGrids(e, bindingSrcCommonTemplateTextDetailCollection, dgvFilterSettings, dgvEditable, dgvTranslator, dgvLookup, dgvCalculated, dgvStringManipulation)
+        ResetSettingGrids(e, bindingSrcCommonTemplateTextDetailCollection, SettingGrids)
     End Sub
 
     Private Sub setDataSourceToBindingSource()
@@ -508,8 +515,7 @@ Partial Public Class ucCommonTemplateTextDetail
 
         ' The Map and Translation grids show the current template's own lists. The setting grids'
         ' new rows are off meanwhile.
-        Dim settingGrids() As DataGridView = {dgvFilterSettings, dgvEditable, dgvTranslator, dgvLookup, dgvCalculated, dgvStringManipulation}
-        AllowNewRows(False, settingGrids)
+        AllowNewRows(False, SettingGrids)
         bindingSrcMapSourceFieldCollection.DataSource = _dataModel.MapSourceFields
         bindingSrcMapBankFieldCollection.DataSource = _dataModel.MapBankFields
         bindingSrcTranslatorSettingCollection.DataSource = _dataModel.TranslatorSettings
@@ -537,7 +543,7 @@ Partial Public Class ucCommonTemplateTextDetail
         dgvCalculated.DataSource = bindingSrcCalculatedFieldCollection
         dgvStringManipulation.DataMember = ""
         dgvStringManipulation.DataSource = bindingSrcStringManipulationCollection
-        AllowNewRows(True, settingGrids)
+        AllowNewRows(True, SettingGrids)
 
 
         ' With record types, only P-Field entries are offered. They are copied into one new

@@ -9,8 +9,15 @@ Partial Public Class ucSwiftTemplate
     Inherits ucSwiftTemplateBase
 
 #Region "PRIVATE METHODS - GUI"
+    ''' <summary>The grids of the template's settings, whose new rows take items.</summary>
+    Private ReadOnly Property SettingGrids() As DataGridView()
+        Get
+            Return New DataGridView() {dgvFilterSettings, dgvEditable, dgvTranslator, dgvLookup, dgvCalculated, dgvStringManipulation}
+        End Get
+    End Property
+
     Private Sub bindingSrcSwiftTemplateCollection_ListChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ListChangedEventArgs) Handles bindingSrcSwiftTemplateCollection.ListChanged
-        ResetSettingGrids(e, bindingSrcSwiftTemplateCollection, dgvFilterSettings, dgvEditable, dgvTranslator, dgvLookup, dgvCalculated, dgvStringManipulation)
+        ResetSettingGrids(e, bindingSrcSwiftTemplateCollection, SettingGrids)
     End Sub
 
     ''' <summary>
@@ -23,8 +30,7 @@ Partial Public Class ucSwiftTemplate
 
         ' The Map and Translation grids show the current template's own lists. The setting grids'
         ' new rows are off meanwhile.
-        Dim settingGrids() As DataGridView = {dgvFilterSettings, dgvEditable, dgvTranslator, dgvLookup, dgvCalculated, dgvStringManipulation}
-        AllowNewRows(False, settingGrids)
+        AllowNewRows(False, SettingGrids)
         bindingSrcMapSourceFieldCollection.DataSource = _dataModel.MapSourceFields
         bindingSrcMapBankFieldCollection.DataSource = _dataModel.MapBankFields
         bindingSrcTranslatorSettingCollection.DataSource = _dataModel.TranslatorSettings
@@ -59,7 +65,7 @@ Partial Public Class ucSwiftTemplate
         dgvCalculated.DataSource = bindingSrcCalculatedFieldCollection
         dgvStringManipulation.DataMember = ""
         dgvStringManipulation.DataSource = bindingSrcStringManipulationCollection
-        AllowNewRows(True, settingGrids)
+        AllowNewRows(True, SettingGrids)
 
         cboDuplicateTxnRefField1.Items.Clear()
         cboDuplicateTxnRefField2.Items.Clear()
