@@ -790,7 +790,8 @@ Public Class TemplateScreenTests
         Dim book As String = Path.Combine(Root, Unique("payees") & ".xlsx")
         File.WriteAllBytes(book, Convert.FromBase64String(PayeesXlsx))
         Dim name As String = Unique("XL")
-        Using answers As New ModalAnswerer(Function(t) If(t.StartsWith("Open"), "Open", "Yes"))
+        Dim reply As String = "Yes"
+        Using answers As New ModalAnswerer(Function(t) If(t.StartsWith("Open"), "Open", reply))
             Dim frm = OpenForm(Of frmCommonTemplateExcel)()
             Try
                 Dim view As Control = Find(Of Control)(frm, "UcCommonTemplateExcelView1")
@@ -850,6 +851,15 @@ Public Class TemplateScreenTests
                 tabs.SelectedIndex = 2
                 Application.DoEvents()
                 Assert.Equal("USD-2", CStr(translator.Rows(0).Cells("dgvTranslatorCellBankValueEditCbo").Value))
+
+                ' Back to the list, then New, Cancel and No: the list's Close closes the screen.
+                reply = "No"
+                Click(detail, "btnCancel")
+                Click(view, "btnNew")
+                Click(detail, "btnCancel")
+                Assert.True(view.Visible)
+                Click(view, "btnClose")
+                Assert.False(frm.Visible)
             Finally
                 frm.Dispose()
             End Try

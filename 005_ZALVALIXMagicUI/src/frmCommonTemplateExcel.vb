@@ -2,6 +2,9 @@ Public Class frmCommonTemplateExcel
 
     Private Sub frmCommonTemplateExcel_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         'If one is open, the other is not
+        ' Only the detail's question may keep the form open: on Mono, validating the hidden
+        ' editor's empty combos has already set Cancel.
+        e.Cancel = False
 
         If UcCommonTemplateExcelDetail1.Visible = True And Not UcCommonTemplateExcelDetail1.isView Then
             ' Only asked when the detail is visible and isView is False; a True result cancels the
