@@ -860,6 +860,21 @@ Public Class TemplateScreenTests
                 Assert.True(view.Visible)
                 Click(view, "btnClose")
                 Assert.False(frm.Visible)
+
+                ' A screen just opened from the menu: Edit opens the saved template.
+                reply = "Yes"
+                frm.Dispose()
+                frm = OpenForm(Of frmCommonTemplateExcel)()
+                view = Find(Of Control)(frm, "UcCommonTemplateExcelView1")
+                detail = Find(Of Control)(frm, "UcCommonTemplateExcelDetail1")
+                SelectRow(Member(Of DataGridView)(view, "dgvView"), name)
+                Click(view, "btnEdit")
+                Assert.DoesNotContain(answers.Seen, Function(t) t.Contains("Error"))
+                Assert.Equal(name, Find(Of TextBox)(detail, "txtTemplateName").Text)
+                Assert.Equal("Payees", Find(Of ComboBox)(detail, "cboWorksheet").SelectedValue)
+                Find(Of TabControl)(detail, "tabDetail").SelectedIndex = 1
+                Application.DoEvents()
+                Assert.Equal("Field3", CStr(Find(Of DataGridView)(detail, "dgvBank").Rows(2).Cells("dgvBankMappedFieldsText").Value))
             Finally
                 frm.Dispose()
             End Try

@@ -286,6 +286,9 @@ Partial Public Class ucCommonTemplateExcelDetail
             'CGM180253
             'this part was put on the old location, but it won't work
             'that is why we have move it up so that it can load correctly
+            ' The lists show the loaded template's own before it goes in, as after New, so the worksheet
+            ' combo already holds the template's worksheet when the binding selects it.
+            setDataSourceToBindingSource()
             _templateObj.Add(Me._dataModel)
 
             'need to add additional code to make it able to save 

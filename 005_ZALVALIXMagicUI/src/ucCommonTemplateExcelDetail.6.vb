@@ -39,6 +39,9 @@ Partial Public Class ucCommonTemplateExcelDetail
             ' supplies the call.
             _dataModel = _dataModel.LoadFromFile2(commonTemplateFile)
 
+            ' The lists show the loaded template's own before it goes in, as after New, so the worksheet
+            ' combo already holds the template's worksheet when the binding selects it.
+            Me.setDataSourceToBindingSource()
             Me._templateObj.Add(_dataModel)
             _dataModel.Validate()
 
