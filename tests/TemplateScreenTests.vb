@@ -509,6 +509,12 @@ Public Class TemplateScreenTests
                 Assert.True(File.Exists(final), String.Join(" / ", answers.Seen))
                 Assert.Equal("USD-2", SwiftTemplate.LoadFromFile2(final).TranslatorSettings.Cast(Of TranslatorSetting).Single(Function(t) t.CustomerValue = "USD").BankValue)
                 Dim viewGrid As DataGridView = Member(Of DataGridView)(view, "dgvView")
+                ' Duplicate shows the name with " Copy"; Save writes the copy beside the original.
+                SelectRow(viewGrid, name)
+                Click(view, "btnDuplicate")
+                Assert.Equal(name & " Copy", Find(Of TextBox)(detail, "txtSwiftTemplateName").Text)
+                Click(detail, "btnSave")
+                Assert.True(File.Exists(Path.Combine(CommonTemplateModule.SwiftFolder, name & " Copy" & HelperModule.GetCommonTemplateFileExtension)), String.Join(" / ", answers.Seen))
                 SelectRow(viewGrid, name)
                 Click(view, "btnView")
                 Assert.Equal(shown, ShownMapping(detail))
@@ -615,6 +621,13 @@ Public Class TemplateScreenTests
                 Next
                 Click(detail, "btnSave")
                 Assert.Contains(name, CommonTemplateModule.ListAllTextCommonTemplates().Select(Function(t) t.CommonTemplate))
+
+                ' Duplicate shows the name with " Copy"; Save writes the copy beside the original.
+                SelectRow(viewGrid, name)
+                Click(view, "btnDuplicate")
+                Assert.Equal(name & " Copy", Find(Of TextBox)(detail, "txtCommonTemplateName").Text)
+                Click(detail, "btnSave")
+                Assert.True(File.Exists(Path.Combine(CommonTemplateModule.CommonTemplateTextFolder, name & " Copy" & HelperModule.GetCommonTemplateFileExtension)), String.Join(" / ", answers.Seen))
 
                 ' View opens it read only.
                 SelectRow(viewGrid, name)

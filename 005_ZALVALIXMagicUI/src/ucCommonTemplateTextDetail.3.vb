@@ -143,6 +143,8 @@ Partial Public Class ucCommonTemplateTextDetail
         If _dataModel Is Nothing Then Exit Sub
         ' For example, "Payroll" becomes "Payroll Copy".
         _dataModel.CommonTemplateName = _dataModel.CommonTemplateName & " Copy"
+        ' ReadValue shows the new name in the name box, which the model's change does not reach.
+        txtCommonTemplateName.DataBindings("Text").ReadValue()
         _dataModel.IsDraft = IsDraft
         ' Sets the property, not the field, so the copy is flagged as new rather than as an edit
         ' of the source.

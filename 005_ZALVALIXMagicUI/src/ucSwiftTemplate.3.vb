@@ -80,6 +80,8 @@ Partial Public Class ucSwiftTemplate
 
         If _dataModel IsNot Nothing Then
             Me._dataModel.SwiftTemplateName = _dataModel.SwiftTemplateName & " Copy"
+            ' ReadValue shows the new name in the name box, which the model's change does not reach.
+            Me.txtSwiftTemplateName.DataBindings("Text").ReadValue()
             Me._dataModel.IsDraft = IsDraft
 
 
