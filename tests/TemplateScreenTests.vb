@@ -454,6 +454,15 @@ Public Class TemplateScreenTests
         Assert.Equal(0, Find(Of DataGridView)(detail, "dgvFilterSettings").Rows.Cast(Of DataGridViewRow).Count(Function(r) Not r.IsNewRow))
     End Sub
 
+    ''' <summary>Duplicate shows the name with " Copy"; Save writes the copy beside the original.</summary>
+    Private Shared Sub DuplicateAndSave(ByVal view As Control, ByVal detail As Control, ByVal viewGrid As DataGridView, ByVal name As String, ByVal nameBox As String, ByVal folder As String, ByVal answers As ModalAnswerer)
+        SelectRow(viewGrid, name)
+        Click(view, "btnDuplicate")
+        Assert.Equal(name & " Copy", Find(Of TextBox)(detail, nameBox).Text)
+        Click(detail, "btnSave")
+        Assert.True(File.Exists(Path.Combine(folder, name & " Copy" & HelperModule.GetCommonTemplateFileExtension)), String.Join(" / ", answers.Seen))
+    End Sub
+
     <Fact>
     Public Sub SwiftTemplate_FromSampleMtFile_MapsTranslatesSavesEditsAndViews()
         Dim master As String = MakeMasterTemplate("CWS", "Transaction Reference", "Amount", "Currency")
@@ -509,12 +518,7 @@ Public Class TemplateScreenTests
                 Assert.True(File.Exists(final), String.Join(" / ", answers.Seen))
                 Assert.Equal("USD-2", SwiftTemplate.LoadFromFile2(final).TranslatorSettings.Cast(Of TranslatorSetting).Single(Function(t) t.CustomerValue = "USD").BankValue)
                 Dim viewGrid As DataGridView = Member(Of DataGridView)(view, "dgvView")
-                ' Duplicate shows the name with " Copy"; Save writes the copy beside the original.
-                SelectRow(viewGrid, name)
-                Click(view, "btnDuplicate")
-                Assert.Equal(name & " Copy", Find(Of TextBox)(detail, "txtSwiftTemplateName").Text)
-                Click(detail, "btnSave")
-                Assert.True(File.Exists(Path.Combine(CommonTemplateModule.SwiftFolder, name & " Copy" & HelperModule.GetCommonTemplateFileExtension)), String.Join(" / ", answers.Seen))
+                DuplicateAndSave(view, detail, viewGrid, name, "txtSwiftTemplateName", CommonTemplateModule.SwiftFolder, answers)
                 SelectRow(viewGrid, name)
                 Click(view, "btnView")
                 Assert.Equal(shown, ShownMapping(detail))
@@ -622,12 +626,7 @@ Public Class TemplateScreenTests
                 Click(detail, "btnSave")
                 Assert.Contains(name, CommonTemplateModule.ListAllTextCommonTemplates().Select(Function(t) t.CommonTemplate))
 
-                ' Duplicate shows the name with " Copy"; Save writes the copy beside the original.
-                SelectRow(viewGrid, name)
-                Click(view, "btnDuplicate")
-                Assert.Equal(name & " Copy", Find(Of TextBox)(detail, "txtCommonTemplateName").Text)
-                Click(detail, "btnSave")
-                Assert.True(File.Exists(Path.Combine(CommonTemplateModule.CommonTemplateTextFolder, name & " Copy" & HelperModule.GetCommonTemplateFileExtension)), String.Join(" / ", answers.Seen))
+                DuplicateAndSave(view, detail, viewGrid, name, "txtCommonTemplateName", CommonTemplateModule.CommonTemplateTextFolder, answers)
 
                 ' View opens it read only.
                 SelectRow(viewGrid, name)
