@@ -1359,9 +1359,10 @@ Public Class CommonTemplateExcelDetail
             'REGION: Primitive Types : System.Array : System.Collections.IList : System.Collections.IEnumerable : System.Collections.IEnumerator
             reader.ReadEndElement()
         Catch ex As Exception
-            ' Any failure shows its message and returns normally without an exception. Fields
-            ' read before the failure keep their new values, and the rest keep their old ones.
+            ' Any failure shows its message and is then passed on to the caller, so a partly
+            ' read object is not returned as loaded.
             MessageBox.Show(ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -1522,8 +1523,11 @@ Public Class CommonTemplateExcelDetail
         serializer = New Xml.Serialization.XmlSerializer(GetType(CommonTemplateExcelDetail))
         ' FileMode.Create replaces any existing file.
         stream = IO.File.Open(filename, IO.FileMode.Create)
-        serializer.Serialize(stream, Me)
-        stream.Close()
+        Try
+            serializer.Serialize(stream, Me)
+        Finally
+            stream.Close()
+        End Try
 
     End Sub
 
@@ -1539,8 +1543,11 @@ Public Class CommonTemplateExcelDetail
 
         serializer = New Xml.Serialization.XmlSerializer(GetType(CommonTemplateExcelDetail))
         stream = IO.File.Open(filename, IO.FileMode.Open)
-        objObject = DirectCast(serializer.Deserialize(stream), CommonTemplateExcelDetail)
-        stream.Close()
+        Try
+            objObject = DirectCast(serializer.Deserialize(stream), CommonTemplateExcelDetail)
+        Finally
+            stream.Close()
+        End Try
 
         ' Copies the fields of the deserialized object into Me. Collections are shared with
         ' it, not copied.
@@ -1558,6 +1565,9 @@ Public Class CommonTemplateExcelDetail
 
         MyBase.Clone(obj)
         Dim objValue As CommonTemplateExcelDetail = DirectCast(obj, CommonTemplateExcelDetail)
+        _curIsDraft = objValue._curIsDraft
+        _oldIsDraft = objValue._oldIsDraft
+        _oriIsDraft = objValue._oriIsDraft
         _curOutputTemplate = objValue._curOutputTemplate
         _oldOutputTemplate = objValue._oldOutputTemplate
         _oriOutputTemplate = objValue._oriOutputTemplate
@@ -1815,24 +1825,12 @@ Public Class CommonTemplateExcelDetail
             Throw New Exception("Unable to save child object")
         End If
 
-        ' filetobedeleted is removed before anything is written. If it names the same path as
-        ' filename, that file is recreated below. Passing Nothing instead of the default ""
-        ' makes Trim throw.
-        If filetobedeleted.Trim.Length > 0 Then
-            If IO.File.Exists(filetobedeleted) Then
-                IO.File.Delete(filetobedeleted)
-            End If
-        End If
-
         Dim objCommonList As New CommonTemplateExcelList
         Dim objMagicTemplate As New Common.MagicFileTemplate
 
         serializer = New Xml.Serialization.XmlSerializer(GetType(CommonTemplateExcelDetail))
         serializerlist = New Xml.Serialization.XmlSerializer(GetType(CommonTemplateExcelList))
         serializerMagicFileTemplate = New Xml.Serialization.XmlSerializer(GetType(Common.MagicFileTemplate))
-
-        ' FileMode.Create truncates any existing file at this path.
-        stream = IO.File.Open(filename, IO.FileMode.Create)
 
         ' Only these six values go into the list summary; everything else is carried in
         ' DetailValue.
@@ -1859,10 +1857,24 @@ Public Class CommonTemplateExcelDetail
         'close data stream
         magicStreamList.Close()
 
-        'Serialize Magic File Template.
-        serializerMagicFileTemplate.Serialize(stream, objMagicTemplate)
+        ' filetobedeleted is removed before the file is written. If it names the same path as
+        ' filename, that file is recreated below. Passing Nothing instead of the default ""
+        ' makes Trim throw.
+        If filetobedeleted.Trim.Length > 0 Then
+            If IO.File.Exists(filetobedeleted) Then
+                IO.File.Delete(filetobedeleted)
+            End If
+        End If
 
-        stream.Close()
+        ' FileMode.Create truncates any existing file at this path.
+        stream = IO.File.Open(filename, IO.FileMode.Create)
+
+        Try
+            'Serialize Magic File Template.
+            serializerMagicFileTemplate.Serialize(stream, objMagicTemplate)
+        Finally
+            stream.Close()
+        End Try
 
     End Sub
 
@@ -2270,6 +2282,9 @@ Public Class CommonTemplateExcelDetail
                                 uniqueColumn.Add(tempDataTable.Rows.Item(headerAtRowNo)(Columns).ToString().Trim)
 
                             Else
+                                Do While Not IsUniqueColumn(uniqueColumn, tempDataTable.Rows.Item(headerAtRowNo)(Columns).ToString().Trim() & ctr.ToString)
+                                    ctr += 1
+                                Loop
                                 uniqueColumn.Add(tempDataTable.Rows.Item(headerAtRowNo)(Columns).ToString().Trim() & ctr.ToString)
                                 'Increment value to 1
                                 ctr += 1
@@ -2821,6 +2836,8 @@ Public Class CommonTemplateExcelDetail
 
         Catch ex As Exception
             Throw New Exception("Error applying Filter Settings : " & vbNewLine & ex.Message.ToString)
+        Finally
+            If objCurrentThreadCultureInfo IsNot Nothing Then Threading.Thread.CurrentThread.CurrentCulture = objCurrentThreadCultureInfo
         End Try
 
     End Sub
