@@ -121,11 +121,11 @@ Public Module ExcelHelperModule
                                                         , String.Format("Provider=Microsoft.Jet.OLEDB.4.0;Data Source={0};Extended Properties=""Excel 8.0;HDR=No;IMEX=1"";", excelFile))))
             oleDBConn.Open()
 
-        Catch ex As OleDbException
+        Catch ex As Exception When TypeOf ex Is OleDbException OrElse TypeOf ex Is InvalidOperationException
             Try
                 oleDBConn = New OleDbConnection(String.Format("Provider=Microsoft.ACE.OLEDB.16.0;Data Source={0};Extended properties=""Excel 16.0 Xml;HDR=No""", excelFile))
                 oleDBConn.Open()
-            Catch exp As OleDbException
+            Catch exp As Exception When TypeOf exp Is OleDbException OrElse TypeOf exp Is InvalidOperationException
                 Throw New Common.MagicException("Invalid excel format(OLEDB Version) or the excel file is password-protected!")
             End Try
 
