@@ -140,9 +140,9 @@ Public Class ExcelWorksheet
             reader.ReadEndElement()
 
         Catch ex As Exception
-            ' Errors are shown in a message box and not rethrown; names read before the
-            ' failure keep their new values.
+            ' Errors are shown in a message box and then rethrown to the caller.
             MessageBox.Show(ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -168,8 +168,11 @@ Public Class ExcelWorksheet
         Else
             Dim s As XmlSerializer = New XmlSerializer(GetType(ExcelWorksheet))
             Dim fs As IO.FileStream = IO.File.Open(filename, IO.FileMode.Create)
-            s.Serialize(fs, Me)
-            fs.Close()
+            Try
+                s.Serialize(fs, Me)
+            Finally
+                fs.Close()
+            End Try
         End If
     End Sub
 
@@ -179,8 +182,12 @@ Public Class ExcelWorksheet
         Else
             Dim s As XmlSerializer = New XmlSerializer(GetType(ExcelWorksheet))
             Dim fs As IO.FileStream = IO.File.Open(filename, IO.FileMode.Open)
-            Dim obj As ExcelWorksheet = CType(s.Deserialize(fs), ExcelWorksheet)
-            fs.Close()
+            Dim obj As ExcelWorksheet
+            Try
+                obj = CType(s.Deserialize(fs), ExcelWorksheet)
+            Finally
+                fs.Close()
+            End Try
             ' The loaded copy's fields are copied into this instance, then validation runs
             ' again on the result.
             Clone(obj)
