@@ -211,6 +211,7 @@ Public Class LookupSetting
             reader.ReadEndElement()
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show(ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -249,8 +250,11 @@ Public Class LookupSetting
         Dim serializer As New XmlSerializer(GetType(LookupSetting))
         ' FileMode.Create overwrites any existing file.
         Dim fs As System.IO.FileStream = System.IO.File.Open(filename, System.IO.FileMode.Create)
-        serializer.Serialize(fs, Me)
-        fs.Close()
+        Try
+            serializer.Serialize(fs, Me)
+        Finally
+            fs.Close()
+        End Try
     End Sub
 
     Public Sub LoadFromFile(ByVal filename As String)
@@ -262,8 +266,11 @@ Public Class LookupSetting
         Dim serializer As New XmlSerializer(GetType(LookupSetting))
         ' FileMode.Open throws if the file does not exist.
         Dim fs As System.IO.FileStream = System.IO.File.Open(filename, System.IO.FileMode.Open)
-        tmpSession = DirectCast(serializer.Deserialize(fs), LookupSetting)
-        fs.Close()
+        Try
+            tmpSession = DirectCast(serializer.Deserialize(fs), LookupSetting)
+        Finally
+            fs.Close()
+        End Try
         ' Deserializes into a temporary object and copies its fields in, so this instance stays
         ' the one that is bound and held in collections. Validate then reruns the rules on the
         ' loaded values.
