@@ -460,8 +460,8 @@ Public Class MapBankField
     ''' Elements are read in a fixed sequence that must match WriteXml exactly, including the mapped
     ''' source fields between the Trailer and DataType triples. Changing the order or adding a field
     ''' on one side only means files written in the other order will not load. Any exception is
-    ''' shown in a message box and not rethrown, so fields read before the failure keep their new
-    ''' values and later ones keep their previous values.
+    ''' shown in a message box and then rethrown, so a partially read object is not treated as
+    ''' loaded.
     ''' </summary>
     Protected Overrides Sub ReadXml(ByVal reader As System.Xml.XmlReader)
         Try
@@ -530,6 +530,7 @@ Public Class MapBankField
             reader.ReadEndElement()
         Catch ex As Exception
             MessageBox.Show(ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -607,8 +608,11 @@ Public Class MapBankField
 
         Dim x As New System.Xml.Serialization.XmlSerializer(GetType(MapBankField))
         Dim writer As IO.FileStream = IO.File.Open(filename, IO.FileMode.Create)
-        x.Serialize(writer, Me)
-        writer.Close()
+        Try
+            x.Serialize(writer, Me)
+        Finally
+            writer.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -622,8 +626,12 @@ Public Class MapBankField
 
         Dim x As New System.Xml.Serialization.XmlSerializer(GetType(MapBankField))
         Dim reader As IO.FileStream = IO.File.Open(filename, IO.FileMode.Open)
-        Dim d As MapBankField = DirectCast(x.Deserialize(reader), MapBankField)
-        reader.Close()
+        Dim d As MapBankField = Nothing
+        Try
+            d = DirectCast(x.Deserialize(reader), MapBankField)
+        Finally
+            reader.Close()
+        End Try
         Me.Clone(d)
         Me.Validate()
 
