@@ -161,8 +161,7 @@ Public Class MapSourceField
     ''' <summary>
     ''' The base part is read first, then nine elements in the exact order WriteXml writes them.
     ''' ReadEndElement then consumes the wrapper, so the collection loop sees the next sibling.
-    ''' Errors are shown and swallowed, which can leave some fields loaded and the reader
-    ''' mid-element.
+    ''' Errors are shown and then passed on to the caller.
     ''' </summary>
     Protected Overrides Sub ReadXml(ByVal reader As XmlReader)
 
@@ -186,6 +185,7 @@ Public Class MapSourceField
 
         Catch ex As Exception
             MessageBox.Show(ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -223,8 +223,11 @@ Public Class MapSourceField
 
         ' FileMode.Create replaces any existing file.
         writer = System.IO.File.Open(filename, System.IO.FileMode.Create)
-        serializer.Serialize(writer, Me)
-        writer.Close()
+        Try
+            serializer.Serialize(writer, Me)
+        Finally
+            writer.Close()
+        End Try
     End Sub
     Public Overloads Sub LoadFromFile(ByVal filename As String)
         Dim reader As System.IO.FileStream
@@ -239,8 +242,11 @@ Public Class MapSourceField
         Dim serializer As New System.Xml.Serialization.XmlSerializer(GetType(MapSourceField))
 
         reader = System.IO.File.Open(filename, System.IO.FileMode.Open)
-        objInstance = serializer.Deserialize(reader)
-        reader.Close()
+        Try
+            objInstance = serializer.Deserialize(reader)
+        Finally
+            reader.Close()
+        End Try
 
         ' The file is deserialized into a separate instance and copied onto Me, so existing
         ' references to this object see the loaded values.
