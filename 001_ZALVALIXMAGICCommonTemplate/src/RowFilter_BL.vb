@@ -309,9 +309,10 @@ Public Class RowFilter
             ' Closes the RowFilter element that the collection's WriteXml opens around each item.
             reader.ReadEndElement()
         Catch ex As Exception
-            ' Read errors are shown and swallowed, so the filter keeps whatever fields were read
-            ' before the failure.
+            ' Read errors are shown and passed on to the caller, so a partly read filter is not
+            ' kept.
             MessageBox.Show(ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -341,8 +342,11 @@ Public Class RowFilter
         Dim fs As IO.FileStream
         ' FileMode.Create overwrites an existing file.
         fs = IO.File.Open(filename, IO.FileMode.Create)
-        s.Serialize(fs, Me)
-        fs.Close()
+        Try
+            s.Serialize(fs, Me)
+        Finally
+            fs.Close()
+        End Try
     End Sub
 
     Public Sub LoadFromFile(ByVal filename As String)
@@ -355,8 +359,11 @@ Public Class RowFilter
         Dim fs As IO.FileStream
         Dim obj As RowFilter
         fs = IO.File.Open(filename, IO.FileMode.Open)
-        obj = DirectCast(s.Deserialize(fs), RowFilter)
-        fs.Close()
+        Try
+            obj = DirectCast(s.Deserialize(fs), RowFilter)
+        Finally
+            fs.Close()
+        End Try
         ' Deserialization builds a separate instance; its fields are copied into this one and then
         ' checked again.
         Me.Clone(obj)
@@ -587,12 +594,16 @@ Public Class RowFilterCollection
             ClauseCount = ClauseCount + 1
         Next
 
+        If ClauseCount = 0 Then
+            sqlString = " 1 = 1 "
+        End If
+
         Return sqlString
     End Function
 
     ''' <summary>
     ''' The given filter counts itself when it is in the list, so True needs at least one other
-    ''' match. The value comparison ignores case, and a Nothing value on the given side counts as
+    ''' match. The value comparison ignores case, and a Nothing value on either side counts as
     ''' "".
     ''' </summary>
     Public Function IsDuplicateRowFilter(ByVal givenFilter As RowFilter) As Boolean
@@ -601,7 +612,7 @@ Public Class RowFilterCollection
             If givenFilter.FilterField = rowFilter.FilterField _
             AndAlso givenFilter.FilterType = rowFilter.FilterType _
             AndAlso givenFilter.FilterOperator = rowFilter.FilterOperator _
-            AndAlso If(givenFilter.FilterValue, "").Equals(rowFilter.FilterValue, StringComparison.InvariantCultureIgnoreCase) Then
+            AndAlso If(givenFilter.FilterValue, "").Equals(If(rowFilter.FilterValue, ""), StringComparison.InvariantCultureIgnoreCase) Then
                 num = num + 1
             End If
             If num >= 2 Then Return True
