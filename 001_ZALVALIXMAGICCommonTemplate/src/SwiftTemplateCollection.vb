@@ -186,9 +186,10 @@ Public Class EditableSetting
             _oriBankFieldName = MyBase.ReadXMLElement(reader, "_oriBankFieldName")
             reader.ReadEndElement()
         Catch ex As Exception
-            ' A read error is shown in a message box and not rethrown; fields read before the
+            ' A read error is shown in a message box and rethrown; fields read before the
             ' error keep their new values.
             MessageBox.Show(ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -212,8 +213,11 @@ Public Class EditableSetting
         Else
             Dim s As XmlSerializer = New XmlSerializer(GetType(EditableSetting))
             Dim fs As IO.FileStream = IO.File.Open(filename, IO.FileMode.Create)
-            s.Serialize(fs, Me)
-            fs.Close()
+            Try
+                s.Serialize(fs, Me)
+            Finally
+                fs.Close()
+            End Try
         End If
     End Sub
 
@@ -223,8 +227,12 @@ Public Class EditableSetting
         Else
             Dim s As XmlSerializer = New XmlSerializer(GetType(EditableSetting))
             Dim fs As IO.FileStream = IO.File.Open(filename, IO.FileMode.Open)
-            Dim obj As EditableSetting = CType(s.Deserialize(fs), EditableSetting)
-            fs.Close()
+            Dim obj As EditableSetting
+            Try
+                obj = CType(s.Deserialize(fs), EditableSetting)
+            Finally
+                fs.Close()
+            End Try
             ' The file is read into a separate instance and its fields are copied into this
             ' one, so existing references to this object keep working.
             Clone(obj)
