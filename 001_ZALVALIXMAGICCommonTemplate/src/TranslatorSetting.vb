@@ -22,6 +22,7 @@ Public Class TranslatorSetting
     Shared MsgReader As ResourceManager = New ResourceManager("ZALVALIX.MAGIC.Common.Resources", GetType(ZALVALIX.MAGIC.Common.ZALVALIXExceptionManager).Assembly)
 
     Private _defaultValues As String
+    Private _oldDefaultValues As String
     Public Property DefaultValues() As String
         Get
             Return _defaultValues
@@ -188,12 +189,16 @@ Public Class TranslatorSetting
         _oldBankFieldName = _curBankFieldName
         _oldCustomerValue = _curCustomerValue
         _oldBankValue = _curBankValue
+        _oldBankValueEmpty = _curBankValueEmpty
+        _oldDefaultValues = _defaultValues
     End Sub
 
     Public Overrides Sub CancelEdit()
         _curBankFieldName = _oldBankFieldName
         _curCustomerValue = _oldCustomerValue
         _curBankValue = _oldBankValue
+        _curBankValueEmpty = _oldBankValueEmpty
+        _defaultValues = _oldDefaultValues
     End Sub
     ''' <summary>
     ''' Reads the elements in the same order WriteXml writes them, so the two lists must stay in
@@ -223,6 +228,7 @@ Public Class TranslatorSetting
 
         Catch ex As Exception
             MessageBox.Show(ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -255,8 +261,11 @@ Public Class TranslatorSetting
         Dim xser As New XmlSerializer(GetType(TranslatorSetting))
         Dim fs As System.IO.FileStream
         fs = System.IO.File.Open(filename, IO.FileMode.Create)
-        xser.Serialize(fs, Me)
-        fs.Close()
+        Try
+            xser.Serialize(fs, Me)
+        Finally
+            fs.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -274,8 +283,11 @@ Public Class TranslatorSetting
         Dim fss As System.IO.FileStream
         fss = System.IO.File.Open(filename, IO.FileMode.Open)
 
-        objFromXml = CType(xsers.Deserialize(fss), TranslatorSetting)
-        fss.Close()
+        Try
+            objFromXml = CType(xsers.Deserialize(fss), TranslatorSetting)
+        Finally
+            fss.Close()
+        End Try
         Me.Clone(objFromXml)
         Me.Validate()
     End Sub
@@ -451,7 +463,7 @@ Public Class TranslatorSetting
         ElseIf Not IsNothing(SwiftTemplate.DataContainer) AndAlso SwiftTemplate.DataContainer.TranslatorSettings Is MyCollection Then
             myMappingObj = SwiftTemplate.DataContainer
         Else
-            Return False
+            Return True
         End If
 
         For Each myTranSetting As TranslatorSetting In myMappingObj.TranslatorSettings
