@@ -1439,10 +1439,10 @@ Imports System.Resources
             reader.ReadEndElement()
 
         Catch ex As Exception
-            ' Any exception is shown to the user and then swallowed. Fields read before the
-            ' failure keep their new values, the rest keep their previous ones, and the caller
-            ' sees no error.
+            ' Any exception is shown to the user and then passed on to the caller, so a partly
+            ' read object is never taken as a complete load.
             MessageBox.Show(ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -1659,8 +1659,14 @@ Imports System.Resources
         Dim ser As New Serialization.XmlSerializer(GetType(GCMSMTTransactionDetail))
         ' FileMode.Create replaces any existing file of that name.
         Dim sw As IO.FileStream = IO.File.Open(filename, IO.FileMode.Create)
-        ser.Serialize(sw, Me)
-        sw.Close()
+        Try
+            ser.Serialize(sw, Me)
+            sw.Close()
+        Catch
+            sw.Close()
+            IO.File.Delete(filename)
+            Throw
+        End Try
     End Sub
     ''' <summary>
     ''' Deserializes into a temporary instance and then copies its state into this one, so
@@ -1675,9 +1681,12 @@ Imports System.Resources
         Dim ser As New Serialization.XmlSerializer(GetType(GCMSMTTransactionDetail))
         ' FileMode.Open throws if the file does not exist.
         Dim sw As IO.FileStream = IO.File.Open(filename, IO.FileMode.Open)
-        ' Deserialize returns Object, so this assignment relies on implicit narrowing.
-        tempGCMGMT = ser.Deserialize(sw)
-        sw.Close()
+        Try
+            ' Deserialize returns Object, so this assignment relies on implicit narrowing.
+            tempGCMGMT = ser.Deserialize(sw)
+        Finally
+            sw.Close()
+        End Try
         Clone(tempGCMGMT)
         ' Clone raised no change notifications for the copied values, so Validate is called once
         ' the copy is done.
@@ -1937,6 +1946,9 @@ Imports System.Resources
             ' The settlement currency is the other side of the currency comparison in E04000360
             ' and E04000370.
             OnPropertyChanged("ExchangeMethod")
+        ElseIf propertyName = "SettlementAccNo" OrElse propertyName = "ChargesAcc" Then
+            ' E04000480 on ChargesAccNoAndName compares these two account numbers.
+            OnPropertyChanged("ChargesAccNoAndName")
         End If
 
     End Sub
