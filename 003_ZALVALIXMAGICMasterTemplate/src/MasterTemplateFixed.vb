@@ -409,9 +409,10 @@ Public Class MasterTemplateFixed
       _oriOutputFormat = ReadXMLElement(reader, "_oriOutputFormat")
       reader.ReadEndElement()
     Catch e As Exception
-      ' A read failure is shown to the user and swallowed. The object keeps whatever fields were
-      ' read before the error.
+      ' A read failure is shown to the user and then passed on, so the load does not complete with
+      ' a partly filled object.
       MessageBox.Show(e.Message)
+      Throw
     End Try
   End Sub
 
@@ -469,8 +470,11 @@ Public Class MasterTemplateFixed
     Dim writer2 As FileStream
 
     writer2 = File.Open(filename, FileMode.Create)
-    serializer.Serialize(writer2, Me)
-    writer2.Close()
+    Try
+      serializer.Serialize(writer2, Me)
+    Finally
+      writer2.Close()
+    End Try
 
   End Sub
 
@@ -495,15 +499,6 @@ Public Class MasterTemplateFixed
 
     Dim writer As New IO.MemoryStream
     Dim writer2 As FileStream
-
-    'Delete the file if there is any existing file first
-    If fileToBeDeleted.Trim.Length > 0 Then
-      ' The delete runs before the target is opened. If both names are the same file, the file is
-      ' then recreated empty.
-      File.Delete(fileToBeDeleted)
-    End If
-
-    writer2 = File.Open(filename, FileMode.Create)
 
     '-- Serilize MasterTemplateList object
     mstTmplNonFixed.TemplateName = Me.TemplateName
@@ -532,9 +527,21 @@ Public Class MasterTemplateFixed
     magicFileTemplate.ListValue = AESEncrypt(System.Text.Encoding.UTF8.GetString(writer.ToArray))
     writer.Close()
 
+    'Delete the file if there is any existing file first
+    If fileToBeDeleted.Trim.Length > 0 Then
+      ' The delete runs before the target is opened. If both names are the same file, the file is
+      ' then recreated empty.
+      File.Delete(fileToBeDeleted)
+    End If
+
+    writer2 = File.Open(filename, FileMode.Create)
+
     '-- Write to file
-    serializerTemplate.Serialize(writer2, magicFileTemplate)
-    writer2.Close()
+    Try
+      serializerTemplate.Serialize(writer2, magicFileTemplate)
+    Finally
+      writer2.Close()
+    End Try
 
   End Sub
 
@@ -554,8 +561,11 @@ Public Class MasterTemplateFixed
     Dim reader As FileStream
 
     reader = File.Open(filename, FileMode.Open)
-    mstNonFixed = CType(serializer.Deserialize(reader), MasterTemplateFixed)
-    reader.Close()
+    Try
+      mstNonFixed = CType(serializer.Deserialize(reader), MasterTemplateFixed)
+    Finally
+      reader.Close()
+    End Try
 
     Clone(mstNonFixed)
 
