@@ -379,8 +379,8 @@ Public Class MasterTemplateFixedDetail
         _oldDataLength = _curDataLength
         _oldMandatory = _curMandatory
         _oldDefaultValue = _curDefaultValue
-        _oriIncludeDecimal = _curIncludeDecimal
-        _oriDecimalSeparator = _curDecimalSeparator
+        _oldIncludeDecimal = _curIncludeDecimal
+        _oldDecimalSeparator = _curDecimalSeparator
         _oldDataSample = _curDataSample
         _oldMapSeparator = _curMapSeparator
         _oldHeader = _curHeader
@@ -401,8 +401,8 @@ Public Class MasterTemplateFixedDetail
         _curDataLength = _oldDataLength
         _curMandatory = _oldMandatory
         _curDefaultValue = _oldDefaultValue
-        _curIncludeDecimal = _oriIncludeDecimal
-        _curDecimalSeparator = _oriDecimalSeparator
+        _curIncludeDecimal = _oldIncludeDecimal
+        _curDecimalSeparator = _oldDecimalSeparator
         _curDataSample = _oldDataSample
         _curMapSeparator = _oldMapSeparator
         _curHeader = _oldHeader
@@ -413,6 +413,11 @@ Public Class MasterTemplateFixedDetail
 #End Region
 
 #Region "Xml Serialization"
+    Private Shared Function ToNullableInteger(ByVal value As Object) As Nullable(Of Integer)
+        If value Is Nothing OrElse CStr(value).Trim.Length = 0 Then Return Nothing
+        Return CType(value, Integer)
+    End Function
+
     ''' <summary>
     ''' Overrides ReadXml.
     ''' </summary>
@@ -435,9 +440,9 @@ Public Class MasterTemplateFixedDetail
             _curDateFormat = ReadXMLElement(reader, "_curDateFormat")
             _oldDateFormat = ReadXMLElement(reader, "_oldDateFormat")
             _oriDateFormat = ReadXMLElement(reader, "_oriDateFormat")
-            _curDataLength = ReadXMLElement(reader, "_curDataLength")
-            _oldDataLength = ReadXMLElement(reader, "_oldDataLength")
-            _oriDataLength = ReadXMLElement(reader, "_oriDataLength")
+            _curDataLength = ToNullableInteger(ReadXMLElement(reader, "_curDataLength"))
+            _oldDataLength = ToNullableInteger(ReadXMLElement(reader, "_oldDataLength"))
+            _oriDataLength = ToNullableInteger(ReadXMLElement(reader, "_oriDataLength"))
             _curMandatory = ReadXMLElement(reader, "_curMandatory")
             _oldMandatory = ReadXMLElement(reader, "_oldMandatory")
             _oriMandatory = ReadXMLElement(reader, "_oriMandatory")
@@ -469,9 +474,10 @@ Public Class MasterTemplateFixedDetail
             ' it for the caller.
             reader.ReadEndElement()
         Catch ex As Exception
-            ' A read error is shown in a message box and not rethrown. Fields after the failing
-            ' element keep whatever values they had before.
+            ' A read error is shown in a message box and then passed on to the caller, so a
+            ' partly read object is not taken as loaded.
             MessageBox.Show(ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -541,8 +547,11 @@ Public Class MasterTemplateFixedDetail
         Dim serializer As New Xml.Serialization.XmlSerializer(GetType(MasterTemplateFixedDetail))
         ' FileMode.Create replaces any existing file of the same name.
         Dim writer As IO.FileStream = IO.File.Open(filename, IO.FileMode.Create)
-        serializer.Serialize(writer, Me)
-        writer.Close()
+        Try
+            serializer.Serialize(writer, Me)
+        Finally
+            writer.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -560,8 +569,11 @@ Public Class MasterTemplateFixedDetail
         ' FileMode.Open throws if the file does not exist.
         Dim reader As IO.FileStream = IO.File.Open(filename, IO.FileMode.Open)
         'first create a new object from the file
-        newMasterTemplateFixedDetail = CType(serializer.Deserialize(reader), MasterTemplateFixedDetail)
-        reader.Close()
+        Try
+            newMasterTemplateFixedDetail = CType(serializer.Deserialize(reader), MasterTemplateFixedDetail)
+        Finally
+            reader.Close()
+        End Try
         'next copy the values into the current object
         Clone(newMasterTemplateFixedDetail)
         ' Validate is needed because the loaded values bypassed the property setters and their
