@@ -34,9 +34,12 @@ Public Class MasterTemplateNonFixedCollection
 
     Friend Sub ReadXml(ByVal reader As System.Xml.XmlReader) Implements IXmlSerializable.ReadXml
         Dim item As MasterTemplateNonFixed
+        Dim isEmptyWrapper As Boolean
 
         ' No whitespace is skipped here. The wrapper and item elements must follow one another
         ' directly.
+        reader.MoveToContent()
+        isEmptyWrapper = reader.IsEmptyElement
         reader.ReadStartElement("MasterTemplateNonFixedCollection")
 
         ' Any node that is not a MasterTemplateNonFixed element ends the loop, whitespace
@@ -48,9 +51,8 @@ Public Class MasterTemplateNonFixedCollection
             Me.Add(item)
         Loop
 
-        ' With no items the wrapper was self-closing and is already consumed. This also relies
-        ' on the collection being empty before reading.
-        If Me.Count > 0 Then
+        ' A self-closing wrapper is already consumed and has no closing tag to read.
+        If Not isEmptyWrapper Then
             reader.ReadEndElement()
         End If
 
