@@ -416,6 +416,11 @@ Public Class MasterTemplateNonFixedDetail
 
 #Region " Serialization Support "
 
+    Private Shared Function ToNullableInteger(ByVal value As Object) As Nullable(Of Integer)
+        If value Is Nothing OrElse CStr(value).Trim.Length = 0 Then Return Nothing
+        Return CType(value, Integer)
+    End Function
+
     Protected Overrides Sub ReadXml(ByVal reader As Xml.XmlReader)
 
         Try
@@ -436,9 +441,9 @@ Public Class MasterTemplateNonFixedDetail
             _curDateFormat = CType(ReadXMLElement(reader, "_curDateFormat"), String)
             _oldDateFormat = CType(ReadXMLElement(reader, "_oldDateFormat"), String)
             _oriDateFormat = CType(ReadXMLElement(reader, "_oriDateFormat"), String)
-            _curDataLength = CType(ReadXMLElement(reader, "_curDataLength"), Integer)
-            _oldDataLength = CType(ReadXMLElement(reader, "_oldDataLength"), Integer)
-            _oriDataLength = CType(ReadXMLElement(reader, "_oriDataLength"), Integer)
+            _curDataLength = ToNullableInteger(ReadXMLElement(reader, "_curDataLength"))
+            _oldDataLength = ToNullableInteger(ReadXMLElement(reader, "_oldDataLength"))
+            _oriDataLength = ToNullableInteger(ReadXMLElement(reader, "_oriDataLength"))
             _curMandatory = CType(ReadXMLElement(reader, "_curMandatory"), Boolean)
             _oldMandatory = CType(ReadXMLElement(reader, "_oldMandatory"), Boolean)
             _oriMandatory = CType(ReadXMLElement(reader, "_oriMandatory"), Boolean)
@@ -470,9 +475,10 @@ Public Class MasterTemplateNonFixedDetail
 
         Catch ex As Exception
 
-            ' A load failure is reported to the user and swallowed. Fields read before the
-            ' failure keep their new values, and fields after it keep their previous ones.
+            ' A load failure is reported to the user and then rethrown to the caller, so a partly
+            ' read object is not taken as loaded.
             MessageBox.Show(ex.Message)
+            Throw
 
         End Try
 
@@ -536,8 +542,11 @@ Public Class MasterTemplateNonFixedDetail
             ' FileMode.Create overwrites an existing file of the same name.
             Dim oFileStream As System.IO.FileStream = System.IO.File.Open(filename, System.IO.FileMode.Create)
 
-            oSerializer.Serialize(oFileStream, Me)
-            oFileStream.Close()
+            Try
+                oSerializer.Serialize(oFileStream, Me)
+            Finally
+                oFileStream.Close()
+            End Try
 
         End If
 
@@ -556,8 +565,11 @@ Public Class MasterTemplateNonFixedDetail
             Dim oFileStream As New System.IO.FileStream(filename, System.IO.FileMode.Open)
             Dim oReadObject As MasterTemplateNonFixedDetail
 
-            oReadObject = CType(oSerializer.Deserialize(oFileStream), MasterTemplateNonFixedDetail)
-            oFileStream.Close()
+            Try
+                oReadObject = CType(oSerializer.Deserialize(oFileStream), MasterTemplateNonFixedDetail)
+            Finally
+                oFileStream.Close()
+            End Try
 
             ' Deserializing creates a separate instance. Copying it into Me lets existing
             ' references to this object see the loaded values.
