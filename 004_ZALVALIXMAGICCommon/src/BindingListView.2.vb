@@ -378,6 +378,13 @@ Public Class BindingListView(Of T As {BusinessBase, New})
             Case ListChangedType.ItemAdded
                 originalIndex = e.NewIndex
                 changedItem = _list(originalIndex)
+                For Each entry As ListItem In _viewIndex
+                    ' Entries at or after the inserted position move up by one, so BaseIndex
+                    ' keeps pointing at the same object in the underlying list.
+                    If entry.BaseIndex >= originalIndex Then
+                        entry.BaseIndex = entry.BaseIndex + 1
+                    End If
+                Next entry
                 ' The new entry is added at the end of the view, so bound controls see it as
                 ' the last row. The filter and the sort reach it only on the next UpdateView
                 ' or SortView.
@@ -812,7 +819,8 @@ Public Class BindingListView(Of T As {BusinessBase, New})
     Public Function Find1(ByVal [property] As PropertyDescriptor, ByVal key As Object) As Integer Implements IBindingList.Find
         For i As Integer = 0 To Count - 1 Step +1
             Dim current As T = Me(i)
-            If [property].GetValue(current).Equals(key) Then
+            Dim value As Object = [property].GetValue(current)
+            If Not value Is Nothing AndAlso value.Equals(key) Then
                 Return i
             End If
         Next
@@ -945,7 +953,9 @@ Public Class BindingListView(Of T As {BusinessBase, New})
 #Region " IList Members "
 
     Public Function Add1(ByVal value As Object) As Integer Implements System.Collections.IList.Add
-        Add(CType(value, T))
+        Dim newItem As T = CType(value, T)
+        Add(newItem)
+        Return IndexOf(newItem)
     End Function
 
     Public Sub Clear1() Implements System.Collections.IList.Clear
@@ -1063,7 +1073,7 @@ Public Class BindingListView(Of T As {BusinessBase, New})
             ' A value not found in the cache is read from the object and stored for the next
             ' comparison.
             Dim value As Object = _itemValues(propertyDesc)
-            If value = Nothing Then
+            If value Is Nothing AndAlso Not _itemValues.Contains(propertyDesc) Then
                 value = propertyDesc.GetValue(_item)
                 _itemValues(propertyDesc) = value
             End If
@@ -1318,7 +1328,8 @@ Public Class BindingListView(Of T As {BusinessBase, New})
 #Region " ICancelAddNew Members "
 
     Public Sub CancelNew(ByVal itemIndex As Integer) Implements System.ComponentModel.ICancelAddNew.CancelNew
-        Dim cancelNewList As ICancelAddNew = CType(_list, ICancelAddNew)
+        Dim cancelNewList As ICancelAddNew = TryCast(_list, ICancelAddNew)
+        If itemIndex >= 0 AndAlso itemIndex < _viewIndex.Count Then itemIndex = CInt(GetOriginalPosition(itemIndex))
         If Not cancelNewList Is Nothing Then
             cancelNewList.CancelNew(itemIndex)
         Else
