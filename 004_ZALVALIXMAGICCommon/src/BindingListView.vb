@@ -135,7 +135,7 @@ Public Class BindingListView(Of T As {New, BusinessBase})
             ' object is seen only after its ListItem is rebuilt or recached, as ItemChanged
             ' does.
             Dim result As Object = _itemValues(propertyDesc)
-            If result = Nothing Then
+            If result Is Nothing Then
 
                 result = propertyDesc.GetValue(_item)
                 _itemValues(propertyDesc) = result
@@ -231,7 +231,7 @@ Public Class BindingListView(Of T As {New, BusinessBase})
             Dim firstTrap As Boolean = False
 
             Dim s1 As IComparable
-            s1 = CType(xValue, IComparable)
+            s1 = TryCast(xValue, IComparable)
             If Not s1 Is Nothing Then
 
                 result = s1.CompareTo(yValue)
@@ -241,10 +241,10 @@ Public Class BindingListView(Of T As {New, BusinessBase})
             Else
 
                 Dim s2 As IComparable
-                s2 = CType(yValue, IComparable)
+                s2 = TryCast(yValue, IComparable)
                 If Not s2 Is Nothing Then
 
-                    result = s2.CompareTo(xValue)
+                    result = -Math.Sign(s2.CompareTo(xValue))
 
                     firstTrap = True
 
@@ -256,7 +256,7 @@ Public Class BindingListView(Of T As {New, BusinessBase})
 
                 ' Used only when neither value implements IComparable; the values are then
                 ' compared by their ToString text.
-                result = xValue.ToString().CompareTo(yValue.ToString())
+                result = Convert.ToString(xValue).CompareTo(Convert.ToString(yValue))
 
             End If
 
@@ -464,13 +464,19 @@ Public Class BindingListView(Of T As {New, BusinessBase})
             ' filter nor placed by the sort order until the next UpdateView or SortView.
             Case ListChangedType.ItemAdded
                 originalIndex = e.NewIndex
+                Dim shifted As ListItem
+                For Each shifted In _viewIndex
+                    If shifted.BaseIndex >= originalIndex Then
+                        shifted.BaseIndex += 1
+                    End If
+                Next
                 itemValue = _list(originalIndex)
                 _viewIndex.Add(New ListItem(itemValue, originalIndex, sortProperties))
                 viewIndex = _viewIndex.Count - 1
                 OnListChanged(New ListChangedEventArgs( _
                     e.ListChangedType, viewIndex))
             Case ListChangedType.ItemChanged
-                originalIndex = e.OldIndex
+                originalIndex = e.NewIndex
                 viewIndex = GetViewPosition(originalIndex)
                 If viewIndex <> -1 Then
                     itemValue = _list(originalIndex)
@@ -478,8 +484,6 @@ Public Class BindingListView(Of T As {New, BusinessBase})
                     ' the row keeps its view position and no re-sort happens.
                     _viewIndex.Item(viewIndex) = _
                         New ListItem(itemValue, originalIndex, sortProperties)
-                Else
-                    _viewIndex.Item(viewIndex).CachePropertyValues(sortProperties)
                 End If
                 ' Only rows present in the view are reported, so edits to filtered-out items
                 ' raise no event.
@@ -1129,7 +1133,8 @@ Public Class BindingListView(Of T As {New, BusinessBase})
 
             Dim test As T = Item(i)
 
-            If [property].GetValue(test).Equals(key) Then
+            Dim testValue As Object = [property].GetValue(test)
+            If Not testValue Is Nothing AndAlso testValue.Equals(key) Then
                 Return i
             End If
 
@@ -1235,6 +1240,7 @@ Public Class BindingListView(Of T As {New, BusinessBase})
     Public Function Add1(ByVal value As Object) As Integer Implements System.Collections.IList.Add
 
         Add(CType(value, T))
+        Return IndexOf(CType(value, T))
 
     End Function
 
@@ -1301,21 +1307,25 @@ Public Class BindingListView(Of T As {New, BusinessBase})
 
     Public Sub CancelNew(ByVal itemIndex As Int32) Implements ICancelAddNew.CancelNew
 
-        Dim listCancel As ICancelAddNew = CType(_list, ICancelAddNew)
+        Dim listCancel As ICancelAddNew = TryCast(_list, ICancelAddNew)
+        Dim sourceIndex As Integer = itemIndex
+        If itemIndex >= 0 AndAlso itemIndex < _viewIndex.Count Then
+            sourceIndex = CInt(GetOriginalPosition(itemIndex))
+        End If
         If Not listCancel Is Nothing Then
 
-            listCancel.CancelNew(itemIndex)
+            listCancel.CancelNew(sourceIndex)
 
         Else
 
-            _list.RemoveAt(itemIndex)
+            _list.RemoveAt(sourceIndex)
 
         End If
     End Sub
 
     Public Sub EndNew(ByVal itemIndex As Int32) Implements ICancelAddNew.EndNew
 
-        Dim listCanel As ICancelAddNew = CType(_list, ICancelAddNew)
+        Dim listCanel As ICancelAddNew = TryCast(_list, ICancelAddNew)
         If Not listCanel Is Nothing Then
 
             listCanel.EndNew(itemIndex)
