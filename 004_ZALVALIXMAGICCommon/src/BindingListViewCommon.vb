@@ -243,21 +243,24 @@ Public Class BindingListViewCommon(Of T As {New, CommonListItem})
             ' moves to its filtered or sorted place on the next UpdateView.
             Case ListChangedType.ItemAdded
                 originalIndex = e.NewIndex
+                For Each Item As ListItem In _viewIndex
+                    If Item.BaseIndex >= originalIndex Then
+                        Item.BaseIndex += 1
+                    End If
+                Next
                 Dim sourceItem As T = _list(originalIndex)
                 _viewIndex.Add(New ListItem(sourceItem, originalIndex, props))
                 viewIndex = _viewIndex.Count - 1
                 OnListChanged(New ListChangedEventArgs(e.ListChangedType, viewIndex))
 
             Case ListChangedType.ItemChanged
-                originalIndex = e.OldIndex
+                originalIndex = e.NewIndex
                 viewIndex = GetViewPosition(originalIndex)
                 If viewIndex <> -1 Then
                     Dim sourceItem As T = _list(originalIndex)
                     ' Replaces the entry with freshly cached values so the next sort uses the new
                     ' data. The entry keeps its view position until that sort happens.
                     _viewIndex(viewIndex) = New ListItem(sourceItem, originalIndex, props)
-                Else
-                    _viewIndex(viewIndex).CachePropertyValues(props)
                 End If
 
                 If viewIndex <> -1 Then
@@ -599,7 +602,8 @@ Public Class BindingListViewCommon(Of T As {New, CommonListItem})
 
         For i As Integer = 0 To Count - 1 Step 1
             Dim TheItem As T = Item(i)
-            If [property].GetValue(TheItem).Equals(key) Then
+            Dim TheValue As Object = [property].GetValue(TheItem)
+            If TheValue IsNot Nothing AndAlso TheValue.Equals(key) Then
                 Result = i
                 Exit For
             End If
@@ -692,6 +696,7 @@ Public Class BindingListViewCommon(Of T As {New, CommonListItem})
 
     Public Function Add1(ByVal value As Object) As Integer Implements IList.Add
         Add(CType(value, T))
+        Return GetViewPosition(_list.Count - 1)
     End Function
 
     Public Sub Clear1() Implements IList.Clear
@@ -750,10 +755,12 @@ Public Class BindingListViewCommon(Of T As {New, CommonListItem})
     ''' </summary>
     Public Sub CancelNew(ByVal itemIndex As Integer) Implements System.ComponentModel.ICancelAddNew.CancelNew
         Dim AddNewList As ICancelAddNew = TryCast(_list, ICancelAddNew)
+        Dim sourceIndex As Integer = itemIndex
+        If itemIndex >= 0 AndAlso itemIndex < _viewIndex.Count Then sourceIndex = CInt(GetOriginalPosition(itemIndex))
         If AddNewList IsNot Nothing Then
-            AddNewList.CancelNew(itemIndex)
+            AddNewList.CancelNew(sourceIndex)
         Else
-            _list.RemoveAt(itemIndex)
+            _list.RemoveAt(sourceIndex)
         End If
 
     End Sub
@@ -862,7 +869,7 @@ Public Class BindingListViewCommon(Of T As {New, CommonListItem})
         Public Function GetPropertyValue(ByVal propertyDesc As ComponentModel.PropertyDescriptor) As Object
             Dim Result As Object = _itemValues(propertyDesc)
 
-            If Result = Nothing Then
+            If Result Is Nothing Then
                 Result = propertyDesc.GetValue(_item)
                 _itemValues(propertyDesc) = Result
             End If
@@ -957,13 +964,13 @@ Public Class BindingListViewCommon(Of T As {New, CommonListItem})
             Else
                 Dim yComparable As IComparable = TryCast(yValue, IComparable)
                 If yComparable IsNot Nothing Then
-                    retValue = yComparable.CompareTo(xValue)
+                    retValue = -Math.Sign(yComparable.CompareTo(xValue))
                     Implemented = True
                 End If
             End If
 
             If Not Implemented Then
-                retValue = (xValue.ToString).CompareTo(yValue.ToString)
+                retValue = Convert.ToString(xValue).CompareTo(Convert.ToString(yValue))
             End If
 
             If direction = ComponentModel.ListSortDirection.Descending Then
