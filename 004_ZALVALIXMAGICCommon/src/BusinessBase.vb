@@ -44,11 +44,11 @@ Public Sub setSequence(ByVal seq As Integer)
 End Sub
 
 Public Sub EnableValidationEngine()
-_validationEngine.EnableValidationEngine = True
+Me.ValidationEngine.EnableValidationEngine = True
 End Sub
 
 Public Sub DisableValidationEngine()
-_validationEngine.EnableValidationEngine = False
+Me.ValidationEngine.EnableValidationEngine = False
 End Sub
 
 Private _myCollection As Object
@@ -257,7 +257,7 @@ Protected Overridable Overloads Sub PropertyHasChanged(ByVal propertyName As Str
 
  ' Validation runs before listeners are notified, so a bound screen reading IDataErrorInfo in
  ' its handler sees the new errors.
- _validationEngine.Validate(propertyName)
+ Me.ValidationEngine.Validate(propertyName)
 
  MarkDirty()
 
@@ -468,7 +468,7 @@ End Property
 Private ReadOnly Property Item(ByVal columnName As String) As String Implements System.ComponentModel.IDataErrorInfo.Item
  Get
 ' Returns an empty string for a column with no failing rule.
-Return _validationEngine.RetrieveError(columnName)
+Return Me.ValidationEngine.RetrieveError(columnName)
  End Get
 End Property
 
@@ -590,7 +590,7 @@ writer.WriteString(value)
 writer.WriteEndElement()
  Catch ex As Exception
 
-System.Windows.Forms.MessageBox.Show(ex.Message)
+Throw
 
  End Try
 
