@@ -88,7 +88,7 @@ Friend Class DefaultFilterEngine(Of T)
         ' Each condition must have exactly one "=". A value containing "=" gives three parts and
         ' is rejected.
         Dim pc() As String = expression.Split(New Char() {"="c})
-        If Not (pc.Length = 2) Or pc(0) = String.Empty Or pc(1) = String.Empty Then
+        If Not (pc.Length = 2) OrElse pc(0) = String.Empty OrElse pc(1).Trim() = String.Empty Then
             Throw New ArgumentException("Filter string must be of the form 'properyName=value'.", "Filter")
         End If
         Dim propertyName As String = pc(0).Trim()
