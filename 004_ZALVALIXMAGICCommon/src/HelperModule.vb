@@ -445,8 +445,11 @@ Public Module HelperModule
             Dim formatedDateString As String
             If (IsDate(value)) Then
                 Dim dateValue As DateTime
-                Date.TryParseExact(value.ToString(), dateFormat, CultureInfo.InvariantCulture, DateTimeStyles.None, dateValue)
-                formatedDateString = dateValue.ToString(dateFormat)
+                If Date.TryParseExact(value.ToString(), dateFormat, CultureInfo.InvariantCulture, DateTimeStyles.None, dateValue) Then
+                    formatedDateString = dateValue.ToString(dateFormat)
+                Else
+                    formatedDateString = value.ToString()
+                End If
             Else
                 formatedDateString = value.ToString()
             End If
@@ -872,7 +875,7 @@ Public Module HelperModule
         fs.Close()
     End Sub
     Public Function ReadActivityLog(ByVal _fileName As String, ByVal _isArchive As Boolean, ByVal _userid As String) As String
-        Dim sr As StreamReader
+        Dim sr As StreamReader = Nothing
         Dim str As String = ""
         Dim revstr As String = ""
         Dim splitWord() As String
@@ -914,11 +917,13 @@ Public Module HelperModule
             Return revstr
         Catch ex As FileNotFoundException
             Return "No activity log found."
+        Finally
+            If sr IsNot Nothing Then sr.Close()
         End Try
     End Function
 
     Public Function ReadConvertLog(ByVal filePath As String, ByVal _fileName As String) As DataTable
-        Dim sr As StreamReader
+        Dim sr As StreamReader = Nothing
         Dim str As String = ""
         Dim table As New DataTable
         table.Columns.Add("FileName", GetType(String))
@@ -939,6 +944,8 @@ Public Module HelperModule
             End While
             sr.Close()
         Catch ex As FileNotFoundException
+        Finally
+            If sr IsNot Nothing Then sr.Close()
         End Try
         Return table
     End Function
@@ -1575,6 +1582,8 @@ Public Module HelperModule
 
             If (rowarr.Length > 0) Then
                 bankHolidayBranchID = rowarr(0)("Branch_Id")
+            Else
+                Return False
             End If
 
             ldvfindBankHoliday = New DataView(ldsBankHolidays.Tables("holiday"), "Branch_Id = '" + bankHolidayBranchID + "'", "Date", DataViewRowState.CurrentRows)
