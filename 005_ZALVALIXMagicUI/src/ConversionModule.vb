@@ -295,7 +295,8 @@ Module ConversionModule
                 End If
             End If
             If ObjMasterTemplateList.OutputFormat = MalaysiaGIROFormat.OutputFormatString AndAlso ObjPreview.PreviewDataTable.Rows.Count > 5000 Then
-                If MessageBox.Show("Number of detail records in source file exceeds 5000 records. Output file will be split into several files automatically. Do you want to proceed?", "Convert Common Transaction", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.OK Then
+                If MessageBox.Show("Number of detail records in source file exceeds 5000 records. Output file will be split into several files automatically. Do you want to proceed?", "Convert Common Transaction", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.No Then
+                    Exit Function
                 End If
             End If
         Else
