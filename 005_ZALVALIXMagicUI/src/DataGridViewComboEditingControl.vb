@@ -13,7 +13,7 @@ Public Class DataGridViewEditableComboBoxColumn
             Return MyBase.CellTemplate
         End Get
         Set(ByVal value As DataGridViewCell)
-            If value IsNot Nothing AndAlso Not value.GetType().IsAssignableFrom(GetType(DataGridViewComboCell)) Then
+            If value IsNot Nothing AndAlso Not GetType(DataGridViewComboCell).IsAssignableFrom(value.GetType()) Then
                 Throw New InvalidCastException("DataGridViewComboCell is expected")
             End If
             MyBase.CellTemplate = value
@@ -84,7 +84,7 @@ Public Class DataGridViewComboCell
             ' DropDown lets the user type a value that is not in the list.
             comboEditingControl.DropDownStyle = ComboBoxStyle.DropDown
             If initialFormattedValue IsNot Nothing Then
-                comboEditingControl.SelectedText = initialFormattedValue.ToString()
+                comboEditingControl.Text = initialFormattedValue.ToString()
                 ' The initial value is kept here because AddItems clears the list and needs it
                 ' to restore the selection.
                 comboEditingControl.SelectedItemPersistent = initialFormattedValue
@@ -156,7 +156,9 @@ Public Class DataGridViewComboEditingControl
             ' Every text change, including the one from setting EditingControlFormattedValue,
             ' marks the cell dirty, so EditingControlDataGridView must be set before any text
             ' change.
-            _dataGridView.NotifyCurrentCellDirty(True)
+            If value Then
+                _dataGridView.NotifyCurrentCellDirty(True)
+            End If
         End Set
     End Property
 
@@ -194,6 +196,9 @@ Public Class DataGridViewComboEditingControl
             ' on Enter, so the current cell does not move.
             If keyData = Keys.Enter Then
                 _dataGridView.EndEdit()
+            End If
+            If (keyData And Keys.KeyCode) = Keys.Tab OrElse keyData = Keys.Escape Then
+                Return False
             End If
             Return True
         End If
