@@ -638,12 +638,13 @@ Public Class frmConvertCommonTransactionExcel
         ' "True". Any dialog result other than Cancel continues.
         If _masterTemplateList.OutputFormat = MAGIC.FileFormat.GCMSFormat.OutputFormatString AndAlso My.Settings.GCMSHashing = "True" Then
 
-            Dim frmGCMSHashingView As New frmGCMSHashingView
-            frmGCMSHashingView.GetHash(SourceFileNameTextBox.Text)
+            Using frmGCMSHashingView As New frmGCMSHashingView
+                frmGCMSHashingView.GetHash(SourceFileNameTextBox.Text)
 
-            If frmGCMSHashingView.ShowDialog = Windows.Forms.DialogResult.Cancel Then
-                Return False
-            End If
+                If frmGCMSHashingView.ShowDialog = Windows.Forms.DialogResult.Cancel Then
+                    Return False
+                End If
+            End Using
         End If
         Return True
     End Function
@@ -661,9 +662,10 @@ Public Class frmConvertCommonTransactionExcel
         Dim trueDate As Date = New Date()
         Dim nowDate As Date = New Date()
         Dim searchdone As Boolean = False
+        Dim xmlReader As System.Xml.XmlTextReader = Nothing
         Try
             bOutdated = False
-            Dim xmlReader As New System.Xml.XmlTextReader(path)
+            xmlReader = New System.Xml.XmlTextReader(path)
             ' No external DTDs or entities are fetched while reading.
             xmlReader.XmlResolver = Nothing
             While (xmlReader.Read) And Not searchdone
@@ -694,7 +696,7 @@ Public Class frmConvertCommonTransactionExcel
             If fn.ToUpper.Equals("IFSCPC.XML") Then
                 ' The first eight characters must be yyyyMMdd. A missing or shorter LastUpdate
                 ' makes Substring throw, and the error propagates to the caller.
-                trueDate = DateTime.ParseExact(strYear.Substring(0, 8), "yyyyMMdd", System.Globalization.CultureInfo.CurrentCulture.DateTimeFormat)
+                trueDate = DateTime.ParseExact(strYear.Substring(0, 8), "yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture.DateTimeFormat)
                 ' Weekday with Sunday first runs 1 to 7. Subtracting it gives the most recent
                 ' Saturday before today: on a Wednesday (4) it goes back four days, and on a
                 ' Saturday (7) it goes back a full week.
@@ -720,6 +722,8 @@ Public Class frmConvertCommonTransactionExcel
 
         Catch ex As Exception
             Throw ex
+        Finally
+            If xmlReader IsNot Nothing Then xmlReader.Close()
         End Try
         Return bOutdated
 
