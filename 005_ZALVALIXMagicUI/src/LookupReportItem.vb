@@ -149,10 +149,9 @@ Public Class LookupReportItem
             If IO.File.Exists(fileName) = True Then
                 Dim res As LookupReportItem
 
-                ' The file is read as text and re-encoded as UTF-8 bytes, so the serializer
-                ' works on already-decoded text.
-                Dim xmlstr As String = IO.File.ReadAllText(fileName)
-                Dim ms As New IO.MemoryStream(System.Text.Encoding.UTF8.GetBytes(xmlstr))
+                ' The file's raw bytes are handed to the serializer, so the byte-order mark or
+                ' the XML declaration decides how the text is decoded.
+                Dim ms As New IO.MemoryStream(IO.File.ReadAllBytes(fileName))
                 Try
                     res = xmlser.Deserialize(ms)
                 Catch ex As Exception
