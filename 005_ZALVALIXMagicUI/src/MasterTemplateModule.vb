@@ -61,7 +61,8 @@ Module MasterTemplateModule
                 iNewRow = iSelectedRow - 1
             End If
 
-            ' Down must stay clear of the last row: with 5 rows, row 3 cannot move because 4 < 4
+            ' Down must stay clear of the last row, the grid's new-row placeholder (Up and Down
+            ' are enabled only while it shows): with 5 rows, row 3 cannot move because 4 < 4
             ' fails. A blocked up or down move changes nothing.
             If ((range = mode.up And iSelectedRow > 0) Or (range = mode.down And iSelectedRow + 1 < DataGridView.Rows.Count - 1)) Then
                 'move by 1 step
@@ -133,8 +134,8 @@ Module MasterTemplateModule
 
     ''' <summary>
     ''' Loads every template file in the folder and its subfolders, AES-decrypting the ListValue
-    ''' text before deserializing it. Any failure ends the loop and returns the entries read so far,
-    ''' without error.
+    ''' text before deserializing it. A file that fails to load is skipped; any other failure
+    ''' returns the entries read so far, without error.
     ''' </summary>
     Public Function ListAllMasterTemplateList() As MasterTemplateListCollection
         Dim strFilename As String
@@ -145,6 +146,7 @@ Module MasterTemplateModule
         Dim mtsf As New MasterTemplateSharedFunction
         Try
             For Each s As String In Directory.GetFiles(MasterTemplateViewFolder, "*" & MasterTemplateFileExtension, SearchOption.AllDirectories)
+              Try
                 strFilename = s
                 Dim xmlDoc As New System.Xml.XPath.XPathDocument(strFilename)
 
@@ -165,6 +167,8 @@ Module MasterTemplateModule
 
                 MasterTemplateList = CType(ser.Deserialize(memStream), MasterTemplateList)
                 mtlc.Add(MasterTemplateList)
+              Catch fileEx As Exception
+              End Try
             Next
             Return mtlc
         Catch ex As Exception
