@@ -41,10 +41,14 @@ Public Class ucQuickConversionEditorList
                 If sNewCombinedContent.Trim.Length > 0 Then
                     Try
                         ' The decrypted text is the settings XML, not a password. If decryption
-                        ' fails, E00000005 is shown and the grid is left unbound.
+                        ' fails, E00000005 is shown and the grid is bound to the empty list.
                         sPassword = AESDecrypt(sNewCombinedContent)
                     Catch ex As Exception
                         ZALVALIXExceptionManager.LogAndShowError(String.Format(_msgReader.GetString("E00000005"), path), String.Empty)
+                        QuickConversionCollectionBindingSource.DataSource = lstQuickConversion.DefaultView
+                        QuickConvSettingDatagridView.DataSource = QuickConversionCollectionBindingSource
+                        QuickConversionCollectionBindingSource.RaiseListChangedEvents = True
+                        QuickConversionCollectionBindingSource.ResetBindings(False)
                         Exit Sub
                     End Try
 
@@ -154,11 +158,10 @@ Public Class ucQuickConversionEditorList
                 End If
             Else
                 ZALVALIXExceptionManager.LogAndShowError(String.Format(_msgReader.GetString("E00000003"), path), String.Empty)
-                Exit Sub
             End If
         Catch ex As Exception
-            ' ex.Message is used as the format string, with the path as argument {0}.
-            ZALVALIXExceptionManager.LogAndShowError(String.Format(ex.Message, path), String.Empty)
+            ' Any {0} in ex.Message is replaced by the path.
+            ZALVALIXExceptionManager.LogAndShowError(ex.Message.Replace("{0}", path), String.Empty)
         End Try
 
         ' Binding runs even after a caught error, so the grid shows whatever rows were added,
