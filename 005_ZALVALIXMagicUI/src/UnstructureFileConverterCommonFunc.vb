@@ -24,7 +24,9 @@ Public Module UnstructureFileConverterCommonFunc
 
         ' When everything is selected the keystroke replaces it, so the old text is cleared before
         ' the length checks. An empty box also passes this test (0 = 0).
+        Dim originalText As String = Nothing
         If pTextBox.SelectionLength = pTextBox.Text.Length Then
+            originalText = pTextBox.Text
             pTextBox.Text = ""
         End If
 
@@ -39,12 +41,12 @@ Public Module UnstructureFileConverterCommonFunc
                         blnKeepChar = False
                     End If
                 Else
-                    If splitText(0).Length > Precision And Not pTextBox.Text.Contains(".") Then
+                    If splitText(0).Length >= Precision And Not pTextBox.Text.Contains(".") Then
                         blnKeepChar = False
                     End If
 
                     If blnKeepChar AndAlso splitText.Length = 2 Then
-                        If splitText(1).Length > DecimalPoint Then
+                        If splitText(1).Length >= DecimalPoint Then
                             blnKeepChar = False
                         End If
                     End If
@@ -73,6 +75,10 @@ Public Module UnstructureFileConverterCommonFunc
 
         If Not blnKeepChar Then
             e.Handled = False
+            If originalText IsNot Nothing Then
+                pTextBox.Text = originalText
+                pTextBox.SelectAll()
+            End If
             Beep()
             ' Chr(0) replaces the key so nothing is inserted.
             e.KeyChar = Chr(0)
@@ -206,7 +212,7 @@ Public Module UnstructureFileConverterCommonFunc
                         start = Integer.Parse(position(0))
                         exp = Integer.Parse(position(1))
 
-                        If (Integer.Parse(lineIndexParameter) + 1 - Integer.Parse(position(0))) Mod Integer.Parse(position(1)) = 0 Then
+                        If curr >= start AndAlso (Integer.Parse(lineIndexParameter) + 1 - Integer.Parse(position(0))) Mod Integer.Parse(position(1)) = 0 Then
                             Return True
                         Else
                             Return False
