@@ -12,6 +12,7 @@ Public Class frmConsolidate
         Me.Visible = True
         ' Load sets Visible to False, so Show is needed here to display the form.
         Me.Show()
+        Return True
 
     End Function
 
