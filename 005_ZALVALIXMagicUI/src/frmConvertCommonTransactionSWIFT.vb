@@ -566,13 +566,14 @@ Public Class frmConvertCommonTransactionSWIFT
             ' "true", skips the hashing view.
             If My.Settings.GCMSHashing = "True" Then
 
-                Dim frmHash As frmGCMSHashingView = New frmGCMSHashingView()
-                frmHash.GetHash(SWIFTFileTextBox.Text)
-                Dim cancel As DialogResult = frmHash.ShowDialog()
+                Using frmHash As frmGCMSHashingView = New frmGCMSHashingView()
+                    frmHash.GetHash(SWIFTFileTextBox.Text)
+                    Dim cancel As DialogResult = frmHash.ShowDialog()
 
-                If cancel = DialogResult.Cancel Then
-                    Return False
-                End If
+                    If cancel = DialogResult.Cancel Then
+                        Return False
+                    End If
+                End Using
             End If
         End If
         Return True
@@ -587,9 +588,10 @@ Public Class frmConvertCommonTransactionSWIFT
         Dim blnXMLDate As Boolean = False
         Dim blnOutdated As Boolean
 
+        Dim oRd As XmlTextReader = Nothing
         Try
             blnOutdated = False
-            Dim oRd As XmlTextReader = New XmlTextReader(strXMLPath)
+            oRd = New XmlTextReader(strXMLPath)
             ' With no resolver, external DTDs or entities named in the file are not fetched.
             oRd.XmlResolver = Nothing
             ' When no LastUpdate node or holiday Date attribute is found, strUpdateDate stays
@@ -629,7 +631,7 @@ Public Class frmConvertCommonTransactionSWIFT
             If fn.ToUpper.Equals("IFSCPC.XML") Then
                 ' Only the first eight characters of LastUpdate are read, as yyyyMMdd. A value
                 ' such as 20240615 parses, while a shorter or non-numeric one throws.
-                dtUpdateDate = DateTime.ParseExact(strUpdateDate.Substring(0, 8), "yyyyMMdd", System.Globalization.CultureInfo.CurrentCulture.DateTimeFormat)
+                dtUpdateDate = DateTime.ParseExact(strUpdateDate.Substring(0, 8), "yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture.DateTimeFormat)
                 ' Weekday with 1 (Sunday first) gives 1 for Sunday up to 7 for Saturday, so the
                 ' cut-off is the Saturday before today. On a Wednesday, Weekday returns 4 and the
                 ' cut-off is four days back. A LastUpdate on or after that Saturday counts as
@@ -651,6 +653,8 @@ Public Class frmConvertCommonTransactionSWIFT
 
         Catch ex As Exception
             Throw ex
+        Finally
+            If oRd IsNot Nothing Then oRd.Close()
         End Try
 
     End Function
