@@ -745,12 +745,13 @@ Public Class frmConvertCommonTransactionText
 
         If _masterTemplateList.OutputFormat = GCMSFormat.OutputFormatString Then
             If My.Settings.GCMSHashing = "True" Then
-                Dim frmHashView As New frmGCMSHashingView
-                frmHashView.GetHash(SourceFileTextBox.Text)
+                Using frmHashView As New frmGCMSHashingView
+                    frmHashView.GetHash(SourceFileTextBox.Text)
 
-                If frmHashView.ShowDialog = DialogResult.Cancel Then
-                    Return False
-                End If
+                    If frmHashView.ShowDialog = DialogResult.Cancel Then
+                        Return False
+                    End If
+                End Using
             End If
         End If
         Return True
@@ -773,13 +774,13 @@ Public Class frmConvertCommonTransactionText
 
         Dim bFlag As Boolean = False
         Dim strPath As String
+        Dim xmlR As XmlTextReader = Nothing
 
         Try
             strPath = AppDomain.CurrentDomain.BaseDirectory + fn
 
             IsOutdated = False
 
-            Dim xmlR As XmlTextReader
             xmlR = New XmlTextReader(strPath)
             ' Stops the reader from fetching external DTDs or entities named in the file.
             xmlR.XmlResolver = Nothing
@@ -822,7 +823,7 @@ Public Class frmConvertCommonTransactionText
 
             If fn.ToUpper.Equals("IFSCPC.XML") Then
 
-                dtmXMLLastUpdate = Date.ParseExact(strXMLLastUpdated.Substring(0, 8), "yyyyMMdd", CultureInfo.CurrentCulture.DateTimeFormat)
+                dtmXMLLastUpdate = Date.ParseExact(strXMLLastUpdated.Substring(0, 8), "yyyyMMdd", CultureInfo.InvariantCulture.DateTimeFormat)
                 ' The cutoff is the Saturday before the current week, with Sunday counted as day
                 ' 1. On a Wednesday, Weekday gives 4, so the cutoff is four days back. A
                 ' LastUpdate on or after that Saturday counts as current.
@@ -853,6 +854,8 @@ Public Class frmConvertCommonTransactionText
 
         Catch ex As Exception
             Throw ex
+        Finally
+            If xmlR IsNot Nothing Then xmlR.Close()
         End Try
 
     End Function
