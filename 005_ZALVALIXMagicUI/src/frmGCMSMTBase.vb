@@ -436,7 +436,7 @@ Public Class frmGCMSMTBase
     ''' </summary>
     Public Function ConfirmToClose() As Boolean
         Dim res As DialogResult = Windows.Forms.DialogResult.None
-        res = MessageBox.Show("Data has not been saved. Do you want to close the module?", "Confirmation", MessageBoxButtons.OKCancel, MessageBoxIcon.Question, MessageBoxDefaultButton.Button3)
+        res = MessageBox.Show("Data has not been saved. Do you want to close the module?", "Confirmation", MessageBoxButtons.OKCancel, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2)
 
         If res = Windows.Forms.DialogResult.OK Then
             Return True
