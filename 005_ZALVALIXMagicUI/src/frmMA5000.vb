@@ -92,8 +92,16 @@ Public Class frmMA5000
         Try
             File.Copy(unstructuredFileConverter.DefinitionFile, editFilePath)
         Catch ex As Exception
-            File.Delete(editFilePath)
-            File.Copy(unstructuredFileConverter.DefinitionFile, editFilePath)
+            Try
+                File.Delete(editFilePath)
+                File.Copy(unstructuredFileConverter.DefinitionFile, editFilePath)
+            Catch ex2 As Exception
+                Dim sCopyError As New ErrorWindow
+                sCopyError.BriefErrorMessage = "Unable to create the edit copy of the definition file!"
+                sCopyError.DetailedErrorMessage = editFilePath & vbCrLf & ex2.Message
+                sCopyError.ShowDialog()
+                Exit Sub
+            End Try
         End Try
 
         unstructuredFileConverter.DefinitionFile = editFilePath
@@ -162,10 +170,12 @@ Public Class frmMA5000
         Me.Refresh()
 
         If (ValidateSourceFile(DefinationFileTextBox.Text.ToString, "definition file") = False) Then
+            lblConvertMessage.Visible = False
             Exit Sub
         End If
 
         If (ValidateSourceFile(SourceFileTextBox.Text.ToString, "source file") = False) Then
+            lblConvertMessage.Visible = False
             Exit Sub
         End If
 
@@ -177,6 +187,7 @@ Public Class frmMA5000
         definationSetup.DefinitionFile = unstructuredFileConverter.DefinitionFile
         definationSetup.SourceFile = unstructuredFileConverter.SourceFile
         definationSetup.ShowDialog()
+        definationSetup.Dispose()
     End Sub
 
     Private Sub btnNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnNew.Click
@@ -206,9 +217,11 @@ Public Class frmMA5000
                 unstructuredFileConverter = definationSetup2.unstructuredFileConverter
                 DefinationFileTextBox.Text = unstructuredFileConverter.DefinitionFile
             End If
+            definationSetup2.Dispose()
 
 
         End If
+        definationSetup.Dispose()
 
         Me.Visible = True
     End Sub
