@@ -149,8 +149,8 @@ Public Class frmMA5002
                     posx = posx + 1
                     colname = Mid(strline, posx, 6)
                     posx = posx + 6
+                    colvalue = ""
                     If colname = "Column" Then
-                        colvalue = ""
 
                         For k As Integer = posx + 1 To strline.Length - 1
                             Dim nxchar As String = CStr(strline(k))
