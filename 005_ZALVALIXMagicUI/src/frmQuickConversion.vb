@@ -123,11 +123,10 @@ Public Class frmQuickConversion
             Else
                 If GBLNEWConfigurationMaster.SetupList.Count > 0 Then
                     For Each ConfigSet As QCSetup In GBLNEWConfigurationMaster.SetupList
-                        ' In the new format a setup is found by matching the clicked button's text
-                        ' against TemplateName, ignoring case, and the first match wins. Two
-                        ' setups with the same template name therefore always run the first one.
+                        ' In the new format a setup is found by matching the clicked button's name
+                        ' against its SetupButton, ignoring case, and the first match wins.
                         ' If nothing matches, setup keeps whatever item was run before.
-                        If ConfigSet.QcItem.TemplateName.Equals(CType(sender, Button).Text, StringComparison.InvariantCultureIgnoreCase) Then
+                        If ("btn" & ConfigSet.SetupButton).Equals(CType(sender, Button).Name, StringComparison.InvariantCultureIgnoreCase) Then
                             setup = ConfigSet.QcItem
                             Exit For
                         End If
@@ -138,7 +137,7 @@ Public Class frmQuickConversion
             ' HasSourceFile is taken before conversion because isValidateSetupInfo may fill
             ' SourceFileName from the file browser. The Finally block uses it to put the name back
             ' to empty, so a setup saved without a file prompts for one again on the next run.
-            HasSourceFile = IIf(setup.SourceFileName.Trim <> String.Empty, True, False)
+            HasSourceFile = setup IsNot Nothing AndAlso setup.SourceFileName IsNot Nothing AndAlso setup.SourceFileName.Trim <> String.Empty
             If setup IsNot Nothing Then
                 ConvertSource()
             End If
@@ -146,7 +145,7 @@ Public Class frmQuickConversion
         Catch ex As Exception
             ZALVALIXExceptionManager.LogAndShowError("Error on converting source file : ", ex.Message.ToString)
         Finally
-            If HasSourceFile = False Then
+            If HasSourceFile = False AndAlso setup IsNot Nothing Then
                 setup.SourceFileName = ""
             End If
         End Try
@@ -228,10 +227,13 @@ Public Class frmQuickConversion
         _objPreview.SaveLocation = IIf(HelperModule.IsNothingOrEmptyString(setup.SaveLocation) = True, GetOutputFileFolder(setup.SourceFormat), HelperModule.TrimmedString(setup.SaveLocation))
         _objPreview.DefinitionFile = IIf(HelperModule.IsNothingOrEmptyString(setup.DefinitionFile) = True, "", HelperModule.TrimmedString(setup.DefinitionFile))
 
-        ' The unstructured step is triggered by the common template's definition file, but the
-        ' converter is given the setup's definition file.
+        ' The unstructured step is triggered by the common template's definition file. The
+        ' converter is given the setup's definition file, or the template's when the setup has none.
         If _dataModel.DefinitionFile <> String.Empty Then
 
+            If _objPreview.DefinitionFile = String.Empty Then
+                _objPreview.DefinitionFile = _dataModel.DefinitionFile
+            End If
             Dim _objUnstructured As New UnstructuredFileConverter.UnstructuredFileConverter
             _objUnstructured.DefinitionFile = _objPreview.DefinitionFile
             outputFileSplitCharacter = My.Settings.IntermediateFile
@@ -597,12 +599,13 @@ Public Class frmQuickConversion
     Private Function ShowHash() As Boolean
         If _masterTemplateList.OutputFormat = GCMSFormat.OutputFormatString Then
             If My.Settings.GCMSHashing = True.ToString Then
-                Dim view As New frmGCMSHashingView
-                view.GetHash(setup.SourceFileName)
+                Using view As New frmGCMSHashingView
+                    view.GetHash(setup.SourceFileName)
 
-                If view.ShowDialog = Windows.Forms.DialogResult.Cancel Then
-                    Return False
-                End If
+                    If view.ShowDialog = Windows.Forms.DialogResult.Cancel Then
+                        Return False
+                    End If
+                End Using
 
             End If
         End If
