@@ -26,7 +26,8 @@ Public Class frmQuickConversionConfigurationEditor
 
     Private Sub btnCreateNew_Click(sender As Object, e As EventArgs) Handles btnCreateNew.Click
         ' Create New always targets magic.xml in the application folder and replaces whatever path
-        ' is in the box.
+        ' is in the box; the previous path is put back if the user keeps the existing file.
+        Dim previousFileName As String = txtFileName.Text
         txtFileName.Text = _applicationFolder & "magic.xml"
         If System.IO.File.Exists(txtFileName.Text) Then
             'Ask user to confirm overwriting
@@ -36,6 +37,8 @@ Public Class frmQuickConversionConfigurationEditor
             If dr = System.Windows.Forms.DialogResult.Yes Then
                 _configurationMaster = New ConfigurationMaster()
                 WriteConfigurationToFile(_configurationMaster)
+            Else
+                txtFileName.Text = previousFileName
             End If
         Else
             _configurationMaster = New ConfigurationMaster()
@@ -73,9 +76,8 @@ Public Class frmQuickConversionConfigurationEditor
             End If
 
         Catch ex As Exception
-            ' The exception message is used as a format string, with the file name filling any {0}
-            ' placeholder.
-            ZALVALIXExceptionManager.LogAndShowError(String.Format(ex.Message, txtFileName.Text), String.Empty)
+            ' The file name fills any {0} placeholder in the exception message.
+            ZALVALIXExceptionManager.LogAndShowError(ex.Message.Replace("{0}", txtFileName.Text), String.Empty)
         End Try
 
     End Sub
@@ -90,7 +92,7 @@ Public Class frmQuickConversionConfigurationEditor
             'Read xml file
             ReadConfigurationFromFile()
         Catch ex As Exception
-            ZALVALIXExceptionManager.LogAndShowError(String.Format(ex.Message, txtFileName.Text), String.Empty)
+            ZALVALIXExceptionManager.LogAndShowError(ex.Message.Replace("{0}", txtFileName.Text), String.Empty)
         End Try
     End Sub
 
@@ -136,7 +138,7 @@ Public Class frmQuickConversionConfigurationEditor
                 Exit Sub
             End If
         Catch ex As Exception
-            ZALVALIXExceptionManager.LogAndShowError(String.Format(ex.Message, txtFileName.Text), String.Empty)
+            ZALVALIXExceptionManager.LogAndShowError(ex.Message.Replace("{0}", txtFileName.Text), String.Empty)
         End Try
     End Sub
 
@@ -171,7 +173,7 @@ Public Class frmQuickConversionConfigurationEditor
                 'Read xml file
                 ReadConfigurationFromFile()
             Catch ex As Exception
-                ZALVALIXExceptionManager.LogAndShowError(String.Format(ex.Message, txtFileName.Text), String.Empty)
+                ZALVALIXExceptionManager.LogAndShowError(ex.Message.Replace("{0}", txtFileName.Text), String.Empty)
             End Try
         End If
 
@@ -193,7 +195,7 @@ Public Class frmQuickConversionConfigurationEditor
                         'Read xml file
                         ReadConfigurationFromFile()
                     Catch ex As Exception
-                        ZALVALIXExceptionManager.LogAndShowError(String.Format(ex.Message, txtFileName.Text), String.Empty)
+                        ZALVALIXExceptionManager.LogAndShowError(ex.Message.Replace("{0}", txtFileName.Text), String.Empty)
                     End Try
 
                     Exit Sub
