@@ -365,7 +365,7 @@ Public Class ucColumnsProperty
                     Me.erroProvider.SetError(sender, "Length cannot be less than one!")
                 End If
             Catch ex As Exception
-
+                Me.erroProvider.SetError(sender, "Length must be a valid number!")
             End Try
 
         End If
@@ -395,7 +395,7 @@ Public Class ucColumnsProperty
     End Sub
 
     ''' <summary>
-    ''' The combo can change even when the parent refuses. column.IDNo is only updated when
+    ''' When the parent refuses, the combo is set back to column.IDNo. column.IDNo is only updated when
     ''' ColumnChangeIdentifier returns True.
     ''' </summary>
     Private Sub IdentiferNoChange(ByVal sender As Object, ByVal e As System.EventArgs) Handles IdentiferComboBox.SelectedIndexChanged
@@ -418,6 +418,10 @@ Public Class ucColumnsProperty
             Else
                 Me.erroProvider.SetError(Me.DataTypeComboBox, "")
             End If
+        Else
+            _isStillFillData = True
+            Me.IdentiferComboBox.Text = Me.column.IDNo
+            _isStillFillData = False
         End If
 
 
