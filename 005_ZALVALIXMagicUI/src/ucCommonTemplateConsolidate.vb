@@ -231,19 +231,22 @@ Public Class ucCommonTemplateConsolidate
             ' List-change events stay off while the data is rebuilt, so the preview grid is
             ' refreshed once afterwards instead of on every change.
             frmPreview.UcCommonTemplatePreview1._previewDataBindingSource.RaiseListChangedEvents = False
-            _preview.GenerateConsolidatedData(_groupBy, _group_Reference, _group_ReferenceForRef)
-            frmPreview.UcCommonTemplatePreview1._previewDataBindingSource.RaiseListChangedEvents = True
-            frmPreview.UcCommonTemplatePreview1._previewDataBindingSource.ResetBindings(False)
+            Try
+                _preview.GenerateConsolidatedData(_groupBy, _group_Reference, _group_ReferenceForRef)
+            Finally
+                frmPreview.UcCommonTemplatePreview1._previewDataBindingSource.RaiseListChangedEvents = True
+                frmPreview.UcCommonTemplatePreview1._previewDataBindingSource.ResetBindings(False)
+            End Try
 
             frmPreview.UcCommonTemplatePreview1.PrepareGridForDisplay()
             frmPreview.UcCommonTemplatePreview1.labelValueConsolidatedRecords.Text = _preview.ConsolidatedRecords
             frmPreview.Show()
 
-            ' On an exception this line is skipped, so the wait cursor stays.
-            Cursor = Cursors.Default
-
         Catch ex As Exception
             ZALVALIXExceptionManager.LogAndShowError("Error on consolidating data", ex.Message)
+        Finally
+            ' The wait cursor is reset whether or not consolidation succeeded.
+            Cursor = Cursors.Default
         End Try
 
         ' The stored option follows the radio buttons even when consolidation failed.
