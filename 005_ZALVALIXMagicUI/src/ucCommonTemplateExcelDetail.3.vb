@@ -16,10 +16,10 @@ Partial Public Class ucCommonTemplateExcelDetail
 
     Private Sub btnClear_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClear.Click
 
-        Dim flg_found As Boolean = True
+        Dim flg_found As Boolean = False
 
         If Not dgvSource.CurrentRow Is Nothing AndAlso dgvSource.CurrentRow.Index <> -1 _
-                    AndAlso dgvBank.CurrentRow.Index <> -1 Then
+                    AndAlso Not dgvBank.CurrentRow Is Nothing AndAlso dgvBank.CurrentRow.Index <> -1 Then
 
             flg_found = True
             ' Only the link between the selected bank field and the selected source field is
@@ -350,7 +350,12 @@ Partial Public Class ucCommonTemplateExcelDetail
                 ' not as a draft.
                 _dataModel.IsDraft = False
 
-                _dataModel.SaveToFile2(System.IO.Path.Combine(CommonTemplateModule.CommonTemplateExcelFolder, _dataModel.CommonTemplateName.Trim()) & CommonTemplateModule.CommonTemplateFileExtension, OldValue)
+                Try
+                    _dataModel.SaveToFile2(System.IO.Path.Combine(CommonTemplateModule.CommonTemplateExcelFolder, _dataModel.CommonTemplateName.Trim()) & CommonTemplateModule.CommonTemplateFileExtension, OldValue)
+                Catch
+                    _dataModel.IsDraft = (OldValue <> "")
+                    Throw
+                End Try
 
                 ' _isNew chooses between a create entry and a modify entry in the user's log.
                 If _isNew Then
@@ -392,7 +397,12 @@ Partial Public Class ucCommonTemplateExcelDetail
             _dataModel.IsDraft = True
             _dataModel.ApplyEdit()
 
-            _dataModel.SaveToFile2(System.IO.Path.Combine(CommonTemplateModule.CommonTemplateExcelDraftFolder, Me.txtTemplateName.Text) & CommonTemplateModule.CommonTemplateFileExtension, OldValue)
+            Try
+                _dataModel.SaveToFile2(System.IO.Path.Combine(CommonTemplateModule.CommonTemplateExcelDraftFolder, Me.txtTemplateName.Text) & CommonTemplateModule.CommonTemplateFileExtension, OldValue)
+            Catch
+                _dataModel.IsDraft = (OldValue = "")
+                Throw
+            End Try
 
 
             If _isNew Then
