@@ -113,7 +113,7 @@ Partial Public Class ucCommonTemplateExcelDetail
         Dim dragged As String = e.Data.GetData(Type.GetType("System.String"))
         ' Only a matching prefix gets Copy; with None the drop event does not fire, so a payload
         ' from this same grid cannot be dropped back on it.
-        If dragged.StartsWith("SourceFields") Then
+        If dragged IsNot Nothing AndAlso dragged.StartsWith("SourceFields") Then
             e.Effect = DragDropEffects.Copy
         Else
             e.Effect = DragDropEffects.None
@@ -146,7 +146,7 @@ Partial Public Class ucCommonTemplateExcelDetail
 
     Private Sub dgvSource_DragOver(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles dgvSource.DragOver
         Dim dragged As String = e.Data.GetData(Type.GetType("System.String"))
-        If dragged.StartsWith("BankFields") Then
+        If dragged IsNot Nothing AndAlso dragged.StartsWith("BankFields") Then
             e.Effect = DragDropEffects.Copy
         Else
             e.Effect = DragDropEffects.None
