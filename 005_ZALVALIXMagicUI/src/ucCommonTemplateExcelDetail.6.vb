@@ -269,9 +269,9 @@ Partial Public Class ucCommonTemplateExcelDetail
                     'Use the filtered fields at Lookup, Calculation Tab
                     If CommonTemplate.MapBankFields.Count > 34 Then
                         ' Only master lists with more than 34 bank fields are used, and entries 13
-                        ' through 42 are taken, which is 30 fields. Shorter lists leave the combos
-                        ' empty.
-                        For x = 13 To 42
+                        ' through 42 are taken (at most 30 fields), stopping at the list end.
+                        ' Shorter lists leave the combos empty.
+                        For x = 13 To Math.Min(42, CommonTemplate.MapBankFields.Count - 1)
                             Me.dtPaymentBankFields.Rows.Add(New Object() {CommonTemplate.MapBankFields(x).BankField})
                         Next
                     End If
