@@ -110,7 +110,9 @@ Public Class ucCommonTemplatePreview
             Dim allCheckTransTotal As Decimal
             Dim allCheckCurrency As String = ""
             Dim noOfTrans As Integer
-            If _objMasterTemplateList.OutputFormat.ToString.Equals(IndiaNACHFormat.OutputFormatString) Or _objMasterTemplateList.OutputFormat.ToString.Equals(OmakaseFundsTransferInvFormat.OutputFormatString) Then
+            If _objPreview.PreviewDataTable.Rows.Count = 0 Then
+                ' No header row to read; the row count check below reports it.
+            ElseIf _objMasterTemplateList.OutputFormat.ToString.Equals(IndiaNACHFormat.OutputFormatString) Or _objMasterTemplateList.OutputFormat.ToString.Equals(OmakaseFundsTransferInvFormat.OutputFormatString) Then
                 allCheckTransTotal = _objPreview.PreviewDataTable.Rows(0)("Total Amount")
                 allCheckCurrency = _objPreview.PreviewDataTable.Rows(0)("Currency-H").ToString
                 noOfTrans = _objPreview.PreviewDataTable.Rows(0)("No. of Record")
@@ -765,7 +767,8 @@ Public Class ucCommonTemplatePreview
                 Dim blnErrGroup As Boolean = False
                 CurGroup = TrInGrouping_Dv(0)("GroupID")
                 ' Sums TotalInvoices per GroupID and stops at the first group over Max Invoices
-                ' per Group. A group's total is tested only when the next group begins.
+                ' per Group. A group's total is tested when the next group begins, and the last
+                ' group's total after the loop.
                 For Each dr As DataRowView In TrInGrouping_Dv
                     If CurGroup <> dr("GroupID") Then
                         If iCntInvoice > Val(_objPreview.TblBankFields("Max Invoices per Group").BankSampleValue) Then
@@ -778,7 +781,7 @@ Public Class ucCommonTemplatePreview
                     End If
                     iCntInvoice += dr("TotalInvoices")
                 Next
-                If CurGroup = "00001" AndAlso iCntInvoice > Val(_objPreview.TblBankFields("Max Invoices per Group").BankSampleValue) Then blnErrGroup = True
+                If iCntInvoice > Val(_objPreview.TblBankFields("Max Invoices per Group").BankSampleValue) Then blnErrGroup = True
 
                 If blnErrGroup = True Then
                     MessageBox.Show("Number of invoice in Group [#" & CurGroup & "] exceeds " & _objPreview.TblBankFields("Max Invoices per Group").BankSampleValue & " records acceptable by Group/Confidential Payment. Please split the invoices per Group to maximum " & _objPreview.TblBankFields("Max Invoices per Group").BankSampleValue & " records and perform conversion again.", "Convert Common Transaction", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -1012,11 +1015,11 @@ Public Class ucCommonTemplatePreview
                             End If
                             If iLast = 1 Then
                                 ' Worked example: limit 200000.00 and Amount 450000.50 give iRows
-                                ' = 450000 \ 200000 - 1 = 1. Two rows are inserted, 200000.00 and
-                                ' the remainder 50000.50, and the original becomes 200000.00, so
-                                ' the total stays 450000.50. Convert.ToInt64 rounds the amount to
-                                ' a whole number before the division.
-                                Dim iRows As Integer = CInt(Convert.ToInt64(Convert.ToDecimal(_objPreview.PreviewDataTable.Rows(posted_Row)("Amount"))) \ Convert.ToInt64(ModifiedAmount) - 1)
+                                ' = 2 - 1 = 1, the whole part of 450000.50 / 200000.00 less one.
+                                ' Two rows are inserted, 200000.00 and the remainder 50000.50,
+                                ' and the original becomes 200000.00, so the total stays
+                                ' 450000.50. The quotient is truncated, not rounded.
+                                Dim iRows As Integer = CInt(Decimal.Truncate(Convert.ToDecimal(_objPreview.PreviewDataTable.Rows(posted_Row)("Amount")) / ModifiedAmount) - 1)
                                 Dim jRow As Integer
                                 Dim jCol As Integer
                                 Dim drNew As DataRow
