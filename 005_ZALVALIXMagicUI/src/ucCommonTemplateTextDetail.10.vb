@@ -454,7 +454,7 @@ Partial Public Class ucCommonTemplateTextDetail
                 ElseIf outputFormat.OutputFormat = OMAKASEFormat.OutputFormatString() Then
                     'ingore header
                     If commonTemplate.MapBankFields.Count > 34 Then
-                        For i = 13 To 42
+                        For i = 13 To Math.Min(42, commonTemplate.MapBankFields.Count - 1)
                             dtPaymentBankFields.Rows.Add(New Object() {commonTemplate.MapBankFields(i).BankField})
                         Next
                     End If
