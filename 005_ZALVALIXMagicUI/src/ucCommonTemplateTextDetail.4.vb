@@ -28,7 +28,11 @@ Partial Public Class ucCommonTemplateTextDetail
             _dataModel = CommonTemplate.CommonTemplateTextDetail.LoadFromFile2(commonTemplateFile)
 
 
+            ' Adding the model pushes its delimiter into the bound combo, whose handler would blank
+            ' OtherSeparator.
+            RemoveHandler cboDelimiter.SelectedIndexChanged, AddressOf cboDelimiter_SelectedIndexChanged
             _dataList.Add(_dataModel)
+            AddHandler cboDelimiter.SelectedIndexChanged, AddressOf cboDelimiter_SelectedIndexChanged
 
             populateReferenceFields()
 
@@ -83,10 +87,12 @@ Partial Public Class ucCommonTemplateTextDetail
                 _dataModel.OtherSeparator = ""
                 txtOtherDelimiter.Enabled = False
             Else
+                RemoveHandler cboDelimiter.SelectedIndexChanged, AddressOf cboDelimiter_SelectedIndexChanged
                 cboDelimiter.DataSource = DelimiterCharacters
                 ' Index -1 leaves nothing chosen, so the saved delimiter text set further down
                 ' decides the selection.
                 cboDelimiter.SelectedIndex = -1
+                AddHandler cboDelimiter.SelectedIndexChanged, AddressOf cboDelimiter_SelectedIndexChanged
             End If
             AddHandler chkFixedWidth.CheckedChanged, AddressOf chkFixedWidth_CheckedChanged
 
@@ -200,7 +206,9 @@ Partial Public Class ucCommonTemplateTextDetail
             _dataModel = New CommonTemplate.CommonTemplateTextDetail().LoadForMigrationText(commonTemplateFile)
             _dataModel.CommonTemplateName = "Migrated GCMSPlus File - " & _dataModel.CommonTemplateName
 
+            RemoveHandler cboDelimiter.SelectedIndexChanged, AddressOf cboDelimiter_SelectedIndexChanged
             _dataList.Add(_dataModel)
+            AddHandler cboDelimiter.SelectedIndexChanged, AddressOf cboDelimiter_SelectedIndexChanged
 
             populateReferenceFields()
 
@@ -260,8 +268,10 @@ Partial Public Class ucCommonTemplateTextDetail
                 _dataModel.OtherSeparator = ""
                 txtOtherDelimiter.Enabled = False
             Else
+                RemoveHandler cboDelimiter.SelectedIndexChanged, AddressOf cboDelimiter_SelectedIndexChanged
                 cboDelimiter.DataSource = DelimiterCharacters
                 cboDelimiter.SelectedIndex = -1
+                AddHandler cboDelimiter.SelectedIndexChanged, AddressOf cboDelimiter_SelectedIndexChanged
             End If
             AddHandler chkFixedWidth.CheckedChanged, AddressOf chkFixedWidth_CheckedChanged
 
@@ -347,27 +357,27 @@ Partial Public Class ucCommonTemplateTextDetail
 
         ' Each Replace helper runs only when the model's matching collection is non-empty. The
         ' text template's collections are passed to the Excel detail control's helpers.
-        If _dataModel.EditableSettings.Count > 0 Then
+        If _dataModel IsNot Nothing AndAlso _dataModel.EditableSettings.Count > 0 Then
             Dim editableSettings As EditableSettingCollection = gcmsPlusTextDetailMoved.EditableSettings
             ucCommonTemplateExcelDetail.ReplaceEditableFields(editableSettings)
         End If
 
-        If _dataModel.LookupSettings.Count > 0 Then
+        If _dataModel IsNot Nothing AndAlso _dataModel.LookupSettings.Count > 0 Then
             Dim lookupSettings As LookupSettingCollection = gcmsPlusTextDetailMoved.LookupSettings
             ucCommonTemplateExcelDetail.ReplaceLookupFields(lookupSettings)
         End If
 
-        If _dataModel.CalculatedFields.Count > 0 Then
+        If _dataModel IsNot Nothing AndAlso _dataModel.CalculatedFields.Count > 0 Then
             Dim calculatedFields As CalculatedFieldCollection = gcmsPlusTextDetailMoved.CalculatedFields
             ucCommonTemplateExcelDetail.ReplaceCalculationFields(calculatedFields)
         End If
 
-        If _dataModel.TranslatorSettings.Count > 0 Then
+        If _dataModel IsNot Nothing AndAlso _dataModel.TranslatorSettings.Count > 0 Then
             Dim translatorSettings As TranslatorSettingCollection = gcmsPlusTextDetailMoved.TranslatorSettings
             ucCommonTemplateExcelDetail.ReplaceTranslatorFields(translatorSettings)
         End If
 
-        If _dataModel.StringManipulations.Count > 0 Then
+        If _dataModel IsNot Nothing AndAlso _dataModel.StringManipulations.Count > 0 Then
             Dim strManipulationFields As StringManipulationCollection = gcmsPlusTextDetailMoved.StringManipulations
             ucCommonTemplateExcelDetail.ReplaceStrManipulationFields(strManipulationFields)
         End If
@@ -398,7 +408,7 @@ Partial Public Class ucCommonTemplateTextDetail
     ''' </summary>
     Public Sub ViewExisting(ByVal commonTemplateFile As String)
         EditExisting(commonTemplateFile)
-        _dataModel.ApplyEdit()
+        If _dataModel IsNot Nothing Then _dataModel.ApplyEdit()
         EnableDisableForm(False)
     End Sub
 #End Region
