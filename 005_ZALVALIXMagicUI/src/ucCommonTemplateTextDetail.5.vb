@@ -85,7 +85,6 @@ Partial Public Class ucCommonTemplateTextDetail
 
 
                         'just fill
-                        isSampleRowExist = True
                         ' In delimited mode only the first line of the file is used as the
                         ' sample.
                         sampleRowData = sr.ReadLine()
@@ -93,6 +92,7 @@ Partial Public Class ucCommonTemplateTextDetail
                         ' takes Substring(2, 5). A line that is too short, or a missing first
                         ' line, throws here and is reported by the catch below.
                         sampleRowData = sampleRowData.Substring(Convert.ToInt32(txtStartingChar.Number) - 1, Convert.ToInt32(txtLenOfChar.Number))
+                        isSampleRowExist = True
                     End If
                 Catch ex As Exception
                     ' Read and parse errors inside this block are shown here and do not reach
