@@ -220,9 +220,9 @@ Partial Public Class ucCommonTemplateTextDetail
                 End If
 
                 _dataModel.MapSourceFields.Add(objCusValue)
-                cboDuplicateTxnRefField1.Items.Add(val)
-                cboDuplicateTxnRefField2.Items.Add(val)
-                cboDuplicateTxnRefField3.Items.Add(val)
+                cboDuplicateTxnRefField1.Items.Add(objCusValue.SourceFieldName)
+                cboDuplicateTxnRefField2.Items.Add(objCusValue.SourceFieldName)
+                cboDuplicateTxnRefField3.Items.Add(objCusValue.SourceFieldName)
             Else
                 _dataModel.MapSourceFields.Item(isIndexExceed).SourceFieldValue = SourceFieldValues.Item(isIndexExceed)
             End If
@@ -342,7 +342,6 @@ Partial Public Class ucCommonTemplateTextDetail
                             _dataModel.MapSourceFields.Insert(isIndexExceed, objCusValue)
                         End If
 
-                        objCusValue.SourceFieldName = String.Format("{0}_{1}", val, isIndexExceed + 1)
                     End If
 
                     isIndexExceed = isIndexExceed + 1
