@@ -339,7 +339,7 @@ Partial Public Class ucCommonTemplateTextDetail
             Dim sr As New StreamReader(filename, encodingSource)
             ' Only the first line is read in this mode. The header and sample row numbers are not
             ' used.
-            srLine = sr.ReadLine()
+            srLine = If(sr.ReadLine(), "")
             sr.Close()
 
             ' The header here is the whole first line, while the value is only the part cut out
@@ -349,7 +349,7 @@ Partial Public Class ucCommonTemplateTextDetail
             If Convert.ToInt32(txtStartingChar.Number) > srLine.Length Then
                 Throw New MagicException(MsgReader.GetString("E10000055"))
 
-            ElseIf (Convert.ToInt32(txtStartingChar.Number) + Convert.ToInt32(txtLenOfChar.Number)) > srLine.Length Then
+            ElseIf (Convert.ToInt32(txtStartingChar.Number) - 1 + Convert.ToInt32(txtLenOfChar.Number)) > srLine.Length Then
                 Throw New MagicException(MsgReader.GetString("E10000056"))
 
             End If
@@ -557,7 +557,7 @@ Partial Public Class ucCommonTemplateTextDetail
 
     Private Sub dgvBank_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles dgvBank.DragOver
         Dim val As String = e.Data.GetData(Type.GetType("System.String"))
-        If val.StartsWith("SourceFields") Then
+        If val IsNot Nothing AndAlso val.StartsWith("SourceFields") Then
             e.Effect = DragDropEffects.Copy
         Else
             e.Effect = DragDropEffects.None
@@ -590,7 +590,7 @@ Partial Public Class ucCommonTemplateTextDetail
 
 
         Dim val As String = e.Data.GetData(Type.GetType("System.String"))
-        If val.StartsWith("BankFields") Then
+        If val IsNot Nothing AndAlso val.StartsWith("BankFields") Then
             e.Effect = DragDropEffects.Copy
         Else
             e.Effect = DragDropEffects.None
@@ -668,7 +668,7 @@ Partial Public Class ucCommonTemplateTextDetail
         ' the prompt below.
         If dgvSource.CurrentRow Is Nothing Then
 
-        ElseIf (dgvSource.CurrentRow.Index = -1 OrElse dgvBank.CurrentRow.Index = -1) Then
+        ElseIf (dgvSource.CurrentRow.Index = -1 OrElse dgvBank.CurrentRow Is Nothing OrElse dgvBank.CurrentRow.Index = -1) Then
         Else
             ' This is set even when the pair turns out not to be mapped, so the prompt below shows
             ' only when nothing was selected.
