@@ -223,8 +223,8 @@ Public Class ucCommonTemplateTextView
 
         For Each fileName In listFiles
 
-            ' A file that cannot be parsed, decrypted or deserialized is skipped, so it does not
-            ' appear on either tab.
+            ' A file that cannot be parsed, decrypted or deserialized is reported and skipped, so
+            ' it does not appear on either tab.
             Try
 
                 Dim myXPathDoc As XPathDocument
@@ -252,7 +252,7 @@ Public Class ucCommonTemplateTextView
 
                 mStream.Dispose()
             Catch ex As Exception
-                'File is broken
+                ZALVALIXExceptionManager.LogAndShowError(fileName & ": " & ex.Message, ex.Message)
             End Try
 
         Next
