@@ -60,6 +60,10 @@ Partial Public Class ucGCMSMTTransDetail
                         ' Choosing Yes with invalid data does not leave the screen; the errors are
                         ' shown instead.
                         If objTransDet.IsValid Then
+                            If ContainerForm.PRecordState = 0 Then
+                                objTransDet.Sequenc = ContainerForm.UcGCMSMTTransList1.PGetListMasterIndex
+                            End If
+
                             objTransDet.ApplyEdit()
 
                             'Display Transaction List
