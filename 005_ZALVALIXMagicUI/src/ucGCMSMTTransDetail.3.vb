@@ -117,10 +117,8 @@ Partial Public Class ucGCMSMTTransDetail
         Try
             Dim drv As GCMSMTTransactionDetail
             drv = CType(GCMSMTTransactionDetailBindingSource.Current, GCMSMTTransactionDetail)
-            ' This handler has no Nothing check on drv, unlike the C and D handlers. If there is
-            ' no current record, the call below raises an error, which the Catch shows as a
-            ' message.
-            If BeneficiaryBankOptionARadioButton.Checked Then
+            ' With no current record there is nothing to update, so the change is ignored.
+            If Not drv Is Nothing AndAlso BeneficiaryBankOptionARadioButton.Checked Then
 
                 ' Reset Beneficiary Bank Detail
                 UnsetBeneficiaryBankDetail(drv)
@@ -144,7 +142,7 @@ Partial Public Class ucGCMSMTTransDetail
         Try
             Dim drv As GCMSMTTransactionDetail
             drv = CType(GCMSMTTransactionDetailBindingSource.Current, GCMSMTTransactionDetail)
-            If BeneficiaryBankOptionCRadioButton.Checked Then
+            If Not drv Is Nothing AndAlso BeneficiaryBankOptionCRadioButton.Checked Then
 
                 ' Reset Beneficiary Bank Detail
                 UnsetBeneficiaryBankDetail(drv)
