@@ -64,10 +64,6 @@ Partial Public Class ucGCMSMTTransDetail
                     objDetail.ExchangeMethod = CStr(templateRow("ExchangeMethod"))
                     objDetail.ContractNo = CStr(templateRow("ContractNo"))
 
-                    accNoRow = objMaster.GetBankAndBranchRow(CStr(templateRow("IntermediaryBank")), CStr(templateRow("IntermediaryBranch")))
-                    If Not accNoRow Is Nothing Then
-                        objDetail.IntermediaryBankAndBranch = CStr(accNoRow("BankAndBranchName"))
-                    End If
                     If templateRow("IntermediaryBankOption") Is Nothing Then
                         'NOTHING
                     Else
@@ -119,23 +115,27 @@ Partial Public Class ucGCMSMTTransDetail
                             Me.EnableIntermediaryBankFields()
                         End If
                     End If
+                    ' Set after the option, because checking a radio button above clears it.
+                    accNoRow = objMaster.GetBankAndBranchRow(CStr(templateRow("IntermediaryBank")), CStr(templateRow("IntermediaryBranch")))
+                    If Not accNoRow Is Nothing Then
+                        objDetail.IntermediaryBankAndBranch = CStr(accNoRow("BankAndBranchName"))
+                    End If
 
                     ' Copied whatever the option, including when no option branch ran.
                     objDetail.IntermediaryBankMasterCode = CStr(templateRow("IntermediaryBankMasterCode"))
 
-                    accNoRow = objMaster.GetBankAndBranchRow(CStr(templateRow("BeneficiaryBank")), CStr(templateRow("BeneficiaryBranch")))
-                    If Not accNoRow Is Nothing Then objDetail.BeneficiaryBankAndBranch = CStr(accNoRow("BankAndBranchName"))
                     objDetail.BeneficiaryBankMasterCode = CStr(templateRow("BeneficiaryBankMasterCode"))
                     If templateRow("BeneficiaryBankOption") Is Nothing Then
                         'NOTHING
                     Else
-                        ' Same mapping as the intermediary block, but no beneficiary radio button
-                        ' is checked here. DisableBankOptionsFields is the shown routine that sets
-                        ' those buttons from the option flags.
+                        ' Same mapping as the intermediary block, including checking the matching
+                        ' beneficiary radio button. DisableBankOptionsFields is the shown routine
+                        ' that sets those buttons from the option flags.
                         If templateRow("BeneficiaryBankOption") = ContainerForm.PTemplateOption_D Then
                             objDetail.BeneficiaryBankOptionA = False
                             objDetail.BeneficiaryBankOptionC = False
                             objDetail.BeneficiaryBankOptionD = True
+                            Me.BeneficiaryBankOptionDRadioButton.Checked = True
                             objDetail.BeneficiaryBank = CStr(templateRow("BeneficiaryBank"))
                             objDetail.BeneficiaryBranch = CStr(templateRow("BeneficiaryBranch"))
                             objDetail.BeneficiaryBankAddress1 = CStr(templateRow("BeneficiaryBankAddress1"))
@@ -145,6 +145,7 @@ Partial Public Class ucGCMSMTTransDetail
                             objDetail.BeneficiaryBankOptionA = False
                             objDetail.BeneficiaryBankOptionC = True
                             objDetail.BeneficiaryBankOptionD = False
+                            Me.BeneficiaryBankOptionCRadioButton.Checked = True
                             objDetail.BeneficiaryBank = CStr(templateRow("BeneficiaryBankNCC"))
                             objDetail.BeneficiaryBranch = String.Empty
                             objDetail.BeneficiaryBankAddress1 = String.Empty
@@ -154,6 +155,7 @@ Partial Public Class ucGCMSMTTransDetail
                             objDetail.BeneficiaryBankOptionA = True
                             objDetail.BeneficiaryBankOptionC = False
                             objDetail.BeneficiaryBankOptionD = False
+                            Me.BeneficiaryBankOptionARadioButton.Checked = True
                             objDetail.BeneficiaryBank = CStr(templateRow("BeneficiaryBankSWIFTBIC"))
                             objDetail.BeneficiaryBranch = String.Empty
                             objDetail.BeneficiaryBankAddress1 = String.Empty
@@ -163,6 +165,7 @@ Partial Public Class ucGCMSMTTransDetail
                             objDetail.BeneficiaryBankOptionA = False
                             objDetail.BeneficiaryBankOptionC = False
                             objDetail.BeneficiaryBankOptionD = True
+                            Me.BeneficiaryBankOptionDRadioButton.Checked = True
                             objDetail.BeneficiaryBank = String.Empty
                             objDetail.BeneficiaryBranch = String.Empty
                             objDetail.BeneficiaryBankAddress1 = String.Empty
@@ -170,6 +173,9 @@ Partial Public Class ucGCMSMTTransDetail
                             Me.EnableBeneficiaryBankFields()
                         End If
                     End If
+                    ' Set after the option, because checking a radio button above clears it.
+                    accNoRow = objMaster.GetBankAndBranchRow(CStr(templateRow("BeneficiaryBank")), CStr(templateRow("BeneficiaryBranch")))
+                    If Not accNoRow Is Nothing Then objDetail.BeneficiaryBankAndBranch = CStr(accNoRow("BankAndBranchName"))
 
                     ' The beneficiary account is matched on both the account number and the first
                     ' name line.
@@ -192,6 +198,7 @@ Partial Public Class ucGCMSMTTransDetail
                     objDetail.BeneficiaryRemitInfo3 = CStr(templateRow("BeneficiaryRemitInfo3"))
 
                     objDetail.BankCharges = CStr(templateRow("BankCharges"))
+                    objDetail.ChargesAcc = CStr(templateRow("ChargesAcc"))
 
                     ' The charges account is looked up among the settlement accounts by account
                     ' number.
@@ -454,7 +461,7 @@ Partial Public Class ucGCMSMTTransDetail
     End Sub
 
     ''' <summary>
-    ''' Unlike the template handler, this also clears ChargesAcc itself.
+    ''' Unlike the template handler, which sets ChargesAcc from the template, this clears ChargesAcc itself.
     ''' </summary>
     Sub ResetChargeAccDetail(ByRef objTransDet As GCMSMTTransactionDetail)
         objTransDet.ChargesAccNoAndName = String.Empty
