@@ -209,7 +209,7 @@ Public Class ucGridEditor
                     If columnNo > 0 Then
                         ' Lines with fewer fields than the widest line leave DBNull cells, so they
                         ' are matched as empty text.
-                        If .Rows(i).Cells(columnNo - 1).Value Is DBNull.Value Then
+                        If columnNo > .ColumnCount OrElse .Rows(i).Cells(columnNo - 1).Value Is DBNull.Value Then
                             dcv = ""
                         Else
                             dcv = CStr(.Rows(i).Cells(columnNo - 1).Value)
@@ -219,17 +219,16 @@ Public Class ucGridEditor
                             .Rows(i).DefaultCellStyle.BackColor = identifierColor
                             If column IsNot Nothing Then
                                 For j As Integer = 0 To .ColumnCount - 1
-                                    ' Row i + ColLineNo can pass the last row, and columnNo can
-                                    ' exceed ColumnCount. Either index throws into the catch
-                                    ' below, which ends painting for every remaining row.
-                                    .Rows(i + column.ColLineNo).Cells(j).Style.BackColor = clearColor
+                                    ' Row i + ColLineNo can pass the last row, so that row is
+                                    ' painted only when it exists.
+                                    If i + column.ColLineNo < .Rows.Count Then .Rows(i + column.ColLineNo).Cells(j).Style.BackColor = clearColor
 
                                     If column.ColNo - 1 = j Then
                                         If .Rows(i).Cells(j).Style.BackColor <> columnColor Then
                                             .Rows(i).Cells(j).Style.BackColor = identifierColor
                                         End If
 
-                                        .Rows(i + column.ColLineNo).Cells(j).Style.BackColor = columnColor
+                                        If i + column.ColLineNo < .Rows.Count Then .Rows(i + column.ColLineNo).Cells(j).Style.BackColor = columnColor
                                     Else
                                         If .Rows(i).Cells(j).Style.BackColor <> columnColor Then
                                             .Rows(i).Cells(j).Style.BackColor = identifierColor
@@ -435,10 +434,12 @@ Public Class ucGridEditor
 
                 Try
                     Dim fileEncoding As System.Text.Encoding = HelperModule.GetFileEncoding(Me.unstructuredFileConverter.SourceFile)
-                    Dim sr As New IO.StreamReader(Me.unstructuredFileConverter.SourceFile, fileEncoding)
-                    ' CR CR LF collapses to one CR before the text box splits the lines.
-                    RawTextRickTextBox.Text = sr.ReadToEnd.Replace(vbCr & vbCrLf, vbCr)
+                    Using sr As New IO.StreamReader(Me.unstructuredFileConverter.SourceFile, fileEncoding)
+                        ' CR CR LF collapses to one CR before the text box splits the lines.
+                        RawTextRickTextBox.Text = sr.ReadToEnd.Replace(vbCr & vbCrLf, vbCr)
+                    End Using
                 Catch ex As Exception
+                    Me.Cursor = Cursors.Default
                     Return False
                 End Try
                 Call BuildRawDataTable()
@@ -479,9 +480,12 @@ Public Class ucGridEditor
             Case "{tab}" : delimiterCode = vbTab
             Case "{new line}" : delimiterCode = vbCrLf
             Case "{,}" : delimiterCode = ","
-            Case Not delimiterName.IndexOf("{") = -1 And Not delimiterName.IndexOf("}") = -1
-                delimiterCode = delimiterName.Replace("{", "").Replace("}", "")
-            Case Else : Exit Sub
+            Case Else
+                If Not delimiterName.IndexOf("{") = -1 And Not delimiterName.IndexOf("}") = -1 Then
+                    delimiterCode = delimiterName.Replace("{", "").Replace("}", "")
+                Else
+                    Exit Sub
+                End If
         End Select
 
         ' An empty delimiter leaves the table as it is.
@@ -492,13 +496,14 @@ Public Class ucGridEditor
     End Sub
 
     ''' <summary>
-    ''' Needs at least one line in RawTextRickTextBox, because the column count comes from the
-    ''' fields of the first line.
+    ''' The column count comes from the fields of the first line in RawTextRickTextBox. With no
+    ''' lines the table is left empty.
     ''' </summary>
     Public Sub BuildRawDataTable()
         editDataTable.Columns.Clear()
         editDataTable.Rows.Clear()
 
+        If RawTextRickTextBox.Lines.Length = 0 Then Exit Sub
         Dim firstRowString As String
         firstRowString = RawTextRickTextBox.Lines(0)
         GetDelimiterCode()
