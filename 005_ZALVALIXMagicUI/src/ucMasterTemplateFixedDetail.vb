@@ -255,6 +255,7 @@ Public Class ucMasterTemplateFixedDetail
             Dim tb As TextBox = e.Control
 
             If MasterTemplateFixedDetailCollectionDataGridView.Columns(MasterTemplateFixedDetailCollectionDataGridView.CurrentCell.ColumnIndex).DataPropertyName = "DataLength" Then
+                RemoveHandler tb.KeyPress, AddressOf IntegerTextBox_KeyPress
                 AddHandler tb.KeyPress, AddressOf IntegerTextBox_KeyPress
             Else
                 RemoveHandler tb.KeyPress, AddressOf IntegerTextBox_KeyPress
@@ -483,7 +484,10 @@ Public Class ucMasterTemplateFixedDetail
         Catch ex As Exception
             ' Log the exception.
             ' Message box (Generic)
-            ZALVALIXExceptionManager.LogAndShowError("", "")
+            ZALVALIXExceptionManager.LogAndShowError("", ex.Message)
+            MasterTemplateFixedCollectionBindingSource.RaiseListChangedEvents = True
+            MasterTemplateFixedCollectionBindingSource.ResetBindings(False)
+            ContainerForm.ShowView()
 
         End Try
 
@@ -513,7 +517,10 @@ Public Class ucMasterTemplateFixedDetail
         Catch ex As Exception
             ' Log the exception.
             ' Message box (Generic)
-            ZALVALIXExceptionManager.LogAndShowError("", "")
+            ZALVALIXExceptionManager.LogAndShowError("", ex.Message)
+            MasterTemplateFixedCollectionBindingSource.RaiseListChangedEvents = True
+            MasterTemplateFixedCollectionBindingSource.ResetBindings(False)
+            ContainerForm.ShowView()
         End Try
 
     End Sub
@@ -541,7 +548,10 @@ Public Class ucMasterTemplateFixedDetail
         Catch ex As Exception
             ' Log the exception.
             ' Message box (Generic)
-            ZALVALIXExceptionManager.LogAndShowError("", "")
+            ZALVALIXExceptionManager.LogAndShowError("", ex.Message)
+            MasterTemplateFixedCollectionBindingSource.RaiseListChangedEvents = True
+            MasterTemplateFixedCollectionBindingSource.ResetBindings(False)
+            ContainerForm.ShowView()
 
         End Try
 
@@ -856,8 +866,8 @@ Public Class ucMasterTemplateFixedDetail
 
                     If TemplateNameTextBox.Enabled = True And (File.Exists(MasterTemplateViewFolder & TemplateNameTextBox.Text & MasterTemplateFileExtension) Or File.Exists(MasterTemplateViewDraftFolder & TemplateNameTextBox.Text & MasterTemplateFileExtension)) Then
                         ZALVALIXExceptionManager.LogAndShowError("Template Name already exists. Please use different Template Name.", "")
-                        ' Returns with result still set to Yes.
-                        Exit Function
+                        ' Cancel keeps the user on this screen.
+                        Return DialogResult.Cancel
                     End If
 
                     isFound = TemplateNameTextBox.Text.IndexOfAny(New Char() {".", ";", "!", ",", "@", "#", "$", "%", "^", _
@@ -866,7 +876,7 @@ Public Class ucMasterTemplateFixedDetail
                     If Not IsNothingOrEmptyString(TemplateNameTextBox.Text) Then
                         If (isFound <> -1) Then
                             ZALVALIXExceptionManager.LogAndShowError(String.Format(MsgReader.GetString("E01000010"), ""), "")
-                            Exit Function
+                            Return DialogResult.Cancel
                         End If
                     End If
 
