@@ -30,7 +30,7 @@ Public Class ucMasterTemplateFixedView
     Private Sub btnEdit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEdit.Click
         ' An empty list means there is no selected row, so rowCol(0) below would fail. The error
         ' message is shown instead.
-        If lstMaster.Count = 0 Then
+        If lstMaster.Count = 0 OrElse Me.MasterTemplateListDataGridView.SelectedRows.Count = 0 Then
             E01000000()
         Else
             Dim rowCol As DataGridViewSelectedRowCollection = Me.MasterTemplateListDataGridView.SelectedRows
@@ -50,7 +50,7 @@ Public Class ucMasterTemplateFixedView
     End Sub
 
     Private Sub btnView_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnView.Click
-        If lstMaster.Count = 0 Then
+        If lstMaster.Count = 0 OrElse Me.MasterTemplateListDataGridView.SelectedRows.Count = 0 Then
             E01000000()
         Else
             Dim rowCol As DataGridViewSelectedRowCollection = Me.MasterTemplateListDataGridView.SelectedRows
@@ -61,7 +61,7 @@ Public Class ucMasterTemplateFixedView
     End Sub
 
     Private Sub btnDuplicate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDuplicate.Click
-        If lstMaster.Count = 0 Then
+        If lstMaster.Count = 0 OrElse Me.MasterTemplateListDataGridView.SelectedRows.Count = 0 Then
             E01000000()
         Else
             Dim rowCol As DataGridViewSelectedRowCollection = Me.MasterTemplateListDataGridView.SelectedRows
@@ -72,7 +72,7 @@ Public Class ucMasterTemplateFixedView
     End Sub
 
     Private Sub btnEditDraft_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEditDraft.Click
-        If lstMasterDraft.Count = 0 Then
+        If lstMasterDraft.Count = 0 OrElse Me.MasterTemplateFixedDraftDataGridView.SelectedRows.Count = 0 Then
             E01000000()
         Else
             ' Draft actions read the draft grid and draft folder. Mixing them with the published
@@ -85,7 +85,7 @@ Public Class ucMasterTemplateFixedView
     End Sub
 
     Private Sub btnDuplicateDraft_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDuplicateDraft.Click
-        If lstMasterDraft.Count = 0 Then
+        If lstMasterDraft.Count = 0 OrElse Me.MasterTemplateFixedDraftDataGridView.SelectedRows.Count = 0 Then
             E01000000()
         Else
             Dim rowCol As DataGridViewSelectedRowCollection = Me.MasterTemplateFixedDraftDataGridView.SelectedRows
@@ -96,7 +96,7 @@ Public Class ucMasterTemplateFixedView
     End Sub
 
     Private Sub btnViewDraft_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnViewDraft.Click
-        If lstMasterDraft.Count = 0 Then
+        If lstMasterDraft.Count = 0 OrElse Me.MasterTemplateFixedDraftDataGridView.SelectedRows.Count = 0 Then
             E01000000()
         Else
             Dim rowCol As DataGridViewSelectedRowCollection = Me.MasterTemplateFixedDraftDataGridView.SelectedRows
