@@ -133,7 +133,7 @@ Partial Class ucMasterTemplateNonFixedView
         Me.MasterTemplateListCollectionDataGridView.AutoGenerateColumns = False
         Me.MasterTemplateListCollectionDataGridView.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.DisableResizing
         Me.MasterTemplateListCollectionDataGridView.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.DataGridViewTextBoxColumn6, Me.DataGridViewTextBoxColumn7, Me.DataGridViewCheckBoxColumn4, Me.DataGridViewTextBoxColumn8, Me.DataGridViewCheckBoxColumn5})
-        Me.MasterTemplateListCollectionDataGridView.DataSource = Me.MasterTemplateNonFixedDraftCollectionBindingSource
+        Me.MasterTemplateListCollectionDataGridView.DataSource = Me.MasterTemplateNonFixedCollectionBindingSource
         Me.MasterTemplateListCollectionDataGridView.Location = New System.Drawing.Point(0, 86)
         Me.MasterTemplateListCollectionDataGridView.MultiSelect = False
         Me.MasterTemplateListCollectionDataGridView.Name = "MasterTemplateListCollectionDataGridView"
