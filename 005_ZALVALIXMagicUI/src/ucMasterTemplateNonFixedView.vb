@@ -28,8 +28,8 @@ Public Class ucMasterTemplateNonFixedView
     End Sub
 
     Private Sub btnEdit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEdit.Click
-        ' The check counts the loaded templates, not the rows a filter leaves visible.
-        If lstMaster.Count = 0 Then
+        ' The check counts the loaded templates and the selected rows.
+        If lstMaster.Count = 0 OrElse MasterTemplateListCollectionDataGridView.SelectedRows.Count = 0 Then
             ShowError01000000()
             Exit Sub
         End If
@@ -52,7 +52,7 @@ Public Class ucMasterTemplateNonFixedView
     End Sub
 
     Private Sub btnView_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnView.Click
-        If lstMaster.Count = 0 Then
+        If lstMaster.Count = 0 OrElse MasterTemplateListCollectionDataGridView.SelectedRows.Count = 0 Then
             ShowError01000000()
             Exit Sub
         End If
@@ -65,7 +65,7 @@ Public Class ucMasterTemplateNonFixedView
     End Sub
 
     Private Sub btnDuplicate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDuplicate.Click
-        If lstMaster.Count = 0 Then
+        If lstMaster.Count = 0 OrElse MasterTemplateListCollectionDataGridView.SelectedRows.Count = 0 Then
             ShowError01000000()
             Exit Sub
         End If
@@ -78,7 +78,7 @@ Public Class ucMasterTemplateNonFixedView
     End Sub
 
     Private Sub btnEditDraft_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEditDraft.Click
-        If lstMasterDraft.Count = 0 Then
+        If lstMasterDraft.Count = 0 OrElse MasterTemplateListCollectionDraftDataGridView.SelectedRows.Count = 0 Then
             ShowError01000000()
             Exit Sub
         End If
@@ -90,7 +90,7 @@ Public Class ucMasterTemplateNonFixedView
 
     End Sub
     Private Sub btnViewDraft_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnViewDraft.Click
-        If lstMasterDraft.Count = 0 Then
+        If lstMasterDraft.Count = 0 OrElse MasterTemplateListCollectionDraftDataGridView.SelectedRows.Count = 0 Then
             ShowError01000000()
             Exit Sub
         End If
@@ -104,7 +104,7 @@ Public Class ucMasterTemplateNonFixedView
     End Sub
 
     Private Sub btnDuplicateDraft_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDuplicateDraft.Click
-        If lstMasterDraft.Count = 0 Then
+        If lstMasterDraft.Count = 0 OrElse MasterTemplateListCollectionDraftDataGridView.SelectedRows.Count = 0 Then
             ShowError01000000()
             Exit Sub
         End If
@@ -229,8 +229,7 @@ Public Class ucMasterTemplateNonFixedView
             End Try
         Next
 
-        ' This grid is bound to the non-fixed binding source here, replacing the draft source it
-        ' is given at design time.
+        ' This grid is bound to the non-fixed binding source again here, as at design time.
         MasterTemplateListCollectionDataGridView.DataSource = MasterTemplateNonFixedCollectionBindingSource
         MasterTemplateNonFixedCollectionBindingSource.DataSource = lstMaster.DefaultView
 
