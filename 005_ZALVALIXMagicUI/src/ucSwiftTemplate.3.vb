@@ -352,7 +352,7 @@ Partial Public Class ucSwiftTemplate
         Me.EditExisting(swiftTemplateFile)
         ' The edit is committed and the form locked. EnableDisableForm(False) leaves only Modify
         ' enabled.
-        _dataModel.ApplyEdit()
+        If _dataModel IsNot Nothing Then _dataModel.ApplyEdit()
         EnableDisableForm(False)
     End Sub
 
