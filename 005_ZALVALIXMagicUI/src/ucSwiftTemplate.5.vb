@@ -25,7 +25,13 @@ Partial Public Class ucSwiftTemplate
                 Dim wasNew As Boolean = _isNew
                 _isNew = False
                 _dataModel.IsDraft = False
-                _dataModel.SaveToFile2(Path.Combine(SwiftFolder, txtSwiftTemplateName.Text) & CommonTemplateFileExtension, draftFileName)
+                Try
+                    _dataModel.SaveToFile2(Path.Combine(SwiftFolder, txtSwiftTemplateName.Text) & CommonTemplateFileExtension, draftFileName)
+                Catch
+                    _isNew = wasNew
+                    _dataModel.IsDraft = (draftFileName <> "")
+                    Throw
+                End Try
                 If wasNew Then
                     Log_CreateCommonTemplate(frmLogin.GsUserName, Path.Combine(SwiftFolder, txtSwiftTemplateName.Text) & CommonTemplateFileExtension)
                 Else
@@ -53,13 +59,24 @@ Partial Public Class ucSwiftTemplate
             If Not _dataModel.IsDraft Then
                 draftFileName = Path.Combine(SwiftFolder, txtSwiftTemplateName.Text) & CommonTemplateFileExtension
             End If
+            Dim wasNew As Boolean = _isNew
             _dataModel.IsDraft = True
             _dataModel.ApplyEdit()
             _isNew = False
             prepareForSave()
-            If Not IsSavableAsDraft() Then Exit Sub
+            If Not IsSavableAsDraft() Then
+                _dataModel.IsDraft = (draftFileName = "")
+                _isNew = wasNew
+                Exit Sub
+            End If
 
-            _dataModel.SaveToFile2(Path.Combine(SwiftDraftFolder, txtSwiftTemplateName.Text) & CommonTemplateFileExtension, draftFileName)
+            Try
+                _dataModel.SaveToFile2(Path.Combine(SwiftDraftFolder, txtSwiftTemplateName.Text) & CommonTemplateFileExtension, draftFileName)
+            Catch
+                _dataModel.IsDraft = (draftFileName = "")
+                _isNew = wasNew
+                Throw
+            End Try
             MessageBox.Show(MsgReader.GetString("E10000044"), "Success", MessageBoxButtons.OK, MessageBoxIcon.Information)
             ContainerForm.ShowDraftView()
 
@@ -75,11 +92,11 @@ Partial Public Class ucSwiftTemplate
 
             If row = GridRow.Up Then
                 If grid.CurrentRow.Index = 0 Then Exit Sub
-                grid(0, grid.CurrentRow.Index - 1).Selected = True
+                grid.CurrentCell = grid(0, grid.CurrentRow.Index - 1)
             Else
 
                 If (grid.CurrentRow.Index + 2) = grid.Rows.Count Then Exit Sub
-                grid(0, grid.CurrentRow.Index + 1).Selected = True
+                grid.CurrentCell = grid(0, grid.CurrentRow.Index + 1)
             End If
 
 
