@@ -66,7 +66,7 @@ Partial Public Class ucSwiftTemplate
             MessageBox.Show(MsgReader.GetString("E02000170"), "Generate Swift Transaction Template", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             cboDuplicateTxnRefField1.Focus()
         ElseIf cboDuplicateTxnRefField2.Text.Trim = "" Then
-            MessageBox.Show(MsgReader.GetString("E02000180"), "Generate Swift Transaction Template", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            MessageBox.Show(MsgReader.GetString("E02000200"), "Generate Swift Transaction Template", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             cboDuplicateTxnRefField2.Focus()
         Else
             ' Both checks run, so two warnings can appear in a row, and focus ends on field 3 in
