@@ -142,7 +142,7 @@ Partial Public Class ucSwiftTemplate
     Private Sub dgvBank_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles dgvBank.DragOver
         Dim data As String = CType(e.Data.GetData(Type.GetType("System.String")), String)
 
-        If data.StartsWith("SourceFields") Then
+        If data IsNot Nothing AndAlso data.StartsWith("SourceFields") Then
             e.Effect = DragDropEffects.Copy
         Else
             e.Effect = DragDropEffects.None
@@ -178,7 +178,7 @@ Partial Public Class ucSwiftTemplate
     Private Sub dgvSource_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles dgvSource.DragOver
         Dim data As String = CType(e.Data.GetData(Type.GetType("System.String")), String)
 
-        If data.StartsWith("BankFields") Then
+        If data IsNot Nothing AndAlso data.StartsWith("BankFields") Then
             e.Effect = DragDropEffects.Copy
         Else
             e.Effect = DragDropEffects.None
@@ -244,7 +244,7 @@ Partial Public Class ucSwiftTemplate
     Private Sub btnClear_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClear.Click
         Dim flitem As Boolean = False
         If Not dgvSource.CurrentRow Is Nothing Then
-            If Not dgvSource.CurrentRow.Index = -1 AndAlso Not dgvBank.CurrentRow.Index = -1 Then
+            If Not dgvSource.CurrentRow.Index = -1 AndAlso Not dgvBank.CurrentRow Is Nothing AndAlso Not dgvBank.CurrentRow.Index = -1 Then
                 flitem = True
                 If _dataModel.MapBankFields(dgvBank.CurrentRow.Index).MappedSourceFields.IsFound(_dataModel.MapSourceFields(dgvSource.CurrentRow.Index)) Then
                     _dataModel.MapBankFields(dgvBank.CurrentRow.Index).MappedSourceFields.Remove(_dataModel.MapSourceFields(dgvSource.CurrentRow.Index))
