@@ -205,6 +205,7 @@ Partial Public Class ucSwiftView
 
                 ms.Dispose()
             Catch ex As Exception
+                ZALVALIXExceptionManager.LogAndShowError(filePath + ": " + ex.Message, ex.Message)
             End Try
         Next
 
