@@ -263,7 +263,7 @@ Public Class ucTextEditor
         vStartMouseMovePoint = WorkShopTextBox.GetCharIndexFromPosition( _
                            New Point(e.X, e.Y))
         Dim vCanBeNewIdentifier As Boolean = False
-        If identifier Is Nothing Or identifier.IDNo Is Nothing Then
+        If identifier Is Nothing OrElse identifier.IDNo Is Nothing Then
             vCanBeNewIdentifier = True
         Else
             If identifier.IDString Is Nothing Then
@@ -858,9 +858,10 @@ HideColumnDataEnd:
         Dim ReadSuccess As Boolean = True
         Try
             Dim sourceEncoding As Encoding = GetFileEncoding(sourceFilePath)
-            Dim sourceStreamReader As New System.IO.StreamReader(sourceFilePath, sourceEncoding)
-            WorkShopTextBox.SelectionBackColor = Color.White
-            WorkShopTextBox.Text = sourceStreamReader.ReadToEnd().Replace(ControlChars.Cr + ControlChars.Cr + ControlChars.Lf, ControlChars.Cr).Replace(ControlChars.Tab, " ")
+            Using sourceStreamReader As New System.IO.StreamReader(sourceFilePath, sourceEncoding)
+                WorkShopTextBox.SelectionBackColor = Color.White
+                WorkShopTextBox.Text = sourceStreamReader.ReadToEnd().Replace(ControlChars.Cr + ControlChars.Cr + ControlChars.Lf, ControlChars.Cr).Replace(ControlChars.Tab, " ")
+            End Using
             If WorkShopTextBox.Lines.Length > 2000 Then
                 With WorkShopTextBox
                     Dim vLines As String() = .Lines
