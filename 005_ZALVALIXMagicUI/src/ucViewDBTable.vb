@@ -39,11 +39,12 @@ Public Class ucViewDBTable
             If TableComboBox.SelectedItem = "" Then Throw New MagicException(MsgReader.GetString("E00041002"))
             dbCEConnectionString = strConnectionString
             Dim strOriginalDBPath As String = My.Settings.MagicDB + "\Excel2DB.sdf"
-            Dim e As SqlCeEngine = New SqlCeEngine(dbCEConnectionString)
-            If File.Exists(strOriginalDBPath) Then
-                ' Runs on the engine before any connection opens, and only when the file exists.
-                frmExcel2DB.EnsureVersion40(e, strOriginalDBPath)
-            End If
+            Using e As SqlCeEngine = New SqlCeEngine(dbCEConnectionString)
+                If File.Exists(strOriginalDBPath) Then
+                    ' Runs on the engine before any connection opens, and only when the file exists.
+                    frmExcel2DB.EnsureVersion40(e, strOriginalDBPath)
+                End If
+            End Using
             dbCEConnection = New SqlCeConnection(dbCEConnectionString)
             dbCEConnection.Open()
 
