@@ -250,7 +250,6 @@ Public Class BACHOFormat : Inherits BaseFileFormat
             ' Every row is parsed before any row is changed, so a bad value stops generation
             ' before amounts are scaled.
             For Each objDataRow As DataRow In _PreviewTable.Rows
-                countRow = countRow + 1
                 If objDataRow("Amount") Is Nothing Then
                     Throw New MagicException(String.Format(MsgReader.GetString("E09030200"), "Record ", countRow + 1, "Amount"))
                 Else
@@ -264,6 +263,7 @@ Public Class BACHOFormat : Inherits BaseFileFormat
                 If (objDataRow("Other Party Account").ToString().Trim() <> String.Empty) And Not Decimal.TryParse(objDataRow("Other Party Account").ToString(), Temp) Then
                     Throw New MagicException(String.Format(MsgReader.GetString("E09030020"), "Record ", countRow + 1, "Other Party Account"))
                 End If
+                countRow = countRow + 1
             Next
 
             'Calculate Transaction Total & Credit
@@ -339,7 +339,6 @@ Public Class BACHOFormat : Inherits BaseFileFormat
         Try
 
             For Each objDataRow As DataRow In _PreviewTable.Rows
-                countRow = countRow + 1
                 If objDataRow("Amount") Is Nothing Then
                     Throw New MagicException(String.Format(MsgReader.GetString("E09030200"), "Record ", countRow + 1, "Amount"))
                 Else
@@ -353,6 +352,7 @@ Public Class BACHOFormat : Inherits BaseFileFormat
                 If (objDataRow("Other Party Account").ToString().Trim() <> String.Empty) And Not Decimal.TryParse(objDataRow("Other Party Account").ToString(), Temp) Then
                     Throw New MagicException(String.Format(MsgReader.GetString("E09030020"), "Record ", countRow + 1, "Other Party Account"))
                 End If
+                countRow = countRow + 1
             Next
 
             'Calculate Transaction Total & Credit
@@ -1107,9 +1107,10 @@ Public Class BACHOFormat : Inherits BaseFileFormat
                     _ErrorAtMandatoryField = True
                 End If
 
-                ' Modulus 11 runs only when both Branch and Account hold only digits or '-'.
+                ' Modulus 11 runs only when both Branch and Account hold only digits or '-' and the
+                ' weighted positions of the composite hold digits.
                 ' Otherwise a separate "cannot be done" error is raised.
-                If Not numericRegex.IsMatch(objDataRow("Branch").ToString().Trim()) AndAlso Not numericRegex.IsMatch(objDataRow("Account").ToString().Trim()) Then
+                If Not numericRegex.IsMatch(objDataRow("Branch").ToString().Trim()) AndAlso Not numericRegex.IsMatch(objDataRow("Account").ToString().Trim()) AndAlso Regex.IsMatch(objDataRow("D_Reserve (1)").ToString() + objDataRow("Bank").ToString() + objDataRow("Branch").ToString() + objDataRow("Account").ToString() + objDataRow("Suffix").ToString(), "^.{3}[0-9]{4}.{2}[0-9]{6}") Then
                     ' D_Reserve (1) is the leading reserve character the check's offsets count on.
                     If Not Modulus11Check(objDataRow("D_Reserve (1)").ToString() + objDataRow("Bank").ToString() + objDataRow("Branch").ToString() + objDataRow("Account").ToString() + objDataRow("Suffix").ToString()) Then
                         valError = New FileFormatError
@@ -1270,7 +1271,7 @@ Public Class BACHOFormat : Inherits BaseFileFormat
                     _ErrorAtMandatoryField = True
                 End If
 
-                If Not numericRegex.IsMatch(objDataRow("Other Party Account").ToString().Trim()) AndAlso Not numericRegex.IsMatch(objDataRow("Other Party Branch").ToString().Trim()) Then
+                If Not numericRegex.IsMatch(objDataRow("Other Party Account").ToString().Trim()) AndAlso Not numericRegex.IsMatch(objDataRow("Other Party Branch").ToString().Trim()) AndAlso Regex.IsMatch(objDataRow("Other Party Reserve").ToString() + objDataRow("Other Party Bank").ToString() + objDataRow("Other Party Branch").ToString() + objDataRow("Other Party Account").ToString() + objDataRow("Other Party Suffix").ToString(), "^.{3}[0-9]{4}.{2}[0-9]{6}") Then
                     If Not Modulus11Check(objDataRow("Other Party Reserve").ToString() + objDataRow("Other Party Bank").ToString() + objDataRow("Other Party Branch").ToString() + objDataRow("Other Party Account").ToString() + objDataRow("Other Party Suffix").ToString()) Then
                         valError = New FileFormatError
                         valError.ColumnName = "Other Party Account"
@@ -1371,7 +1372,7 @@ Public Class BACHOFormat : Inherits BaseFileFormat
                     valError.ColumnName = "Input Date"
                     valError.ColumnOrdinalNo = _PreviewTable.Columns("Input Date").Ordinal + 1
                     valError.Description = String.Format(MsgReader.GetString("E09030060"), "Record", rowNum + 1, "Input Date", TblBankFields("Input Date").DateFormat)
-                    valError.RecordNo = rowNum
+                    valError.RecordNo = rowNum + 1
                     _ValidationErrors.Add(valError)
 
                     _ErrorAtMandatoryField = True
@@ -1534,7 +1535,6 @@ Public Class BACHOFormat : Inherits BaseFileFormat
             ' All amounts are checked to parse before anything is changed, so a bad row aborts
             ' before any row is negated or overwritten.
             For Each objDataRow As DataRow In _PreviewTable.Rows
-                rowcount = rowcount + 1
                 If objDataRow("Amount") Is Nothing Then
                     Throw New MagicException(String.Format(MsgReader.GetString("E09030200"), "Record ", rowcount + 1, "Amount"))
                 Else
@@ -1542,6 +1542,7 @@ Public Class BACHOFormat : Inherits BaseFileFormat
                         Throw New MagicException(String.Format(MsgReader.GetString("E09050030"), "Record ", rowcount + 1, "Amount"))
                     End If
                 End If
+                rowcount = rowcount + 1
 
             Next
 
@@ -1621,6 +1622,7 @@ Public Class BACHOFormat : Inherits BaseFileFormat
                             End If
                         Next
                         TotalAmount = 0
+                        Dim firstRow As DataRow = _consolidatedDataView.Item(0).Row
                         For Each drv As System.Data.DataRowView In _consolidatedDataView
                             ' Negates the amount in place through the view. That writes into
                             ' _PreviewTable itself, so the source rows hold the negated value from
@@ -1642,7 +1644,7 @@ Public Class BACHOFormat : Inherits BaseFileFormat
                         dr = _consolidatedData.NewRow()
                         ' Also writes the group total into the first source row of the group, so
                         ' the source table is changed, not just read.
-                        _consolidatedDataView.Item(0)(_amountFieldName) = TotalAmount.ToString()
+                        firstRow(_amountFieldName) = TotalAmount.ToString()
 
                         'copy order is by transaction row to be copied first
                         'input file need to copy all fields
@@ -1650,7 +1652,7 @@ Public Class BACHOFormat : Inherits BaseFileFormat
                             ' Every configured field is taken from the first row of the group.
                             ' Only Amount and the reference fields are recomputed. Columns not in
                             ' TblBankFields stay empty in the new row.
-                            dr(bankFieldName) = _consolidatedDataView.Item(0)(bankFieldName)
+                            dr(bankFieldName) = firstRow(bankFieldName)
                             dr(_amountFieldName) = TotalAmount.ToString()
 
                         Next
@@ -1900,8 +1902,8 @@ Public Class BACHOFormat : Inherits BaseFileFormat
     Private Function Modulus11Check(ByVal accNo As String) As Boolean
 
         ' Offsets 3-6 are the four branch digits. A string shorter than 15 characters makes
-        ' Substring throw, and any non-digit (a '-' included) makes Convert.ToInt16 throw.
-        ' Validate reports either as "Error on Validation".
+        ' Substring throw, and any non-digit (a '-' included) makes Convert.ToInt16 throw, so
+        ' Validate calls this only when those offsets hold digits.
         Dim branchNo As String = accNo.Substring(3, 4)
         ' Six characters from offset 9, which starts two characters into the account field (it
         ' begins at offset 7). The suffix is never weighted.
