@@ -262,7 +262,7 @@ Partial Public Class CMSSFormat
                     AddValidationError("Forward Contract No.", _PreviewTable.Columns("Forward Contract No.").Ordinal + 1, String.Format("Record: {0} 'Forward Contract No.' must be filled when 'Exchange method' is 'AGRD'.", intRowNo + 1), intRowNo + 1, True)
                 End If
 
-                If _PreviewTable.Columns("Option 8").ToString().Equals(_PreviewTable.Columns("Currency").ToString(), StringComparison.InvariantCultureIgnoreCase) Then
+                If dr.Item("Option 8").ToString().Equals(dr.Item("Currency").ToString(), StringComparison.InvariantCultureIgnoreCase) Then
 
                     If dr.Item("Exchange Method").ToString() <> "" Then
                         Dim er As New FileFormatError
@@ -364,7 +364,7 @@ Partial Public Class CMSSFormat
                 End If 'End to End Identification
 
                 If (isDomestic = True) Then
-                    If dr.Item("Urgent").ToString = "0" AndAlso dr.Item("Urgent").ToString = "1" Then
+                    If dr.Item("Urgent").ToString <> "0" AndAlso dr.Item("Urgent").ToString <> "1" Then
                         AddValidationError("Urgent", _PreviewTable.Columns("Urgent").Ordinal + 1, String.Format("Record: {0} Field: '{1}' must be '0' o '1'.", intRowNo + 1, "Urgent"), intRowNo + 1, True)
                     End If
                 Else
@@ -470,7 +470,7 @@ Partial Public Class CMSSFormat
 
                         ' The IBAN length and checksum rules apply only to International rows
                         ' with IBAN Flag "1".
-                        If dr.Item("IBAN Flag").ToString().Trim() = "1" AndAlso dr.Item("Payment Type").ToString.ToUpper() = "INTERNATIONAL" Then
+                        If dr.Item("IBAN Flag").ToString().Trim() = "1" AndAlso dr.Item("Payment Type").ToString.Trim().ToUpper() = "INTERNATIONAL" Then
                             ' Lengths from 15 to 31 inclusive pass the range check.
                             ' IsValidIBANAccount is called only for lengths in that range. For
                             ' example, a 14-character value gets the length error and is not
@@ -676,10 +676,10 @@ Partial Public Class CMSSFormat
                 End If
 
                 If isInternational = True AndAlso
-                    dr.Item("Ultimate Debtor Name").ToString().Trim() <> String.Empty AndAlso
-                    dr.Item("Ultimate Debtor Address / Street Name").ToString().Trim() <> String.Empty AndAlso
-                    dr.Item("Ultimate Debtor City / Town Name").ToString().Trim() <> String.Empty AndAlso
-                    dr.Item("Ultimate Debtor Country").ToString().Trim() <> String.Empty Then
+                    (dr.Item("Ultimate Debtor Name").ToString().Trim() <> String.Empty OrElse
+                    dr.Item("Ultimate Debtor Address / Street Name").ToString().Trim() <> String.Empty OrElse
+                    dr.Item("Ultimate Debtor City / Town Name").ToString().Trim() <> String.Empty OrElse
+                    dr.Item("Ultimate Debtor Country").ToString().Trim() <> String.Empty) Then
 
                     If (dr.Item("Ultimate Debtor Name").ToString().Trim() = String.Empty OrElse
                         dr.Item("Ultimate Debtor City / Town Name").ToString().Trim() = String.Empty OrElse
@@ -944,9 +944,9 @@ Partial Public Class CMSSFormat
                     End If
 
                     If dr.Item("Option 9").ToString().Split(";").Length > 1 Or dr.Item("Option 9").ToString().Split(",").Length > 1 Then
-                        ' Only ';' is used to split here. A comma-separated pair is tested as
-                        ' one string against the unanchored pattern.
-                        emailSplit = dr.Item("Option 9").ToString().Split(";")
+                        ' Both ';' and ',' are used to split here, and each part is tested
+                        ' against the unanchored pattern.
+                        emailSplit = dr.Item("Option 9").ToString().Split(New Char() {";"c, ","c})
                         For i As Integer = 0 To emailSplit.Length - 1 Step 1
                             If regEX.IsMatch(emailSplit(i)) = False OrElse emailSplit(i).IndexOf("@@") > 0 Then
                                 AddValidationError("Option 9", _PreviewTable.Columns("Option 9").Ordinal + 1, String.Format(MsgReader.GetString("E09030022"), "Record", intRowNo + 1, "Option 9"), intRowNo + 1, True)
