@@ -234,11 +234,15 @@ Partial Public Class CMSSFormat : Inherits BaseFileFormat
 
             Dim counter1 As Integer
             If _splitFile = True And _outputFile.Contains("_") Then
-                ' Only the single character after the last "_" is read and converted to a
-                ' number, so part numbers run from 1 to 9. For example, "PAY_3.txt" gives 3. A
-                ' non-digit there fails the conversion and surfaces as a file generation
-                ' error.
-                counter1 = _outputFile.Substring(_outputFile.LastIndexOf("_") + 1, 1)
+                ' The run of digits after the last "_" is read and converted to a number.
+                ' For example, "PAY_3.txt" gives 3 and "PAY_10.txt" gives 10. A non-digit
+                ' there fails the conversion and surfaces as a file generation error.
+                Dim partText As String = _outputFile.Substring(_outputFile.LastIndexOf("_") + 1)
+                Dim digitCount As Integer = 0
+                While digitCount < partText.Length AndAlso Char.IsDigit(partText(digitCount))
+                    digitCount += 1
+                End While
+                counter1 = partText.Substring(0, Math.Max(digitCount, 1))
                 ' Upper bound of the slice. With 12000 rows, part 3 stops at 12000 rather than
                 ' at 15000.
                 totrow = IIf(_PreviewTable.Rows.Count < (counter1 * 5000), _PreviewTable.Rows.Count, (counter1 * 5000))
@@ -366,12 +370,15 @@ Partial Public Class CMSSFormat : Inherits BaseFileFormat
             If SaveTextToFile(UCase(_objTextFile), _tempTxtFile) Then
                 If _CurrentMaster.EncryptCustomerOutputFile Then
                     ' The encrypted result goes to OutputFileName. The plain temporary file is
-                    ' deleted only after encryption returns.
-                    EncryptNormalOutput(BaseFileFormat.GIROENGnu147, _tempTxtFile, OutputFileName)
-                    _file = New FileInfo(_tempTxtFile)
-                    If _file.Exists Then
-                        _file.Delete()
-                    End If
+                    ' deleted whether or not encryption succeeds.
+                    Try
+                        EncryptNormalOutput(BaseFileFormat.GIROENGnu147, _tempTxtFile, OutputFileName)
+                    Finally
+                        _file = New FileInfo(_tempTxtFile)
+                        If _file.Exists Then
+                            _file.Delete()
+                        End If
+                    End Try
                 End If
                 _tempFile = True
             End If
