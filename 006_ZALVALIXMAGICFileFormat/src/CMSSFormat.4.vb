@@ -320,13 +320,16 @@ Partial Public Class CMSSFormat
         Dim arguments As String = " --output " & Chr(34) & argOutputFile & Chr(34) & " -er mygiro_normal  --armor " & Chr(34) & argInputFile & Chr(34)
         arguments = "--homedir " & Chr(34) & gpgHomeDirectory & Chr(34) & arguments
         Dim proc As Process = Process.Start(GiroGPG, arguments)
-        proc.WaitForExit()
-        ' Waits for gpg to finish and treats any non-zero exit code as failure.
-        If proc.ExitCode <> 0 Then
-            Throw New Exception("Failed to encrypt normal file!")
-        End If
-        proc.Close()
-        proc.Dispose()
+        Try
+            proc.WaitForExit()
+            ' Waits for gpg to finish and treats any non-zero exit code as failure.
+            If proc.ExitCode <> 0 Then
+                Throw New Exception("Failed to encrypt normal file!")
+            End If
+        Finally
+            proc.Close()
+            proc.Dispose()
+        End Try
     End Sub
 #End Region
 
@@ -396,10 +399,10 @@ Partial Public Class CMSSFormat
 #Region "Purpose Codes"
     Private Function isPurposeRequired(ByVal cur As String, ByVal Amt As Double, ByVal sampleAmt As Double) As Boolean
 
+        isPurposeRequired = False
         If cur.Equals("MYR") AndAlso Convert.ToDouble(Amt) > sampleAmt Then
             isPurposeRequired = True
         End If
-        isPurposeRequired = False
 
     End Function
 #End Region
@@ -513,8 +516,8 @@ Partial Public Class CMSSFormat
         Dim idx As Int16
         If HelperModule.CMSSCOUNTRY.Equals("VIETNAM") AndAlso vBTDT <> False Then
             If Field = "Interm" Then
-                ReplaceUnacceptedChar(BankName.ToString)
-                ReplaceUnacceptedChar(BankAddress.ToString)
+                BankName = ReplaceUnacceptedChar(BankName.ToString)
+                BankAddress = ReplaceUnacceptedChar(BankAddress.ToString)
                 'Long Length checking'
                 If BankName.ToString.Length >= 35 Then
                     LineName = BankName.ToString.Substring(0, 35)
