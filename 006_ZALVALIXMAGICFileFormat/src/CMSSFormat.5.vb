@@ -39,7 +39,7 @@ Partial Public Class CMSSFormat
             If IntmBankBranchAddress.ToString() <> "" Then
                 ' An existing value that starts with "A:" already carries the BIC, so it is not
                 ' prefixed again.
-                If (IntmSWIFTBIC.ToString() <> "" And IntmBankBranchAddress.Substring(0, 2) <> "A:") Then
+                If (IntmSWIFTBIC.ToString() <> "" AndAlso Not IntmBankBranchAddress.StartsWith("A:", StringComparison.Ordinal)) Then
                     IntmBankBranchAddress = IntmSWIFTBIC.ToString() & " " & IntmBankBranchAddress.ToString()
                 Else
                     IntmBankBranchAddress = IntmBankBranchAddress.ToString()
