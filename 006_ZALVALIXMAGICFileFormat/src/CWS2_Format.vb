@@ -904,6 +904,7 @@ Public Class CWS2_Format
         '--start setting file split
         Dim TotalFlag As Boolean = False
         Dim iFileNo As Integer, iChkperFile As Integer, iStartFileNo As Integer, iEndFileNo As Integer, iCntRowSkip As Integer
+        Dim iFileStartRow As Integer = 0
 
         iFileNo = 1
         ' The File Split Index field's sample value is the number of checks per file. A value
@@ -942,20 +943,20 @@ Public Class CWS2_Format
                     _Header = String.Empty
                     _Trailer = String.Empty
                     _headerLine = String.Empty
-                    ' Files are written with iFileNo counting down. The row offset is (files
-                    ' already written) times checks per file. Example: 25 checks at 10 per
+                    ' Files are written with iFileNo counting down. The row offset is the
+                    ' row where the previous file ended. Example: 25 checks at 10 per
                     ' file gives 3 files. The first two get 10 checks each, and the last
                     ' (iFileNo = 1) gets the remaining 25 Mod 10 = 5.
-                    iCntRowSkip = (iEndFileNo - iFileNo) * iChkperFile
+                    iCntRowSkip = iFileStartRow
                     detailCount = 0
-                    ' Only rows that carry a detail record type count toward this file's check
-                    ' quota. Every row visited still adds to the per-file totals.
+                    ' A check is counted on its last row, where the next row starts a new payee
+                    ' or the table ends, so a check's invoice rows all add to this file's totals.
                     While detailCount < (IIf(iFileNo > 1, iChkperFile, IIf(iRowcount Mod iChkperFile = 0, iChkperFile, iRowcount Mod iChkperFile)))
                         _TotalCheckAmount += (Convert.ToDecimal(_PreviewTable.Rows(iCntRowSkip)("Invoice Amount").ToString()) - Convert.ToDecimal(_PreviewTable.Rows(iCntRowSkip)("Tax Amount").ToString()))
                         _TotalInvoiceAmount += Convert.ToDecimal(_PreviewTable.Rows(iCntRowSkip)("Invoice Amount").ToString())
                         _TotalTaxableAmount += Convert.ToDecimal(_PreviewTable.Rows(iCntRowSkip)("Taxable Amount").ToString())
                         _TotalTaxAmount += Convert.ToDecimal(_PreviewTable.Rows(iCntRowSkip)("Tax Amount").ToString())
-                        If _PreviewTable.Rows(iCntRowSkip)("Record Type-D").ToString.Trim <> String.Empty Then
+                        If iCntRowSkip = _PreviewTable.Rows.Count - 1 OrElse _PreviewTable.Rows(iCntRowSkip + 1)("Payee Name").ToString.Trim <> String.Empty Then
                             detailCount = detailCount + 1
                         End If
                         iCntRowSkip = iCntRowSkip + 1
@@ -994,9 +995,9 @@ Public Class CWS2_Format
                 End If
 
 
-                iCntRowSkip = (iEndFileNo - iFileNo) * iChkperFile
+                iCntRowSkip = iFileStartRow
                 detailCount = 0
-                While detailCount < (IIf(iFileNo > 1, iChkperFile, IIf(iRowcount Mod iChkperFile = 0, iChkperFile, iRowcount Mod iChkperFile)))
+                While detailCount < If(iChkperFile = 0, iRowcount, If(iFileNo > 1, iChkperFile, If(iRowcount Mod iChkperFile = 0, iChkperFile, iRowcount Mod iChkperFile)))
                     _detailLine = ""
                     columnCount = 0
                     For Each key As String In TblBankFields.Keys
@@ -1032,10 +1033,9 @@ Public Class CWS2_Format
 
                     Next
 
-                    ' A newline follows each detail line except on the last row of the table
-                    ' or the last row of this file. rowCount runs across all files, so the
-                    ' bound is the last global row index covered by this file.
-                    If rowCount <> (_PreviewTable.Rows.Count - 1) AndAlso rowCount <> (((iEndFileNo - iFileNo) + 1) * iChkperFile) - 1 Then
+                    ' A newline follows each detail line except on the last row of the table.
+                    ' The last line of a split file gets one here, and the trailer adds none.
+                    If rowCount <> (_PreviewTable.Rows.Count - 1) Then
                         _headerLine = _headerLine + _detailLine.ToUpper() + vbNewLine
                     Else
                         _headerLine += _detailLine
@@ -1056,6 +1056,7 @@ Public Class CWS2_Format
                     End If
                     iCntRowSkip = iCntRowSkip + 1
                 End While
+                iFileStartRow = iCntRowSkip
 
                 ' A newline is ensured before the trailer whichever branch wrote the last
                 ' detail line.
@@ -1066,7 +1067,7 @@ Public Class CWS2_Format
                     ' files cut back to the last underscore, which is the suffix added before,
                     ' and add the next number. Example: out.txt gives out_1.txt, then
                     ' out_2.txt, then out_3.txt. The extension is always .txt.
-                    _outputFile = CStr(IIf(iFileNo = iEndFileNo, _outputFile.Substring(0, _outputFile.LastIndexOf(".")), _outputFile.Substring(0, (_outputFile.LastIndexOf("_"))))) + "_" + CStr(iEndFileNo - iFileNo + 1) + ".txt"
+                    _outputFile = CStr(If(iFileNo = iEndFileNo, _outputFile.Substring(0, _outputFile.LastIndexOf(".")), _outputFile.Substring(0, (_outputFile.LastIndexOf("_"))))) + "_" + CStr(iEndFileNo - iFileNo + 1) + ".txt"
                 End If
                 ' The whole file content is upper-cased, including detail lines written
                 ' without ToUpper.
