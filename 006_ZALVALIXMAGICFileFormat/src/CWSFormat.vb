@@ -710,7 +710,9 @@ Public Class CWSFormat
                         _PreviewTable.Rows(j)("Reference ID (I)") = sID
 
                         For index = j + 1 To _PreviewTable.Rows.Count - 1
-                            If _PreviewTable.Rows(index)("Reference ID (D)") = "" Then
+                            If _PreviewTable.Rows(index)("Reference ID (D)") = "" AndAlso _
+                                (Not sGroupBy.Contains("Consolidate Field") OrElse _
+                                 xConsoField = _PreviewTable.Rows(index)("Consolidate Field").ToString) Then
 
                                 If sGroupBy.Contains("Beneficiary Code") AndAlso sGroupBy.Contains("Payee Name") Then
                                     'Beneficiary Code + PayeeName
