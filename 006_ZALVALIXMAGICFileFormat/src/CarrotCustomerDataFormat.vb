@@ -151,10 +151,12 @@ Public Class CarrotCustomerDataFormat
         Try
             For Each dr As DataRow In _PreviewTable.Rows
                 RowText = String.Empty
+                Dim IsFirstField As Boolean = True
                 ' Each bank field key must also be a column of the preview table.
                 For Each Field As String In TblBankFields.Keys
                     ' With enclosure " the line is "A","B"; with no enclosure it is A,B.
-                    RowText = RowText & IIf(RowText = "", "", ",") & EnclosedByChar & dr(Field).ToString() & EnclosedByChar
+                    RowText = RowText & IIf(IsFirstField, "", ",") & EnclosedByChar & dr(Field).ToString() & EnclosedByChar
+                    IsFirstField = False
                 Next
                 ' No line break follows the last row, so 3 rows give 2 CRLFs.
                 BodyText = BodyText + RowText & IIf(RowCount = LastRowNo, "", vbCrLf)
