@@ -360,7 +360,7 @@ Public Class CarrotInvoiceDataFormat
         Dim amount As Decimal = 0
         ' Ten slots, one more than the nine fields listed in _validreferenceFields.
         Dim strReference(9) As String
-        Dim amountCounter As Integer = 0
+        Dim amountCounter As Integer = -1
         ' Every amount must parse before anything is changed, so a bad value stops consolidation
         ' with the table untouched.
         For Each dRow As DataRow In _PreviewTable.Rows
@@ -442,6 +442,7 @@ Public Class CarrotInvoiceDataFormat
                     Next
 
                     amount = 0
+                    Dim firstRow As DataRow = _consolidatedDataView(0).Row
                     For Each drv As DataRowView In _consolidatedDataView
                         'Negative payment option: amounts are computed as negative
                         If _isNegativePaymentOption = True Then
@@ -468,14 +469,14 @@ Public Class CarrotInvoiceDataFormat
 
                     ' The group total is also written back into the first preview row of the
                     ' group, not only into the new consolidated row.
-                    _consolidatedDataView(0).Item(_amountFieldName) = amount.ToString()
+                    firstRow.Item(_amountFieldName) = amount.ToString()
 
                     'Updated to support dynamic fields from the file format
                     For Each key As String In TblBankFields.Keys
                         ' Only bank-field columns are copied, all from the group's first row, so
                         ' fields outside the grouping and reference lists keep the first record's
                         ' value in the merged row.
-                        drNew(key) = _consolidatedDataView(0).Item(key)
+                        drNew(key) = firstRow.Item(key)
                         drNew(_amountFieldName) = amount.ToString()
                     Next
 
@@ -557,7 +558,7 @@ Public Class CarrotInvoiceDataFormat
         Try
             For Each dataRow As DataRow In _PreviewTable.Rows
                 tempString = String.Empty
-
+                Dim IsFirstField As Boolean = True
 
                 ' Columns follow the bank field key order, with Consolidate Field left out.
                 For Each fieldKey As String In TblBankFields.Keys
@@ -568,7 +569,8 @@ Public Class CarrotInvoiceDataFormat
                             ' FormatException handler.
                             dataRow.Item(fieldKey) = Math.Abs(Convert.ToDecimal(dataRow.Item(fieldKey))).ToString()
                         End If
-                        tempString = tempString & IIf(tempString = "", "", ",")
+                        tempString = tempString & IIf(IsFirstField, "", ",")
+                        IsFirstField = False
 
                         tempString = tempString & EnclosureCharacter & dataRow.Item(fieldKey).ToString() & EnclosureCharacter
                     End If
@@ -581,7 +583,7 @@ Public Class CarrotInvoiceDataFormat
             Next
             blnCompleted = SaveTextToFile(outputText, _outputFile)
         Catch ex As FormatException
-            Throw New MagicException(String.Format("Record: {0} Field: 'Amount of Invoice' has invalid value", recordCounter))
+            Throw New MagicException(String.Format("Record: {0} Field: 'Amount of Invoice' has invalid value", recordCounter + 1))
         Catch ex As Exception
             Throw New Exception("Error on file generation: " & ex.Message.ToString)
         End Try
