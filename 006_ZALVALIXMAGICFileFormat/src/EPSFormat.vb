@@ -1475,13 +1475,13 @@ Public Class EPSFormat
         For Each tRow As DataRow In _PreviewTable.Rows
             consolidatedRecordCount += 1
             If tRow(_amountFieldName) Is Nothing Then
-                Throw New MagicException(String.Format(MsgReader.GetString("E09030200"), "Record ", consolidatedRecordCount + 1, _amountFieldName))
+                Throw New MagicException(String.Format(MsgReader.GetString("E09030200"), "Record ", consolidatedRecordCount, _amountFieldName))
             Else
                 Dim strAmount As String = tRow(_amountFieldName).ToString()
                 Dim decAmount As Decimal = 0
 
                 If Not Decimal.TryParse(strAmount, decAmount) Then
-                    Throw New MagicException(String.Format(MsgReader.GetString("E09030020"), "Record ", consolidatedRecordCount + 1, _amountFieldName))
+                    Throw New MagicException(String.Format(MsgReader.GetString("E09030020"), "Record ", consolidatedRecordCount, _amountFieldName))
                 End If
             End If
         Next
@@ -1558,6 +1558,7 @@ Public Class EPSFormat
                     Next
 
                     totalAmount = 0
+                    Dim firstRow As DataRow = _consolidatedDataView(0).Row
                     For Each drvTemp As DataRowView In _consolidatedDataView
                         If _isNegativePaymentOption Then
                             ' This negates the amount in the underlying preview row through the
@@ -1579,14 +1580,14 @@ Public Class EPSFormat
                     ' The view is _PreviewTable.DefaultView, so this writes the group total into
                     ' the first matching row of the preview table itself, not only into the new
                     ' row.
-                    _consolidatedDataView(0)(_amountFieldName) = totalAmount.ToString
+                    firstRow(_amountFieldName) = totalAmount.ToString
 
                     ' Every bank field is copied from the group's first row. The amount is then
                     ' overwritten with the group total, and the reference fields are overwritten
                     ' below.
                     For Each fieldName As String In TblBankFields.Keys
                         ' Assign this one record with value except consolidate field.
-                        newRow.Item(fieldName) = _consolidatedDataView(0)(fieldName)
+                        newRow.Item(fieldName) = firstRow(fieldName)
                         newRow(_amountFieldName) = totalAmount.ToString
                     Next
 
