@@ -189,8 +189,9 @@ Public Class G3BulkFormat
                         End If
 
                         For Each _data As String In _adviceRecords
-                            ' An over-long advice chunk is reported but never sets
-                            ' _ErrorAtMandatoryField, even though advice is never auto-trimmed.
+                            ' An over-long advice chunk is reported without blocking, as for
+                            ' the other auto-trimmable fields: TrimData cuts Transaction Advice
+                            ' to its length.
                             If _data.Length > TblBankFields(_columnName).DataLength.Value Then
                                 AddValidationError(_columnName, _PreviewTable.Columns(_columnName).Ordinal + 1, String.Format(MsgReader.GetString("E09020050"), "Record", _record + 1, _columnName, TblBankFields(_columnName).DataLength.Value), _record + 1, False)
                             End If
@@ -710,6 +711,7 @@ Public Class G3BulkFormat
                         Next
 
                         disAmount = 0
+                        Dim firstRow As DataRow = _consolidatedDataView(0).Row
                         For Each dv As DataRowView In _consolidatedDataView
                             ' The sign is flipped on the preview row itself. Every row belongs to
                             ' exactly one group, so each amount is negated only once.
@@ -722,7 +724,7 @@ Public Class G3BulkFormat
                             If IsCheckedSumAmount Then
                                 disAmount += Convert.ToDecimal(dv(_amountFieldName).ToString())
                             Else
-                                disAmount = Convert.ToDecimal(_consolidatedDataView(0)(_amountFieldName).ToString())
+                                disAmount = Convert.ToDecimal(firstRow(_amountFieldName).ToString())
                             End If
 
                             For i As Integer = 0 To strRefFields.GetUpperBound(0)
@@ -736,11 +738,11 @@ Public Class G3BulkFormat
                         Next
                         Dim _dr As DataRow = _consolidatedData.NewRow()
                         ' The total is also written back into the first source row of the group.
-                        _consolidatedDataView(0)(_amountFieldName) = disAmount.ToString()
+                        firstRow(_amountFieldName) = disAmount.ToString()
                         For Each _column As String In TblBankFields.Keys
                             ' Apart from the amount and the reference fields, the consolidated row
                             ' copies the first row of the group in view order.
-                            _dr(_column) = _consolidatedDataView(0)(_column)
+                            _dr(_column) = firstRow(_column)
                             _dr(_amountFieldName) = disAmount.ToString()
                         Next
 
@@ -925,13 +927,15 @@ Public Class G3BulkFormat
         tempString = IFXBuffer.ToUpper
         If SaveTextToFile(tempString, _tempFile) Then
             If _EncryptMasterTemplateNonFixed.EncryptCustomerOutputFile Then
-                ' If encryption throws, the delete below is not reached and the temporary file
-                ' stays on disk.
-                EncryptNormalOutput(GIROENGnu147, _tempFile, OutputFileName)
-                Dim tfile As New IO.FileInfo(_tempFile)
-                If tfile.Exists Then
-                    tfile.Delete()
-                End If
+                ' The temporary file is deleted whether or not encryption succeeds.
+                Try
+                    EncryptNormalOutput(GIROENGnu147, _tempFile, OutputFileName)
+                Finally
+                    Dim tfile As New IO.FileInfo(_tempFile)
+                    If tfile.Exists Then
+                        tfile.Delete()
+                    End If
+                End Try
 
             End If
             boolen = True
@@ -1026,6 +1030,7 @@ Public Class G3BulkFormat
         ' This blocks until gpg exits, and any non-zero exit code is treated as failure.
         proc.WaitForExit()
         If proc.ExitCode <> 0 Then
+            proc.Dispose()
             Throw New Exception("Failed to encrypt normal file!")
         End If
         proc.Close()
