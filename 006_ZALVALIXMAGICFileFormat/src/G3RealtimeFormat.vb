@@ -687,6 +687,7 @@ Public Class G3RealtimeFormat
                     Next
                     Dim drConsolidated As DataRow
                     totalAmount = 0.0
+                    Dim firstRow As DataRow = _consolidatedDataView(0).Row
                     For Each drConsolidateView As DataRowView In _consolidatedDataView
                         ' With the negative payment option, the sign is flipped in the preview
                         ' row itself, before it is summed.
@@ -699,7 +700,7 @@ Public Class G3RealtimeFormat
                         If IsCheckedSumAmount Then
                             totalAmount = totalAmount + Convert.ToDecimal(drConsolidateView(_amountFieldName).ToString)
                         Else
-                            totalAmount = Convert.ToDecimal(_consolidatedDataView(0).Item(_amountFieldName).ToString)
+                            totalAmount = Convert.ToDecimal(firstRow.Item(_amountFieldName).ToString)
                         End If
                         For i3 As Int32 = 0 To strReferenceFields.GetUpperBound(0)
                             If strReferenceFields(i3, 1).Trim.Length <> 0 Then
@@ -714,11 +715,11 @@ Public Class G3RealtimeFormat
                     drConsolidated = _consolidatedData.NewRow()
                     ' The total is also written back into the first row of the group in the
                     ' view.
-                    _consolidatedDataView(0).Item(_amountFieldName) = totalAmount.ToString
+                    firstRow.Item(_amountFieldName) = totalAmount.ToString
                     For Each dField As String In TblBankFields.Keys
                         ' Every field of the consolidated row is copied from the first row of
                         ' the group, except the amount, which is the group total.
-                        drConsolidated.Item(dField) = _consolidatedDataView(0).Item(dField)
+                        drConsolidated.Item(dField) = firstRow.Item(dField)
                         drConsolidated.Item(_amountFieldName) = totalAmount.ToString
                     Next
 
@@ -865,13 +866,16 @@ Public Class G3RealtimeFormat
         If SaveTextToFile(strContent.ToUpper, outputfile) Then
             If objmastertemplate.EncryptCustomerOutputFile Then
                 ''Encrypt the normal customer file
-                EncryptNormalOutput(BaseFileFormat.GIROENGnu147, outputfile, OutputFileName)
-                ' The plain temporary file is deleted once encryption has returned, so only
-                ' the encrypted OutputFileName remains.
-                Dim file As FileInfo = New FileInfo(outputfile)
-                If file.Exists Then
-                    file.Delete()
-                End If
+                Try
+                    EncryptNormalOutput(BaseFileFormat.GIROENGnu147, outputfile, OutputFileName)
+                Finally
+                    ' The plain temporary file is deleted whether or not encryption succeeds, so
+                    ' only the encrypted OutputFileName can remain.
+                    Dim file As FileInfo = New FileInfo(outputfile)
+                    If file.Exists Then
+                        file.Delete()
+                    End If
+                End Try
                 '' ends of encrypt normal customer file
             End If
 
@@ -992,6 +996,7 @@ Public Class G3RealtimeFormat
         'Gets a value that indicates the values to indicate whether the specified process has terminated successfully or faulted
         'code = 0, successful else fail
         If _process.ExitCode <> 0 Then
+            _process.Dispose()
             Throw New System.Exception("Failed to encrypt normal file!")
         End If
 
