@@ -113,6 +113,7 @@ Partial Public Class GCMSPlusFormat
                             ' Accounts longer than 8 characters give their first 3 characters as
                             ' bank code; shorter ones use the Holidays URL column. The bene SWIFT
                             ' BIC is then appended to match the Temp1+Temp2 keys.
+                            _bankCode = ""
                             If _row("Settlement Account No").ToString.Trim <> "" Then
                                 If _row("Settlement Account No").ToString.Length > 8 Then
                                     If _row("Settlement Account No").ToString.Length > 3 Then
@@ -265,10 +266,15 @@ Partial Public Class GCMSPlusFormat
             End If
 
             If _splitFile And _outputFile.Contains("_") Then
-                ' Only the single character after the last underscore is read as the file number.
-                ' So "..._3.csv" writes rows 2000 to 2999 (zero-based), only files 1 to 9 can be
-                ' addressed, and a non-digit there throws.
-                _fileCount = _outputFile.Substring(_outputFile.LastIndexOf("_") + 1, 1)
+                ' The run of digits after the last underscore is read as the file number.
+                ' So "..._3.csv" writes rows 2000 to 2999 (zero-based), "..._10.csv" rows 9000
+                ' to 9999, and a non-digit there throws.
+                Dim partText As String = _outputFile.Substring(_outputFile.LastIndexOf("_") + 1)
+                Dim digitCount As Integer = 0
+                While digitCount < partText.Length AndAlso Char.IsDigit(partText(digitCount))
+                    digitCount += 1
+                End While
+                _fileCount = partText.Substring(0, Math.Max(digitCount, 1))
                 _index = IIf(_PreviewTable.Rows.Count < (_fileCount * 1000), _PreviewTable.Rows.Count, _fileCount * 1000)
             Else
                 ' Without splitting, _fileCount stays 0, so the start bound below is -1000 and
@@ -369,15 +375,17 @@ Partial Public Class GCMSPlusFormat
                 If _MasterTemplate.EncryptCustomerOutputFile Then
 
                     'encrypt output file
-                    EncryptNormalOutput(GIROENGnu147, _sFinalFile, OutputFileName)
-
-                    'delete temp file
-                    Dim _deleteFile As New System.IO.FileInfo(_sFinalFile)
-                    ' The temp file holds the unencrypted text and is deleted after
-                    ' EncryptNormalOutput returns.
-                    If _deleteFile.Exists Then
-                        _deleteFile.Delete()
-                    End If
+                    Try
+                        EncryptNormalOutput(GIROENGnu147, _sFinalFile, OutputFileName)
+                    Finally
+                        'delete temp file
+                        Dim _deleteFile As New System.IO.FileInfo(_sFinalFile)
+                        ' The temp file holds the unencrypted text and is deleted once
+                        ' EncryptNormalOutput has finished, also when it fails.
+                        If _deleteFile.Exists Then
+                            _deleteFile.Delete()
+                        End If
+                    End Try
                 End If
 
                 _createdFile = True
