@@ -132,6 +132,7 @@ Partial Public Class GCMSPlusFormat
                 _consolidatedDataView.RowFilter = String.Empty
                 _consolidatedDataView.RowFilter = fil
                 Dim drtmp As DataRow
+                Dim firstRow As DataRow = _consolidatedDataView(0).Row
                 If _consolidatedDataView.Count > 0 Then
                     For idx As Integer = 0 To ReferenceFieldsArray.GetUpperBound(0)
                         If Not ReferenceFieldsArray(idx, 1) = "" Then
@@ -159,9 +160,9 @@ Partial Public Class GCMSPlusFormat
                 End If
                 drtmp = _consolidatedData.NewRow()
                 'update the remittance amount for first row of consolidated table with total amount
-                _consolidatedDataView(0)(_amountFieldName) = dAmount.ToString
+                firstRow(_amountFieldName) = dAmount.ToString
                 For Each fld As String In TblBankFields.Keys
-                    drtmp(fld) = _consolidatedDataView(0)(fld)
+                    drtmp(fld) = firstRow(fld)
                     drtmp(_amountFieldName) = dAmount.ToString
                     If Not drtmp(_amountFieldName).ToString = String.Empty Then
                         ' Decimals follow the currency: three for TND, KWD, BHD and OMR, none
@@ -414,12 +415,15 @@ Partial Public Class GCMSPlusFormat
         Dim proc As Process =
                 System.Diagnostics.Process.Start(GiroGPG, cmdline)
         ' Blocks until gpg exits. Any non-zero exit code counts as failure.
-        proc.WaitForExit()
-        If proc.ExitCode Then
-            Throw New Exception("Failed to encrypt normal file!")
-        End If
-        proc.Close()
-        proc.Dispose()
+        Try
+            proc.WaitForExit()
+            If proc.ExitCode Then
+                Throw New Exception("Failed to encrypt normal file!")
+            End If
+        Finally
+            proc.Close()
+            proc.Dispose()
+        End Try
 
     End Sub
 
@@ -638,8 +642,8 @@ Partial Public Class GCMSPlusFormat
                 BankName = BankName.ToString.Replace("@", "AT")
                 BankAddress = BankAddress.ToString.Replace("&", "AND")
                 BankAddress = BankAddress.ToString.Replace("@", "AT")
-                ReplaceUnacceptedChar(BankName.ToString)
-                ReplaceUnacceptedChar(BankAddress.ToString)
+                BankName = ReplaceUnacceptedChar(BankName.ToString)
+                BankAddress = ReplaceUnacceptedChar(BankAddress.ToString)
 
                 If BankName.ToString.Length >= 35 Then
                     'Risk ID: 20537 - 122 – SWIFT | gCMS | GPP MEA | function | blank lines in the “Beneficiary Bank Name” of the output payment file
