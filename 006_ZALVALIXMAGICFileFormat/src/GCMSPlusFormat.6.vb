@@ -353,9 +353,9 @@ Partial Public Class GCMSPlusFormat
         Catch ex As ArithmeticException
             ' Overflow and parse failures on the amount map to their own message codes. Any other
             ' error is rethrown below as a plain Exception carrying only the message.
-            Throw New MagicException(String.Format(MsgReader.GetString("E09030180"), "Record ", RecCounter + 1, "Remittance Amount"))
+            Throw New MagicException(String.Format(MsgReader.GetString("E09030180"), "Record ", RecCounter, "Remittance Amount"))
         Catch ex As FormatException
-            Throw New MagicException(String.Format(MsgReader.GetString("E09030190"), "Record ", RecCounter + 1, "Remittance Amount"))
+            Throw New MagicException(String.Format(MsgReader.GetString("E09030190"), "Record ", RecCounter, "Remittance Amount"))
         Catch ex As Exception
             Throw New Exception("Error on generating records : " & ex.Message.ToString())
         End Try
