@@ -392,9 +392,9 @@ Partial Public Class GCMSPlusFormat
         Catch ex As ArithmeticException
             ' Arithmetic and format failures are reported against Remittance Amount using the
             ' record counter. Any other failure is rethrown carrying only its message text.
-            Throw New ZALVALIX.MAGIC.Common.MagicException(String.Format(MsgReader.GetString("E09030180"), "Record ", RecordCnt + 1, "Remittance Amount"))
+            Throw New ZALVALIX.MAGIC.Common.MagicException(String.Format(MsgReader.GetString("E09030180"), "Record ", RecordCnt, "Remittance Amount"))
         Catch ex As FormatException
-            Throw New ZALVALIX.MAGIC.Common.MagicException(String.Format(MsgReader.GetString("E09030190"), "Record ", RecordCnt + 1, "Remittance Amount"))
+            Throw New ZALVALIX.MAGIC.Common.MagicException(String.Format(MsgReader.GetString("E09030190"), "Record ", RecordCnt, "Remittance Amount"))
         Catch ex As Exception
             ' The new exception is built from the message alone, without the caught exception
             ' attached.
@@ -441,7 +441,7 @@ Partial Public Class GCMSPlusFormat
             IntmBankBranchAddress = BankName.ToString & BankAddress.ToString & BankCountry.ToString
         Else
             If IntmBankBranchAddress.ToString <> "" Then
-                If IntmSWIFTBIC.ToString <> "" And IntmBankBranchAddress.Substring(0, 2) <> "A:" Then
+                If IntmSWIFTBIC.ToString <> "" AndAlso Not IntmBankBranchAddress.StartsWith("A:", StringComparison.Ordinal) Then
                     IntmBankBranchAddress = IntmSWIFTBIC.ToString & " " & IntmBankBranchAddress.ToString
                 Else
                     IntmBankBranchAddress = IntmBankBranchAddress.ToString
