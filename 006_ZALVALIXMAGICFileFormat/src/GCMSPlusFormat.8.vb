@@ -155,7 +155,7 @@ Partial Public Class GCMSPlusFormat
             BeneBankBranchAddress = BankName.ToString + BankAddress.ToString + BankCountry.ToString
         Else
             If BeneBankBranchAddress.ToString <> "" Then
-                If BeneSWIFTBIC.ToString <> "" And Not BeneBankBranchAddress.Substring(0, 2) = "A:" Then
+                If BeneSWIFTBIC.ToString <> "" AndAlso Not BeneBankBranchAddress.StartsWith("A:", StringComparison.Ordinal) Then
                     BeneBankBranchAddress = BeneSWIFTBIC.ToString + " " + BeneBankBranchAddress.ToString
                 Else
                     BeneBankBranchAddress = BeneBankBranchAddress.ToString
@@ -222,6 +222,8 @@ Partial Public Class GCMSPlusFormat
                 If IsAccepted Then
                     If CType((BeneName + BeneAddress).ToString.Length, Integer) > Lengh Then
                         BeneNameAddress = (BeneName + BeneAddress).ToString.Substring(0, Lengh) + Space + BeneCountry.ToString
+                    Else
+                        BeneNameAddress = BeneName.ToString + BeneAddress.ToString + Space + BeneCountry.ToString
                     End If
                 Else
                     BeneNameAddress = BeneName.ToString + BeneAddress.ToString + " " + BeneCountry.ToString
