@@ -347,6 +347,7 @@ Partial Public Class GCMSPlusISOFormat
         ' A non-zero gpg exit code is the only failure signal checked; the output is
         ' ASCII-armored.
         If proc.ExitCode <> 0 Then
+            proc.Dispose()
             Throw New Exception("Failed to encrypt normal file!")
         End If
         proc.Close()
@@ -568,8 +569,8 @@ Partial Public Class GCMSPlusISOFormat
         If HelperModule.GCMSPLUSISOCOUNTRY.Equals("VIETNAM") AndAlso vBTDT Then
 
             If Field = "Interm" Then
-                ReplaceUnacceptedChar(BankName.ToString())
-                ReplaceUnacceptedChar(BankAddress.ToString())
+                BankName = ReplaceUnacceptedChar(BankName.ToString())
+                BankAddress = ReplaceUnacceptedChar(BankAddress.ToString())
                 If BankName.ToString.Length >= 35 Then
                     comparestr = BankName.ToString.Substring(0, 35)
                     If Not (comparestr(34).Equals(" ")) Then
