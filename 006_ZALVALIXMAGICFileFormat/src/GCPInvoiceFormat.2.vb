@@ -152,7 +152,7 @@ Partial Public Class GCPInvoiceFormat
                         objFileFormatError.Description = String.Format("Record: {0} Field: '{1}' must be greater than zero.", intRecNo + 1, "Amount")
                         objFileFormatError.RecordNo = intRecNo + 1
                         _ValidationErrors.Add(objFileFormatError)
-                        _ErrorAtMandatoryField = False
+                        _ErrorAtMandatoryField = True
                     End If
                 End If
 
