@@ -22,7 +22,7 @@ Partial Public Class GCPInvoiceFormat
 
         Dim _regNumeric As Regex = New Regex("[^0-9]", RegexOptions.Compiled)
         Dim _regAlphaNumeric As Regex = New Regex("[^a-zA-Z0-9]", RegexOptions.Compiled)
-        Dim _regEmail As Regex = New Regex("^([A-Za-z0-9_.&!=${%}\-~]{1}([0-9A-Za-z_!&{=}$%.\-~]*))(@)([0-9A-Za-z_!&{=}$%.\-~]+)(.)([A-Za-z])$", RegexOptions.Compiled)
+        Dim _regEmail As Regex = New Regex("^([A-Za-z0-9_.&!=${%}\-~]{1}([0-9A-Za-z_!&{=}$%.\-~]*))(@)([0-9A-Za-z_!&{=}$%.\-~]+)(\.)([A-Za-z]+)$", RegexOptions.Compiled)
 
         Dim isValid As Boolean
 
