@@ -45,6 +45,7 @@ Partial Public Class GCPInvoiceFormat
                         ' of one transaction must be adjacent in the Select result.
                         If tempTransID = String.Empty Or tempTransID <> dRows(zz)("I-Transaction Sequence Number") Then
                             tempTransID = dRows(zz)("I-Transaction Sequence Number").ToString()
+                            X = _PreviewTable.Rows.IndexOf(dRows(zz))
                             'treat each total amt in invoice individually
                             If dRows(zz)("Total Amount").ToString().Trim = String.Empty Then
                             Else
@@ -57,7 +58,7 @@ Partial Public Class GCPInvoiceFormat
                                     Err.Description = String.Format("Record: {0} Field: 'Total Amount' must be greater than zero.", X + 1)
                                     Err.RecordNo = X + 1
                                     _ValidationErrors.Add(Err)
-                                    _ErrorAtMandatoryField = False
+                                    _ErrorAtMandatoryField = True
                                 End If
                                 'Validate the Total Amount based on Decimal/Integer length specified.
                                 If dRows(zz)("Total Amount").ToString().IndexOf(".") > 0 Then
@@ -459,15 +460,19 @@ NextStep:
                                 ' "2.34" and 2.355 gives "2.36". The # placeholders do not cap
                                 ' digits, so longer integer parts are still written in full.
                                 dr("Amount") = Math.Round(Convert.ToDecimal(dr("Amount").ToString), 2).ToString("###########0.00")
-                                ' Total Amount has no blank or numeric check here. A blank value
-                                ' throws and ends formatting with the conversion error below.
-                                dr("Total Amount") = Math.Round(Convert.ToDecimal(dr("Total Amount").ToString), 2).ToString("###########0.00")
+                                ' A blank Total Amount is left as is. A non-numeric value throws
+                                ' and ends formatting with the conversion error below.
+                                If dr("Total Amount").ToString.Trim <> String.Empty Then
+                                    dr("Total Amount") = Math.Round(Convert.ToDecimal(dr("Total Amount").ToString), 2).ToString("###########0.00")
+                                End If
                                 If dr("Invoice Amount").ToString.Trim <> String.Empty And IsNumeric(dr("Invoice Amount").ToString.Trim) Then
                                     dr("Invoice Amount") = Math.Round(Convert.ToDecimal(dr("Invoice Amount").ToString), 2).ToString("###########0.00")
                                 End If
                             Case "MYR"
                                 dr("Amount") = Math.Round(Convert.ToDecimal(dr("Amount").ToString), 2).ToString("#######0.00")
-                                dr("Total Amount") = Math.Round(Convert.ToDecimal(dr("Total Amount").ToString), 2).ToString("###########0.00")
+                                If dr("Total Amount").ToString.Trim <> String.Empty Then
+                                    dr("Total Amount") = Math.Round(Convert.ToDecimal(dr("Total Amount").ToString), 2).ToString("###########0.00")
+                                End If
                                 If dr("Invoice Amount").ToString.Trim <> String.Empty And IsNumeric(dr("Invoice Amount").ToString.Trim) Then
                                     dr("Invoice Amount") = Math.Round(Convert.ToDecimal(dr("Invoice Amount").ToString), 2).ToString("#######0.00")
                                 End If
