@@ -30,6 +30,7 @@ Partial Public Class GCPInvoiceFormat
         ' A non-zero exit from gpg aborts generation, and the Catch in GenerateFile wraps the
         ' error.
         If Not p.ExitCode = 0 Then
+            p.Dispose()
             Throw New Exception("Failed to encrypt normal file!")
         End If
         p.Close()
@@ -86,7 +87,7 @@ Partial Public Class GCPInvoiceFormat
                         ' written as "12.50".
                         PreviewDataTable.Rows(GrSt).Item("Total Amount") = sum.ToString("#.00")
                         GrSt = GrSt - 1
-                    Loop While GrSt1 = PreviewDataTable.Rows(GrSt).Item("I-Group Sequence Number")
+                    Loop While GrSt >= 0 AndAlso GrSt1 = PreviewDataTable.Rows(GrSt).Item("I-Group Sequence Number")
                     If y + 1 < PreviewDataTable.Rows.Count Then
                         ' The row after the split keeps its group totals minus the part moved into
                         ' the earlier file. For example, 5 transactions split after 3 leaves
@@ -99,6 +100,7 @@ Partial Public Class GCPInvoiceFormat
                 y = y + 1
             Next
         Catch ex As Exception
+            Throw
         End Try
 
     End Function
@@ -321,22 +323,25 @@ Partial Public Class GCPInvoiceFormat
                         ' than 16 characters throws.
                         _Header = _Header.Remove(16)
                         _Header = _Header & """" & _fileSplitIndex.ToString("0000#") & """"
-                        _tmpOutputData = IIf(_tmpOutputData.EndsWith(vbCrLf), _tmpOutputData.Remove(_tmpOutputData.Length - 1), _tmpOutputData)
+                        _tmpOutputData = IIf(_tmpOutputData.EndsWith(vbCrLf), _tmpOutputData.Remove(_tmpOutputData.Length - 2), _tmpOutputData)
 
                         _tmpOutputData = _Header & vbCrLf & _tmpOutputData
                         ' The first split turns "out.txt" into "out_1.txt". Later splits strip the
-                        ' six characters "_1.txt" and give "out_2.txt".
-                        _outputFile = IIf(_difference = 1, _outputFile.Remove(_outputFile.Length - 4) & "_" & _difference.ToString & ".txt", _outputFile.Remove(_outputFile.Length - 6) & "_" & _difference.ToString & ".txt")
+                        ' previous suffix, e.g. "_1.txt", and give "out_2.txt".
+                        _outputFile = IIf(_difference = 1, _outputFile.Remove(_outputFile.Length - 4) & "_" & _difference.ToString & ".txt", _outputFile.Remove(_outputFile.Length - 5 - (_difference - 1).ToString.Length) & "_" & _difference.ToString & ".txt")
                         If _objMasterTemplate.EncryptCustomerOutputFile Then         'encrypt output file checking
                             ' The plain text goes to "<name>_tmp.txt" first and is encrypted into
                             ' the final name. The temp file is then removed.
                             OutputTmp = _outputFile.Substring(0, _outputFile.LastIndexOf(".")) & "_tmp.txt"
                             If SaveTextToFile(_tmpOutputData, OutputTmp) Then
-                                EncryptNormalOutput(IIf(HelperModule.GCP_INV_COUNTRY.Equals("INDIA", StringComparison.CurrentCultureIgnoreCase), GnuPG147, GIROENGnu147), OutputTmp, _outputFile, HelperModule.GCP_INV_COUNTRY) 'encrypt output file
-                                Dim f1 = New FileInfo(OutputTmp)
-                                If f1.Exists Then
-                                    f1.Delete()
-                                End If
+                                Try
+                                    EncryptNormalOutput(IIf(HelperModule.GCP_INV_COUNTRY.Equals("INDIA", StringComparison.CurrentCultureIgnoreCase), GnuPG147, GIROENGnu147), OutputTmp, _outputFile, HelperModule.GCP_INV_COUNTRY) 'encrypt output file
+                                Finally
+                                    Dim f1 = New FileInfo(OutputTmp)
+                                    If f1.Exists Then
+                                        f1.Delete()
+                                    End If
+                                End Try
                             End If
                         Else
                             SaveTextToFile(_tmpOutputData, _outputFile)
@@ -354,9 +359,9 @@ Partial Public Class GCPInvoiceFormat
             ' unchanged.
             If _difference > 0 Then
                 _difference = _difference + 1
-                ' Dropping the last five characters removes the digit and ".txt", so after
+                ' Dropping the previous number and ".txt", so after
                 ' "out_2.txt" the remaining rows go to "out_3.txt".
-                _outputFile = _outputFile.Remove(_outputFile.Length - 5) & _difference.ToString & ".txt"
+                _outputFile = _outputFile.Remove(_outputFile.Length - 4 - (_difference - 1).ToString.Length) & _difference.ToString & ".txt"
                 _Header = _Header.Remove(16)
                 _Header = _Header & """" & _fileSplitIndex.ToString("0000#") & """"
             End If
@@ -366,11 +371,14 @@ Partial Public Class GCPInvoiceFormat
             If _objMasterTemplate.EncryptCustomerOutputFile Then         'encrypt output file checking
                 OutputTmp = _outputFile.Substring(0, _outputFile.LastIndexOf(".")) & "_tmp.txt"
                 If SaveTextToFile(_tmpOutputData, OutputTmp) Then
-                    EncryptNormalOutput(IIf(HelperModule.GCP_INV_COUNTRY.Equals("INDIA", StringComparison.CurrentCultureIgnoreCase), GnuPG147, GIROENGnu147), OutputTmp, _outputFile, HelperModule.GCP_INV_COUNTRY) 'encrypt output file
-                    Dim f1 = New FileInfo(OutputTmp)
-                    If f1.Exists Then
-                        f1.Delete()
-                    End If
+                    Try
+                        EncryptNormalOutput(IIf(HelperModule.GCP_INV_COUNTRY.Equals("INDIA", StringComparison.CurrentCultureIgnoreCase), GnuPG147, GIROENGnu147), OutputTmp, _outputFile, HelperModule.GCP_INV_COUNTRY) 'encrypt output file
+                    Finally
+                        Dim f1 = New FileInfo(OutputTmp)
+                        If f1.Exists Then
+                            f1.Delete()
+                        End If
+                    End Try
                 End If
             Else
                 SaveTextToFile(_tmpOutputData, _outputFile)
