@@ -169,6 +169,10 @@ Partial Public Class GCPInvoiceFormat
                             tranSeqNumber = tranSeqNumber + 1
                         End If
 
+                        ' The group's rows are kept here, since negating an amount that is a group
+                        ' field moves its row out of the view.
+                        Dim groupRows(_consolidatedDataView.Count - 1) As DataRowView
+                        _consolidatedDataView.CopyTo(groupRows, 0)
                         For Each dr As DataRowView In _consolidatedDataView
 
                             ' The sign flip writes through the view into the preview rows
@@ -189,7 +193,7 @@ Partial Public Class GCPInvoiceFormat
                             Else
                                 ' Without summing, the group's total is the first row's
                                 ' amount, whatever the other rows hold.
-                                totalAmount = Convert.ToDecimal(_consolidatedDataView.Item(0).Item(_amountFieldName).ToString)
+                                totalAmount = Convert.ToDecimal(groupRows(0).Item(_amountFieldName).ToString)
                             End If
 
                             For imdx As Integer = 0 To FieldArray.GetUpperBound(0)
@@ -204,11 +208,11 @@ Partial Public Class GCPInvoiceFormat
 
                         Dim newRow As DataRow
 
-                        For i = 0 To _consolidatedDataView.Count - 1
+                        For i = 0 To groupRows.Length - 1
                             newRow = _consolidatedData.NewRow()
 
                             For Each bankField As String In TblBankFields.Keys
-                                newRow(bankField) = _consolidatedDataView.Item(i).Item(bankField)
+                                newRow(bankField) = groupRows(i).Item(bankField)
                             Next
 
                             ' "0000#" pads to five digits, so 7 becomes "00007". The fixed
@@ -240,7 +244,7 @@ Partial Public Class GCPInvoiceFormat
                                 Next
                             End If
 
-                            CurrencyCode = _consolidatedDataView.Item(i).Item("Currency").ToString.ToUpper
+                            CurrencyCode = groupRows(i).Item("Currency").ToString.ToUpper
                             ' When the amount column lies in the blanked range, later rows
                             ' skip this formatting.
                             If Not newRow(_amountFieldName).ToString = String.Empty Then
@@ -463,14 +467,18 @@ Partial Public Class GCPInvoiceFormat
                                         ' ceiling 1000 gives 1000 and 500.
                                         If CDec(Val(rowCurrTransaction(j)("Invoice Amount"))) > currTransaction_AmtN Then
 
-                                            idrTrans = tblPreview.NewRow()
-                                            idrTrans.ItemArray = rowCurrTransaction(0).ItemArray
-                                            idrTrans("Amount") = (CDec(Val(rowCurrTransaction(j)("Invoice Amount"))) - currTransaction_AmtN).ToString("#.00")
-                                            idrTrans("Invoice Amount") = idrTrans("Amount")
-                                            idrTrans("Transaction Sequence Number") = (CInt(idrTrans("Transaction Sequence Number")) + 1).ToString("0000#")
-                                            idrTrans("I-Transaction Sequence Number") = idrTrans("Transaction Sequence Number")
-                                            idrTrans("Invoice Sequence Number") = "00001"
-                                            tblPreview.Rows.Add(idrTrans)
+                                            Dim remainInvoiceAmt_N As Decimal = CDec(Val(rowCurrTransaction(j)("Invoice Amount"))) - currTransaction_AmtN
+                                            Do While remainInvoiceAmt_N > 0
+                                                idrTrans = tblPreview.NewRow()
+                                                idrTrans.ItemArray = rowCurrTransaction(0).ItemArray
+                                                idrTrans("Amount") = Math.Min(remainInvoiceAmt_N, currTransaction_AmtN).ToString("#.00")
+                                                idrTrans("Invoice Amount") = idrTrans("Amount")
+                                                idrTrans("Transaction Sequence Number") = (CInt(idrTrans("Transaction Sequence Number")) + 1).ToString("0000#")
+                                                idrTrans("I-Transaction Sequence Number") = idrTrans("Transaction Sequence Number")
+                                                idrTrans("Invoice Sequence Number") = "00001"
+                                                tblPreview.Rows.Add(idrTrans)
+                                                remainInvoiceAmt_N -= currTransaction_AmtN
+                                            Loop
 
                                             rowCurrTransaction(j)("Amount") = currTransaction_AmtN.ToString("#.00")
                                             rowCurrTransaction(j)("Invoice Amount") = rowCurrTransaction(j)("Amount")
@@ -565,7 +573,7 @@ Partial Public Class GCPInvoiceFormat
                                 End If
 
                                 totalInvoiceAmt_N = totalInvoiceAmt_N - currTransaction_AmtN
-                                idrTrans("Amount") = IIf(totalInvoiceAmt_N > currTransaction_AmtN, currTransaction_AmtN.ToString("#.00"), totalInvoiceAmt_N.ToString("#.00"))
+                                idrTrans("Amount") = IIf(totalInvoiceAmt_N > currTransaction_AmtN, currTransaction_AmtN.ToString("0.00"), totalInvoiceAmt_N.ToString("0.00"))
 
                                 If idrTrans("Invoice Amount").ToString.Trim <> "" Then
                                     idrTrans("Invoice Amount") = idrTrans("Amount")
