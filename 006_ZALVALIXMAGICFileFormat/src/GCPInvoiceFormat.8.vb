@@ -62,7 +62,7 @@ Partial Public Class GCPInvoiceFormat : Inherits BaseFileFormat
                         invNo += 1
 
                         'Change to next Transaction instance
-                        If sum > maxAmount Then
+                        If sum > maxAmount AndAlso index <> indx Then
                             transactionNo += 1
                             invNo = 1
 
@@ -76,10 +76,10 @@ Partial Public Class GCPInvoiceFormat : Inherits BaseFileFormat
                             sum = Val(dv(indx).Item("Invoice Amount"))
                             invNo += 1
                             index = indx
-                        ElseIf sum = maxAmount Then
+                        ElseIf sum >= maxAmount Then
                             dv(index).Item("Amount") = sum.ToString("#.00")
 
-                            transactionNo += 1
+                            If indx < dv.Count - 1 Then transactionNo += 1
                             invNo = 1
                             sum = 0
                         End If
