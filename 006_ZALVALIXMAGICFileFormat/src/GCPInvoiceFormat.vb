@@ -194,7 +194,7 @@ Partial Public Class GCPInvoiceFormat
                 ' in case or outer spaces are numbered once as a single group.
                 If collection.Contains(row(groupField).ToString().Trim().ToUpper()) = False Then
                     collection.Add(row(groupField).ToString().Trim().ToUpper())
-                    dtFiltered = _PreviewTable.Select(String.Format("[{0}] = '{1}'", groupField, row(groupField).ToString.Trim))
+                    dtFiltered = _PreviewTable.Select(String.Format("[{0}] = '{1}'", groupField, row(groupField).ToString.Trim.Replace("'", "''")))
 
                     ' ctr only advances for a new group, so group numbers run 1, 2, 3 with no
                     ' gaps.
@@ -222,6 +222,7 @@ Partial Public Class GCPInvoiceFormat
                     'Transfer from ApplyToAll
 
                     For i As Integer = 0 To dtFiltered.Length - 1
+                        CtrError = _PreviewTable.Rows.IndexOf(dtFiltered(i))
                         dtFiltered(i)("File Record ID") = "0001"
                         dtFiltered(i)("File Creation Date") = Date.Now.ToString(TblBankFields("Value Date").DateFormat.Replace("D", "d").Replace("Y", "y"), enUSCulture)
                         ' Counts rows of the distinct-value table, e.g. four groups give "00004".
@@ -316,22 +317,22 @@ Partial Public Class GCPInvoiceFormat
                                 dtFiltered(i)("Amount") = CDec(dtFiltered(i)("Amount").ToString) / 100
                             End If
 
-                            If dtFiltered(i)("Invoice Amount") Then
+                            If Val(dtFiltered(i)("Invoice Amount").ToString) <> 0 Then
                                 dtFiltered(i)("Invoice Amount") = CDec(dtFiltered(i)("Invoice Amount").ToString) / 100
                             End If
 
                             'Transfer from Preview Form
                             If GCP_INV_COUNTRY.Equals("INDIA", StringComparison.InvariantCultureIgnoreCase) Then
-                                If dtFiltered(i)("TDS Amount") Then
+                                If Val(dtFiltered(i)("TDS Amount").ToString) <> 0 Then
                                     dtFiltered(i)("TDS Amount") = CDec(dtFiltered(i)("TDS Amount").ToString) / 100
                                 End If
-                                If dtFiltered(i)("Discount Amount") Then
+                                If Val(dtFiltered(i)("Discount Amount").ToString) <> 0 Then
                                     dtFiltered(i)("Discount Amount") = CDec(dtFiltered(i)("Discount Amount").ToString) / 100
                                 End If
 
                                 ' Net Amount was computed above from the undivided values, so it
                                 ' is divided here along with them to stay in the same unit.
-                                If dtFiltered(i)("Net Amount") Then
+                                If Val(dtFiltered(i)("Net Amount").ToString) <> 0 Then
                                     dtFiltered(i)("Net Amount") = CDec(dtFiltered(i)("Net Amount").ToString) / 100
                                 End If
                             End If
@@ -399,7 +400,7 @@ Partial Public Class GCPInvoiceFormat
                     If collection.Contains(row(groupField).ToString().Trim().ToUpper()) = False Then
                         collection.Add(row(groupField).ToString().Trim().ToUpper())
 
-                        dtFiltered = _PreviewTable.Select(String.Format("[{0}] = '{1}'", groupField, row(groupField).ToString.Trim))
+                        dtFiltered = _PreviewTable.Select(String.Format("[{0}] = '{1}'", groupField, row(groupField).ToString.Trim.Replace("'", "''")))
 
                         ctr = ctr + 1
                         totalAmount = 0
