@@ -91,21 +91,21 @@ Public Class MTSFormat
     ''' </summary>
     Private Shared _fieldsTaxRecord1() As String = _
         {"W1-Record Type-W", "W1-W/H Tax No.", "W1-Name", "W1-Address", "W1-Tax ID/ID Card No.", "W1-No. (in the form)", _
-         "W1-Tax Form", "W1-The Payer of Income", "W1-The Payer of Income Description ", _
+         "W1-Tax Form", "W1-The Payer of Income", "W1-The Payer of Income Description", _
          "W1-Type of Income (1)", "W1-Type of Income (1) Description", "W1-Date (1)", "W1-Amount Paid (1)", "W1-Tax Rate (1)", "W1-WHT Amount (1)", _
          "W1-Type of Income (2)", "W1-Type of Income (2) Description", "W1-Date (2)", "W1-Amount Paid (2)", "W1-Tax Rate (2)", "W1-WHT Amount (2)", _
          "W1-Type of Income (3)", "W1-Type of Income (3) Description", "W1-Date (3)", "W1-Amount Paid (3)", "W1-Tax Rate (3)", "W1-WHT Amount (3)"}
 
     Private Shared _fieldsTaxRecord2() As String = _
         {"W2-Record Type-W", "W2-W/H Tax No.", "W2-Name", "W2-Address", "W2-Tax ID/ID Card No.", "W2-No. (in the form)", _
-         "W2-Tax Form", "W2-The Payer of Income", "W2-The Payer of Income Description ", _
+         "W2-Tax Form", "W2-The Payer of Income", "W2-The Payer of Income Description", _
          "W2-Type of Income (1)", "W2-Type of Income (1) Description", "W2-Date (1)", "W2-Amount Paid (1)", "W2-Tax Rate (1)", "W2-WHT Amount (1)", _
          "W2-Type of Income (2)", "W2-Type of Income (2) Description", "W2-Date (2)", "W2-Amount Paid (2)", "W2-Tax Rate (2)", "W2-WHT Amount (2)", _
          "W2-Type of Income (3)", "W2-Type of Income (3) Description", "W2-Date (3)", "W2-Amount Paid (3)", "W2-Tax Rate (3)", "W2-WHT Amount (3)"}
 
     Private Shared _fieldsTaxRecord3() As String = _
         {"W3-Record Type-W", "W3-W/H Tax No.", "W3-Name", "W3-Address", "W3-Tax ID/ID Card No.", "W3-No. (in the form)", _
-         "W3-Tax Form", "W3-The Payer of Income", "W3-The Payer of Income Description ", _
+         "W3-Tax Form", "W3-The Payer of Income", "W3-The Payer of Income Description", _
          "W3-Type of Income (1)", "W3-Type of Income (1) Description", "W3-Date (1)", "W3-Amount Paid (1)", "W3-Tax Rate (1)", "W3-WHT Amount (1)", _
          "W3-Type of Income (2)", "W3-Type of Income (2) Description", "W3-Date (2)", "W3-Amount Paid (2)", "W3-Tax Rate (2)", "W3-WHT Amount (2)", _
          "W3-Type of Income (3)", "W3-Type of Income (3) Description", "W3-Date (3)", "W3-Amount Paid (3)", "W3-Tax Rate (3)", "W3-WHT Amount (3)"}
@@ -1469,13 +1469,12 @@ Public Class MTSFormat
                                 ' every row of the group.
                                 For j = 0 To refFields.GetUpperBound(0)
                                     If refFields(j, 1).Trim.Length <> 0 Then
-                                        ' bene keeps the append text seen on the first row of the
-                                        ' first group. On the first row of every later group it
-                                        ' replaces the value carried over from the previous group,
-                                        ' so each group starts again from the append text.
-                                        If seqNo = 1 And pvlNo = 1 And bene = String.Empty Then
-                                            bene = arrNval(j)
-                                        ElseIf seqNo = 1 And Not bene.Equals(arrNval(j)) Then
+                                        ' bene keeps the append text of the current reference
+                                        ' field. On the first row of every group it replaces the
+                                        ' value carried over from the previous group, so each
+                                        ' group starts again from the append text.
+                                        bene = If(j < AppendText.Count, AppendText(j), "")
+                                        If seqNo = 1 Then
                                             arrNval(j) = bene
                                         End If
                                         arrNval(j) = arrNval(j) & IIf(arrNval(j).Length > bene.Length, ",", "") & gRow(refFields(j, 1).ToString())
@@ -1652,15 +1651,17 @@ Public Class MTSFormat
                     Next
                     'Withold Tax
                     For tax_no As Integer = 1 To 3
+                        For inc As Integer = 1 To 3
                         'amountfield
-                        _fieldName = String.Format("W{0}-Amount Paid ({0})", tax_no)
+                        _fieldName = String.Format("W{0}-Amount Paid ({1})", tax_no, inc)
                         If datarow(_fieldName).ToString() <> "" Then datarow(_fieldName) = Math.Round(Math.Abs(Convert.ToDecimal(datarow(_fieldName))), 2).ToString("############0.00")
                         'tax rate
-                        _fieldName = String.Format("W{0}-Tax Rate ({0})", tax_no)
+                        _fieldName = String.Format("W{0}-Tax Rate ({1})", tax_no, inc)
                         If datarow(_fieldName).ToString() <> "" Then datarow(_fieldName) = Math.Round(Math.Abs(Convert.ToDecimal(datarow(_fieldName))), 2).ToString("##0.00")
                         'Tax Amount
-                        _fieldName = String.Format("W{0}-WHT Amount ({0})", tax_no)
+                        _fieldName = String.Format("W{0}-WHT Amount ({1})", tax_no, inc)
                         If datarow(_fieldName).ToString() <> "" Then datarow(_fieldName) = Math.Round(Math.Abs(Convert.ToDecimal(datarow(_fieldName))), 2).ToString("############0.00")
+                        Next
 
                     Next
 
@@ -1760,8 +1761,8 @@ Public Class MTSFormat
             Next
 
             If output.Length > 0 Then
-                If output(output.Length - 1) = vbCrLf Then
-                    output = output.Remove(output.Length - 1)
+                If output.EndsWith(vbCrLf) Then
+                    output = output.Remove(output.Length - vbCrLf.Length)
                 End If
             End If
 
