@@ -439,7 +439,7 @@ Public Class MYGIROEmail
             ' using the first match in the XML list.
             If dr("Recipient Reference").ToString.Trim = String.Empty Then
                 For Each p As PaymentDesc In paydescList
-                    If p.SegCode.ToString.Trim.Equals(dr("Segment Code")) Then
+                    If p.SegCode.ToString.Trim.Equals(dr("Segment Code").ToString, StringComparison.InvariantCultureIgnoreCase) Then
                         dr("Recipient Reference") = p.l.ToString.Trim
                         Exit For
                     End If
@@ -588,7 +588,7 @@ Public Class MYGIROEmail
         Dim rxAlphaNum As Regex = New Regex("[^a-zA-Z0-9]", RegexOptions.Compiled)
 
         'Declaration for email checking
-        Dim strEmailMatch As String = "^([A-Za-z0-9_.&!=${%}\-~]{1}([0-9A-Za-z_!&{=}$%.\-~]*))(@)([0-9A-Za-z_!&{=}$%.\-~]+)(.)([A-Za-z])$"
+        Dim strEmailMatch As String = "^([A-Za-z0-9_.&!=${%}\-~]{1}([0-9A-Za-z_!&{=}$%.\-~]*))(@)([0-9A-Za-z_!&{=}$%.\-~]+)(\.)([A-Za-z]+)$"
         Dim rxEmail As Regex = New Regex(strEmailMatch, RegexOptions.Compiled)
         Dim ldtValidate As DataTable = Nothing
         Dim iHeaderCount As Integer
@@ -1129,8 +1129,9 @@ Public Class MYGIROEmail
                 'Mandatory when segment code is N
                 If dr("Segment Code").ToString.Trim.Equals("n", StringComparison.InvariantCultureIgnoreCase) Then
 
-                    ' Segment N requires Batch Date (parsed with the Value Date format), EPF
-                    ' Member ID, and at least one of the three ID fields.
+                    ' Segment N requires Batch Date (parsed with its own format, or with the
+                    ' Value Date format when it has none), EPF Member ID, and at least one of
+                    ' the three ID fields.
                     If dr("Batch Date").ToString.Trim = "" Then
                         drValidateErr = New FileFormatError
                         drValidateErr.ColumnName = "Batch Date"
@@ -1143,12 +1144,13 @@ Public Class MYGIROEmail
 
                     Else
 
-                        If Not HelperModule.IsDateDataType(dr("Batch Date").ToString, TblBankFields("Value Date").DateFormat, False) Then
+                        Dim batchDateFormat As String = IIf(TblBankFields("Batch Date").DateFormat = "", TblBankFields("Value Date").DateFormat, TblBankFields("Batch Date").DateFormat)
+                        If Not HelperModule.IsDateDataType(dr("Batch Date").ToString, batchDateFormat, False) Then
                             drValidateErr = New FileFormatError
                             With drValidateErr
                                 .ColumnName = "Batch Date"
                                 .ColumnOrdinalNo = _PreviewTable.Columns("Batch Date").Ordinal + 1
-                                .Description = String.Format(MsgReader.GetString("E09030060").ToString, "Record", "", "Batch Date", TblBankFields("Batch Date").DateFormat)
+                                .Description = String.Format(MsgReader.GetString("E09030060").ToString, "Record", "", "Batch Date", batchDateFormat)
                                 .RecordNo = iSrcRowNum + 1
                             End With
                             _ValidationErrors.Add(drValidateErr)
@@ -1444,8 +1446,8 @@ Public Class MYGIROEmail
 
                 If bProcessHeader Then
                     ' An addenda line is counted for segment N, or for other segments that
-                    ' have a Business Number. GetNextDetailCount uses the same rule.
-                    If CStr(ldtValidate.Rows(0).Item("Segment Code")).ToUpper.Trim = "N" OrElse CStr(ldtValidate.Rows(0).Item("Segment Code")).ToUpper.Trim <> "N" And CStr(ldtValidate.Rows(0).Item("Business Number")).Trim <> "" Then
+                    ' have any ID field filled. GetNextDetailCount uses the same rule.
+                    If CStr(ldtValidate.Rows(0).Item("Segment Code")).ToUpper.Trim = "N" OrElse ldtValidate.Rows(0).Item("New IC No").ToString.Trim <> "" OrElse ldtValidate.Rows(0).Item("Old IC No").ToString.Trim <> "" OrElse ldtValidate.Rows(0).Item("Business Number").ToString.Trim <> "" OrElse ldtValidate.Rows(0).Item("Police/Army ID/Passport").ToString.Trim <> "" Then
                         iHeaderCount = 1
                     End If
 
@@ -1914,15 +1916,18 @@ Public Class MYGIROEmail
                                         ' Only these two template names choose a GPG
                                         ' recipient. They are matched against GIROMSTName
                                         ' ignoring case.
-                                        If GIROMSTName.Equals("MYGIRO Email Notification-Normal", StringComparison.InvariantCultureIgnoreCase) Then
-                                            EncryptNormalOutput(GIROENGnu147, sCustomerFile, OutputFileName)
-                                        ElseIf GIROMSTName.Equals("MYGIRO Email Notification-Confidential", StringComparison.InvariantCultureIgnoreCase) Then
-                                            EncryptConfOutput(GIROENGnu147, sCustomerFile, OutputFileName)
-                                        End If
-                                        pendingFile = New FileInfo(sCustomerFile)
-                                        If pendingFile.Exists Then
-                                            pendingFile.Delete()
-                                        End If
+                                        Try
+                                            If GIROMSTName.Equals("MYGIRO Email Notification-Normal", StringComparison.InvariantCultureIgnoreCase) Then
+                                                EncryptNormalOutput(GIROENGnu147, sCustomerFile, OutputFileName)
+                                            ElseIf GIROMSTName.Equals("MYGIRO Email Notification-Confidential", StringComparison.InvariantCultureIgnoreCase) Then
+                                                EncryptConfOutput(GIROENGnu147, sCustomerFile, OutputFileName)
+                                            End If
+                                        Finally
+                                            pendingFile = New FileInfo(sCustomerFile)
+                                            If pendingFile.Exists Then
+                                                pendingFile.Delete()
+                                            End If
+                                        End Try
                                     End If
                                 End If
 
@@ -1994,15 +1999,18 @@ Public Class MYGIROEmail
                                 sTotPayAmt += OutputFileName
 
                                 If objMasterTemplate.EncryptCustomerOutputFile Then
-                                    If GIROMSTName.Equals("MYGIRO Email Notification-Normal", StringComparison.InvariantCultureIgnoreCase) Then
-                                        EncryptNormalOutput(GIROENGnu147, sCustomerFile, OutputFileName)
-                                    ElseIf GIROMSTName.Equals("MYGIRO Email Notification-Confidential", StringComparison.InvariantCultureIgnoreCase) Then
-                                        EncryptConfOutput(GIROENGnu147, sCustomerFile, OutputFileName)
-                                    End If
-                                    pendingFile = New FileInfo(sCustomerFile)
-                                    If pendingFile.Exists Then
-                                        pendingFile.Delete()
-                                    End If
+                                    Try
+                                        If GIROMSTName.Equals("MYGIRO Email Notification-Normal", StringComparison.InvariantCultureIgnoreCase) Then
+                                            EncryptNormalOutput(GIROENGnu147, sCustomerFile, OutputFileName)
+                                        ElseIf GIROMSTName.Equals("MYGIRO Email Notification-Confidential", StringComparison.InvariantCultureIgnoreCase) Then
+                                            EncryptConfOutput(GIROENGnu147, sCustomerFile, OutputFileName)
+                                        End If
+                                    Finally
+                                        pendingFile = New FileInfo(sCustomerFile)
+                                        If pendingFile.Exists Then
+                                            pendingFile.Delete()
+                                        End If
+                                    End Try
                                 End If
                             End If
 
@@ -2145,7 +2153,6 @@ Public Class MYGIROEmail
             For Each dr As DataRow In _PreviewTable.Rows
 
 
-                iSrcRowNum += 1
 
                 If dr("Payment Amount") Is Nothing Then
                     Throw New MagicException(String.Format(MsgReader.GetString("E09030200").ToString, "Record ", iSrcRowNum + 1, "Payment Amount"))
@@ -2175,6 +2182,7 @@ Public Class MYGIROEmail
                     dr("WITH_INVOICE") = "NO"
                 End If
                 dr("GRP_ORDER") = CStr(dr("GRP_ORDER")) & CStr(dr("ROW_NO")).PadLeft(10, "0")
+                iSrcRowNum += 1
 
 
             Next
@@ -2564,6 +2572,7 @@ Public Class MYGIROEmail
 
         GIROENCgpg.WaitForExit()
         If GIROENCgpg.ExitCode <> 0 Then
+            GIROENCgpg.Dispose()
             Throw New Exception("Failed to encrypt normal file!")
         End If
 
@@ -2582,6 +2591,7 @@ Public Class MYGIROEmail
 
         GIROENCgpg.WaitForExit()
         If GIROENCgpg.ExitCode <> 0 Then
+            GIROENCgpg.Dispose()
             Throw New Exception("Failed to encrypt normal file!")
         End If
 
@@ -3607,7 +3617,7 @@ Public Class MYGIROEmail
                 Dim sInvoice As String = drDtls("Invoice Amount").ToString().Trim()
                 If Not abGrouped OrElse IsNullDec(sInvoice, 0) = 0 Then
                     iCount = 1
-                    If CStr(drDtls("Segment Code")).ToUpper.Trim = "N" OrElse CStr(drDtls("Segment Code")).ToUpper.Trim <> "N" And CStr(drDtls("Business Number")).Trim <> "" Then
+                    If CStr(drDtls("Segment Code")).ToUpper.Trim = "N" OrElse drDtls("New IC No").ToString.Trim <> "" OrElse drDtls("Old IC No").ToString.Trim <> "" OrElse drDtls("Business Number").ToString.Trim <> "" OrElse drDtls("Police/Army ID/Passport").ToString.Trim <> "" Then
                         iCount += 1
                     End If
 
