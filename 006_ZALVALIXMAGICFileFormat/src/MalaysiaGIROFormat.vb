@@ -404,10 +404,9 @@ Public Class MalaysiaGIROFormat
             ReadPaymentDescription()
             If row("Recipient Reference").ToString.Trim = String.Empty Then
                 For Each p As PaymentDesc In paydescList
-                    ' SegCode is stored upper-cased and trimmed, but the row value is compared as
-                    ' an untrimmed Object with a case-sensitive Equals. Only an exact upper-case
-                    ' code picks up a default description.
-                    If p.SegCode.ToString.Trim.Equals(row("Segment Code")) Then
+                    ' SegCode is stored upper-cased and trimmed. The row value is compared
+                    ' untrimmed but without regard to case, as Validate does.
+                    If p.SegCode.ToString.Trim.Equals(row("Segment Code").ToString, StringComparison.InvariantCultureIgnoreCase) Then
                         row("Recipient Reference") = p.Description.ToString.Trim
                         Exit For
                     End If
@@ -867,14 +866,15 @@ Public Class MalaysiaGIROFormat
                         Me._ValidationErrors.Add(vError)
                         Me._ErrorAtMandatoryField = True
                     Else
-                        ' Batch Date is parsed with the Value Date format, although the message
-                        ' shows the Batch Date format.
-                        If Not Common.IsDateDataType(row("Batch Date").ToString, TblBankFields("Value Date").DateFormat, False) Then
+                        ' Batch Date is parsed with its own format, or with the Value Date format
+                        ' when it has none. The message shows the format used.
+                        Dim batchDateFormat As String = IIf(TblBankFields("Batch Date").DateFormat = "", TblBankFields("Value Date").DateFormat, TblBankFields("Batch Date").DateFormat)
+                        If Not Common.IsDateDataType(row("Batch Date").ToString, batchDateFormat, False) Then
                             vError = New FileFormatError
                             With vError
                                 .ColumnName = "Batch Date"
                                 .ColumnOrdinalNo = Me._PreviewTable.Columns("Batch Date").Ordinal + 1
-                                .Description = String.Format(MsgReader.GetString("E09030060"), "Record", "", "Batch Date", TblBankFields("Batch Date").DateFormat)
+                                .Description = String.Format(MsgReader.GetString("E09030060"), "Record", "", "Batch Date", batchDateFormat)
                                 .RecordNo = rcdCount + 1
 
                             End With
@@ -1130,10 +1130,10 @@ Public Class MalaysiaGIROFormat
 
                 grandAmount += Val(row("Payment Amount").ToString())
                 grandNo = grandNo + 1
-                ' The split happens after row 5000, row 10000 and so on. This applies only when
-                ' more than one file is needed, so the single-file header written above is never
-                ' repeated.
-                If cntFile > 1 And sequentialCounter <> 0 And (sequentialCounter + 1) Mod 5000 = 0 Then
+                ' The split happens after row 5000, row 10000 and so on, but not after the last
+                ' row, which the final write below handles. This applies only when more than one
+                ' file is needed, so the single-file header written above is never repeated.
+                If cntFile > 1 And sequentialCounter <> 0 And (sequentialCounter + 1) Mod 5000 = 0 And sequentialCounter < Me._PreviewTable.Rows.Count() - 1 Then
                     'get the new header
                     If Me.Header <> String.Empty Then
                         'get the pointer from Preview Table and apply to separated header Before concat
@@ -1147,11 +1147,11 @@ Public Class MalaysiaGIROFormat
                     If Me.Trailer <> String.Empty Then bxString &= Me.Trailer
 
                     If outputFiles >= 1 Then
-                        ' The name is rebuilt from the last 18 characters of _outputFile: a
-                        ' 14-character numeric stem and a 4-character extension. The stem is
-                        ' increased by 2. Val drops leading zeros, so a stem of 00000000000100
-                        ' becomes "102".
-                        headerstring = _outputFile.Substring(_outputFile.Length - 18, 14)
+                        ' The name is rebuilt from the last 18 characters of the previous
+                        ' OutputFileName: a 14-character numeric stem and a 4-character extension.
+                        ' The stem is increased by 2. Val drops leading zeros, so a stem of
+                        ' 00000000000100 becomes "102".
+                        headerstring = Me.OutputFileName.Substring(Me.OutputFileName.Length - 18, 14)
                         headerstring = (Val(headerstring) + 2)
                         Me.OutputFileName = _outputFile.Substring(0, _outputFile.Length - 18) + headerstring + ".TXT"
                     End If
@@ -1173,14 +1173,17 @@ Public Class MalaysiaGIROFormat
 
                         'Does user want to encrypt the random file
                         If _masterTemplate.EncryptCustomerOutputFile Then
-                            If GIROMSTName.Equals("Malaysia GIRO-Normal", StringComparison.InvariantCultureIgnoreCase) Then
-                                EncryptNormalOutput(GIROENGnu147, sOutputFile, Me.OutputFileName)
-                            ElseIf GIROMSTName.Equals("Malaysia GIRO-Confidential", StringComparison.InvariantCultureIgnoreCase) Then
-                                EncryptConfOutput(GIROENGnu147, sOutputFile, Me.OutputFileName)
-                            End If
-                            'Delete the GN file
-                            tbFi = New System.IO.FileInfo(sOutputFile)
-                            If tbFi.Exists Then tbFi.Delete()
+                            Try
+                                If GIROMSTName.Equals("Malaysia GIRO-Normal", StringComparison.InvariantCultureIgnoreCase) Then
+                                    EncryptNormalOutput(GIROENGnu147, sOutputFile, Me.OutputFileName)
+                                ElseIf GIROMSTName.Equals("Malaysia GIRO-Confidential", StringComparison.InvariantCultureIgnoreCase) Then
+                                    EncryptConfOutput(GIROENGnu147, sOutputFile, Me.OutputFileName)
+                                End If
+                            Finally
+                                'Delete the GN file
+                                tbFi = New System.IO.FileInfo(sOutputFile)
+                                If tbFi.Exists AndAlso Not Common.GIROMSTName.Equals(OutputFormatString(), StringComparison.InvariantCultureIgnoreCase) Then tbFi.Delete()
+                            End Try
                         End If
                         outputFiles += 1
                         blSaveToOutputFile = True
@@ -1234,14 +1237,17 @@ Public Class MalaysiaGIROFormat
                 ) Then
                 'Does user want to encrypt the random file
                 If _masterTemplate.EncryptCustomerOutputFile Then
-                    If GIROMSTName.Equals("Malaysia GIRO-Normal", StringComparison.InvariantCultureIgnoreCase) Then
-                        EncryptNormalOutput(GIROENGnu147, sOutputFile, Me.OutputFileName)
-                    ElseIf GIROMSTName.Equals("Malaysia GIRO-Confidential", StringComparison.InvariantCultureIgnoreCase) Then
-                        EncryptConfOutput(GIROENGnu147, sOutputFile, Me.OutputFileName)
-                    End If
-                    'Delete the GN file
-                    tbFi = New System.IO.FileInfo(sOutputFile)
-                    If tbFi.Exists Then tbFi.Delete()
+                    Try
+                        If GIROMSTName.Equals("Malaysia GIRO-Normal", StringComparison.InvariantCultureIgnoreCase) Then
+                            EncryptNormalOutput(GIROENGnu147, sOutputFile, Me.OutputFileName)
+                        ElseIf GIROMSTName.Equals("Malaysia GIRO-Confidential", StringComparison.InvariantCultureIgnoreCase) Then
+                            EncryptConfOutput(GIROENGnu147, sOutputFile, Me.OutputFileName)
+                        End If
+                    Finally
+                        'Delete the GN file
+                        tbFi = New System.IO.FileInfo(sOutputFile)
+                        If tbFi.Exists AndAlso Not Common.GIROMSTName.Equals(OutputFormatString(), StringComparison.InvariantCultureIgnoreCase) Then tbFi.Delete()
+                    End Try
                 End If
                 blSaveToOutputFile = True
             End If
@@ -1413,10 +1419,11 @@ Public Class MalaysiaGIROFormat
                         End If
 
                         Dim row As DataRow = Me._consolidatedData.NewRow()
-                        ' The group total is also written into the first matching preview row
-                        ' through the view. The new row copies all its fields from that first row,
-                        ' so fields outside the grouping take the first row's values.
-                        Me._consolidatedDataView(0)(_amountFieldName) = totalAmt.ToString()
+                        ' Unless Payment Amount is a group field, the group total is also written
+                        ' into the first matching preview row through the view. The new row copies
+                        ' all its fields from that first row, so fields outside the grouping take
+                        ' the first row's values.
+                        If Array.IndexOf(listGroupByFields, _amountFieldName) < 0 Then Me._consolidatedDataView(0)(_amountFieldName) = totalAmt.ToString()
 
                         For Each key As String In Me.TblBankFields.Keys
                             row(key) = Me._consolidatedDataView(0)(key)
@@ -1613,6 +1620,7 @@ Public Class MalaysiaGIROFormat
         proc.WaitForExit()
 
         If proc.ExitCode <> 0 Then
+            proc.Dispose()
             Throw New Exception("Failed to encrypt normal file!")
         End If
 
@@ -1634,6 +1642,7 @@ Public Class MalaysiaGIROFormat
         proc.WaitForExit()
 
         If proc.ExitCode <> 0 Then
+            proc.Dispose()
             Throw New Exception("Failed to encrypt normal file!")
         End If
 
