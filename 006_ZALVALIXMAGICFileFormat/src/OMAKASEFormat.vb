@@ -593,6 +593,9 @@ Public Class OMAKASEFormat
                     CurrentSub = i
                     Exit For
                 End If
+            Else
+                CurrentSub = i
+                Exit For
             End If
         Next
 
@@ -928,7 +931,7 @@ Public Class OMAKASEFormat
                         Select Case row.Item("Commission Charge To")
                             Case "A", "B"
                             Case Else
-                                AddValidationError("Commission Charge To)", _PreviewTable.Columns("Commission Charge To").Ordinal + 1, _
+                                AddValidationError("Commission Charge To", _PreviewTable.Columns("Commission Charge To").Ordinal + 1, _
                                                    String.Format(MsgReader.GetString("E09030100"), "Record", recid + 1, "Commission Charge To"), recid + 1, True)
                         End Select
                     End If
@@ -953,7 +956,7 @@ Public Class OMAKASEFormat
                     End If
                     If row.Item("Invoice Amount-I") <> "" Then
                         If Not Decimal.TryParse(row.Item("Invoice Amount-I"), inputAmt) Then
-                            AddValidationError(FieldName, _PreviewTable.Columns("Invoice Amount-I").Ordinal + 1,
+                            AddValidationError("Invoice Amount-I", _PreviewTable.Columns("Invoice Amount-I").Ordinal + 1,
                                                String.Format(MsgReader.GetString("E09030020"), "Record", recid + 1, "Invoice Amount-I"), recid + 1, True)
                         ElseIf inputAmt.ToString.IndexOf(".") > 0 AndAlso inputAmt.ToString.Substring(inputAmt.ToString.IndexOf(".") + 1).Length > 2 Then
                             AddValidationError("Invoice Amount-I", _PreviewTable.Columns("Invoice Amount-I").Ordinal + 1, _
@@ -962,7 +965,7 @@ Public Class OMAKASEFormat
                     End If
                     If row.Item("VAT Amount-I") <> "" Then
                         If Not Decimal.TryParse(row.Item("VAT Amount-I"), inputAmt) Then
-                            AddValidationError(FieldName, _PreviewTable.Columns("VAT Amount-I").Ordinal + 1,
+                            AddValidationError("VAT Amount-I", _PreviewTable.Columns("VAT Amount-I").Ordinal + 1,
                                                String.Format(MsgReader.GetString("E09030020"), "Record", recid + 1, "VAT Amount-I"), recid + 1, True)
                         ElseIf inputAmt.ToString.IndexOf(".") > 0 AndAlso inputAmt.ToString.Substring(inputAmt.ToString.IndexOf(".") + 1).Length > 2 Then
                             AddValidationError("VAT Amount-I", _PreviewTable.Columns("VAT Amount-I").Ordinal + 1, _
@@ -1020,7 +1023,7 @@ Public Class OMAKASEFormat
                     ' Total Amount is checked only on row 0, after the common checks.
                     If row.Item("Total Amount") <> "" Then
                         If Not Decimal.TryParse(row.Item("Total Amount"), inputAmt) Then
-                            AddValidationError(FieldName, _PreviewTable.Columns("Total Amount").Ordinal + 1, _
+                            AddValidationError("Total Amount", _PreviewTable.Columns("Total Amount").Ordinal + 1, _
                                                String.Format(MsgReader.GetString("E09030020"), "Header", recid + 1, "Total Amount"), recid + 1, True)
                         ElseIf inputAmt.ToString.IndexOf(".") > 0 AndAlso inputAmt.ToString.Substring(inputAmt.ToString.IndexOf(".") + 1).Length > 2 Then
                             AddValidationError("Total Amount", _PreviewTable.Columns("Total Amount").Ordinal + 1, _
@@ -1646,11 +1649,12 @@ Public Class OMAKASEFormat
         ' This blocks until gpg exits. A non-zero exit code throws.
         p.WaitForExit()
 
-        If p.ExitCode <> 0 Then
-            Throw New Exception("Failed to encrypt output file!")
-        End If
+        Dim exitCode As Integer = p.ExitCode
         p.Close()
         p.Dispose()
+        If exitCode <> 0 Then
+            Throw New Exception("Failed to encrypt output file!")
+        End If
     End Sub
 
 End Class
