@@ -17,7 +17,7 @@ Public Class OMAKASEFormatII
     Private _tblPayment As DataTable
     Private _tblPaymentSrc As DataTable
     ''' <summary>
-    ''' Shared across all instances. Only Validate writes it, and only the value False.
+    ''' Shared across all instances. Only Validate writes it: True at the start of each run, False on a differing date.
     ''' </summary>
     Private Shared _IsSameDateValue As Boolean = True
 
@@ -628,6 +628,7 @@ Public Class OMAKASEFormatII
         Dim regexEmailFormatChecking As New System.Text.RegularExpressions.Regex("\w+([-+.']\w+)*@\w+([-.]\w+)*\.\w+([-.]\w+)*", RegexOptions.Compiled) 'E-mail Format Checking
         Dim AccountHolderChecking As String = ""
         Dim Accountno As String = ""
+        _IsSameDateValue = True
 
         'Start of 12 Mar 2013 Code Change
         Dim regexSalary As New Regex("[^0-9A-Za-z., -]", RegexOptions.Compiled) 'Special Characters Are Not Allowed
@@ -962,8 +963,7 @@ Public Class OMAKASEFormatII
                 End If
 
                 If Not _dr("Value Date").ToString.Equals(AccountHolderChecking) Then
-                    ' One differing row is enough to clear the shared flag, and only this line
-                    ' writes it.
+                    ' One differing row is enough to clear the shared flag for this run.
                     _IsSameDateValue = False
                 End If
 
@@ -1314,6 +1314,7 @@ Public Class OMAKASEFormatII
 
                     _consolidatedDataView.RowFilter = String.Empty
                     _consolidatedDataView.RowFilter = _PaymentGroupByCriteria
+                    Dim firstRow As DataRow = _consolidatedDataView(0).Row
 
                     If _consolidatedDataView.Count > 0 Then
 
@@ -1357,11 +1358,11 @@ Public Class OMAKASEFormatII
                     Dim dr_T As DataRow = _consolidatedData.NewRow
                     ' The group total is also written back into the first matching preview row,
                     ' not only into the merged row.
-                    _consolidatedDataView(0)(_amountFieldName) = _previousTotalPayment.ToString
+                    firstRow(_amountFieldName) = _previousTotalPayment.ToString
 
                     For Each strKey As String In TblBankFields.Keys
 
-                        dr_T(strKey) = _consolidatedDataView(0)(strKey)
+                        dr_T(strKey) = firstRow(strKey)
                         'For TBML Format where Amount does not passing in the input file.
                         dr_T(_amountFieldName) = _previousTotalPayment.ToString
 
@@ -1522,13 +1523,16 @@ Public Class OMAKASEFormatII
             End If
             SaveTextToFile(AllOutput, _outputFile)
             If strMasterTemplateNonFixed.EncryptCustomerOutputFile Then
-                ' The plain-text file is deleted only after gpg has written the encrypted output
-                ' to the original path.
-                EncryptOmakase(GnuPG147, _outputFile, outputPath)
-                Dim fi As New FileInfo(_outputFile)
-                If fi.Exists Then
-                    fi.Delete()
-                End If
+                ' The plain-text file is deleted once gpg has finished, whether or not it wrote
+                ' the encrypted output to the original path.
+                Try
+                    EncryptOmakase(GnuPG147, _outputFile, outputPath)
+                Finally
+                    Dim fi As New FileInfo(_outputFile)
+                    If fi.Exists Then
+                        fi.Delete()
+                    End If
+                End Try
             End If
 
             Return True
@@ -1641,12 +1645,15 @@ Public Class OMAKASEFormatII
 
         Dim gpgProcess As Process = Process.Start(GnuPg147, strCommand)
         ' The call waits with no time limit. Any non-zero exit code is treated as failure.
-        gpgProcess.WaitForExit()
-        If gpgProcess.ExitCode <> 0 Then
-            Throw New Exception("Failed to encrypt output file!")
-        End If
-        gpgProcess.Close()
-        gpgProcess.Dispose()
+        Try
+            gpgProcess.WaitForExit()
+            If gpgProcess.ExitCode <> 0 Then
+                Throw New Exception("Failed to encrypt output file!")
+            End If
+        Finally
+            gpgProcess.Close()
+            gpgProcess.Dispose()
+        End Try
 
     End Sub
 
