@@ -314,9 +314,10 @@ Public Class MasterTemplateNonFixed
             ' A freshly read object does not count as edited.
             _isDirty = False
         Catch ex As Exception
-            ' Errors are shown to the user and not rethrown. Fields read before the failure
-            ' keep their new values.
+            ' Errors are shown to the user and then rethrown, so a partly read object is not
+            ' taken as loaded.
             MessageBox.Show(ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -378,8 +379,11 @@ Public Class MasterTemplateNonFixed
         Dim xs As XmlSerializer = New XmlSerializer(GetType(MasterTemplateNonFixed))
         ' FileMode.Create overwrites an existing file of the same name.
         Dim s As FileStream = File.Open(filename, FileMode.Create)
-        xs.Serialize(s, Me)
-        s.Close()
+        Try
+            xs.Serialize(s, Me)
+        Finally
+            s.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -399,12 +403,6 @@ Public Class MasterTemplateNonFixed
         Dim xsFT As XmlSerializer = New XmlSerializer(GetType(MagicFileTemplate))
 
         Dim sT As MemoryStream = New MemoryStream()
-        ' A blank or empty name deletes nothing. The given file is removed before the new one
-        ' is opened.
-        If fileToBeDeleted.Trim.Length > 0 Then
-            File.Delete(fileToBeDeleted)
-        End If
-        Dim sFT As FileStream = File.Open(filename, FileMode.Create)
 
         ' Template list
         tmpMasterTemplateList.TemplateName = Me.TemplateName
@@ -427,9 +425,19 @@ Public Class MasterTemplateNonFixed
         xfT.ListValue = HelperModule.AESEncrypt(Encoding.UTF8.GetString(sT.ToArray))
         sT.Close()
 
+        ' A blank or empty name deletes nothing. The given file is removed before the new one
+        ' is opened.
+        If fileToBeDeleted.Trim.Length > 0 Then
+            File.Delete(fileToBeDeleted)
+        End If
+        Dim sFT As FileStream = File.Open(filename, FileMode.Create)
+
         ' The outer MagicFileTemplate holds both encrypted strings, DetailValue and ListValue.
-        xsFT.Serialize(sFT, xfT)
-        sFT.Close()
+        Try
+            xsFT.Serialize(sFT, xfT)
+        Finally
+            sFT.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -444,8 +452,12 @@ Public Class MasterTemplateNonFixed
         Dim s As FileStream = File.Open(filename, FileMode.Open)
         ' The file's contents are deserialized into a separate object first, then copied into
         ' this one.
-        Dim t As MasterTemplateNonFixed = CType(xs.Deserialize(s), MasterTemplateNonFixed)
-        s.Close()
+        Dim t As MasterTemplateNonFixed
+        Try
+            t = CType(xs.Deserialize(s), MasterTemplateNonFixed)
+        Finally
+            s.Close()
+        End Try
         ' Copies every field from t into this object, detail collection included.
         Clone(t)
         ' Validate re-runs the rules and also marks this object dirty after loading.
