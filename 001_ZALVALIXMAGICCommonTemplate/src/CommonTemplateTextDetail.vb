@@ -1227,6 +1227,7 @@ Public Class CommonTemplateTextDetail
 
         Catch ex As Exception
             MessageBox.Show(ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -1644,20 +1645,12 @@ Public Class CommonTemplateTextDetail
             Throw New Exception("Unable to save child object")
         End If
 
-        If filetobedeleted.Trim.Length > 0 Then
-            If IO.File.Exists(filetobedeleted) Then
-                IO.File.Delete(filetobedeleted)
-            End If
-        End If
-
         Dim objTextList As New TextTemplateList
         Dim objMagicTemplate As New Common.MagicFileTemplate
 
         serializer = New Xml.Serialization.XmlSerializer(GetType(CommonTemplateTextDetail))
         serializerlist = New Xml.Serialization.XmlSerializer(GetType(TextTemplateList))
         serializerMagicFileTemplate = New Xml.Serialization.XmlSerializer(GetType(Common.MagicFileTemplate))
-
-        stream = IO.File.Open(filename, IO.FileMode.Create)
 
         objTextList.CommonTemplate = CommonTemplateName
         objTextList.OutputTemplate = OutputTemplateName
@@ -1675,10 +1668,20 @@ Public Class CommonTemplateTextDetail
         objMagicTemplate.ListValue = Common.HelperModule.AESEncrypt(System.Text.Encoding.UTF8.GetString(magicStreamList.ToArray))
         magicStreamList.Close()
 
-        'Serialize Magic File Template.
-        serializerMagicFileTemplate.Serialize(stream, objMagicTemplate)
+        If filetobedeleted.Trim.Length > 0 Then
+            If IO.File.Exists(filetobedeleted) Then
+                IO.File.Delete(filetobedeleted)
+            End If
+        End If
 
-        stream.Close()
+        stream = IO.File.Open(filename, IO.FileMode.Create)
+
+        Try
+            'Serialize Magic File Template.
+            serializerMagicFileTemplate.Serialize(stream, objMagicTemplate)
+        Finally
+            stream.Close()
+        End Try
 
     End Sub
 
@@ -2195,6 +2198,8 @@ Public Class CommonTemplateTextDetail
 
         Catch ex As Exception
             Throw New Exception("Error applying Filter Settings : " & vbNewLine & ex.Message.ToString)
+        Finally
+            If objCurrentThreadCultureInfo IsNot Nothing Then Threading.Thread.CurrentThread.CurrentCulture = objCurrentThreadCultureInfo
         End Try
 
     End Sub
