@@ -785,9 +785,10 @@ Imports System.Runtime.InteropServices
             reader.ReadEndElement()
 
         Catch ex As Exception
-            ' Any failure is shown in a message box and not rethrown. Fields read before the
-            ' failure keep their values, and the rest keep their defaults.
+            ' Any failure is shown in a message box and then rethrown, so a partly read template
+            ' is not taken as loaded.
             MessageBox.Show(ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -893,8 +894,11 @@ Imports System.Runtime.InteropServices
         Dim ws As FileStream = _
             File.Open(filename, FileMode.Create)
 
-        xs.Serialize(ws, Me)
-        ws.Close()
+        Try
+            xs.Serialize(ws, Me)
+        Finally
+            ws.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -913,9 +917,11 @@ Imports System.Runtime.InteropServices
             File.Open(filename, FileMode.Open)
 
 
-        objTemplate = CType(xs.Deserialize(ws), SwiftTemplate)
-
-        ws.Close()
+        Try
+            objTemplate = CType(xs.Deserialize(ws), SwiftTemplate)
+        Finally
+            ws.Close()
+        End Try
         Clone(objTemplate)
         Validate()
         SwiftTemplate.DataContainer = objTemplate
@@ -1135,26 +1141,12 @@ Imports System.Runtime.InteropServices
             Dim objSwiftTemplateList As New SwiftTemplateList()
             Dim fsTemplateFile As FileStream
 
-            'Delete file if exists
-            If filetobedeleted.Trim().Length > 0 Then
-                ' Runs before the new file is opened, so a failure later on leaves the named
-                ' file already deleted.
-                If File.Exists(filetobedeleted) Then
-                    File.Delete(filetobedeleted)
-                End If
-
-            End If
-
-
             'Define Serialize here
             Dim objTemplateXMLSerializer As New XmlSerializer(GetType(SwiftTemplate))
             Dim objTemplateListXMLSerializer As New XmlSerializer(GetType(SwiftTemplateList))
             Dim objFileTemplateXMLSerializer As New XmlSerializer(GetType(MagicFileTemplate))
 
             Dim objMemStream As New MemoryStream
-
-            'Create new file
-            fsTemplateFile = File.Open(Filename, FileMode.Create)
 
 
             'Start Write SwiftTemplateList into MemoryStream
@@ -1182,9 +1174,24 @@ Imports System.Runtime.InteropServices
             objFileTpl.ListValue = HelperModule.AESEncrypt(System.Text.Encoding.UTF8.GetString(objMemStream.ToArray))
             objMemStream.Close()
 
+            'Delete file if exists
+            If filetobedeleted.Trim().Length > 0 Then
+                ' Runs once the content is ready, just before the new file is opened.
+                If File.Exists(filetobedeleted) Then
+                    File.Delete(filetobedeleted)
+                End If
+
+            End If
+
+            'Create new file
+            fsTemplateFile = File.Open(Filename, FileMode.Create)
+
             'Start Write MemoryStream to File
-            objFileTemplateXMLSerializer.Serialize(fsTemplateFile, objFileTpl)
-            fsTemplateFile.Close()
+            Try
+                objFileTemplateXMLSerializer.Serialize(fsTemplateFile, objFileTpl)
+            Finally
+                fsTemplateFile.Close()
+            End Try
 
         Catch ex As Exception
             _isDirty = True
@@ -2298,13 +2305,13 @@ Imports System.Runtime.InteropServices
         ' matching rows. Numeric and Date filters compare typed values. To do that, the string
         ' column is moved to FIELD_0 for a while, and a typed column is added under the
         ' original name.
+        Dim objCurrentTrheadCulture As Object = System.Threading.Thread.CurrentThread.CurrentCulture
         Try
 
             ' TryParse and Convert below use the current thread culture. The culture is
             ' therefore swapped for an en-US based one with the template's decimal separator,
             ' no group separator and the template's date pattern. It is put back once the
-            ' filter has been set.
-            Dim objCurrentTrheadCulture As Object = System.Threading.Thread.CurrentThread.CurrentCulture
+            ' filter has been set, or on an error.
             Dim objCustomCulture As New System.Globalization.CultureInfo("en-US", True)
 
             ' "No Separator" maps to ".". ThousandSeparator always returns "", so the group
@@ -2418,6 +2425,8 @@ Imports System.Runtime.InteropServices
             _FilteredSourceData = _SourceData.DefaultView
         Catch ex As Exception
             Throw New Exception("Error applying Filter Settings : " & vbCrLf & ex.Message.ToString)
+        Finally
+            System.Threading.Thread.CurrentThread.CurrentCulture = objCurrentTrheadCulture
         End Try
 
 
