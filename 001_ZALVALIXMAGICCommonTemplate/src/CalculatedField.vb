@@ -161,6 +161,7 @@ Public Class CalculatedField
             reader.ReadEndElement()
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show(ex.Message)
+            Throw
         End Try
     End Sub
 
