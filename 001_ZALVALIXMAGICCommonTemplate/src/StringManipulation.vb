@@ -271,9 +271,10 @@ Public Class StringManipulation
             reader.ReadEndElement()
 
         Catch ex As Exception
-            ' Errors are shown and not rethrown, so the caller gets a partly filled object and
-            ' the reader may stop inside this element.
+            ' Errors are shown and then rethrown, so the caller does not get a partly filled
+            ' object.
             MessageBox.Show(ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -307,8 +308,11 @@ Public Class StringManipulation
         Dim serializer As New XmlSerializer(GetType(StringManipulation))
         ' FileMode.Create replaces any existing file of that name.
         Dim fs As FileStream = File.Open(filename, FileMode.Create)
-        serializer.Serialize(fs, Me)
-        fs.Close()
+        Try
+            serializer.Serialize(fs, Me)
+        Finally
+            fs.Close()
+        End Try
     End Sub
 
     Public Sub LoadFromFile(ByVal filename As String)
@@ -319,8 +323,11 @@ Public Class StringManipulation
         Dim data As StringManipulation
         Dim serializer As New XmlSerializer(GetType(StringManipulation))
         Dim fs As FileStream = File.Open(filename, FileMode.Open)
-        data = CType(serializer.Deserialize(fs), StringManipulation)
-        fs.Close()
+        Try
+            data = CType(serializer.Deserialize(fs), StringManipulation)
+        Finally
+            fs.Close()
+        End Try
 
         ' The loaded values are copied into this instance. The rules then run again, because
         ' the file may hold values that break them.
