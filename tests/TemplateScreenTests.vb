@@ -796,6 +796,28 @@ Public Class TemplateScreenTests
         "AACAAfcDAAB4bC93b3Jrc2hlZXRzL3NoZWV0MS54bWxQSwECFAMUAAAACAAAOI9dVDlQfAwBAAB4AgAAGAAAAAAAAAAAAAAAgAHs" &
         "BAAAeGwvd29ya3NoZWV0cy9zaGVldDIueG1sUEsFBgAAAAAGAAYAiwEAAC4GAAAAAA=="
 
+    ''' <summary>A workbook of one worksheet, "Amounts", whose header row gives the title Amount three times.</summary>
+    Private Const AmountsXlsx As String =
+        "UEsDBBQAAAAIAAA4j10cdPw42AAAAPYBAAATAAAAW0NvbnRlbnRfVHlwZXNdLnhtbK2RvU4DMQzHX+WUtWpcGDqgXhfKCgy8gJvz" &
+        "9aLLl2K3XN++uVAYUIGFyUr+Hz9L3rydE3EzeRe4VYNIegBgM5BH1jFRKEofs0cpz3yAhGbEA8H9arUGE4NQkKXMHWq72VGPRyfN" &
+        "01S+2cbQqkyOVfP4YZxZrcKUnDUoRYdT6L5RlleCLsnq4cEmXhSDgpuEWfkZcM29nChn21Hzilme0RcXTA7eYx73MY7695IbW8a+" &
+        "t4a6aI6+RDSnTNjxQCTe6Tq1RxsWf/OrmaGOu39e5Kv/cw+o595eAFBLAwQUAAAACAAAOI9d/luGcooAAADwAAAACwAAAF9yZWxz" &
+        "Ly5yZWxzjc8xDsIwDAXQq1Q+QF0YGFDaiaUr4gImddqqTRw5QZTbk7EgBkbrf70vmyuvlGcJaZpjqja/htTClHM8IyY7sadUS+RQ" &
+        "EifqKZdTR4xkFxoZj01zQt0b0Jm9WfVDC9oPB6hur8j/2OLcbPki9uE55B8TX40ik46cW9hWfIoud5GlLihgZ/Djwe4NUEsDBBQA" &
+        "AAAIAAA4j11oC266kgAAAOUAAAAPAAAAeGwvd29ya2Jvb2sueG1sjY9BCoNADEWvMuQAjXbRhahQ6MZjTDV2Bs1EkpH2+BWt+66S" &
+        "/z95n9Rv0ekpMrkPz8kaCDkvFaL1gdjbRRZKWzKKss+b1BfaouQHC0SZZ7wWxQ3ZxwQHodJ/GDKOsaeH9CtTygdEafY5SrIQF4O2" &
+        "3hvsN13yTA3cWdaUDdxudkMDJTit4rZoN5SAbY3nHZ6vtV9QSwMEFAAAAAgAADiPXbZUqs+OAAAA8QAAABoAAAB4bC9fcmVscy93" &
+        "b3JrYm9vay54bWwucmVsc43PPQ7CMAwF4KtUOUDdMjCgJhNLV8QFotRtojY/so2A2xMxoCIxMFl+lr4nDxfcrISc2IfCzSNuibXy" &
+        "IuUEwM5jtNzmgqle5kzRSl1pgWLdaheEQ9cdgfaGMsPebMZJKxqnXjXXZ8F/7DzPweE5u1vEJD8q4J5pZY8oFbW0oGj1iRjeo2+r" &
+        "qsAM8PWheQFQSwMEFAAAAAgAADiPXTVockypAAAAcAEAABgAAAB4bC93b3Jrc2hlZXRzL3NoZWV0MS54bWyVkFEOgjAMhq9CdgA7" &
+        "MPHBjCaIN/AEC05ZZBvpKnh8BxhCfOOt/Zqv+fOrMdArtsZw9nGdj6VomfszQGxa43Q8hN74dHkEcprTSk+IPRl9nyXXQSHlCZy2" &
+        "XqCa2VWzRkVhzKgUeaLNNFS5yLgU1nfWmxtT4jaiYqxceHtWwKhgItD8jMtuo95jQEq4xizWmNM0YC6lgmEbZuHFP68Xftzw5TFs" &
+        "uoC1ZPwCUEsBAhQDFAAAAAgAADiPXRx0/DjYAAAA9gEAABMAAAAAAAAAAAAAAKQBAAAAAFtDb250ZW50X1R5cGVzXS54bWxQSwEC" &
+        "FAMUAAAACAAAOI9d/luGcooAAADwAAAACwAAAAAAAAAAAAAApAEJAQAAX3JlbHMvLnJlbHNQSwECFAMUAAAACAAAOI9daAtuupIA" &
+        "AADlAAAADwAAAAAAAAAAAAAApAG8AQAAeGwvd29ya2Jvb2sueG1sUEsBAhQDFAAAAAgAADiPXbZUqs+OAAAA8QAAABoAAAAAAAAA" &
+        "AAAAAKQBewIAAHhsL19yZWxzL3dvcmtib29rLnhtbC5yZWxzUEsBAhQDFAAAAAgAADiPXTVockypAAAAcAEAABgAAAAAAAAAAAAA" &
+        "AKQBQQMAAHhsL3dvcmtzaGVldHMvc2hlZXQxLnhtbFBLBQYAAAAABQAFAEUBAAAgBAAAAAA="
+
     <Fact>
     Public Sub ExcelTemplate_FromSecondWorksheet_MappedByDragAndTranslated_SavesAndReopens()
         Dim master As String = MakeMasterTemplate("CWS", "Beneficiary Name", "Amount", "Currency")
@@ -868,6 +890,26 @@ Public Class TemplateScreenTests
                 reply = "No"
                 Click(detail, "btnCancel")
                 Click(view, "btnNew")
+
+                ' Header as field name on a header that repeats a title: each repeat gets the next number.
+                Dim amounts As String = Path.Combine(Root, Unique("amounts") & ".xlsx")
+                File.WriteAllBytes(amounts, Convert.FromBase64String(AmountsXlsx))
+                tabs.SelectedIndex = 0
+                ChooseMaster(detail, "cboOutputTemplate", master)
+                DropFile(detail, "txtSource_DragDrop", Find(Of TextBox)(detail, "txtSource"), amounts)
+                Pick(detail, "cboWorksheet", "Amounts")
+                Type(Find(Of TextBox)(detail, "txtStartCol"), "A")
+                Type(Find(Of TextBox)(detail, "txtEndCol"), "C")
+                Type(Find(Of TextBox)(detail, "txtHeaderAtRow"), "1")
+                Type(Find(Of TextBox)(detail, "txtTransactionStartRow"), "2")
+                Type(Find(Of TextBox)(detail, "txtSampleRowNo"), "2")
+                Dim header As CheckBox = Find(Of CheckBox)(detail, "chkHeaderAsFieldName")
+                header.Checked = True
+                header.DataBindings(0).WriteValue()
+                Click(detail, "btnRetrieve")
+                tabs.SelectedIndex = 1
+                Application.DoEvents()
+                Assert.Equal({"Amount", "Amount1", "Amount2"}, Find(Of DataGridView)(detail, "dgvSource").Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(1).Value)))
                 Click(detail, "btnCancel")
                 Assert.True(view.Visible)
                 Click(view, "btnClose")
