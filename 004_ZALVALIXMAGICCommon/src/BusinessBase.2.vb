@@ -42,16 +42,14 @@ Public MustInherit Class BusinessBase
     ''' Method To Enable ValidationEngine Used For EditableGrid or DataGrid
     ''' </summary>
     Public Sub EnableValidationEngine()
-        ' This uses the field directly, so the ValidationEngine property must have been read at
-        ' least once before this call.
-        _validationEngine.EnableValidationEngine = True
+        ValidationEngine.EnableValidationEngine = True
     End Sub
 
     ''' <summary>
     ''' Method To Disable ValidationEngine Used For EditableGrid or DataGrid
     ''' </summary>
     Public Sub DisableValidationEngine()
-        _validationEngine.EnableValidationEngine = False
+        ValidationEngine.EnableValidationEngine = False
     End Sub
 
     ''' <summary>
@@ -183,7 +181,7 @@ Public MustInherit Class BusinessBase
     ''' When IsDirty Will Return True
     ''' </summary>
     Protected Overridable Sub PropertyHasChanged(ByVal propertyName As String)
-        _validationEngine.Validate(propertyName)
+        ValidationEngine.Validate(propertyName)
         MarkDirty()
         OnPropertyChanged(propertyName)
     End Sub
@@ -344,7 +342,7 @@ Public MustInherit Class BusinessBase
 
     Private ReadOnly Property IDataErrorInfo_Item(ByVal columnName As String) As String Implements IDataErrorInfo.Item
         Get
-            Return _validationEngine.RetrieveError(columnName)
+            Return ValidationEngine.RetrieveError(columnName)
         End Get
     End Property
 #End Region
@@ -415,8 +413,7 @@ Public MustInherit Class BusinessBase
             writer.WriteString(CStr(value))
             writer.WriteEndElement()
         Catch ex As Exception
-            ' The exception is not rethrown, so writing continues after a failed element.
-            System.Windows.Forms.MessageBox.Show(ex.Message)
+            Throw
         End Try
     End Sub
 
