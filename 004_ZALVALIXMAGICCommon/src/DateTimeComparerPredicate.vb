@@ -25,7 +25,7 @@ Class DateTimeComparerPredicate
         If item Is Nothing Then
             Throw New ArgumentNullException("item")
         End If
-        If Not (m_property.ComponentType Is item.GetType()) Then
+        If Not m_property.ComponentType.IsAssignableFrom(item.GetType()) Then
             Throw New ArgumentException("item")
         End If
         ' Comparison is by ticks and ignores Kind, so a value must match down to the tick.
