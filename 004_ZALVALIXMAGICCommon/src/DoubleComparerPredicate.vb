@@ -25,7 +25,7 @@ Class DoubleComparerPredicate
         If item Is Nothing Then
             Throw New ArgumentNullException("item")
         End If
-        If Not (m_property.ComponentType Is item.GetType()) Then
+        If Not m_property.ComponentType.IsAssignableFrom(item.GetType()) Then
             Throw New ArgumentException("item")
         End If
         ' CompareTo treats NaN as equal to NaN. The boxed value must be a Double.
