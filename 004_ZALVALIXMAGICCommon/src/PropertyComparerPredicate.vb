@@ -22,7 +22,7 @@ Class PropertyComparerPredicate
         If item Is Nothing Then
             Throw New ArgumentNullException("item")
         End If
-        If Not (m_property.ComponentType Is item.GetType()) Then
+        If Not m_property.ComponentType.IsAssignableFrom(item.GetType()) Then
             Throw New ArgumentException("item")
         End If
         Dim propValue As Object = m_property.GetValue(item)
