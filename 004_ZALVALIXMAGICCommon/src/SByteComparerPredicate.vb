@@ -25,7 +25,7 @@ Class SByteComparerPredicate
         If item Is Nothing Then
             Throw New ArgumentNullException("item")
         End If
-        If Not (m_property.ComponentType Is item.GetType()) Then
+        If Not m_property.ComponentType.IsAssignableFrom(item.GetType()) Then
             Throw New ArgumentException("item")
         End If
         ' Unboxed first, so a typed comparison follows.
