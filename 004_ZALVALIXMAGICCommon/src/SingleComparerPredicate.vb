@@ -25,7 +25,7 @@ Class SingleComparerPredicate
         If item Is Nothing Then
             Throw New ArgumentNullException("item")
         End If
-        If Not (m_property.ComponentType Is item.GetType()) Then
+        If Not m_property.ComponentType.IsAssignableFrom(item.GetType()) Then
             Throw New ArgumentException("item")
         End If
         ' CompareTo treats NaN as equal to NaN. A filter of NaN therefore matches NaN properties.
