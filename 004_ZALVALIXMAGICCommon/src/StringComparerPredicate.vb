@@ -40,9 +40,7 @@ Class StringComparerPredicate
         If item Is Nothing Then
             Throw New ArgumentNullException("item")
         End If
-        ' The item's runtime type must equal the declaring type exactly, so subclass instances
-        ' throw.
-        If Not (m_property.ComponentType Is item.GetType()) Then
+        If Not m_property.ComponentType.IsAssignableFrom(item.GetType()) Then
             Throw New ArgumentException("item")
         End If
         Dim propValue As String = DirectCast(m_property.GetValue(item), String)
