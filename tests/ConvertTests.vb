@@ -301,6 +301,10 @@ Public Class ConvertTests
     Public Sub TextConversion_AShortSettlementAccountIsRefusedWithTheErrorsMessage()
         Dim template As String = "Short Account"
         SaveTextTemplate(template)
+        Dim dated As CommonTemplateTextDetail = SaveTextTemplate("Dated Payments")
+        dated.MapSourceFields.Add(New MapSourceField With {.SourceFieldName = "Date"})
+        dated.MapBankFields.Cast(Of MapBankField).Single(Function(b) b.BankField = "Value Date").MappedSourceFields.Add(New MapSourceField With {.SourceFieldName = "Date"})
+        dated.SaveToFile2(Path.Combine(Root, "common", "Dated Payments" & HelperModule.GetCommonTemplateFileExtension))
         Dim source As String = Path.Combine(Root, "short-account.txt")
         File.WriteAllLines(source, {"12345,USD,100.50,REF005,JOHN TAN,BEN"})
         Dim output As String = Path.Combine(Root, "short-out")
@@ -310,6 +314,15 @@ Public Class ConvertTests
             Try
                 PreviewAndConvert(screen, "btnPreview")
                 answers.AssertSaw("cannot be converted as there are errors")
+                Assert.Empty(Directory.GetFiles(output))
+
+                ' A value date taken from the file, but written in another layout than the
+                ' template's date type (YYYYMMDD), is refused too.
+                File.WriteAllLines(source, {"1234567890USD,USD,100.50,REF005,JOHN TAN,BEN,2026-12-18"})
+                FillTextScreen(screen, "Dated Payments", source, output)
+                Find(Of CheckBox)(screen, "ValueDateCheckBox").Checked = False
+                Find(Of Button)(screen, "btnPreview").PerformClick()
+                answers.AssertSaw("not a valid date")
                 Assert.Empty(Directory.GetFiles(output))
             Finally
                 CloseForm(screen)
