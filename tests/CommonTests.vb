@@ -73,6 +73,12 @@ Public Class CommonTests
         view.RemoveFilter()
         view.Sort = "Name DESC"
         Assert.Equal(New String() {"Carol", "Bob", "Alice", "Alice"}, view.Select(Function(p) p.Name).ToArray())
+
+        ' Names left empty sort first.
+        list(0).Name = Nothing
+        list(2).Name = Nothing
+        view.Sort = "Name"
+        Assert.Equal(New String() {Nothing, Nothing, "Alice", "Alice"}, view.Select(Function(p) p.Name).ToArray())
     End Sub
 
     <Fact>
