@@ -335,7 +335,7 @@ Public Class ucQuickConversionEditorDetail
                 Exit Sub
             End If
         Catch ex As Exception
-            ZALVALIXExceptionManager.LogAndShowError(String.Format(ex.Message, settingsFilePath),
+            ZALVALIXExceptionManager.LogAndShowError(ex.Message.Replace("{0}", settingsFilePath),
                                                  String.Empty)
         End Try
 
