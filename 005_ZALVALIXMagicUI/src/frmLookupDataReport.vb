@@ -261,7 +261,6 @@ Public Class frmLookupDataReport
         Dim _reader As XmlSerializer = New XmlSerializer(GetType(LookupReportItem))
         Dim _fileName As String
         Dim _lookupRptData As LookupReportItem = New LookupReportItem
-        Dim _textreader As String
 
         ' The file sits in the application base folder; WriteLookupDataToFile must use the same
         ' name for the choice to be restored.
@@ -271,8 +270,7 @@ Public Class frmLookupDataReport
             ' A missing file is reported and the default empty item returned; XML that fails to
             ' deserialize is ignored and also yields the empty item.
             If File.Exists(_fileName) Then
-                _textreader = File.ReadAllText(_fileName)
-                Dim ms As MemoryStream = New MemoryStream(System.Text.Encoding.UTF8.GetBytes(_textreader))
+                Dim ms As MemoryStream = New MemoryStream(File.ReadAllBytes(_fileName))
                 Try
                     Try
                         _lookupRptData = DirectCast(_reader.Deserialize(ms), LookupReportItem)
@@ -287,7 +285,7 @@ Public Class frmLookupDataReport
                 Return _lookupRptData
             End If
         Catch ex As Exception
-            ZALVALIXExceptionManager.LogAndShowError(String.Format(ex.Message, _fileName), String.Empty)
+            ZALVALIXExceptionManager.LogAndShowError(ex.Message.Replace("{0}", _fileName), String.Empty)
         End Try
         Return _lookupRptData
     End Function
