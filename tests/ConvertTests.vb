@@ -659,6 +659,13 @@ Public Class ConvertTests
         Dim config As New QuickConversionConfigMaster
         config.SetupList.Add(QuickSetup("Setup1", "Daily Payments", template, source, output))
         config.SetupList.Add(QuickSetup("Setup2", "Missing Template", "No Such Template", source, output))
+        ' A setup that leaves the definition file blank: its template's definition file is used.
+        SaveTextTemplate("Quick Report", SaveDefinition("quick-report"))
+        Dim report As String = Path.Combine(Root, "quick-report.txt")
+        File.WriteAllLines(report, {"REPORT OF PAYMENTS", String.Format("PAY {0,-13} {1,-3} {2,-8} {3,-6} {4,-10} {5,-3}", "1234567890USD", "USD", "100.50", "REF001", "JOHN TAN", "BEN")})
+        Dim reportOutput As String = Path.Combine(Root, "quick-report-out")
+        Directory.CreateDirectory(reportOutput)
+        config.SetupList.Add(QuickSetup("Setup4", "Report Payments", "Quick Report", report, reportOutput))
         WriteMagicXml(config)
         Using answers As New ModalAnswerer(Function(t) If(t.Contains("non-working day"), "Yes", ConvertAnswers(t)))
             ' COMMON users get this window at sign-in.
@@ -678,6 +685,9 @@ Public Class ConvertTests
                 Dim lines As String() = File.ReadAllLines(Path.Combine(output, "quick_payments.txt"))
                 Assert.Contains(lines, Function(l) l.Contains("1234567890USD") AndAlso l.Contains("100.50"))
                 Assert.Contains(lines, Function(l) l.Contains("2234567890USD") AndAlso l.Contains("250.00"))
+
+                Find(Of Button)(quick, "btnSetup4").PerformClick()
+                Assert.Contains(File.ReadAllLines(Path.Combine(reportOutput, "quick_payments.txt")), Function(l) l.Contains("1234567890USD") AndAlso l.Contains("JOHN TAN"))
             Finally
                 CloseForm(quick)
                 CloseForm(DefaultForm("frmPreview"))
