@@ -283,6 +283,7 @@ Public Class ucMasterTemplateNonFixedDetail
             Dim tb As TextBox = e.Control
 
             If MasterTemplateNonFixedDetailCollectionDataGridView.Columns(MasterTemplateNonFixedDetailCollectionDataGridView.CurrentCell.ColumnIndex).DataPropertyName = "DataLength" Then
+                RemoveHandler tb.KeyPress, AddressOf IntegerTextBox_KeyPress
                 AddHandler tb.KeyPress, AddressOf IntegerTextBox_KeyPress
             Else
                 RemoveHandler tb.KeyPress, AddressOf IntegerTextBox_KeyPress
@@ -484,7 +485,10 @@ Public Class ucMasterTemplateNonFixedDetail
         Catch ex As Exception
             ' Log the exception.
             ' Message box (Generic)
-            ZALVALIXExceptionManager.LogAndShowError("", "")
+            ZALVALIXExceptionManager.LogAndShowError("", ex.Message)
+            MasterTemplateNonFixedCollectionBindingSource.RaiseListChangedEvents = True
+            MasterTemplateNonFixedCollectionBindingSource.ResetBindings(False)
+            ContainerForm.ShowView()
 
         End Try
 
@@ -514,7 +518,10 @@ Public Class ucMasterTemplateNonFixedDetail
         Catch ex As Exception
             ' Log the exception.
             ' Message box (Generic)
-            ZALVALIXExceptionManager.LogAndShowError("", "")
+            ZALVALIXExceptionManager.LogAndShowError("", ex.Message)
+            MasterTemplateNonFixedCollectionBindingSource.RaiseListChangedEvents = True
+            MasterTemplateNonFixedCollectionBindingSource.ResetBindings(False)
+            ContainerForm.ShowView()
         End Try
 
     End Sub
@@ -542,7 +549,10 @@ Public Class ucMasterTemplateNonFixedDetail
         Catch ex As Exception
             ' Log the exception.
             ' Message box (Generic)
-            ZALVALIXExceptionManager.LogAndShowError("", "")
+            ZALVALIXExceptionManager.LogAndShowError("", ex.Message)
+            MasterTemplateNonFixedCollectionBindingSource.RaiseListChangedEvents = True
+            MasterTemplateNonFixedCollectionBindingSource.ResetBindings(False)
+            ContainerForm.ShowView()
 
         End Try
 
