@@ -504,11 +504,11 @@ Public Class frmExcel2DB
                 SetupDB(databaseConnectionString)
             Else
                 Dim strMagicDBPath As String = My.Settings.MagicDB & "\Excel2DB.sdf"
-                Dim engine As SqlCeEngine = New SqlCeEngine(databaseConnectionString)
-
-                If File.Exists(strMagicDBPath) Then
-                    EnsureVersion40(engine, strMagicDBPath)
-                End If
+                Using engine As SqlCeEngine = New SqlCeEngine(databaseConnectionString)
+                    If File.Exists(strMagicDBPath) Then
+                        EnsureVersion40(engine, strMagicDBPath)
+                    End If
+                End Using
             End If
 
             sqlceConn = New SqlCeConnection(databaseConnectionString)
