@@ -211,7 +211,12 @@ Partial Public Class ucCommonTemplateTextDetail
                 End If
 
                 _dataModel.IsDraft = False
-                _dataModel.SaveToFile2(Path.Combine(CommonTemplateTextFolder, txtCommonTemplateName.Text) & CommonTemplateFileExtension, OldFilePath)
+                Try
+                    _dataModel.SaveToFile2(Path.Combine(CommonTemplateTextFolder, txtCommonTemplateName.Text) & CommonTemplateFileExtension, OldFilePath)
+                Catch
+                    _dataModel.IsDraft = (OldFilePath <> "")
+                    Throw
+                End Try
                 If _isNew = True Then
                     Log_CreateCommonTemplate(frmLogin.GsUserName, Path.Combine(CommonTemplateTextFolder, txtCommonTemplateName.Text) & CommonTemplateFileExtension)
                 Else
@@ -319,6 +324,7 @@ Partial Public Class ucCommonTemplateTextDetail
         End If
 
 
+        Dim wasNew As Boolean = _isNew
         _dataModel.IsDraft = True
 
         _dataModel.ApplyEdit()
@@ -326,7 +332,13 @@ Partial Public Class ucCommonTemplateTextDetail
         _isNew = False ' Save as Draft= isnew always False 
 
         prepareForSave()
-        _dataModel.SaveToFile2(Path.Combine(CommonTemplateTextDraftFolder, txtCommonTemplateName.Text) & CommonTemplateFileExtension, OldFilePath)
+        Try
+            _dataModel.SaveToFile2(Path.Combine(CommonTemplateTextDraftFolder, txtCommonTemplateName.Text) & CommonTemplateFileExtension, OldFilePath)
+        Catch
+            _dataModel.IsDraft = (OldFilePath = "")
+            _isNew = wasNew
+            Throw
+        End Try
 
         MessageBox.Show(MsgReader.GetString("E10000044"), "Success", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
@@ -346,12 +358,12 @@ Partial Public Class ucCommonTemplateTextDetail
 
             If row = GridRow.Up Then
                 If grid.CurrentRow.Index = 0 Then Exit Sub
-                grid.Item(0, grid.CurrentRow.Index - 1).Selected = True
+                grid.CurrentCell = grid.Item(0, grid.CurrentRow.Index - 1)
             Else
                 ' Moving down stops when the next row is the last one. For example, with 5
                 ' rows and the current index at 3, 3 + 2 = 5, so nothing moves.
                 If grid.CurrentRow.Index + 2 = grid.Rows.Count Then Exit Sub
-                grid.Item(0, grid.CurrentRow.Index + 1).Selected = True
+                grid.CurrentCell = grid.Item(0, grid.CurrentRow.Index + 1)
             End If
 
             ' List-change events are off during the swap so the grid does not refresh halfway
