@@ -323,6 +323,14 @@ Public Class TemplateScreenTests
                 SelectRow(viewGrid, name & " Copy")
                 Click(view, "btnView")
                 Assert.Equal("Amount,Beneficiary Name", GridFields(grid))
+
+                ' A file that no longer loads is reported, and the list is shown again.
+                Click(detail, "btnCancel")
+                File.WriteAllText(MasterFile(MasterFolder, name & " Copy"), "broken")
+                SelectRow(viewGrid, name & " Copy")
+                Click(view, "btnEdit")
+                File.Delete(MasterFile(MasterFolder, name & " Copy"))
+                Assert.True(view.Visible, String.Join(" / ", answers.Seen))
             Finally
                 frm.Dispose()
             End Try
@@ -638,6 +646,28 @@ Public Class TemplateScreenTests
                 frm.Dispose()
             End Try
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub TextTemplate_EditShowsItsOtherSeparator()
+        Dim name As String = Unique("TO")
+        Dim template As New CommonTemplateTextDetail
+        template.CommonTemplateName = name
+        template.OutputTemplateName = MakeMasterTemplate("CWS", "Amount")
+        template.DelimiterCharacter = "Other"
+        template.OtherSeparator = "|"
+        template.SaveToFile2(Path.Combine(CommonTemplateModule.CommonTemplateTextFolder, name & HelperModule.GetCommonTemplateFileExtension))
+        Dim frm = OpenForm(Of frmCommonTemplateText)()
+        Try
+            Dim view As Control = Find(Of Control)(frm, "UcCommonTemplateTextView1")
+            Dim detail As Control = Find(Of Control)(frm, "UcCommonTemplateTextDetail1")
+            SelectRow(Member(Of DataGridView)(view, "dgvView"), name)
+            Click(view, "btnEdit")
+            Assert.Equal("|", Find(Of TextBox)(detail, "txtOtherDelimiter").Text)
+            Assert.Equal("|", Member(Of CommonTemplateTextDetail)(detail, "_dataModel").OtherSeparator)
+        Finally
+            frm.Dispose()
+        End Try
     End Sub
 
     <Fact>
