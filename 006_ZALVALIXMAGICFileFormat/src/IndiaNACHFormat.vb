@@ -381,9 +381,9 @@ Public Class IndiaNACHFormat
                 _PreviewTable.Rows(0)("File Type-D") = "DBT1"
             End If
         Catch arithEx As ArithmeticException
-            Throw New MagicException(String.Format(MsgReader.GetString("E09030180"), "Record ", liRecCount + 1, "Transaction Amount"))
+            Throw New MagicException(String.Format(MsgReader.GetString("E09030180"), "Record ", liRecCount, "Transaction Amount"))
         Catch formEx As FormatException
-            Throw New MagicException(String.Format(MsgReader.GetString("E09030190"), "Record ", liRecCount + 1, "Transaction Amount"))
+            Throw New MagicException(String.Format(MsgReader.GetString("E09030190"), "Record ", liRecCount, "Transaction Amount"))
         Catch ex As Exception
             Throw New Exception("Error on generating records : " & ex.Message.ToString)
         End Try
@@ -450,9 +450,9 @@ Public Class IndiaNACHFormat
                 _PreviewTable.Rows(0)("Credit Type") = "1"
             End If
         Catch arithEx As ArithmeticException
-            Throw New MagicException(String.Format(MsgReader.GetString("E09030180"), "Record ", liRecCount + 1, "Transaction Amount"))
+            Throw New MagicException(String.Format(MsgReader.GetString("E09030180"), "Record ", liRecCount, "Transaction Amount"))
         Catch formEx As FormatException
-            Throw New MagicException(String.Format(MsgReader.GetString("E09030190"), "Record ", liRecCount + 1, "Transaction Amount"))
+            Throw New MagicException(String.Format(MsgReader.GetString("E09030190"), "Record ", liRecCount, "Transaction Amount"))
         Catch ex As Exception
             Throw New Exception("Error on generating records : " & ex.Message.ToString)
         End Try
@@ -1224,6 +1224,7 @@ Public Class IndiaNACHFormat
         oProcess.WaitForExit()
 
         If (oProcess.ExitCode <> 0) Then
+            oProcess.Dispose()
             Throw New System.Exception("Failed to encrypt normal file!")
         End If
         oProcess.Close()
@@ -1244,6 +1245,7 @@ Public Class IndiaNACHFormat
         oProcess.WaitForExit()
 
         If (oProcess.ExitCode <> 0) Then
+            oProcess.Dispose()
             Throw New System.Exception("Failed to encrypt normal file!")
         End If
         oProcess.Close()
@@ -1344,12 +1346,12 @@ Public Class IndiaNACHFormat
                 For Each dr As DataRow In _PreviewTable.Rows
                     liRecCounter += 1
                     If dr("Transaction Amount") Is Nothing Then
-                        Throw New MagicException(String.Format(MsgReader.GetString("E09030200"), "Record ", liRecCounter + 1, "Transaction Amount"))
+                        Throw New MagicException(String.Format(MsgReader.GetString("E09030200"), "Record ", liRecCounter, "Transaction Amount"))
                     End If
                     Dim lsTransAmountTmp As String = dr("Transaction Amount").ToString()
                     Dim liTramsAmount As Decimal = Nothing
                     If Decimal.TryParse(lsTransAmountTmp, liTramsAmount) = False Then
-                        Throw New MagicException(String.Format(MsgReader.GetString("E09030020"), "Record ", liRecCounter + 1, "Transaction Amount"))
+                        Throw New MagicException(String.Format(MsgReader.GetString("E09030020"), "Record ", liRecCounter, "Transaction Amount"))
                     End If
                     ' Here only Invoice Amount and Net Amount decide. Any non-blank value, "0"
                     ' included, marks the row as invoiced.
@@ -1679,18 +1681,20 @@ Public Class IndiaNACHFormat
             lsIndiaNACHFTOutputFile += IIf(lsIndiaNACHFTOutputFile = "", "", ",") & OutputFileName
 
             If objMasterTemplate.EncryptCustomerOutputFile = True Then
-                If _PreviewTable.Rows(0)("Confidential Flag").ToString = "0" Then
+                Try
+                    If _PreviewTable.Rows(0)("Confidential Flag").ToString = "0" Then
 
-                    EncryptNormalOutput(GnuPG147, lsTempFile, OutputFileName)
+                        EncryptNormalOutput(GnuPG147, lsTempFile, OutputFileName)
 
-                ElseIf _PreviewTable.Rows(0)("Confidential Flag").ToString = "1" Then
-                    EncryptConfOutput(GnuPG147, lsTempFile, OutputFileName)
-                End If
-
-                fi = New FileInfo(lsTempFile)
-                If fi.Exists Then
-                    fi.Delete()
-                End If
+                    ElseIf _PreviewTable.Rows(0)("Confidential Flag").ToString = "1" Then
+                        EncryptConfOutput(GnuPG147, lsTempFile, OutputFileName)
+                    End If
+                Finally
+                    fi = New FileInfo(lsTempFile)
+                    If fi.Exists Then
+                        fi.Delete()
+                    End If
+                End Try
             End If
         End If
     End Sub
@@ -1992,18 +1996,20 @@ Public Class IndiaNACHFormat
                         If SaveTextToFile(lsInvRecord, lsTempFile) Then
                             lsIndiaNACHFTOutputFile += IIf(lsIndiaNACHFTOutputFile = "", "", ",") & OutputFileName
                             If objMasterTemplate.EncryptCustomerOutputFile = True Then
-                                If _PreviewTable.Rows(0)("Confidential Flag").ToString = "0" Then
-                                    EncryptNormalOutput(GnuPG147, lsTempFile, OutputFileName)
+                                Try
+                                    If _PreviewTable.Rows(0)("Confidential Flag").ToString = "0" Then
+                                        EncryptNormalOutput(GnuPG147, lsTempFile, OutputFileName)
 
-                                ElseIf _PreviewTable.Rows(0)("Confidential Flag").ToString = "1" Then
-                                    EncryptConfOutput(GnuPG147, lsTempFile, OutputFileName)
+                                    ElseIf _PreviewTable.Rows(0)("Confidential Flag").ToString = "1" Then
+                                        EncryptConfOutput(GnuPG147, lsTempFile, OutputFileName)
 
-                                End If
-
-                                fi = New FileInfo(lsTempFile)
-                                If fi.Exists Then
-                                    fi.Delete()
-                                End If
+                                    End If
+                                Finally
+                                    fi = New FileInfo(lsTempFile)
+                                    If fi.Exists Then
+                                        fi.Delete()
+                                    End If
+                                End Try
 
                             End If
                         End If
