@@ -348,6 +348,7 @@ Public MustInherit Class iRTMSFormat
                         Next
 
                         amount = 0
+                        Dim firstRow As DataRow = _consolidatedDataView(0).Row
                         For Each drv As DataRowView In _consolidatedDataView
                             ' Flips the sign on the source rows themselves, so _PreviewTable
                             ' is changed even before it is replaced.
@@ -357,7 +358,7 @@ Public MustInherit Class iRTMSFormat
                             If Me.IsCheckedSumAmount Then
                                 amount += Convert.ToDecimal(drv(_amountFieldName).ToString)
                             Else
-                                amount = Convert.ToDecimal(_consolidatedDataView(0)(_amountFieldName).ToString)
+                                amount = Convert.ToDecimal(firstRow(_amountFieldName).ToString)
                             End If
 
                             For i As Integer = 0 To strReferenceFields.GetUpperBound(0)
@@ -369,11 +370,11 @@ Public MustInherit Class iRTMSFormat
 
                         Dim drTemp As DataRow = _consolidatedData.NewRow()
                         ' The total is also written back into the group's first source row.
-                        _consolidatedDataView(0)(_amountFieldName) = amount.ToString
+                        firstRow(_amountFieldName) = amount.ToString
                         ' Only TblBankFields keys are copied, so other columns of the
                         ' consolidated row stay empty.
                         For Each dcKey As String In TblBankFields.Keys
-                            drTemp(dcKey) = _consolidatedDataView(0)(dcKey)
+                            drTemp(dcKey) = firstRow(dcKey)
                             drTemp(_amountFieldName) = amount.ToString
                         Next
 
@@ -528,13 +529,15 @@ Public MustInherit Class iRTMSFormat
         ' The whole output, advice text included, is written in upper case.
         If SaveTextToFile(UCase(TempOutput), TempOutputFile) Then
             If objMasterTemplate.EncryptCustomerOutputFile Then
-                ' The plain temporary file is deleted only after encryption returns.
-                EncryptNormalOutput(GIROENGnu147, TempOutputFile, OutputFileName)
-
-                Dim fiTemp As New FileInfo(TempOutputFile)
-                If fiTemp.Exists Then
-                    fiTemp.Delete()
-                End If
+                ' The plain temporary file is deleted whether or not encryption succeeds.
+                Try
+                    EncryptNormalOutput(GIROENGnu147, TempOutputFile, OutputFileName)
+                Finally
+                    Dim fiTemp As New FileInfo(TempOutputFile)
+                    If fiTemp.Exists Then
+                        fiTemp.Delete()
+                    End If
+                End Try
 
             End If
 
@@ -591,6 +594,7 @@ Public MustInherit Class iRTMSFormat
 
         p.WaitForExit()
         If (p.ExitCode <> 0) Then
+            p.Dispose()
             Throw New Exception("Failed to encrypt normal file!")
         Else
 
