@@ -572,6 +572,7 @@ Public Class iFTSFormat : Inherits BaseFileFormat
                         End If
                     Next
                     _TotalAmount = 0
+                    Dim firstRow As DataRow = _consolidatedDataView.Item(0).Row
                     For Each drRowView As DataRowView In _consolidatedDataView
                         If _isNegativePaymentOption Then
                             ' Negates the source rows in place before summing, so rows of 100 and
@@ -591,11 +592,11 @@ Public Class iFTSFormat : Inherits BaseFileFormat
                     Next
                     drSummedData = _consolidatedData.NewRow
                     ' Also writes the total into the group's first source row.
-                    _consolidatedDataView.Item(0).Item(_amountFieldName) = _TotalAmount.ToString
+                    firstRow.Item(_amountFieldName) = _TotalAmount.ToString
                     For Each key As String In Me.TblBankFields.Keys
                         ' Fields that are neither grouped nor referenced take the first row's
                         ' values.
-                        drSummedData.Item(key) = _consolidatedDataView.Item(0).Item(key)
+                        drSummedData.Item(key) = firstRow.Item(key)
                         drSummedData(_amountFieldName) = _TotalAmount.ToString
                     Next
 
