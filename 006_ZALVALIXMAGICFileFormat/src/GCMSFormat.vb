@@ -1138,6 +1138,7 @@ Public Class GCMSFormat
                     ' _consolidatedDataView is the preview table's own DefaultView. Filtering
                     ' selects preview rows, and writes through the view change those rows.
                     _consolidatedDataView.RowFilter = itm
+                    Dim firstRow As DataRow = _consolidatedDataView(0).Row
                     If _consolidatedDataView.Count > 0 Then
                         For i As Integer = 0 To _strReferenceFields.GetUpperBound(0)
                             If _strReferenceFields(i, 1) <> "" Then
@@ -1170,13 +1171,13 @@ Public Class GCMSFormat
                     _newrow = _consolidatedData.NewRow
                     ' The total is also written into the first preview row of the group, which
                     ' is the row the new row copies from.
-                    _consolidatedDataView(0)(_amountFieldName) = decAmount.ToString
+                    firstRow(_amountFieldName) = decAmount.ToString
 
                     For Each field As String In TblBankFields.Keys
 
                         ' Every field is taken from the first row of the group, except the
                         ' amount. For group-by fields all rows of the group agree.
-                        _newrow(field) = _consolidatedDataView(0)(field)
+                        _newrow(field) = firstRow(field)
                         _newrow(_amountFieldName) = decAmount.ToString
                         If Not (_newrow(_amountFieldName).ToString() = String.Empty) Then
                             Select Case _newrow("Currency").ToString.ToUpper
