@@ -229,6 +229,39 @@ Public Class FileFormatTests
         Assert.Equal("7999-999            000001505000000150500000000000                        000001" & Space(40), lines(2))
     End Sub
 
+    Private Const CWS2Fields As String = "Record Type-H:1!HN|Total No. of Checks-H:5!HN|Total Check Amount-H:15!HN|Total Invoice Amount-H:15!HN|Total Taxable Amount-H:15!HN|Total Tax Amount-H:15!HN|" & _
+        "Record Type-D:1|Payee Name:60|Beneficiary Name:60|Zip Code:10|Contact Person:35|Address1:35|Address2:35|Address3:35|Pickup Location Code:10|Telephone No.:20|Mobile No.:20|TIN:15|" & _
+        "Check Amount:15|Total Invoice Amount:15|Total Invoice Data Record:5|Invoice Line Limit:5!N|File Split Index:5!N|Consolidate Field:35!N|" & _
+        "Invoice No.:20|Invoice Date:8@DDMMYYYY|Invoice Amount:15|Taxable Amount:15|ATC Code:5|Tax Amount:15|" & _
+        "Record Type-T:1!TN|Total No. of Checks-T:5!TN|Total Check Amount-T:15!TN|Total Invoice Amount-T:15!TN|Total Taxable Amount-T:15!TN|Total Tax Amount-T:15!TN"
+
+    <Fact>
+    Public Sub CWS2_ConsolidatedPreviewAndGenerateFile_WritesEachCheckWithItsInvoices()
+        Dim alpha As String() = {"D;ALPHA;ALPHA;;;;;;;;;;150.50;150.50;2", "I1;01122026;100.00;0.00;;0.0000", "I3;02122026;50.50;0.00;;0.0000"}
+        Dim beta As String() = {"D;BETA;BETA;;;;;;;;;;20.00;20.00;1", "I2;01122026;20.00;0.00;;0.0000"}
+        Dim cws2File As Func(Of Integer, String, IEnumerable(Of String), String()) = _
+            Function(checks, total, details) {String.Format("H;{0};{1};{1};00.00;00.0000", checks, total)}.Concat(details).Concat({String.Format("T;{0};{1};{1};00.00;00.0000", checks, total)}).ToArray
+        ' A blank File Split Index writes one file; 1 writes one check a file, with its own totals.
+        For Each split As String In New String() {"", "1"}
+            Dim t As Template = Build("CWS2", False, CWS2Fields.Replace("File Split Index:5!N", "File Split Index:5!N=" & split))
+            Dim preview As BaseFileFormat = RunPreview(t, _
+                "Payee Name=ALPHA;Beneficiary Name=ALPHA;Invoice No.=I1;Invoice Date=01122026;Invoice Amount=100.00;Taxable Amount=0;Tax Amount=0", _
+                "Payee Name=BETA;Beneficiary Name=BETA;Invoice No.=I2;Invoice Date=01122026;Invoice Amount=20.00;Taxable Amount=0;Tax Amount=0", _
+                "Payee Name=ALPHA;Beneficiary Name=ALPHA;Invoice No.=I3;Invoice Date=02122026;Invoice Amount=50.50;Taxable Amount=0;Tax Amount=0")
+            Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+            Convert(t)
+            preview.IsCheckedSumAmount = True
+            preview.GenerateConsolidatedData(New List(Of String) From {"Payee Name"}, New List(Of String), New List(Of String))
+            Dim lines As String() = Generate(t, False)
+            If split = "" Then
+                Assert.Equal(cws2File(2, "170.50", alpha.Concat(beta)), lines)
+            Else
+                Assert.Equal(cws2File(1, "150.50", alpha), File.ReadAllLines(Path.Combine(_folder, "output_1.txt")))
+                Assert.Equal(cws2File(1, "20.00", beta), File.ReadAllLines(Path.Combine(_folder, "output_2.txt")))
+            End If
+        Next
+    End Sub
+
     Private Const GCMSPlusFields As String = "Settlement Account No:20*|Value Date:8*@DDMMYYYY|Customer Reference:16|Payment Type/Sector Selection:15*|Currency:3*=USD,SGD|Remittance Amount:15*|Exchange Method:3|Forward Contract Number:16|" & _
         "Intermediary Bank/Branch/Address:140|Intermediary Bank Master Code:11|Beneficiary Bank/Branch/Address:140|Beneficiary Bank Master Code:11|Beneficiary Account No:34*|Beneficiary Name/Address:140*|Message To Beneficiary:140|" & _
         "Purpose of Remittance:35|Information To Remitting Bank:140|Bank Charges:3*=OUR,BEN,SHA|Charges Account Number:20|IBAN Flag:1|Option 1:35|Option 2:35|Option 3:35|Option 4:35|Option 5:35|Option 6:35|Option 7:35|Option 8:35|Option 9:35|Option 10:35|" & _
