@@ -201,13 +201,18 @@ Public Class FileFormatTests
                                                 "Reference ID (I):20|Invoice No.:20|Invoice Date:8@DDMMYYYY|Invoice Amount:15|" & _
                                                 "Record Type (T):1!TN|Customer Code (T):10!TN|Total No. of Checks (T):5!TN|Total Check Amount (T):15!TN|Consolidate Field:35!N")
         Dim preview As BaseFileFormat = RunPreview(t, _
-            "Customer Code (H)=C001;Beneficiary Code=B1;Payee Name=ALPHA;Invoice No.=I1;Invoice Date=01122026;Invoice Amount=100.00", _
-            "Customer Code (H)=C001;Beneficiary Code=B2;Payee Name=BETA;Invoice No.=I2;Invoice Date=01122026;Invoice Amount=20.00", _
-            "Customer Code (H)=C001;Beneficiary Code=B1;Payee Name=ALPHA;Invoice No.=I3;Invoice Date=02122026;Invoice Amount=50.50")
+            "Customer Code (H)=C001;Beneficiary Code=B1;Payee Name=ALPHA;Invoice No.=I1;Invoice Date=01122026;Invoice Amount=100.00;Consolidate Field=X", _
+            "Customer Code (H)=C001;Beneficiary Code=B2;Payee Name=BETA;Invoice No.=I2;Invoice Date=01122026;Invoice Amount=20.00;Consolidate Field=X", _
+            "Customer Code (H)=C001;Beneficiary Code=B1;Payee Name=ALPHA;Invoice No.=I3;Invoice Date=02122026;Invoice Amount=50.50;Consolidate Field=Y")
         Dim rows As DataRowCollection = preview.PreviewDataTable.Rows
         Assert.Equal("2", rows(0)("Total No. of Checks (H)").ToString.Trim)
         Assert.Equal(170.5D, CDec(rows(0)("Total Check Amount (H)")))
         Assert.Equal(New Decimal() {150.5D, 150.5D, 20D}, New Decimal() {CDec(rows(0)("Check Amount")), CDec(rows(1)("Check Amount")), CDec(rows(2)("Check Amount"))})
+        ' Consolidated by Beneficiary Code and Consolidate Field, ALPHA's two invoices are two cheques.
+        preview.PaymentOption = "+"
+        preview.GenerateConsolidatedData(New List(Of String) From {"Beneficiary Code", "Consolidate Field"}, New List(Of String), New List(Of String))
+        rows = preview.PreviewDataTable.Rows
+        Assert.Equal(3, rows.Cast(Of DataRow).Select(Function(r) r("Reference ID (D)").ToString).Distinct.Count)
     End Sub
 
     Private Const EPSFields As String = "Record Type H:1!HN|Blank Field H1:17!HN|Reel Sequence:2!HN|Financial Institution:3!HN|Blank Field H2:7!HN|Customer Name:26*!HN|APCA ID:6*!HN|Description of file:12*!HN|Value Date:6*!HN@DDMMYY|Blank Field H3:40!HN|" & _
