@@ -402,7 +402,7 @@ Partial Public Class GCMSPlusISOFormat
                         AddValidationError("Forward Contract No.", _PreviewTable.Columns("Forward Contract No.").Ordinal + 1, String.Format("Record: {0} 'Forward Contract No.' must be filled when 'Exchange method' is 'AGRD'.", intMappedRowNum + 1), intMappedRowNum + 1, True)
                     End If
 
-                    If _PreviewTable.Columns("Option 8").ToString.Equals(_PreviewTable.Columns("Currency").ToString, StringComparison.InvariantCultureIgnoreCase) Then
+                    If row.Item("Option 8").ToString.Equals(row.Item("Currency").ToString, StringComparison.InvariantCultureIgnoreCase) Then
                         If row.Item("Exchange Method").ToString() <> "" Then ' Exchange Control
                             Dim objError As New FileFormatError()
                             objError.ColumnName = "Exchange Method"
@@ -833,13 +833,13 @@ Partial Public Class GCMSPlusISOFormat
                 End If
 
                 ' The first branch needs International (or Domestic in Australia, Thailand,
-                ' New Zealand) with name, address, city and country all filled. Every other
-                ' row goes to the Else, including such rows with one of those four blank.
+                ' New Zealand) with any of name, address, city and country filled. Every other
+                ' row goes to the Else.
                 If (blnInternational OrElse (blnBookTransfer AndAlso (blnIsAustralia OrElse blnIsThailand OrElse blnIsNewZealand))) _
-                AndAlso Not String.IsNullOrEmpty(row.Item("Ultimate Debtor Name").ToString.Trim()) _
-                AndAlso Not String.IsNullOrEmpty(row.Item("Ultimate Debtor Address / Street Name").ToString.Trim()) _
-                AndAlso Not String.IsNullOrEmpty(row.Item("Ultimate Debtor City / Town Name").ToString.Trim()) _
-                AndAlso Not String.IsNullOrEmpty(row.Item("Ultimate Debtor Country").ToString.Trim()) Then
+                AndAlso (Not String.IsNullOrEmpty(row.Item("Ultimate Debtor Name").ToString.Trim()) _
+                OrElse Not String.IsNullOrEmpty(row.Item("Ultimate Debtor Address / Street Name").ToString.Trim()) _
+                OrElse Not String.IsNullOrEmpty(row.Item("Ultimate Debtor City / Town Name").ToString.Trim()) _
+                OrElse Not String.IsNullOrEmpty(row.Item("Ultimate Debtor Country").ToString.Trim())) Then
                     If String.IsNullOrEmpty(row.Item("Ultimate Debtor Name").ToString.Trim()) OrElse String.IsNullOrEmpty(row.Item("Ultimate Debtor City / Town Name").ToString.Trim()) OrElse String.IsNullOrEmpty(row.Item("Ultimate Debtor Country").ToString.Trim()) Then
                         AddValidationError("Ultimate Debtor Name", _PreviewTable.Columns("Ultimate Debtor Name").Ordinal + 1, String.Format("Record: {0} Field: '{1}' As Debtor fields has been entered, Ultimate debtor name, City and Country should not be left blank", intMappedRowNum + 1, "Ultimate Debtor Name"), intMappedRowNum + 1, True)
                     End If
@@ -1134,12 +1134,12 @@ Partial Public Class GCMSPlusISOFormat
                         AddValidationError("Email Address", _PreviewTable.Columns("Email Address").Ordinal + 1, String.Format("Record: {0} Field: '{1}' should not include more than two email addresses.", intMappedRowNum + 1, "Email Address"), intMappedRowNum + 1, True)
                     End If
 
-                    ' When any separator is present, entries are split on ";" and each entry
-                    ' is tested on its own. A trailing ";" leaves an empty entry that fails
+                    ' When any separator is present, entries are split on ";" and "," and each
+                    ' entry is tested on its own. A trailing ";" leaves an empty entry that fails
                     ' the pattern. The loop stops at the first failing entry, so the field
                     ' gets at most one format error.
                     If (row.Item("Email Address").ToString.Split(";").Length > 1 Or row.Item("Email Address").ToString.Split(",").Length > 1) Then
-                        strEmailArray = row.Item("Email Address").ToString.Split(";")
+                        strEmailArray = row.Item("Email Address").ToString.Split(New Char() {";"c, ","c})
                         For i = 0 To strEmailArray.Length - 1
                             If GCMSPLUSISOCOUNTRY = "MYANMAR" Then
                                 If Not objRegWellformedAddress.IsMatch(strEmailArray(i)) OrElse strEmailArray(i).IndexOf("@@") > 0 Then
@@ -1200,7 +1200,7 @@ Partial Public Class GCMSPlusISOFormat
                     End If
 
                     If (row.Item("Option 9").ToString.Split(";").Length > 1 Or row.Item("Option 9").ToString.Split(",").Length > 1) Then
-                        strEmailArray = row.Item("Option 9").ToString.Split(";")
+                        strEmailArray = row.Item("Option 9").ToString.Split(New Char() {";"c, ","c})
                         For i = 0 To strEmailArray.Length - 1
                             If GCMSPLUSISOCOUNTRY = "MYANMAR" Then
                                 If Not objRegWellformedAddress.IsMatch(strEmailArray(i)) OrElse strEmailArray(i).IndexOf("@@") > 0 Then
