@@ -1120,12 +1120,12 @@ Partial Public Class GCMSPlusFormat
                         AddValidationError("Option 9", _PreviewTable.Columns("Option 9").Ordinal + 1, String.Format("Record: {0} Field: '{1}' should not include more than two email addresses.", intRecordNo + 1, "Option 9"), intRecordNo + 1, True)
                     End If
 
-                    ' Only ';' splits the list for checking, so addresses joined by ',' are
-                    ' matched as one string against the unanchored pattern. The loop stops at
-                    ' the first bad entry, giving at most one error per row. An empty part,
-                    ' such as after a trailing ';', fails the pattern.
+                    ' Both ';' and ',' split the list for checking, and each address is matched
+                    ' on its own. The loop stops at the first bad entry, giving at most one
+                    ' error per row. An empty part, such as after a trailing ';', fails the
+                    ' pattern.
                     If ((dtRow.Item("Option 9").ToString().Split(";")).Length > 1) Or ((dtRow.Item("Option 9").ToString().Split(",")).Length > 1) Then
-                        aryEmail = dtRow.Item("Option 9").ToString().Split(";")
+                        aryEmail = dtRow.Item("Option 9").ToString().Split(New Char() {";"c, ","c})
                         For i As Integer = 0 To aryEmail.Length - 1
                             If (HelperModule.GCMSPLUSCOUNTRY = "MYANMAR") Then
                                 'Validate for multiple email with validation
