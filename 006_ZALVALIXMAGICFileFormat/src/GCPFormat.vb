@@ -993,9 +993,9 @@ Public Class GCPFormat
             Dim reBankCode As New Regex("[^0-9\-]", RegexOptions.Compiled)
             Dim reNonAlNum As New Regex("[^a-zA-Z0-9]", RegexOptions.Compiled)
             Dim reNonAlNumWithHyphen As New Regex("[^a-zA-Z0-9\-]", RegexOptions.Compiled)
-            Dim rxEmailValidator As New Regex("^([A-Za-z0-9_.\-]{1}([0-9A-Za-z_.\-]*))(@)([0-9A-Za-z_.\-]+)(.)([A-Za-z])$", RegexOptions.Compiled)
+            Dim rxEmailValidator As New Regex("^([A-Za-z0-9_.\-]{1}([0-9A-Za-z_.\-]*))(@)([0-9A-Za-z_.\-]+)(\.)([A-Za-z]+)$", RegexOptions.Compiled)
             ''Allow & # ! | ~ ^ / = ? $ + { % \} this characters in email also
-            Dim rxEmailValidator1 As New Regex("^([A-Za-z0-9_.&#!|~^/=?$+{%\}\-]{1}([0-9A-Za-z_!&+{#|~^/=?\}$%.\-]*))(@)([0-9A-Za-z_!&+{#=?|~^/\}$%.\-]+)(.)([A-Za-z])$", RegexOptions.Compiled)
+            Dim rxEmailValidator1 As New Regex("^([A-Za-z0-9_.&#!|~^/=?$+{%\}\-]{1}([0-9A-Za-z_!&+{#|~^/=?\}$%.\-]*))(@)([0-9A-Za-z_!&+{#=?|~^/\}$%.\-]+)(\.)([A-Za-z]+)$", RegexOptions.Compiled)
 
             For Each row As DataRow In _PreviewTable.Rows
 
@@ -2113,6 +2113,7 @@ Public Class GCPFormat
 
         ' A non-zero exit code from gpg raises an exception, which stops GenerateFile.
         If Not objProcess.ExitCode = 0 Then
+            objProcess.Dispose()
             Throw New Exception("Failed to encrypt normal file!")
         End If
         objProcess.Close()
@@ -2346,16 +2347,19 @@ Public Class GCPFormat
                     _outputFile = IIf(filenames = 1, _outputFile.Remove(_outputFile.Length - 4), _outputFile.Remove(_outputFile.Length - 6)) & "_" & filenames.ToString & ".txt"
                     If CurrentMasterTemplate.EncryptCustomerOutputFile Then
                         ' The plain text is written to "<name>_tmp.txt" and encrypted into the
-                        ' final name. The temporary file is deleted only after encryption returns.
+                        ' final name. The temporary file is deleted once encryption has finished,
+                        ' also when it fails.
                         Dim OutputFile As String = _outputFile.Substring(0, _outputFile.LastIndexOf(".")) & "_tmp.txt"
                         If SaveTextToFile(strOutput, OutputFile) Then
-                            EncryptNormalOutput(IIf(GCPCOUNTRY.Equals("INDIA", StringComparison.CurrentCultureIgnoreCase), BaseFileFormat.GnuPG147, BaseFileFormat.GIROENGnu147), OutputFile, _outputFile, GCPCOUNTRY)
-
-                            'Delete temp file
-                            Dim fiOriginalFile As New FileInfo(OutputFile)
-                            If fiOriginalFile.Exists Then
-                                fiOriginalFile.Delete()
-                            End If
+                            Try
+                                EncryptNormalOutput(IIf(GCPCOUNTRY.Equals("INDIA", StringComparison.CurrentCultureIgnoreCase), BaseFileFormat.GnuPG147, BaseFileFormat.GIROENGnu147), OutputFile, _outputFile, GCPCOUNTRY)
+                            Finally
+                                'Delete temp file
+                                Dim fiOriginalFile As New FileInfo(OutputFile)
+                                If fiOriginalFile.Exists Then
+                                    fiOriginalFile.Delete()
+                                End If
+                            End Try
 
                         End If
                     Else
@@ -2389,13 +2393,15 @@ Public Class GCPFormat
             If CurrentMasterTemplate.EncryptCustomerOutputFile Then
                 Dim OutputFile As String = _outputFile.Substring(0, _outputFile.LastIndexOf(".")) & "_tmp.txt"
                 If SaveTextToFile(strOutput, OutputFile) Then
-                    EncryptNormalOutput(IIf(GCPCOUNTRY.Equals("INDIA", StringComparison.CurrentCultureIgnoreCase), BaseFileFormat.GnuPG147, BaseFileFormat.GIROENGnu147), OutputFile, _outputFile, GCPCOUNTRY)
-
-                    'Delete temp file
-                    Dim fiOriginalFile As New FileInfo(OutputFile)
-                    If fiOriginalFile.Exists Then
-                        fiOriginalFile.Delete()
-                    End If
+                    Try
+                        EncryptNormalOutput(IIf(GCPCOUNTRY.Equals("INDIA", StringComparison.CurrentCultureIgnoreCase), BaseFileFormat.GnuPG147, BaseFileFormat.GIROENGnu147), OutputFile, _outputFile, GCPCOUNTRY)
+                    Finally
+                        'Delete temp file
+                        Dim fiOriginalFile As New FileInfo(OutputFile)
+                        If fiOriginalFile.Exists Then
+                            fiOriginalFile.Delete()
+                        End If
+                    End Try
 
                 End If
             Else
@@ -2552,6 +2558,7 @@ Public Class GCPFormat
                 'Filter Data for each Dimension
                 _consolidatedDataView.RowFilter = String.Empty
                 _consolidatedDataView.RowFilter = dimValue
+                Dim firstRow As DataRow = _consolidatedDataView(0).Row
 
                 If _consolidatedDataView.Count > 0 Then
 
@@ -2587,9 +2594,9 @@ Public Class GCPFormat
                 ' The group total is written back into the first source row. All bank fields are
                 ' then copied from that row, so fields that are neither group-by nor reference
                 ' fields take the first row's value.
-                _consolidatedDataView(0).Item(_amountFieldName) = totalAmt.ToString
+                firstRow.Item(_amountFieldName) = totalAmt.ToString
                 For Each fieldName As String In TblBankFields.Keys
-                    drNew.Item(fieldName) = _consolidatedDataView(0).Item(fieldName)
+                    drNew.Item(fieldName) = firstRow.Item(fieldName)
                     drNew(_amountFieldName) = totalAmt.ToString
 
 
