@@ -21,10 +21,10 @@ Partial Public Class GCPInvoiceFormat
         ' means the value is rejected.
         Dim rDebitAccNo As New Regex("[^a-zA-Z0-9]", RegexOptions.Compiled)
         ' Anchored at both ends. It takes a run of letters, digits, underscore, dot or hyphen,
-        ' then one '@', then a domain of the same characters, then any one character and a
-        ' final letter. Spaces, commas and semicolons never match, so list separators must be
+        ' then one '@', then a domain of the same characters, then a dot and a run of
+        ' letters. Spaces, commas and semicolons never match, so list separators must be
         ' split off before testing.
-        Dim rEmail As New Regex("^([A-Za-z0-9_.\-]{1}([0-9A-Za-z_.\-]*))(@)([0-9A-Za-z_.\-]+)(.)([A-Za-z])$", RegexOptions.Compiled)
+        Dim rEmail As New Regex("^([A-Za-z0-9_.\-]{1}([0-9A-Za-z_.\-]*))(@)([0-9A-Za-z_.\-]+)(\.)([A-Za-z]+)$", RegexOptions.Compiled)
         ' _valueDate is read by the range and holiday checks, so both sit inside this branch
         ' and are skipped when the date cannot be parsed.
         If IsDateDataType(_previewRecord("Value Date").ToString(), "", TblBankFields("Value Date").DateFormat, _valueDate, True) Then
