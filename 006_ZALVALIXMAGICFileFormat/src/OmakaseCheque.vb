@@ -1681,12 +1681,15 @@ Public Class OmakaseCheque
 
                                 If objMasterNonFixed.EncryptCustomerOutputFile Then
                                     'encrypt output file
-                                    EncryptNormalOutput(BaseFileFormat.GnuPG147, FilePath, OutputFileName)
-                                    file = New FileInfo(FilePath)
-                                    If file.Exists Then
-                                        'Delete the temporary file
-                                        file.Delete()
-                                    End If
+                                    Try
+                                        EncryptNormalOutput(BaseFileFormat.GnuPG147, FilePath, OutputFileName)
+                                    Finally
+                                        file = New FileInfo(FilePath)
+                                        If file.Exists Then
+                                            'Delete the temporary file
+                                            file.Delete()
+                                        End If
+                                    End Try
                                 End If
                             End If
 
@@ -1742,12 +1745,15 @@ Public Class OmakaseCheque
 
                             If objMasterNonFixed.EncryptCustomerOutputFile Then
                                 'encrypt output file
-                                EncryptNormalOutput(BaseFileFormat.GnuPG147, FilePath, OutputFileName)
-                                file = New FileInfo(FilePath)
-                                If file.Exists Then
-                                    'Delete the temporary file
-                                    file.Delete()
-                                End If
+                                Try
+                                    EncryptNormalOutput(BaseFileFormat.GnuPG147, FilePath, OutputFileName)
+                                Finally
+                                    file = New FileInfo(FilePath)
+                                    If file.Exists Then
+                                        'Delete the temporary file
+                                        file.Delete()
+                                    End If
+                                End Try
                             End If
                         End If
 
@@ -1797,6 +1803,7 @@ Public Class OmakaseCheque
         objProcess.WaitForExit()
 
         If objProcess.ExitCode <> 0 Then
+            objProcess.Dispose()
             Throw New System.Exception("Failed to encrypt normal file!")
 
         End If
