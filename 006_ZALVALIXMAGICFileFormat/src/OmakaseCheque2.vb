@@ -1958,13 +1958,15 @@ Public Class OmakaseCheque2
                             If SaveTextToFile(outputBuilder, argOutputFile) Then
                                 sTmp += IIf(sTmp = "", "", ",") & OutputFileName
                                 If objMaster.EncryptCustomerOutputFile Then
-                                    EncryptNormalOutput(GnuPG147, argOutputFile, OutputFileName)
-
-                                    ' remove tmp file
-                                    fi = New FileInfo(argOutputFile)
-                                    If fi.Exists Then
-                                        fi.Delete()
-                                    End If
+                                    Try
+                                        EncryptNormalOutput(GnuPG147, argOutputFile, OutputFileName)
+                                    Finally
+                                        ' remove tmp file
+                                        fi = New FileInfo(argOutputFile)
+                                        If fi.Exists Then
+                                            fi.Delete()
+                                        End If
+                                    End Try
                                 End If
                             End If
                             ' Count, total and line counter restart at 1 for the header, so
@@ -2020,13 +2022,15 @@ Public Class OmakaseCheque2
                         If SaveTextToFile(outputBuilder, argOutputFile) Then
                             sTmp += IIf(sTmp = "", "", ",") & OutputFileName
                             If objMaster.EncryptCustomerOutputFile Then
-                                EncryptNormalOutput(GnuPG147, argOutputFile, OutputFileName)
-
-                                ' remove tmp file
-                                fi = New FileInfo(argOutputFile)
-                                If fi.Exists Then
-                                    fi.Delete()
-                                End If
+                                Try
+                                    EncryptNormalOutput(GnuPG147, argOutputFile, OutputFileName)
+                                Finally
+                                    ' remove tmp file
+                                    fi = New FileInfo(argOutputFile)
+                                    If fi.Exists Then
+                                        fi.Delete()
+                                    End If
+                                End Try
                             End If
                         End If
                         totalAmount = 0
@@ -2078,7 +2082,8 @@ Public Class OmakaseCheque2
 
         'check if process completed successfully
         If ProcEnc.ExitCode <> 0 Then
-            ' The caller deletes the temporary plain file only after this returns.
+            ' The caller deletes the temporary plain file once this has finished.
+            ProcEnc.Dispose()
             Throw New Exception("Failed to encrypt normal file!")
         End If
 
