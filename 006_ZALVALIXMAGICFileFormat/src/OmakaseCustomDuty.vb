@@ -189,9 +189,9 @@ Public Class OmakaseCustomDuty
         Catch ex As ArithmeticException
             ' ArithmeticException, such as a decimal overflow, maps to E09030180;
             ' FormatException maps to E09030190. Any other failure becomes a plain Exception.
-            Throw New MagicException(String.Format(MsgReader.GetString("E09030180"), "Record ", RecordNo + 1, "Transaction Amount"))
+            Throw New MagicException(String.Format(MsgReader.GetString("E09030180"), "Record ", RecordNo, "Transaction Amount"))
         Catch ex As FormatException
-            Throw New MagicException(String.Format(MsgReader.GetString("E09030190"), "Record ", RecordNo + 1, "Transaction Amount"))
+            Throw New MagicException(String.Format(MsgReader.GetString("E09030190"), "Record ", RecordNo, "Transaction Amount"))
         Catch ex As Exception
             Throw New Exception("Error on generating records : " & ex.Message.ToString)
         End Try
@@ -252,9 +252,9 @@ Public Class OmakaseCustomDuty
             End If
 
         Catch ex As ArithmeticException
-            Throw New MagicException(String.Format(MsgReader.GetString("E09030180"), "Record ", RecordNo + 1, "Transaction Amount"))
+            Throw New MagicException(String.Format(MsgReader.GetString("E09030180"), "Record ", RecordNo, "Transaction Amount"))
         Catch ex As FormatException
-            Throw New MagicException(String.Format(MsgReader.GetString("E09030190"), "Record ", RecordNo + 1, "Transaction Amount"))
+            Throw New MagicException(String.Format(MsgReader.GetString("E09030190"), "Record ", RecordNo, "Transaction Amount"))
         Catch ex As Exception
             Throw New Exception("Error on generating records : " & ex.Message.ToString)
         End Try
@@ -944,12 +944,12 @@ Public Class OmakaseCustomDuty
         For Each row As DataRow In _PreviewTable.Rows
             count += 1
             If row("Transaction Amount") Is Nothing Then
-                Throw New MagicException(String.Format(MsgReader.GetString("E09030200"), "Record ", count + 1, "Transaction Amount"))
+                Throw New MagicException(String.Format(MsgReader.GetString("E09030200"), "Record ", count, "Transaction Amount"))
             End If
             Dim val As String = row("Transaction Amount").ToString
             Dim DecValue As Decimal = Nothing
             If Not Decimal.TryParse(val, DecValue) Then
-                Throw New MagicException(String.Format(MsgReader.GetString("E09030020"), "Record ", count + 1, "Transaction Amount"))
+                Throw New MagicException(String.Format(MsgReader.GetString("E09030020"), "Record ", count, "Transaction Amount"))
             End If
 
         Next
@@ -1027,6 +1027,7 @@ Public Class OmakaseCustomDuty
                         End If
                     Next
                     requestAmount = 0
+                    Dim firstRow As DataRow = _consolidatedDataView(0).Row
                     For Each rowItem As DataRowView In _consolidatedDataView
                         ' With the negative payment option, each source row's amount is
                         ' negated in the preview table itself before summing, so 100 is stored
@@ -1042,13 +1043,13 @@ Public Class OmakaseCustomDuty
                         Next
                     Next
                     Dim drv As DataRow = _consolidatedData.NewRow
-                    ' The group total is also written into the first source row of the view,
+                    ' The group total is also written into the first source row of the group,
                     ' as well as into the new consolidated row.
-                    _consolidatedDataView(0).Item(_amountFieldName) = requestAmount.ToString
+                    firstRow.Item(_amountFieldName) = requestAmount.ToString
 
                     'copy all fields value from the first row of the duplicate rows
                     For Each key As String In TblBankFields.Keys
-                        drv(key) = _consolidatedDataView(0)(key)
+                        drv(key) = firstRow(key)
                         drv(_amountFieldName) = requestAmount.ToString
                     Next
 
@@ -1343,15 +1344,18 @@ Public Class OmakaseCustomDuty
                             ' Validate accepts only "0" or "1" here. With any other value
                             ' neither branch encrypts, yet the temporary file is still deleted
                             ' below.
-                            If _PreviewTable.Rows(0)("Confidential Flag").ToString = "0" Then
-                                EncryptNormalOutput(GnuPG147, tmpikeafile, OutputFileName)
-                            ElseIf _PreviewTable.Rows(0)("Confidential Flag").ToString = "1" Then
-                                EncryptConfOutput(GnuPG147, tmpikeafile, OutputFileName)
-                            End If
-                            fInfo = New System.IO.FileInfo(tmpikeafile)
-                            If fInfo.Exists Then
-                                fInfo.Delete()
-                            End If
+                            Try
+                                If _PreviewTable.Rows(0)("Confidential Flag").ToString = "0" Then
+                                    EncryptNormalOutput(GnuPG147, tmpikeafile, OutputFileName)
+                                ElseIf _PreviewTable.Rows(0)("Confidential Flag").ToString = "1" Then
+                                    EncryptConfOutput(GnuPG147, tmpikeafile, OutputFileName)
+                                End If
+                            Finally
+                                fInfo = New System.IO.FileInfo(tmpikeafile)
+                                If fInfo.Exists Then
+                                    fInfo.Delete()
+                                End If
+                            End Try
                         End If
 
                         fileCount += 1
@@ -1399,15 +1403,18 @@ Public Class OmakaseCustomDuty
 
             If SaveTextToFile(recordline, tmpikeafile) Then
                 If MsTemp.EncryptCustomerOutputFile Then
-                    If _PreviewTable.Rows(0)("Confidential Flag").ToString = "0" Then
-                        EncryptNormalOutput(GnuPG147, tmpikeafile, OutputFileName)
-                    ElseIf _PreviewTable.Rows(0)("Confidential Flag").ToString = "1" Then
-                        EncryptConfOutput(GnuPG147, tmpikeafile, OutputFileName)
-                    End If
-                    fInfo = New System.IO.FileInfo(tmpikeafile)
-                    If fInfo.Exists Then
-                        fInfo.Delete()
-                    End If
+                    Try
+                        If _PreviewTable.Rows(0)("Confidential Flag").ToString = "0" Then
+                            EncryptNormalOutput(GnuPG147, tmpikeafile, OutputFileName)
+                        ElseIf _PreviewTable.Rows(0)("Confidential Flag").ToString = "1" Then
+                            EncryptConfOutput(GnuPG147, tmpikeafile, OutputFileName)
+                        End If
+                    Finally
+                        fInfo = New System.IO.FileInfo(tmpikeafile)
+                        If fInfo.Exists Then
+                            fInfo.Delete()
+                        End If
+                    End Try
                 End If
 
             End If
@@ -1439,6 +1446,7 @@ Public Class OmakaseCustomDuty
         Dim Proc As Process = System.Diagnostics.Process.Start(GnuPG147, encryptargs)
         Proc.WaitForExit()
         If Proc.ExitCode <> 0 Then
+            Proc.Dispose()
             Throw New Exception("Failed to encrypt normal file!")
         End If
         Proc.Close()
@@ -1459,6 +1467,7 @@ Public Class OmakaseCustomDuty
         Dim Proc As Process = System.Diagnostics.Process.Start(GnuPG147, encryptargs)
         Proc.WaitForExit()
         If Proc.ExitCode <> 0 Then
+            Proc.Dispose()
             Throw New Exception("Failed to encrypt normal file!")
         End If
         Proc.Close()
