@@ -237,9 +237,9 @@ Public Class OmakaseFundsTransferFormat
         Catch ex As ArithmeticException
             ' OverflowException derives from ArithmeticException, so a Decimal overflow while
             ' converting or summing is reported here with the record number.
-            Throw New MagicException(String.Format(MsgReader.GetString("E09030180"), "Record ", recCnt + 1, "Transaction Amount"))
+            Throw New MagicException(String.Format(MsgReader.GetString("E09030180"), "Record ", recCnt, "Transaction Amount"))
         Catch ex As FormatException
-            Throw New MagicException(String.Format(MsgReader.GetString("E09030190"), "Record ", recCnt + 1, "Transaction Amount"))
+            Throw New MagicException(String.Format(MsgReader.GetString("E09030190"), "Record ", recCnt, "Transaction Amount"))
         Catch ex As Exception
             Throw New Exception("Error on generating records : " + ex.Message.ToString())
         End Try
@@ -313,9 +313,9 @@ Public Class OmakaseFundsTransferFormat
 
 
         Catch ex As ArithmeticException
-            Throw New MagicException(String.Format(MsgReader.GetString("E09030180"), "Record ", recCnt + 1, "Transaction Amount"))
+            Throw New MagicException(String.Format(MsgReader.GetString("E09030180"), "Record ", recCnt, "Transaction Amount"))
         Catch ex As FormatException
-            Throw New MagicException(String.Format(MsgReader.GetString("E09030190"), "Record ", recCnt + 1, "Transaction Amount"))
+            Throw New MagicException(String.Format(MsgReader.GetString("E09030190"), "Record ", recCnt, "Transaction Amount"))
         Catch ex As Exception
             Throw New Exception("Error on generating records : " + ex.Message.ToString())
         End Try
@@ -998,7 +998,7 @@ Public Class OmakaseFundsTransferFormat
             count = count + 1
             If dtrow("Transaction Amount") Is Nothing Then
 
-                Throw New MagicException(String.Format(MsgReader.GetString("E09030200"), "Record ", count + 1, "Transaction Amount"))
+                Throw New MagicException(String.Format(MsgReader.GetString("E09030200"), "Record ", count, "Transaction Amount"))
             Else
                 Dim amounttmp As String = dtrow("Transaction Amount").ToString()
                 Dim tmpAmt As Decimal = Nothing
@@ -1006,7 +1006,7 @@ Public Class OmakaseFundsTransferFormat
                 If Decimal.TryParse(amounttmp, tmpAmt) = False Then
 
 
-                    Throw New MagicException(String.Format(MsgReader.GetString("E09030020"), "Record ", count + 1, "Transaction Amount"))
+                    Throw New MagicException(String.Format(MsgReader.GetString("E09030020"), "Record ", count, "Transaction Amount"))
                 End If
             End If
 
@@ -1094,6 +1094,7 @@ Public Class OmakaseFundsTransferFormat
                     ' Loop thru and get each consolidated detail for the given filterexpression then concat it to create bankmaster amount and reference fields
 
                     txtDetails = Nothing
+                    Dim firstRow As DataRow = _consolidatedDataView(0).Row
                     ' get the total amount of specific consolidated data & insert into new temp variable
                     For Each drv As DataRowView In _consolidatedDataView
                         'CCDC Expects Payment field should be negative in Bookingform and Customerform as well
@@ -1120,10 +1121,10 @@ Public Class OmakaseFundsTransferFormat
                     ' other column of the output row is copied from that first row. Example: rows
                     ' of 100, 200 and 50 give one row of 350 carrying the first row's other
                     ' values.
-                    _consolidatedDataView(0)(_amountFieldName) = txtDetails.ToString()
+                    firstRow(_amountFieldName) = txtDetails.ToString()
                     For Each key As String In TblBankFields.Keys
 
-                        tmpRow(key) = _consolidatedDataView(0)(key)
+                        tmpRow(key) = firstRow(key)
                         tmpRow(_amountFieldName) = txtDetails.ToString()
                     Next
 
@@ -1454,15 +1455,18 @@ Public Class OmakaseFundsTransferFormat
                         If masterFormat.EncryptCustomerOutputFile Then
                             ' The recipient key follows the first row's Confidential Flag: "0"
                             ' uses the normal key and "1" the confidential one.
-                            If _PreviewTable.Rows(0)("Confidential Flag").ToString() = "0" Then
-                                EncryptNormalOutput(GnuPG147, tmpOutputFile, OutputFileName)
-                            ElseIf _PreviewTable.Rows(0)("Confidential Flag").ToString() = "1" Then
-                                EncryptConfOutput(GnuPG147, tmpOutputFile, OutputFileName)
-                            End If
-                            filex = New IO.FileInfo(tmpOutputFile)
-                            If filex.Exists Then
-                                filex.Delete()
-                            End If
+                            Try
+                                If _PreviewTable.Rows(0)("Confidential Flag").ToString() = "0" Then
+                                    EncryptNormalOutput(GnuPG147, tmpOutputFile, OutputFileName)
+                                ElseIf _PreviewTable.Rows(0)("Confidential Flag").ToString() = "1" Then
+                                    EncryptConfOutput(GnuPG147, tmpOutputFile, OutputFileName)
+                                End If
+                            Finally
+                                filex = New IO.FileInfo(tmpOutputFile)
+                                If filex.Exists Then
+                                    filex.Delete()
+                                End If
+                            End Try
                         End If
                         fileCnt = fileCnt + 1
                     End If
@@ -1513,15 +1517,18 @@ Public Class OmakaseFundsTransferFormat
 
             If SaveTextToFile(_output, tmpOutputFile) Then
                 If masterFormat.EncryptCustomerOutputFile Then
-                    If _PreviewTable.Rows(0)("Confidential Flag").ToString() = "0" Then
-                        EncryptNormalOutput(GnuPG147, tmpOutputFile, OutputFileName)
-                    ElseIf _PreviewTable.Rows(0)("Confidential Flag").ToString() = "1" Then
-                        EncryptConfOutput(GnuPG147, tmpOutputFile, OutputFileName)
-                    End If
-                    filex = New IO.FileInfo(tmpOutputFile)
-                    If filex.Exists Then
-                        filex.Delete()
-                    End If
+                    Try
+                        If _PreviewTable.Rows(0)("Confidential Flag").ToString() = "0" Then
+                            EncryptNormalOutput(GnuPG147, tmpOutputFile, OutputFileName)
+                        ElseIf _PreviewTable.Rows(0)("Confidential Flag").ToString() = "1" Then
+                            EncryptConfOutput(GnuPG147, tmpOutputFile, OutputFileName)
+                        End If
+                    Finally
+                        filex = New IO.FileInfo(tmpOutputFile)
+                        If filex.Exists Then
+                            filex.Delete()
+                        End If
+                    End Try
 
                 End If
             End If
@@ -1548,9 +1555,10 @@ Public Class OmakaseFundsTransferFormat
         Dim p As Process = Process.Start(GnuPG147, parameters)
         p.WaitForExit()
 
-        ' A non-zero GnuPG exit code throws before the caller reaches its delete step, so the
-        ' temporary plain file is kept after a failed encryption.
+        ' A non-zero GnuPG exit code throws; the caller deletes the temporary plain file all
+        ' the same.
         If p.ExitCode <> 0 Then
+            p.Dispose()
             Throw New Exception("Failed to encrypt normal file!")
         End If
 
@@ -1566,6 +1574,7 @@ Public Class OmakaseFundsTransferFormat
         p.WaitForExit()
 
         If p.ExitCode <> 0 Then
+            p.Dispose()
             Throw New Exception("Failed to encrypt normal file!")
         End If
 
