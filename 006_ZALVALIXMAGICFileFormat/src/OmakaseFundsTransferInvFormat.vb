@@ -264,11 +264,11 @@ Public Class OmakaseFundsTransferInvFormat
             ' Any arithmetic or format error in this loop is reported against "Transaction
             ' Amount", even when an invoice amount caused it.
             Throw New MagicException(
-                String.Format(MsgReader.GetString("E09030180"), "Record ", ln_Counter + 1,
+                String.Format(MsgReader.GetString("E09030180"), "Record ", ln_Counter,
                               "Transaction Amount"))
         Catch fe As FormatException
             Throw New MagicException(
-                String.Format(MsgReader.GetString("E09030190"), "Record ", ln_Counter + 1, "Transaction Amount"))
+                String.Format(MsgReader.GetString("E09030190"), "Record ", ln_Counter, "Transaction Amount"))
         Catch ex As Exception
             Throw New Exception("Error on generating records : " & ex.Message.ToString)
         End Try
@@ -328,11 +328,11 @@ Public Class OmakaseFundsTransferInvFormat
 
         Catch ae As ArithmeticException
             Throw New MagicException(
-                String.Format(MsgReader.GetString("E09030180"), "Record ", ln_Counter + 1,
+                String.Format(MsgReader.GetString("E09030180"), "Record ", ln_Counter,
                               "Transaction Amount"))
         Catch fe As FormatException
             Throw New MagicException(
-                String.Format(MsgReader.GetString("E09030190"), "Record ", ln_Counter + 1, "Transaction Amount"))
+                String.Format(MsgReader.GetString("E09030190"), "Record ", ln_Counter, "Transaction Amount"))
         Catch ex As Exception
             Throw New Exception("Error on generating records : " & ex.Message.ToString)
         End Try
@@ -1332,6 +1332,7 @@ Public Class OmakaseFundsTransferInvFormat
 
         ' A non-zero exit code from GnuPG is treated as a failed encryption.
         If (gpgProcess.ExitCode <> 0) Then
+            gpgProcess.Dispose()
             Throw New Exception("Failed to encrypt normal file!")
         End If
 
@@ -1360,6 +1361,7 @@ Public Class OmakaseFundsTransferInvFormat
         gpgProcess.WaitForExit()
 
         If (gpgProcess.ExitCode <> 0) Then
+            gpgProcess.Dispose()
             Throw New Exception("Failed to encrypt normal file!")
         End If
 
@@ -1475,7 +1477,7 @@ Public Class OmakaseFundsTransferInvFormat
                 lineNumber += 1
 
                 If row("Transaction Amount") Is Nothing Then
-                    Throw New MagicException(String.Format(MsgReader.GetString("E09030200"), "Record ", lineNumber + 1,
+                    Throw New MagicException(String.Format(MsgReader.GetString("E09030200"), "Record ", lineNumber,
                                                        "Transaction Amount"))
 
                 End If
@@ -1485,7 +1487,7 @@ Public Class OmakaseFundsTransferInvFormat
                 Dim co_TxnAmt As Decimal = 0
 
                 If Not Decimal.TryParse(lc_Txn_Amt, co_TxnAmt) Then
-                    Throw New MagicException(String.Format(MsgReader.GetString("E09030020"), "Record ", lineNumber + 1,
+                    Throw New MagicException(String.Format(MsgReader.GetString("E09030020"), "Record ", lineNumber,
                                                        "Transaction Amount"))
                 Else
                     ' Rows with an invoice and rows without one are selected separately below. The
@@ -2074,16 +2076,18 @@ Public Class OmakaseFundsTransferInvFormat
                                 If MasterBase.EncryptCustomerOutputFile Then
                                     ' Validation restricts "Confidential Flag" to 0 or 1, and each
                                     ' value selects a different recipient key.
-                                    If _PreviewTable.Rows(0)("Confidential Flag").ToString = "0" Then
-                                        EncryptNormalOutput(GnuPG147, EncTMPFile, OutputFileName)
-                                    ElseIf _PreviewTable.Rows(0)("Confidential Flag").ToString = "1" Then
-                                        EncryptConfOutput(GnuPG147, EncTMPFile, OutputFileName)
-                                    End If
-
-                                    EncFile = New IO.FileInfo(EncTMPFile)
-                                    If EncFile.Exists Then
-                                        EncFile.Delete()
-                                    End If
+                                    Try
+                                        If _PreviewTable.Rows(0)("Confidential Flag").ToString = "0" Then
+                                            EncryptNormalOutput(GnuPG147, EncTMPFile, OutputFileName)
+                                        ElseIf _PreviewTable.Rows(0)("Confidential Flag").ToString = "1" Then
+                                            EncryptConfOutput(GnuPG147, EncTMPFile, OutputFileName)
+                                        End If
+                                    Finally
+                                        EncFile = New IO.FileInfo(EncTMPFile)
+                                        If EncFile.Exists Then
+                                            EncFile.Delete()
+                                        End If
+                                    End Try
                                 End If
                             End If
 
@@ -2145,16 +2149,18 @@ Public Class OmakaseFundsTransferInvFormat
                             OmakaseFTOutputFile += IIf(OmakaseFTOutputFile = "", "", ",") & OutputFileName
 
                             If MasterBase.EncryptCustomerOutputFile Then
-                                If _PreviewTable.Rows(0)("Confidential Flag").ToString = "0" Then
-                                    EncryptNormalOutput(GnuPG147, EncTMPFile, OutputFileName)
-                                ElseIf _PreviewTable.Rows(0)("Confidential Flag").ToString = "1" Then
-                                    EncryptConfOutput(GnuPG147, EncTMPFile, OutputFileName)
-                                End If
-
-                                EncFile = New IO.FileInfo(EncTMPFile)
-                                If EncFile.Exists Then
-                                    EncFile.Delete()
-                                End If
+                                Try
+                                    If _PreviewTable.Rows(0)("Confidential Flag").ToString = "0" Then
+                                        EncryptNormalOutput(GnuPG147, EncTMPFile, OutputFileName)
+                                    ElseIf _PreviewTable.Rows(0)("Confidential Flag").ToString = "1" Then
+                                        EncryptConfOutput(GnuPG147, EncTMPFile, OutputFileName)
+                                    End If
+                                Finally
+                                    EncFile = New IO.FileInfo(EncTMPFile)
+                                    If EncFile.Exists Then
+                                        EncFile.Delete()
+                                    End If
+                                End Try
                             End If
                         End If
 
