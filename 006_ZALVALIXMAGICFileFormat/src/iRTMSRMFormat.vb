@@ -202,7 +202,7 @@ Public Class iRTMSRMFormat
 
             If CheckAddressFieldLength(sBeneficiaryName, sBeneficiaryAddr, "Bene") Then
 
-                ReplaceUnacceptedChar(sBeneficiaryName.ToString())
+                sBeneficiaryName = ReplaceUnacceptedChar(sBeneficiaryName.ToString())
                 sBeneficiaryName = RemoveIRTMSNonSWIFTCharacters(sBeneficiaryName.ToString())
                 Dim iMaxBytes As Integer
                 ' Matches the limit in CheckAddressFieldLength for the message text. A name
@@ -772,8 +772,8 @@ Public Class iRTMSRMFormat
     ''' </summary>
     Function CheckAddressFieldLength(ByVal Name As String, ByVal Address As String, ByVal Field As String) As Boolean
 
-        ReplaceUnacceptedChar(Name.ToString())
-        ReplaceUnacceptedChar(Address.ToString())
+        Name = ReplaceUnacceptedChar(Name.ToString())
+        Address = ReplaceUnacceptedChar(Address.ToString())
 
 
         Name = RemoveIRTMSNonSWIFTCharacters(Name.ToString())
@@ -802,7 +802,7 @@ Public Class iRTMSRMFormat
     ''' </summary>
     Function CheckNameFieldLength(ByVal Name As String) As Boolean
 
-        ReplaceUnacceptedChar(Name.ToString())
+        Name = ReplaceUnacceptedChar(Name.ToString())
         Name = RemoveIRTMSNonSWIFTCharacters(Name.ToString())
 
         If Name.Length > 70 Then
