@@ -338,13 +338,22 @@ Public Class FileFormatTests
         Dim preview As BaseFileFormat = RunPreview(t, "AccNo=123456;Name=Acme Sdn Bhd;Value Date=" & valueDate & ";Segment Code=N;Beneficiary Bank=12345678;" & _
                                                       "Beneficiary Account Number=98765432101234567;Beneficiary Name=Ali bin Abu;Payment Amount=150.50;New IC No=800101015555;EPF Member ID=12345678;Batch Date=" & valueDate)
         Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
-        Dim lines As String() = Generate(t)
         ' Segment N takes its Recipient Reference from SegmentCodeDescription.xml and leaves out the
         ' Business Number from its addenda record.
-        Assert.Equal(New String() {"01123456" & "ACME SDN BHD".PadRight(40) & valueDate & "000001" & "0000000015050", _
-                                   "02CRN12345678" & "98765432101234567" & "ALI BIN ABU".PadRight(40) & "0000000015050" & Space(40) & "PAYMENT".PadRight(20), _
-                                   "03800101015555" & Space(8) & "12345678".PadRight(19) & valueDate & Space(24), _
-                                   "9999999"}, lines)
+        Dim expected As String() = {"01123456" & "ACME SDN BHD".PadRight(40) & valueDate & "000001" & "0000000015050", _
+                                    "02CRN12345678" & "98765432101234567" & "ALI BIN ABU".PadRight(40) & "0000000015050" & Space(40) & "PAYMENT".PadRight(20), _
+                                    "03800101015555" & Space(8) & "12345678".PadRight(19) & valueDate & Space(24), _
+                                    "9999999"}
+        Assert.Equal(expected, Generate(t))
+        ' A master template named as the format has no key to encrypt for: its output stays as written.
+        Dim masterName As String = HelperModule.GIROMSTName
+        CType(t.Master, MasterTemplateFixed).EncryptCustomerOutputFile = True
+        HelperModule.GIROMSTName = MalaysiaGIROFormat.OutputFormatString
+        Try
+            Assert.Equal(expected, Generate(t, False))
+        Finally
+            HelperModule.GIROMSTName = masterName
+        End Try
     End Sub
 
     Private Const iFTS2PaymentFields As String = "Record Type-P:1*|Beneficiary Name:70*|Account No.:20*|Bank Code:3*|Branch Code:4|Bank Charge:3|Service Type:2|Gross Amount:15*|Fax No.:20|E-mail Address:50|Attention:35|Message to Beneficiary:100|WHT Delivery Method:1|Consolidate Field:35"
