@@ -33,8 +33,8 @@ Public Class MasterTemplateSharedFunction
 
     ''' <summary>
     ''' Reads the summary of every template file under the view folder, including subfolders.
-    ''' Any failure, such as a missing folder or one unreadable file, stops the scan and returns
-    ''' the templates read so far.
+    ''' A file that fails to load is skipped; any other failure, such as a missing folder, stops
+    ''' the scan and returns the templates read so far.
     ''' </summary>
     Public Shared Function ListAllMasterTemplateList() As MasterTemplateListCollection
         Dim file As String
@@ -52,6 +52,7 @@ Public Class MasterTemplateSharedFunction
             Dim files() As String
             files = Directory.GetFiles(MasterTemplateSharedFunction.MasterTemplateViewFolder, "*" + MasterTemplateSharedFunction.MasterTemplateFileExtension, SearchOption.AllDirectories)
             For Each file In files
+              Try
                 Dim dataPath As String = file
                 Dim navigator As XPath.XPathNavigator = New XPath.XPathDocument(dataPath).CreateNavigator
                 ' Only the first ListValue node is used. Its text is an encrypted, serialized
@@ -70,6 +71,8 @@ Public Class MasterTemplateSharedFunction
                 templateList = DirectCast(ListDeserializer.Deserialize(rdSerialStream), MasterTemplateList)
 
                 templateListCollection.Add(templateList)
+              Catch fileEx As Exception
+              End Try
             Next
 
             Return templateListCollection
