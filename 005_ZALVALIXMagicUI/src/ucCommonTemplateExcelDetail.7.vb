@@ -95,14 +95,14 @@ Partial Public Class ucCommonTemplateExcelDetail
                 If grid.CurrentRow.Index = 0 Then
                     Exit Sub
                 End If
-                grid.Item(0, grid.CurrentRow.Index - 1).Selected = True
+                grid.CurrentCell = grid.Item(0, grid.CurrentRow.Index - 1)
             Else
                 ' Down stops when the row below is the last grid row, so a row at index Count-2
                 ' stays put.
                 If grid.CurrentRow.Index + 2 = grid.Rows.Count Then
                     Exit Sub
                 End If
-                grid.Item(0, grid.CurrentRow.Index + 1).Selected = True
+                grid.CurrentCell = grid.Item(0, grid.CurrentRow.Index + 1)
             End If
 
             '' Swipe two rows (UP / Down) within the binding collection
