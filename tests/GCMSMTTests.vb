@@ -343,12 +343,14 @@ Public Class GCMSMTScreenTests
     Public Sub Detail_TemplatePickedAfterAnotherOptionSetsItsOptionBankAndChargesAccount()
         Dim row(46) As String
         row(0) = "T02" : row(1) = "1234567" : row(20) = "BANK A" : row(21) = "MAIN" : row(25) = "D" : row(42) = "1234567"
+        row(12) = "BANK A" : row(13) = "MAIN" : row(17) = "D"
         File.AppendAllLines(Path.Combine(_dir, "GCMS-MT", "Master", "Offline_template00001a.txt"), {String.Join(",", row)})
         Dim screen As frmGCMSMTBase = OpenScreen()
         Click(MainMenu(screen), "btnMainCreate_Click")
         Click(TransList(screen), "btnNew_Click")
         Dim trans As GCMSMTTransactionDetail = CType(Part(Of BindingSource)(Detail(screen), "GCMSMTTransactionDetailBindingSource").Current, GCMSMTTransactionDetail)
         Part(Of RadioButton)(Detail(screen), "BeneficiaryBankOptionARadioButton").Checked = True
+        Part(Of RadioButton)(Detail(screen), "IntermediaryBankOptionARadioButton").Checked = True
 
         Dim templates As ComboBox = Part(Of ComboBox)(Detail(screen), "TemplateIDComboBox")
         templates.SelectedIndex = templates.FindStringExact("T02")
@@ -356,6 +358,7 @@ Public Class GCMSMTScreenTests
 
         Assert.True(Part(Of RadioButton)(Detail(screen), "BeneficiaryBankOptionDRadioButton").Checked)
         Assert.Equal("BANK A - MAIN", trans.BeneficiaryBankAndBranch)
+        Assert.Equal("BANK A - MAIN", trans.IntermediaryBankAndBranch)
         Assert.Equal("1234567", trans.ChargesAcc)
     End Sub
 
