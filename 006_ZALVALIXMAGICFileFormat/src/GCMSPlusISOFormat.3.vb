@@ -255,10 +255,15 @@ Partial Public Class GCMSPlusISOFormat
 
             'File Splitting From 5000 count each
             If _splitFile = True And _outputFile.Contains("_") Then
-                ' The single character after the last underscore is the part number, so only
-                ' parts 1 to 9 work and a non-digit makes CInt throw. Part 2 writes rows 5000
+                ' The run of digits after the last underscore is the part number, so "_10"
+                ' gives part 10, and a non-digit makes CInt throw. Part 2 writes rows 5000
                 ' to 9999, capped at the row count.
-                _intSplitValue = CInt(_outputFile.Substring(_outputFile.LastIndexOf("_") + 1, 1))
+                Dim partText As String = _outputFile.Substring(_outputFile.LastIndexOf("_") + 1)
+                Dim digitCount As Integer = 0
+                While digitCount < partText.Length AndAlso Char.IsDigit(partText(digitCount))
+                    digitCount += 1
+                End While
+                _intSplitValue = CInt(partText.Substring(0, Math.Max(digitCount, 1)))
                 _maxSplitCount = IIf(_PreviewTable.Rows.Count < (_intSplitValue * 5000), _PreviewTable.Rows.Count, (_intSplitValue * 5000))
             Else
                 ' Without splitting, _intSplitValue stays 0, so the loop's start threshold is
@@ -367,15 +372,17 @@ Partial Public Class GCMSPlusISOFormat
                 'checking for Encrypt option in BankMaster table
                 If _masterTemplateNonFixed.EncryptCustomerOutputFile Then
                     ' The plain temp file is encrypted into OutputFileName and then deleted
-                    ' below.
-                    EncryptNormalOutput(GIROENGnu147, _outputFile, OutputFileName)
+                    ' below, whether or not encryption succeeds.
+                    Try
+                        EncryptNormalOutput(GIROENGnu147, _outputFile, OutputFileName)
+                    Finally
+                        'Delete tempFile.txt
+                        Dim _delFile As New FileInfo(_outputFile)
 
-                    'Delete tempFile.txt
-                    Dim _delFile As New FileInfo(_outputFile)
-
-                    If _delFile.Exists Then
-                        _delFile.Delete()
-                    End If
+                        If _delFile.Exists Then
+                            _delFile.Delete()
+                        End If
+                    End Try
                 End If
 
                 _isGenerated = True
