@@ -621,6 +621,7 @@ AvoidReferencelistValidation:
                         sumOfReference(cnt) = referenceFieldNames(cnt, 0).ToString
                     Next
                     sumOfAmount = 0
+                    Dim firstRow As DataRow = _consolidatedDataView(0).Row
                     For Each _rowView As DataRowView In _consolidatedDataView
                         sumOfAmount += Convert.ToDecimal(_rowView(_amountFieldName).ToString)
 
@@ -637,14 +638,13 @@ AvoidReferencelistValidation:
                         sumOfAmount = (-1 * Val(sumOfAmount))
                     End If
                     Dim _row As DataRow = _consolidatedData.NewRow
-                    ' This also writes the sum into the group's first source row in _PreviewTable,
-                    ' through the view.
-                    _consolidatedDataView(0).Item(_amountFieldName) = sumOfAmount.ToString
+                    ' This also writes the sum into the group's first source row in _PreviewTable.
+                    firstRow.Item(_amountFieldName) = sumOfAmount.ToString
 
                     ' Fields that are neither summed nor joined take the values of the group's
                     ' first row.
                     For Each bankField As String In TblBankFields.Keys
-                        _row(bankField) = _consolidatedDataView(0)(bankField)
+                        _row(bankField) = firstRow(bankField)
                         _row(_amountFieldName) = sumOfAmount.ToString
                     Next
 
