@@ -463,11 +463,11 @@ Public Class FileFormatTests
             IndiaNACHFormat.FileSplittingLimit = limit
         End Try
 
-        ' GCMS Plus splits in the UI's ConversionModule, 1000 rows a part: 2000 rows give two parts.
+        ' GCMS Plus splits in the UI's ConversionModule, 1000 rows a part: 9001 rows give ten parts.
         ' DoConvert is left out, as it takes minutes on 2000 rows under Mono; it keeps the rows.
         t = Build("GCMSPlus", False, GCMSPlusFields)
         rows.Clear()
-        For i As Integer = 1 To 2000
+        For i As Integer = 1 To 9001
             rows.Add("Settlement Account No=1234USD890;Value Date=" & Today.ToString("ddMMyyyy") & ";Customer Reference=REF" & i & ";Payment Type/Sector Selection=International;Currency=USD;" & _
                      "Remittance Amount=150.5;Beneficiary Account No=9876543210;Bene Name=John Doe;Bene Country=Singapore;Bene SWIFT BIC=ABCDSGSGXXX;Bank Charges=OUR")
         Next
@@ -495,10 +495,12 @@ Public Class FileFormatTests
             masterModule.GetField("MasterTemplateViewFolder").SetValue(Nothing, folder)
             masterModule.GetField("MasterTemplateFileExtension").SetValue(Nothing, extension)
         End Try
-        Assert.Equal(New String() {"PAY_1.txt", "PAY_2.txt"}, Directory.GetFiles(_folder, "PAY*").Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray)
+        Assert.Equal(Enumerable.Range(1, 10).Select(Function(n) "PAY_" & n & ".txt").OrderBy(Function(f) f).ToArray, Directory.GetFiles(_folder, "PAY*").Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray)
         Dim part2 As String() = File.ReadAllLines(Path.Combine(_folder, "PAY_2.txt"))
         Assert.Equal(1000, File.ReadAllLines(Path.Combine(_folder, "PAY_1.txt")).Length)
         Assert.Equal(New String() {"REF1001", "REF2000"}, {part2(0).Split(","c)(2), part2(999).Split(","c)(2)})
+        ' Part 10 holds the last row, not a repeat of part 1.
+        Assert.Equal(New String() {"REF9001"}, File.ReadAllLines(Path.Combine(_folder, "PAY_10.txt")).Select(Function(l) l.Split(","c)(2)).ToArray)
     End Sub
 
     <Fact>
