@@ -1808,4 +1808,18 @@ Public MustInherit Class BaseFileFormat
             Throw New Exception(String.Format("Error while checking for Editable fields : {0}", ex.Message))
         End Try
     End Function
+
+    ''' <summary>
+    ''' The part number of a split output file: the run of digits after the last "_", so
+    ''' "PAY_3.txt" gives "3" and "PAY_10.txt" gives "10". A non-digit there gives that one
+    ''' character, and the caller's conversion of it throws.
+    ''' </summary>
+    Protected Shared Function SplitPartNumber(ByVal outputFile As String) As String
+        Dim partText As String = outputFile.Substring(outputFile.LastIndexOf("_") + 1)
+        Dim digitCount As Integer = 0
+        While digitCount < partText.Length AndAlso Char.IsDigit(partText(digitCount))
+            digitCount += 1
+        End While
+        Return partText.Substring(0, Math.Max(digitCount, 1))
+    End Function
 End Class

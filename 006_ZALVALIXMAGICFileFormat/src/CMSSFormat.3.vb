@@ -237,12 +237,7 @@ Partial Public Class CMSSFormat : Inherits BaseFileFormat
                 ' The run of digits after the last "_" is read and converted to a number.
                 ' For example, "PAY_3.txt" gives 3 and "PAY_10.txt" gives 10. A non-digit
                 ' there fails the conversion and surfaces as a file generation error.
-                Dim partText As String = _outputFile.Substring(_outputFile.LastIndexOf("_") + 1)
-                Dim digitCount As Integer = 0
-                While digitCount < partText.Length AndAlso Char.IsDigit(partText(digitCount))
-                    digitCount += 1
-                End While
-                counter1 = partText.Substring(0, Math.Max(digitCount, 1))
+                counter1 = SplitPartNumber(_outputFile)
                 ' Upper bound of the slice. With 12000 rows, part 3 stops at 12000 rather than
                 ' at 15000.
                 totrow = IIf(_PreviewTable.Rows.Count < (counter1 * 5000), _PreviewTable.Rows.Count, (counter1 * 5000))

@@ -269,12 +269,7 @@ Partial Public Class GCMSPlusFormat
                 ' The run of digits after the last underscore is read as the file number.
                 ' So "..._3.csv" writes rows 2000 to 2999 (zero-based), "..._10.csv" rows 9000
                 ' to 9999, and a non-digit there throws.
-                Dim partText As String = _outputFile.Substring(_outputFile.LastIndexOf("_") + 1)
-                Dim digitCount As Integer = 0
-                While digitCount < partText.Length AndAlso Char.IsDigit(partText(digitCount))
-                    digitCount += 1
-                End While
-                _fileCount = partText.Substring(0, Math.Max(digitCount, 1))
+                _fileCount = SplitPartNumber(_outputFile)
                 _index = IIf(_PreviewTable.Rows.Count < (_fileCount * 1000), _PreviewTable.Rows.Count, _fileCount * 1000)
             Else
                 ' Without splitting, _fileCount stays 0, so the start bound below is -1000 and

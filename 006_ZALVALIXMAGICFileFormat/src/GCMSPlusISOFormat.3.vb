@@ -258,12 +258,7 @@ Partial Public Class GCMSPlusISOFormat
                 ' The run of digits after the last underscore is the part number, so "_10"
                 ' gives part 10, and a non-digit makes CInt throw. Part 2 writes rows 5000
                 ' to 9999, capped at the row count.
-                Dim partText As String = _outputFile.Substring(_outputFile.LastIndexOf("_") + 1)
-                Dim digitCount As Integer = 0
-                While digitCount < partText.Length AndAlso Char.IsDigit(partText(digitCount))
-                    digitCount += 1
-                End While
-                _intSplitValue = CInt(partText.Substring(0, Math.Max(digitCount, 1)))
+                _intSplitValue = CInt(SplitPartNumber(_outputFile))
                 _maxSplitCount = IIf(_PreviewTable.Rows.Count < (_intSplitValue * 5000), _PreviewTable.Rows.Count, (_intSplitValue * 5000))
             Else
                 ' Without splitting, _intSplitValue stays 0, so the loop's start threshold is
