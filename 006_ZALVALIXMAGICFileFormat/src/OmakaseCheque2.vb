@@ -415,17 +415,11 @@ Public Class OmakaseCheque2
                         dr(idx)("Currency-D") = "INR"
 
                         Dim dNetAmtD As Decimal = 0
-                        ' The first row's cheque amount becomes the sum of the Net Amount-D
-                        ' values of all rows in the group, taken before the hundredths
-                        ' conversion. Example: "1000" and "2500" give 3500, shown as 35.00
-                        ' when amounts are in hundredths.
+                        ' The group's cheque amount is the Net Amount-D of its first row,
+                        ' taken before the hundredths conversion, and every row carries it.
+                        ' Example: "3500" is shown as 35.00 when amounts are in hundredths.
                         If idx = 0 Then
-                            For j = 0 To dr.Length - 1
-                                Dim IonDAmt As Decimal
-                                If Decimal.TryParse(dr(j)("Net Amount-D"), IonDAmt) Then
-                                    dNetAmtD += IonDAmt
-                                End If
-                            Next
+                            Decimal.TryParse(dr(0)("Net Amount-D"), dNetAmtD)
                             dr(idx)("Net Amount-D") = dNetAmtD.ToString
                         Else
                             dr(idx)("Net Amount-D") = dr(0)("Net Amount-D")
@@ -434,7 +428,7 @@ Public Class OmakaseCheque2
                         'Detail NET AMOUNT
                         If dr(idx)("Net Amount-D").ToString <> String.Empty Then
                             asField = "Net Amount-D"
-                            If Not _DataModel.IsAmountInDollars Then
+                            If Not _DataModel.IsAmountInDollars AndAlso idx = 0 Then
                                 dr(idx)("Net Amount-D") = System.Convert.ToDecimal(dr(idx)("Net Amount-D").ToString) / 100
                             End If
                             dr(idx)("Net Amount-D") = System.Math.Round(System.Convert.ToDecimal(dr(idx)("Net Amount-D").ToString), 2, MidpointRounding.AwayFromZero).ToString("############0.00")
@@ -701,7 +695,6 @@ Public Class OmakaseCheque2
                         ' Val reads the leading number of the text, so non-numeric text gives
                         ' 0 and fails as not greater than zero.
                         AddValidationError("Total Amount", _PreviewTable.Columns("Total Amount").Ordinal + 2, String.Format(MsgReader.GetString("E09050080"), "Header", "", "Total Amount"), i, True)
-                        bAllValidated = False
                     End If
                 End If
 
@@ -874,7 +867,7 @@ Public Class OmakaseCheque2
 
                         ' Example: "12345678901234.50" has 14 digits before "." and exceeds
                         ' the 13-digit limit.
-                        If dChk.ToString.IndexOf(".") > 0 AndAlso dChk.ToString.Substring(0, dChk.ToString.IndexOf(".")).Length > 13 Then
+                        If Decimal.Truncate(dChk).ToString.Length > 13 Then
                             AddValidationError("Net Amount-D", _PreviewTable.Columns("Net Amount-D").Ordinal + 2,
                                String.Format("{0}: {1} Field: '{2}' should not include more than {3} integers.", "Record", i + 1, "Net Amount-D", "13"), i + 1, True)
                             bAllValidated = False
@@ -983,8 +976,6 @@ Public Class OmakaseCheque2
                                 End If
                             End If
                         End If
-                    Else
-                        bChkAmtValidated = False
                     End If
 
                     ' All fields must be valid positive numeric if value present
@@ -997,7 +988,6 @@ Public Class OmakaseCheque2
                     'If a TDS value is provided, validate for positive numeric and max 12 integers
 
                     If row("TDS Amount").ToString.Trim <> "" Then
-                        bChkAmtValidated = True
                         ' dTDSAmt is set only when the tax amount passes. It feeds the empty
                         ' Net Amount-I check below.
                         If Not Decimal.TryParse(row("TDS Amount"), dNetAmtX) Then
@@ -1005,15 +995,12 @@ Public Class OmakaseCheque2
                                         String.Format(MsgReader.GetString("E09030020"), "Record", i + 1, "TDS Amount"), i + 1, True)
                             bChkAmtValidated = False
                         Else
-                            If dNetAmtX.ToString.IndexOf(".") > 0 Then
-
-                                If dNetAmtX.ToString.Substring(0, dNetAmtX.ToString.IndexOf(".")).Length > 12 Then
-                                    AddValidationError("TDS Amount", _PreviewTable.Columns("TDS Amount").Ordinal + 2,
-                                       String.Format("{0}: {1} Field: '{2}' should not include more than {3} integers.", "Record", i + 1, "TDS Amount", "12"), i + 1, True)
-                                    bChkAmtValidated = False
-                                Else
-                                    dTDSAmt = dNetAmtX
-                                End If
+                            If Decimal.Truncate(dNetAmtX).ToString.Length > 12 Then
+                                AddValidationError("TDS Amount", _PreviewTable.Columns("TDS Amount").Ordinal + 2,
+                                   String.Format("{0}: {1} Field: '{2}' should not include more than {3} integers.", "Record", i + 1, "TDS Amount", "12"), i + 1, True)
+                                bChkAmtValidated = False
+                            Else
+                                dTDSAmt = dNetAmtX
                             End If
                         End If
                     End If
@@ -1021,7 +1008,6 @@ Public Class OmakaseCheque2
 
                     'If a Net amount I value is provided, validate for positive numeric and max 12 integer and <>0
                     If row("Net Amount-I").ToString.Trim <> "" Then
-                        bChkAmtValidated = True
                         ' A zero Net Amount-I is accepted only when the invoice amount parses
                         ' as non-zero.
                         If Not Decimal.TryParse(row("Net Amount-I"), dNetAmtX) Then
@@ -1365,7 +1351,7 @@ Public Class OmakaseCheque2
         ' This holds up to 29 reference fields. _validreferenceFields lists 28.
         Dim referenceValue(28) As String
 
-        Dim idxRow As Integer = 0
+        Dim idxRow As Integer = -1
         ' Every amount is parsed before any row changes, so a bad value stops consolidation
         ' with the preview untouched.
         For Each row As DataRow In _PreviewTable.Rows
@@ -1483,10 +1469,10 @@ Public Class OmakaseCheque2
                             End If
                         End If  'check negative
 
-                        ' Rows with the same Cheque Grouping are one cheque, so only the first
+                        ' Rows with the same Consolidate Field are one cheque, so only the first
                         ' row's Net Amount-D counts toward x.
-                        If rowView("Cheque Grouping").trim <> "" Then
-                            SetCheckTotals(rowView("Cheque Grouping").TRIM, 0, True, CDec(rowView(_amountFieldNameDet)), IsNullDec(rowView(_amountFieldNameInv), 0))
+                        If rowView("Consolidate Field").trim <> "" Then
+                            SetCheckTotals(rowView("Consolidate Field").TRIM, 0, True, CDec(rowView(_amountFieldNameDet)), IsNullDec(rowView(_amountFieldNameInv), 0))
                         End If
 
                         For i As Integer = 0 To arrRef.GetUpperBound(0)
@@ -1511,10 +1497,10 @@ Public Class OmakaseCheque2
                     End If
 
 
-                    ' Rows without a Cheque Grouping add their own amounts.
+                    ' Rows without a Consolidate Field add their own amounts.
                     For Each rowView As DataRowView In _consolidatedDataView
                         ' Add the amounts of records without a cheque grouping
-                        If rowView("Cheque Grouping").trim = "" Then
+                        If rowView("Consolidate Field").trim = "" Then
                             x = x + Convert.ToDecimal(rowView(_amountFieldNameDet))
                             If rowView(_amountFieldNameInv).ToString <> "" Then
                                 y = y + Convert.ToDecimal(rowView(_amountFieldNameInv))
