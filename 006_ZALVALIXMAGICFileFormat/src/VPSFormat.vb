@@ -200,7 +200,7 @@ NextField:
                                     If MsgBox("Error, Decimal length is greater than decimal data length in master template." & Chr(13) & _
                                     "Do you want to cut or repair customer data ?" & Chr(13) & Chr(13) & _
                                     "Click 'Yes', if you want to cut customer data." & Chr(13) & _
-                                    "Click 'No', if you want to repair customer data.", 32 & 4, "Generate Common Transaction Template") = MsgBoxResult.Yes Then
+                                    "Click 'No', if you want to repair customer data.", MsgBoxStyle.Question Or MsgBoxStyle.YesNo, "Generate Common Transaction Template") = MsgBoxResult.Yes Then
                                         ' Cutting truncates without rounding: 12.345 keeps 34.
                                         SecInt = SecInt.Substring(0, decimallen)
                                     Else
@@ -513,7 +513,7 @@ NextField:
                         Dim defaultValues() As String = TblBankFields("PayType").DefaultValue.Split(New Char() {CChar(",")})
                         PAY_TYPE = defaultValues(0)
 
-                        If dr("PayType").ToString.Equals(PAY_TYPE, StringComparison.InvariantCultureIgnoreCase) = False Then
+                        If dr("PayType").ToString.TrimEnd.Equals(PAY_TYPE, StringComparison.InvariantCultureIgnoreCase) = False Then
                             Dim err As New FileFormatError
                             With err
                                 .ColumnName = "PayType"
@@ -621,7 +621,7 @@ NextField:
                     Dim defaultValues() As String = TblBankFields("PayMode").DefaultValue.Split(New Char() {CChar(",")})
                     PAY_MODE = defaultValues(0)
 
-                    If dr("PayMode").ToString.Equals(PAY_MODE, StringComparison.InvariantCultureIgnoreCase) = False Then
+                    If dr("PayMode").ToString.TrimEnd.Equals(PAY_MODE, StringComparison.InvariantCultureIgnoreCase) = False Then
                         Dim err As New FileFormatError
                         With err
                             .ColumnName = "PayMode"
@@ -1311,7 +1311,7 @@ NextField:
         newVen(0) = String.Empty
         newVen(1) = String.Empty
 
-        Dim index As Integer
+        Dim index As Integer = venForPS.Length
         For i As Integer = 0 To venForPS.Length - 1
             If venForPS(i).Length <= StringLength Then
                 If newVen(0) = String.Empty Then
@@ -1324,6 +1324,9 @@ NextField:
                         Exit For
                     End If
                 End If
+            Else
+                index = i
+                Exit For
             End If
         Next
 
