@@ -714,6 +714,7 @@ Public Class iFTS2MultiLineFormat
                 ' rejected and skips every other check, including the quote check below.
                 If (Not (IsPRecord Or IsTRecord Or IsIRecord) OrElse ((IsPRecord AndAlso (IsTRecord Or IsIRecord)) OrElse (IsTRecord AndAlso (IsPRecord Or IsIRecord)) OrElse (IsIRecord AndAlso (IsPRecord Or IsTRecord)))) Then
                     AddValidationError("", 1, String.Format(MsgReader.GetString("E09030220"), i + 1), (i + 1), True)
+                    i += 1
                 Else
                     ' Validate the header record
                     If i = 0 Then
@@ -1692,8 +1693,7 @@ Public Class iFTS2MultiLineFormat
             Return True
 
         Catch ex1 As System.FormatException
-            ' recordCount is the zero-based index of the row being written.
-            Throw New MagicException(String.Format("Record: {0} Amount Field has invalid numeric value", recordCount))
+            Throw New MagicException(String.Format("Record: {0} Amount Field has invalid numeric value", recordCount + 1))
         Catch ex As Exception
             Throw New Exception("Error on file generation: " & ex.Message.ToString)
         End Try
