@@ -527,7 +527,9 @@ Imports System.Data.OleDb
                 Dim tmpexcelDataTable As DataTable = ReadWorkSheet2(sourcefilename, errlogtxt)
                 errlog = errlog & errlogtxt
                 textfile = Nothing
-                DelimitedAndExcelFileConverter(textfile, tmpexcelDataTable, xmlId, xmlCK, xmlDataTable, errlog)
+                If tmpexcelDataTable IsNot Nothing Then
+                    DelimitedAndExcelFileConverter(textfile, tmpexcelDataTable, xmlId, xmlCK, xmlDataTable, errlog)
+                End If
         End Select
 
 
@@ -885,7 +887,11 @@ Imports System.Data.OleDb
 
                             Else  'column have line no so get column data from another line
 
-                                idLineString = tmptextDataTable.Rows(hdrCount + colLineNo)(0).ToString
+                                If hdrCount + colLineNo < tmptextDataTable.Rows.Count Then
+                                    idLineString = tmptextDataTable.Rows(hdrCount + colLineNo)(0).ToString
+                                Else
+                                    idLineString = ""
+                                End If
 
                                 idString1 = SplitString(idLineString, delimiterCode, textqualified, True)
 
@@ -1049,7 +1055,11 @@ Imports System.Data.OleDb
 
                                         Else  'multiple header line -> create new row 
 
-                                            idLineString = tmptextDataTable.Rows(hdrCount + colLineNo)(0).ToString
+                                            If hdrCount + colLineNo < tmptextDataTable.Rows.Count Then
+                                                idLineString = tmptextDataTable.Rows(hdrCount + colLineNo)(0).ToString
+                                            Else
+                                                idLineString = ""
+                                            End If
                                             idString1 = SplitString(idLineString, delimiterCode, textqualified, True)
 
                                             Try
@@ -1817,11 +1827,11 @@ Imports System.Data.OleDb
                     startidstring = -1
                     exsitData = False
 
-                    For j As Integer = 0 To xmlDataTable.Columns.Count - 1
+                    For j As Integer = 0 To tmptextDataTable.Rows.Count - 1
 
                         startidstring = startidstring + 1
 
-                        If startidstring = xmlDataTable.Columns.Count Then Exit For
+                        If startidstring = tmptextDataTable.Rows.Count Then Exit For
 
                         tmpIdFound = False
                         tmpstring = tmptextDataTable.Rows(startidstring).Item(0).ToString
@@ -1948,6 +1958,8 @@ Imports System.Data.OleDb
                                             End If
 
                                         Case "M"
+                                            arr2 = startidstring
+                                            startcount = tmptextDataTable.Rows.Count - 1
                                             tmpdatavalue = CheckMultilineEnd(multilineEndStr, xmlIdDataTable, textDataArray, xmlDataTable, colname, arr2, startcount, startPosition, collength, dataformat, multilineEnd, repeat, tmpdatavalue)
                                     End Select
 
@@ -2653,8 +2665,9 @@ Imports System.Data.OleDb
 
         repeat = 0
 
-        ' Needs at least one captured entry. The last entry's RowNo bounds the case of a data line
-        ' after the last header.
+        ' With no captured entry the value stays blank. The last entry's RowNo bounds the case of a
+        ' data line after the last header.
+        If tmpHdrDataTable.Rows.Count = 0 Then Exit Sub
         hdrLastRowNo = CInt(tmpHdrDataTable.Rows(tmpHdrDataTable.Rows.Count - 1)("RowNo").ToString)
 
         lastHdrRowCntIdx = (tmpHdrDataTable.Rows.Count - 1)
@@ -3081,8 +3094,8 @@ Imports System.Data.OleDb
                 chkOK = False
             Else
                 ' check source is same as idstring
-                If idTypeStr.Trim.Length > txtdata.Length Then
-                    Dim strlength = idTypeStr.Trim.Length - txtdata.Length
+                If idTypeStr.TrimEnd.Length > txtdata.Length Then
+                    Dim strlength = idTypeStr.TrimEnd.Length
                     txtdata = txtdata.PadRight(strlength, " ")
                 End If
 
