@@ -373,7 +373,7 @@ Public Class OmakaseCheque
 
                         If _grpentry(i).Item("Net Amount-D").ToString() <> String.Empty Then
                             msgfld = "Net Amount-D"
-                            If Not _DataModel.IsAmountInDollars Then
+                            If Not _DataModel.IsAmountInDollars AndAlso i = 0 Then
                                 _grpentry(i).Item("Net Amount-D") = Convert.ToDecimal(_grpentry(i).Item("Net Amount-D").ToString) / 100
                             End If
                             _grpentry(i).Item("Net Amount-D") = Math.Round(Convert.ToDecimal(_grpentry(i).Item("Net Amount-D").ToString), 2, MidpointRounding.AwayFromZero).ToString("############0.00")
@@ -515,8 +515,7 @@ Public Class OmakaseCheque
             For Each row As DataRow In _PreviewTable.Rows
                 ' invalid ends True only when the row's invoice amounts are usable for the Net
                 ' Amount-I checks. travalid is True only when Net Amount-D is a usable
-                ' positive amount; on the first row it also carries the header Total Amount
-                ' result.
+                ' positive amount.
                 invalid = True
                 travalid = True
                 totaldec = 0
@@ -617,7 +616,6 @@ Public Class OmakaseCheque
                             AddValidationError("Total Amount", (_PreviewTable.Columns("Total Amount").Ordinal + 1), _
                                          String.Format(MsgReader.GetString("E09050080"), "Header", "", "Total Amount"), _
                                          rowIndex, True)
-                            travalid = False
                         End If
                     End If
                 End If
@@ -732,9 +730,8 @@ Public Class OmakaseCheque
                         End If
 
                         ' At most 13 digits are allowed before the point; e.g.
-                        ' 12345678901234.00 has 14 and is rejected. A whole number without a
-                        ' point is not length-checked here.
-                        If dec.ToString().IndexOf(".") > 0 AndAlso dec.ToString().Substring(0, dec.ToString().IndexOf(".")).Length > 13 Then
+                        ' 12345678901234.00 has 14 and is rejected.
+                        If Decimal.Truncate(dec).ToString().Length > 13 Then
                             AddValidationError("Net Amount-D", (_PreviewTable.Columns("Net Amount-D").Ordinal + 1), _
                                             String.Format("{0}: {1} Field: '{2}' should not include more than {3} integers.", "Record", rowIndex + 1, "Net Amount-D", "13"), _
                                             rowIndex + 1, True)
@@ -821,36 +818,27 @@ Public Class OmakaseCheque
                                 End If
                             End If
                         End If
-                    Else
-                        invalid = False
                     End If
                     '=== C5.B17-Tax-Amount
                     Dim taxamount As Decimal = 0
-                    ' invalid is set back to True whenever TDS Amount or Net Amount-I is
-                    ' present, so an earlier False from Invoice Amount does not carry past
-                    ' these blocks.
                     If row("TDS Amount").ToString().Trim <> "" Then
-                        invalid = True
                         If Not Decimal.TryParse(row("TDS Amount"), dec) Then
                             AddValidationError("TDS Amount", (_PreviewTable.Columns("TDS Amount").Ordinal + 1),
                                                 String.Format(MsgReader.GetString("E09030020"), "Record", rowIndex + 1, "TDS Amount"), rowIndex + 1, True)
                             invalid = False
                         Else
-                            If dec.ToString.IndexOf(".") > 0 Then
-                                If dec.ToString.Substring(0, dec.ToString.IndexOf(".")).Length > 12 Then
-                                    AddValidationError("TDS Amount", (_PreviewTable.Columns("TDS Amount").Ordinal + 1),
-                                                        String.Format("{0}: {1} Field: '{2}' should not include more than {3} integers.", "Record", rowIndex + 1, "TDS Amount", "12"), rowIndex + 1, True)
+                            If Decimal.Truncate(dec).ToString.Length > 12 Then
+                                AddValidationError("TDS Amount", (_PreviewTable.Columns("TDS Amount").Ordinal + 1),
+                                                    String.Format("{0}: {1} Field: '{2}' should not include more than {3} integers.", "Record", rowIndex + 1, "TDS Amount", "12"), rowIndex + 1, True)
 
-                                    invalid = False
-                                Else
-                                    taxamount = dec
-                                End If
+                                invalid = False
+                            Else
+                                taxamount = dec
                             End If
                         End If
                     End If
                     '== C5.B18-Net-Amount
                     If row("Net Amount-I").ToString().Trim <> "" Then
-                        invalid = True
                         If Not Decimal.TryParse(row("Net Amount-I"), dec) Then
                             AddValidationError("Net Amount-I", (_PreviewTable.Columns("Net Amount-I").Ordinal + 1),
                                                 String.Format(MsgReader.GetString("E09030020"), "Record", rowIndex + 1, "Net Amount-I"), rowIndex + 1, True)
@@ -1173,18 +1161,18 @@ Public Class OmakaseCheque
             ' _PreviewTable is still intact.
             _rowNo = _rowNo + 1
             If row("Net Amount-D") Is Nothing Then
-                Throw New MagicException(String.Format(MsgReader.GetString("E09030200"), "Record ", _rowNo + 1, "Net Amount-D"))
+                Throw New MagicException(String.Format(MsgReader.GetString("E09030200"), "Record ", _rowNo, "Net Amount-D"))
             End If
             Dim amountD As String = row("Net Amount-D").ToString()
             Dim parsedAmount As Decimal = 0
             If Not Decimal.TryParse(amountD, parsedAmount) Then
-                Throw New MagicException(String.Format(MsgReader.GetString("E09030020"), "Record ", _rowNo + 1, "Net Amount-D"))
+                Throw New MagicException(String.Format(MsgReader.GetString("E09030020"), "Record ", _rowNo, "Net Amount-D"))
             End If
             If row("Net Amount-I") IsNot Nothing AndAlso row("Net Amount-I").ToString() <> "" Then
                 Dim amountI As String = row("Net Amount-I").ToString()
                 parsedAmount = 0
                 If Not Decimal.TryParse(amountI, parsedAmount) Then
-                    Throw New MagicException(String.Format(MsgReader.GetString("E09030020"), "Record ", _rowNo + 1, "Net Amount-I"))
+                    Throw New MagicException(String.Format(MsgReader.GetString("E09030020"), "Record ", _rowNo, "Net Amount-I"))
                 End If
             End If
         Next
@@ -1263,8 +1251,8 @@ Public Class OmakaseCheque
                             End If
                         End If
 
-                        If drv("Cheque Grouping").trim() <> "" Then
-                            SetCheckTotals(drv("Cheque Grouping").TRIM(), 0, True, drv(_amountFieldNameDet), IsNullDec(drv(_amountFieldNameInv), 0))
+                        If drv("Consolidate Field").trim() <> "" Then
+                            SetCheckTotals(drv("Consolidate Field").TRIM(), 0, True, drv(_amountFieldNameDet), IsNullDec(drv(_amountFieldNameInv), 0))
                         End If
 
                         For idx As Integer = 0 To _referenceFields.GetUpperBound(0)
@@ -1274,7 +1262,7 @@ Public Class OmakaseCheque
                         Next
                     Next
 
-                    ' Rows with a Cheque Grouping count their Net Amount-D once per grouping
+                    ' Rows with a Consolidate Field count their Net Amount-D once per grouping
                     ' through _dtCheckTotals; ungrouped rows are added one by one below.
                     If _dtCheckTotals IsNot Nothing Then
                         For idx As Integer = 0 To _dtCheckTotals.Rows.Count - 1
@@ -1286,7 +1274,7 @@ Public Class OmakaseCheque
                     End If
 
                     For Each drv As DataRowView In _consolidatedDataView
-                        If drv("Cheque Grouping").trim() = "" Then
+                        If drv("Consolidate Field").trim() = "" Then
                             _totalNetAmountD = _totalNetAmountD + Convert.ToDecimal(drv(_amountFieldNameDet))
                             If drv(_amountFieldNameInv).ToString() <> "" Then
                                 _totalNetAmountI = _totalNetAmountI + Convert.ToDecimal(drv(_amountFieldNameInv))
