@@ -560,6 +560,29 @@ Public Class FileFormatTests
         End Try
     End Sub
 
+    Private Const OMACheque2Fields As String = "File Type-H:4!H|Customer ID:8!H|Payer Name:40!H|Settlement A/C No.:19!H|Cheque Printing Date:8!H@DDMMYYYY|Printing Method:6!H|" & _
+        "No. of Cheque:5!H|Currency-H:3!H|Total Amount:18!H|Payer Address:100!H|Reserve 1-H:35!H|Reserve 2-H:35!H|" & _
+        "File Type-D:4|Cheque Sequence Number:5|Cheque Number:6|Cheque Description:35|Cheque Type:4|Customer Reference:35|Cheque Date:8@DDMMYYYY|Digital Signatures:1|" & _
+        "Delivery Option:3|ZALVALIX Printing Location:3|Currency-D:3|Net Amount-D:16|Addressee:35|Payee Name:35|Payee Address:100|Message to Printing Branch:35|Reserve 2-D:35|" & _
+        "File Type-I:4|Invoice Sequence No:5|Invoice Number:20|Invoice Date:8@DDMMYYYY|Invoice Description:35|Invoice Amount:15|TDS Amount:15|Net Amount-I:15|Reserve 1-I:35|Reserve 2-I:35|" & _
+        "Branch Code:3!N|Consolidate Field:35!N"
+
+    <Fact>
+    Public Sub OMACheque2_GroupedRowsCarryingTheChequeAmount_WriteOneChequeOfThatAmount()
+        ' Both invoice rows of cheque G1 carry its amount, 1500.00, which their invoices add up to.
+        Dim t As Template = Build("OMACheque2", False, OMACheque2Fields)
+        Dim cheque As String = "Cheque Date=" & Today.ToString("ddMMyyyy") & ";Digital Signatures=N;Net Amount-D=1500.00;Payee Name=JOHN DOE;Consolidate Field=G1;"
+        Dim preview As BaseFileFormat = RunPreview(t, _
+            "Payer Name=ACME;Printing Method=PAYERO;Payer Address=MUMBAI;" & cheque & "Invoice Number=INV1;Invoice Amount=1000.00;TDS Amount=0;Net Amount-I=1000.00", _
+            cheque & "Invoice Number=INV2;Invoice Amount=500.00;TDS Amount=0;Net Amount-I=500.00")
+        Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+        Dim lines As String() = Generate(t)
+        Assert.Equal(New String() {"PCP1||ACME|||PAYERO|1|INR|1500.00|MUMBAI||", _
+                                   "CHQ1|C0001|||XCHQ||" & Today.ToString("ddMMyyyy") & "|N|||INR|1500.00|JOHN DOE|JOHN DOE|||", _
+                                   "INV1|I0001|INV1|||1000.00|0.00|1000.00||", _
+                                   "INV1|I0002|INV2|||500.00|0.00|500.00||"}, lines)
+    End Sub
+
     <Fact>
     Public Sub CreateFileFormat_UnknownName_Fails()
         Assert.Throws(Of MagicException)(Function() BaseFileFormat.CreateFileFormat("NO SUCH FORMAT"))
