@@ -535,7 +535,7 @@ Public Class OmakaseCustomDuty
                         If row("Applicant Email Address").ToString.Split(","c).Length > 2 OrElse row("Applicant Email Address").ToString.Split(";"c).Length > 2 Then
                             ' More than one comma, or more than one semicolon, means more than
                             ' two addresses: "a@x;b@y;c@z" splits into 3.
-                            AddValidationError("Applicant Email Address", _PreviewTable.Columns("Applicant Email Address").Ordinal + 1, String.Format("{0}: {1} Field: '{2}' allows maximum two email addresses.", "Record", recordCount + 1, "Applicant Email Address"), recordCount + 1, True)
+                            AddValidationError("Applicant Email Address", _PreviewTable.Columns("Applicant Email Address").Ordinal + 1, String.Format("{0}: {1} Field: '{2}' allows maximum two email addresses.", "Header", "", "Applicant Email Address"), recordCount, True)
                         ElseIf (row("Applicant Email Address").ToString.Split(";"c).Length > 1) Or (row("Applicant Email Address").ToString.Split(","c).Length > 1) Then
                             '2. Check semicolon correctly separated
                             For Each emailadd As String In row("Applicant Email Address").ToString.Split(";"c)
@@ -544,14 +544,14 @@ Public Class OmakaseCustomDuty
                                 ' comma. The first bad address stops the loop, so the field
                                 ' gets one error.
                                 If Not regexEmailCheck.IsMatch(emailadd.Trim) OrElse emailadd.IndexOf("@@") > 0 Then
-                                    AddValidationError("Applicant Email Address", _PreviewTable.Columns("Applicant Email Address").Ordinal + 1, String.Format(MsgReader.GetString("E09030022"), "Record", recordCount + 1, "Applicant Email Address"), recordCount + 1, True)
+                                    AddValidationError("Applicant Email Address", _PreviewTable.Columns("Applicant Email Address").Ordinal + 1, String.Format(MsgReader.GetString("E09030022"), "Header", "", "Applicant Email Address"), recordCount, True)
                                     Exit For
                                 End If
                             Next
                         Else
                             '3. Check email correctly formatted
                             If Not regexEmailCheck.IsMatch(row("Applicant Email Address").ToString.Trim) OrElse row("Applicant Email Address").ToString.IndexOf("@@") > 0 Then
-                                AddValidationError("Applicant Email Address", _PreviewTable.Columns("Applicant Email Address").Ordinal + 1, String.Format(MsgReader.GetString("E09030022"), "Record", recordCount + 1, "Applicant Email Address"), recordCount + 1, True)
+                                AddValidationError("Applicant Email Address", _PreviewTable.Columns("Applicant Email Address").Ordinal + 1, String.Format(MsgReader.GetString("E09030022"), "Header", "", "Applicant Email Address"), recordCount, True)
                             End If
                         End If
                     End If
@@ -1298,7 +1298,7 @@ Public Class OmakaseCustomDuty
                 ' This condition must stay identical to the split test below. A line that
                 ' closes a chunk is appended without a trailing line break, and the chunk is
                 ' flushed right after.
-                If numOfFiles > 1 And fileCount <> 0 And (DetailLineCount + 1) Mod 5000 = 0 Then
+                If numOfFiles > 1 And DetailLineCount <> DetailLineMax And (DetailLineCount + 1) Mod 5000 = 0 Then
                     recordline += strline
                 Else
                     recordline = recordline + strline & IIf((DetailLineCount = DetailLineMax), "", vbCrLf)
@@ -1309,7 +1309,7 @@ Public Class OmakaseCustomDuty
                 totalPayment += Val(rowitem("Transaction Amount").ToString)
                 recordCount += 1
                 'Split file
-                If numOfFiles > 1 And fileCount <> 0 And (DetailLineCount + 1) Mod 5000 = 0 Then
+                If numOfFiles > 1 And DetailLineCount <> DetailLineMax And (DetailLineCount + 1) Mod 5000 = 0 Then
 
                     Dim strheaderline() As String = _Header.Split("|"c)
                     ' Each chunk header carries that chunk's own count and total. A count of
@@ -1420,7 +1420,7 @@ Public Class OmakaseCustomDuty
             End If
             strReturn = True
         Catch exF As FormatException
-            Throw New MagicException(String.Format("Record: {0} Field: 'Transaction Amount' has invalid value", DetailLineCount))
+            Throw New MagicException(String.Format("Record: {0} Field: 'Transaction Amount' has invalid value", DetailLineCount + 1))
         Catch exAll As Exception
             Throw New Exception("Error on file generation: " & exAll.Message.ToString)
         End Try
