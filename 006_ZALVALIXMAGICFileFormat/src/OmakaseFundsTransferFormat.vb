@@ -750,7 +750,7 @@ Public Class OmakaseFundsTransferFormat
 
                     If drow("Beneficiary Email Address").ToString().Split(";").Length > 1 _
                         Or drow("Beneficiary Email Address").ToString().Split(",").Length > 1 Then
-                        Dim arrTmpEmail = drow("Beneficiary Email Address").ToString().Split(";")
+                        Dim arrTmpEmail = drow("Beneficiary Email Address").ToString().Split(New Char() {";"c, ","c})
 
                         ' Each address must match the single-address pattern and contain neither
                         ' '@@' nor '..'. The first failing address adds one error and ends the
@@ -1515,7 +1515,7 @@ Public Class OmakaseFundsTransferFormat
                 End If
             End If
 
-            If SaveTextToFile(_output, tmpOutputFile) Then
+            If (numFiles = 1 OrElse _output <> "") AndAlso SaveTextToFile(_output, tmpOutputFile) Then
                 If masterFormat.EncryptCustomerOutputFile Then
                     Try
                         If _PreviewTable.Rows(0)("Confidential Flag").ToString() = "0" Then
@@ -1535,7 +1535,7 @@ Public Class OmakaseFundsTransferFormat
             fileOutPut = True
 
         Catch ex As FormatException
-            Throw New MagicException(String.Format("Record: {0} Field: 'Transaction Amount' has invalid value", k))
+            Throw New MagicException(String.Format("Record: {0} Field: 'Transaction Amount' has invalid value", k + 1))
 
         Catch ex As Exception
             Throw New Exception("Error on file generation: " + ex.Message.ToString())
