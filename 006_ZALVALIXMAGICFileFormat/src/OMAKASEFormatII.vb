@@ -1538,8 +1538,7 @@ Public Class OMAKASEFormatII
             Return True
 
         Catch ex As FormatException
-            ' rowcount here is the zero-based index of the row being written.
-            Throw New MagicException(String.Format("Record: {0} Amount Field has invalid numeric value", rowcount))
+            Throw New MagicException(String.Format("Record: {0} Amount Field has invalid numeric value", rowcount + 1))
 
         Catch ex As Exception
             Throw New Exception("Error on file generation: " & ex.Message.ToString)
