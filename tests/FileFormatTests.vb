@@ -503,6 +503,39 @@ Public Class FileFormatTests
         Assert.Equal(New String() {"REF9001"}, File.ReadAllLines(Path.Combine(_folder, "PAY_10.txt")).Select(Function(l) l.Split(","c)(2)).ToArray)
     End Sub
 
+    Private Const OmakaseFundsTransferFields As String = "File Type-H:4!HN|Customer ID:8*!HN|Settlement A/C No.:19*!HN|Value Date:8*!HN@DDMMYYYY|No. of Record:5!HN|Currency-H:3!HN|Total Amount:18!HN|" & _
+        "Debit Type:1!HN|Transaction Code:5!HN|Confidential Flag:1!HN|Confidential Password:20!HN|Notification Method:3!HN|Applicant Email Address:100!HN|Applicant Mobile No.:15!HN|" & _
+        "File Type-D:4|Entry Number:5|Transaction Type:4|IFSC Code:11|Beneficiary Bank Name:35|Beneficiary Branch Name:35|Currency-D:3|Transaction Amount:18*|Beneficiary A/C No.:35*|" & _
+        "Beneficiary Name:35*|Beneficiary Address:105|Beneficiary Email Address:70|Customer Reference:35|Purpose of Remittance:35|Message to Beneficiary:35|Commission Charge To:3|Branch Code:4!N|Consolidate Field:35!N"
+
+    ''' <summary>An Omakase funds transfer source row; the first row carries the header fields.</summary>
+    Private Shared Function OmakaseFundsTransferRow(ByVal n As Integer) As String
+        Return IIf(n = 1, "Customer ID=12345678;Settlement A/C No.=1234567890123456INR;Value Date=" & NextWeekday().ToString("ddMMyyyy") & ";Confidential Flag=0;", "") & _
+               "Transaction Type=AUTO;IFSC Code=ABCD0123456;Currency-D=INR;Transaction Amount=100;Beneficiary A/C No.=5000" & n & ";Beneficiary Name=PAYEE " & n & ";Beneficiary Address=MUMBAI;Customer Reference=REF" & n & ";Branch Code=0001"
+    End Function
+
+    <Fact>
+    Public Sub OmakaseFundsTransfer_SplitOfTenThousandRows_WritesTwoFullPartFiles()
+        ' Past 5000 rows the preview screen sets SplitFile: 10000 rows are exactly two parts.
+        Dim t As Template = Build("OMAFundsTransfer", False, OmakaseFundsTransferFields)
+        Dim preview As BaseFileFormat = RunPreview(t, Enumerable.Range(1, 10000).Select(Function(n) OmakaseFundsTransferRow(n)).ToArray)
+        Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+        Convert(t)
+        Dim output As String = Path.Combine(_folder, "output.txt")
+        OmakaseFundsTransferFormat.SplitFile = True
+        Try
+            Assert.True(t.Preview.GenerateFile("tester", "source.xls", output, t.Master))
+        Finally
+            OmakaseFundsTransferFormat.SplitFile = False
+        End Try
+        Assert.Equal(New String() {"output_1.TXT", "output_2.TXT"}, Directory.GetFiles(_folder, "output*").Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray)
+        ' The second part keeps its 5000 rows under its own header.
+        Dim part2 As String() = File.ReadAllLines(Path.Combine(_folder, "output_2.TXT"))
+        Assert.Equal(5001, part2.Length)
+        Assert.StartsWith("HEAD|12345678|1234567890123456INR|" & NextWeekday().ToString("ddMMyyyy") & "|05000|INR|500000.00|", part2(0))
+        Assert.Equal(New String() {"REF5001", "REF10000"}, {part2(1).Split("|"c)(12), part2(5000).Split("|"c)(12)})
+    End Sub
+
     <Fact>
     Public Sub DelimitedFormat_MissingMandatoryAndTooLongFields_AreValidationErrors()
         Dim t As Template = Build("GCMS", False, GCMSFields)
