@@ -537,6 +537,17 @@ Public Class FileFormatTests
     End Sub
 
     <Fact>
+    Public Sub OmakaseFundsTransfer_TwoBeneficiaryAddressesSeparatedByAComma_AreValid()
+        Dim t As Template = Build("OMAFundsTransfer", False, OmakaseFundsTransferFields)
+        Dim preview As BaseFileFormat = RunPreview(t, OmakaseFundsTransferRow(1))
+        Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+        ' Keyed into the editable column of the preview grid, then converted.
+        preview.PreviewDataTable.Rows(0)("Beneficiary Email Address") = "ann@example.com,bob@example.com"
+        Convert(t)
+        Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+    End Sub
+
+    <Fact>
     Public Sub DelimitedFormat_MissingMandatoryAndTooLongFields_AreValidationErrors()
         Dim t As Template = Build("GCMS", False, GCMSFields)
         Dim preview As BaseFileFormat = RunPreview(t, "Settlement Account No=1234USD890;Value Date=" & Today.ToString("ddMMyyyy") & ";Customer Reference=REFERENCE-LONGER-THAN-16;" & _
