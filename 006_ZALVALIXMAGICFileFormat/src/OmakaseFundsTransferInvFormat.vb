@@ -1185,7 +1185,7 @@ Public Class OmakaseFundsTransferInvFormat
                     ' In a consolidated group, the transaction amount already holds the group
                     ' total, so it must equal the sum of the group's net amounts.
                     If Decimal.TryParse(dr("Transaction Amount"), co_TxnAmt) And
-                       Decimal.TryParse(dr("TOTAL_NET_AMOUNT"), co_NetAmt) AndAlso
+                       Decimal.TryParse(dr("TOTAL_NET_AMOUNT").ToString, co_NetAmt) AndAlso
                        co_TxnAmt <> co_NetAmt Then
 
                         AddValidationError("Transaction Amount", _PreviewTable.Columns("Transaction Amount").Ordinal + 2,
