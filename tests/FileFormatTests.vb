@@ -356,6 +356,31 @@ Public Class FileFormatTests
         End Try
     End Sub
 
+    Private Const OmakaseFTInvFields As String = "File Type-H:4!HN|Customer ID:8*!HN|Settlement A/C No.:19*!HN|Value Date:8*!HN@DDMMYYYY|No. of Record:5!HN|Currency-H:3!HN=INR|Total Amount:21!HN|" & _
+        "Debit Type:1!HN=1,2|Transaction Code:5!HN|Confidential Flag:1!HN|Confidential Password:20!HN|Notification Method:3!HN|Applicant Email Address:100!HN|Applicant Mobile No.:20!HN|" & _
+        "File Type-D:4|Entry Number:5|Transaction Type:4=NEFT,RTGS,BOOK|IFSC Code:11|Beneficiary Bank Name:35|Beneficiary Branch Name:35|Currency-D:3=INR|Transaction Amount:15*|" & _
+        "Beneficiary A/C No.:34*|Beneficiary Name:35*|Beneficiary Address:105|Beneficiary Email Address:100|Customer Reference:35|Purpose of Remittance:35|Message to Beneficiary:140|" & _
+        "Commission Charge To:3=OUR,BEN,SHA|File Type-I:4|Invoice Sequence No:5|Invoice No:20|Invoice Date:8@DDMMYYYY|Invoice Description:50|Invoice Amount:15|TDS Amount:15|" & _
+        "Discount Amount:15|Net Amount:15|Reserve 1-I:35|Reserve 2-I:35|Group Sequence No:10!N|Branch Code:4!N=001|Consolidate Field:35!N"
+
+    <Fact>
+    Public Sub OmakaseFundsTransferInv_RowsWithAndWithoutInvoice_PreviewAndGenerateFileWriteBothGroups()
+        ' With "Group Sequence No" mapped, the preview consolidates the rows: one group has an
+        ' invoice, the other none.
+        Dim t As Template = Build("OMAFundsTransferInv", False, OmakaseFTInvFields)
+        Dim valueDate As String = NextWeekday().ToString("ddMMyyyy")
+        Dim preview As BaseFileFormat = RunPreview(t, _
+            "Customer ID=12345678;Settlement A/C No.=12345678;Value Date=" & valueDate & ";Confidential Flag=0;Transaction Type=NEFT;IFSC Code=ABCD0123456;Currency-D=INR;" & _
+            "Transaction Amount=100.00;Beneficiary A/C No.=10001;Beneficiary Name=ALPHA;Beneficiary Address=MUMBAI;Branch Code=001;Invoice No=INV1;Invoice Date=01122026;Invoice Amount=100.00;Group Sequence No=1", _
+            "Group Sequence No=2;Transaction Type=NEFT;IFSC Code=ABCD0123456;Currency-D=INR;Transaction Amount=50.00;Beneficiary A/C No.=10002;Beneficiary Name=BETA;Beneficiary Address=PUNE;Branch Code=001")
+        Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+        ' Payment 1 is written with its invoice line, payment 2 alone.
+        Assert.Equal(New String() {"HEAD|12345678|12345678|" & valueDate & "|00002|INR|150.00|1||0||||", _
+                                   "PFT1|00001|NEFT|ABCD0123456|||INR|100.00|10001|ALPHA|MUMBAI|||||OUR", _
+                                   "INV1|I0001|INV1|01122026||100.00|||100.00||", _
+                                   "PFT1|00002|NEFT|ABCD0123456|||INR|50.00|10002|BETA|PUNE|||||OUR"}, Generate(t))
+    End Sub
+
     Private Const iFTS2PaymentFields As String = "Record Type-P:1*|Beneficiary Name:70*|Account No.:20*|Bank Code:3*|Branch Code:4|Bank Charge:3|Service Type:2|Gross Amount:15*|Fax No.:20|E-mail Address:50|Attention:35|Message to Beneficiary:100|WHT Delivery Method:1|Consolidate Field:35"
     Private Const iFTS2TaxFields As String = "Record Type-W:1|W/H Tax No.:10|Name:70|Address:140|Tax ID/ID Card No.:13|No. (in the form):10|Tax Form:2|The Payer of Income:1|The Payer of Income Description:35|" & _
         "Type of Income (1):2|Type of Income (1) Description:35|Date (1):8|Amount Paid (1):15|Tax Rate (1):6|WHT Amount (1):15|Type of Income (2):2|Type of Income (2) Description:35|Date (2):8|Amount Paid (2):15|Tax Rate (2):6|WHT Amount (2):15|" & _
