@@ -381,6 +381,28 @@ Public Class FileFormatTests
                                    "PFT1|00002|NEFT|ABCD0123456|||INR|50.00|10002|BETA|PUNE|||||OUR"}, Generate(t))
     End Sub
 
+    Private Const VPSFields As String = "RECP (H):1!HN=1|ACNO:10!HN|Name:30!HN|PayType:2!HN=1|PayDate:10!HN@YYYYMMDD|" & _
+        "RECP1.1:1|RECP1.2:3|RECP1.3:3|PayMode:2=1|TotInvAmt:13|TotInvAmtSign:1|VenCode:10|DocNum:10|VenName1:20|VenName2:30|VenAdd1:30|VenAdd2:30|VenAdd3:30|VenAdd4:30|DeliveryMode:1|" & _
+        "RECP2.1:1|RECP2.2:3|RECP2.3:3|InvAmt:13|InvAmtSign:1|InvNum:15|Currency:3=SGD-2|RECP (T):1!TN=9|GrandNo:6!TN|GrandAmt:15!TN|GrandAmtSign:1!TN|Consolidate Field:35!N"
+
+    <Fact>
+    Public Sub VPS_PreviewAndGenerateFile_WritesHeaderTwoDetailLinesAndTrailer()
+        Dim t As Template = Build("VPS", True, VPSFields)
+        Dim payDate As Date = Today.AddDays(1)
+        While payDate.DayOfWeek = DayOfWeek.Saturday OrElse payDate.DayOfWeek = DayOfWeek.Sunday
+            payDate = payDate.AddDays(1)
+        End While
+        Dim preview As BaseFileFormat = RunPreview(t, "ACNO=1234567890;Name=ACME;PayDate=" & payDate.ToString("yyyyMMdd") & ";VenCode=V001;" & _
+                                                      "VenName1=ALPHA TRADING INTERNATIONALHOLDINGS CO;InvAmt=150.50;InvNum=INV1;Currency=SGD")
+        ' PayType and PayMode take their defaults, which are shorter than their fields.
+        Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+        ' A vendor name longer than VenName1 goes on in VenName2 from the first word that does not fit.
+        Assert.Equal(New String() {"11234567890" & "ACME".PadRight(30) & "1 " & payDate.ToString("yyyy-MM-dd"), _
+                                   "10010011 0000000015050+" & "V001".PadRight(20) & "ALPHA TRADING".PadRight(20) & "INTERNATIONALHOLDINGS CO".PadRight(30) & Space(121) & "2001001", _
+                                   "0000000015050+" & "INV1".PadRight(15) & "SGD", _
+                                   "9000001000000000015050+"}, Generate(t))
+    End Sub
+
     Private Const iFTS2PaymentFields As String = "Record Type-P:1*|Beneficiary Name:70*|Account No.:20*|Bank Code:3*|Branch Code:4|Bank Charge:3|Service Type:2|Gross Amount:15*|Fax No.:20|E-mail Address:50|Attention:35|Message to Beneficiary:100|WHT Delivery Method:1|Consolidate Field:35"
     Private Const iFTS2TaxFields As String = "Record Type-W:1|W/H Tax No.:10|Name:70|Address:140|Tax ID/ID Card No.:13|No. (in the form):10|Tax Form:2|The Payer of Income:1|The Payer of Income Description:35|" & _
         "Type of Income (1):2|Type of Income (1) Description:35|Date (1):8|Amount Paid (1):15|Tax Rate (1):6|WHT Amount (1):15|Type of Income (2):2|Type of Income (2) Description:35|Date (2):8|Amount Paid (2):15|Tax Rate (2):6|WHT Amount (2):15|" & _
