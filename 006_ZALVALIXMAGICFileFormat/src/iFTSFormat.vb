@@ -575,11 +575,13 @@ Public Class iFTSFormat : Inherits BaseFileFormat
                     Dim firstRow As DataRow = _consolidatedDataView.Item(0).Row
                     For Each drRowView As DataRowView In _consolidatedDataView
                         If _isNegativePaymentOption Then
-                            ' Negates the source rows in place before summing, so rows of 100 and
-                            ' 50 total -150.
-                            drRowView.Item(_amountFieldName) = Convert.ToDecimal(drRowView.Item(_amountFieldName).ToString()) * -1
+                            ' Negates the amounts as they are summed, so rows of 100 and 50 total
+                            ' -150. The source rows keep their amounts, so that no row moves into
+                            ' the filter of a later group.
+                            _TotalAmount = _TotalAmount - Convert.ToDecimal(drRowView.Item(_amountFieldName).ToString())
+                        Else
+                            _TotalAmount = _TotalAmount + Convert.ToDecimal(drRowView.Item(_amountFieldName).ToString()) 'Calculate total transaction amount
                         End If
-                        _TotalAmount = _TotalAmount + Convert.ToDecimal(drRowView.Item(_amountFieldName).ToString()) 'Calculate total transaction amount
                         For row As Integer = 0 To strReferenceFields.GetUpperBound(0)
                             If strReferenceFields(row, 1).Trim.Length Then
 
@@ -591,8 +593,6 @@ Public Class iFTSFormat : Inherits BaseFileFormat
                         Next
                     Next
                     drSummedData = _consolidatedData.NewRow
-                    ' Also writes the total into the group's first source row.
-                    firstRow.Item(_amountFieldName) = _TotalAmount.ToString
                     For Each key As String In Me.TblBankFields.Keys
                         ' Fields that are neither grouped nor referenced take the first row's
                         ' values.
@@ -690,7 +690,7 @@ Public Class iFTSFormat : Inherits BaseFileFormat
 
             Return True
         Catch oEx As FormatException
-            Throw New MagicException(String.Format("Record: {0} Field: 'Gross Amount' has invalid value", iCount))
+            Throw New MagicException(String.Format("Record: {0} Field: 'Gross Amount' has invalid value", iCount + 1))
         Catch ex As Exception
             Throw New Exception("Error on file generation: " + ex.Message.ToString())
         End Try
