@@ -449,6 +449,37 @@ Public Class FileFormatTests
                                    "I,INV1,01122026,,100.00,,100.00", "I,INV2,02122026,,50.25,,50.25"}, lines)
     End Sub
 
+    <Fact>
+    Public Sub iFTS2MultiLine_Convert_AfterARejectedFirstRowNumbersEachErrorByItsOwnRow()
+        Dim t As Template = Build("iFTS-2 MultiLine", False, "File Format Type:2|" & iFTS2PaymentFields & "|" & iFTS2TaxFields & "|" & iFTS2InvoiceFields)
+        Dim preview As BaseFileFormat = PreviewRecordTypes(t, _
+            "ID=1;Record Type-P=P;Beneficiary Name=Somchai;Account No.=1234567890;Bank Code=002;Branch Code=0001;Bank Charge=OUR;Service Type=01;Gross Amount=100.00", _
+            "ID=1;Record Type-I=I;Invoice No.=INV1;Invoice Date=01122026;Invoice Amount=100.00;Net Amount=100.00", _
+            "ID=2;Record Type-P=P;Beneficiary Name=Somchai;Account No.=1234567890;Bank Code=002;Branch Code=0001;Bank Charge=OUR;Service Type=01;Gross Amount=50.25")
+        ' In the preview, an invoice Description typed into the first (payment) row rejects it; the
+        ' invoice row after it is not checked as the header, and the third row's error names row 3.
+        preview.PreviewDataTable.Rows(0)("Description") = "X"
+        preview.PreviewDataTable.Rows(2)("Bank Charge") = "XYZ"
+        Convert(t)
+        Assert.Equal(New String() {"1:", "3:Bank Charge"}, preview.ValidationErrors.Cast(Of FileFormatError).Select(Function(e) e.RecordNo & ":" & e.ColumnName).ToArray)
+    End Sub
+
+    <Fact>
+    Public Sub iFTS_ConsolidatedByGrossAmount_WritesEachAmountOnce()
+        Dim t As Template = Build("iFTS", False, "Beneficiary Name:70*|Account No.:20*|Bank Code:3*|Branch Code:4*|Less Charge:1|Service Type:2|Gross Amount:15*|Fax Notice:1|Fax No.:20|" & _
+                                                 "Message To Beneficiary:100|W/H Tax No.:10|Name (TH):70|Address (TH):140|Tax ID:13|No. in the form:10|Tax Form:2|The Payer of Income:1|" & _
+                                                 "Other Payer of Income:35|Type of Income:2|Other Type of Income:35|Date:6|Amount Paid:15|WHT Amount:15|Consolidate Field:35")
+        Dim preview As BaseFileFormat = RunPreview(t, _
+            "Beneficiary Name=A;Account No.=1234567890;Bank Code=002;Branch Code=0001;Gross Amount=100.00", _
+            "Beneficiary Name=B;Account No.=1234567890;Bank Code=002;Branch Code=0001;Gross Amount=100.00", _
+            "Beneficiary Name=C;Account No.=1234567890;Bank Code=002;Branch Code=0001;Gross Amount=200.00")
+        Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+        Convert(t)
+        preview.GenerateConsolidatedData(New List(Of String) From {"Gross Amount"}, New List(Of String), New List(Of String))
+        ' The total of the first group does not join the group of 200.
+        Assert.Equal(New String() {"", "A,1234567890,002,0001,,,200.00" & New String(","c, 16), "C,1234567890,002,0001,,,200.00" & New String(","c, 16)}, Generate(t, False))
+    End Sub
+
     Private Const GCPFields As String = "File Record ID:35!HN|File Creation Date:35!HN|Total Instructions:35!HN|Group Record ID:35|Group Sequence Number:35|Group Name:35|Value Date:6*@DDMMYY|Debit Type:35*|" & _
         "Confidential:35*|Settlement Account No.:35*|Currency:35*=USD,INR,MYR|Total Transactions:35|Total Amount:35|Trans Record ID:35|TGroup Sequence Number:35|Transaction Sequence Number:35|" & _
         "Payment System:35*|Amount:35*|Customer Reference:35|Beneficiary Account No.:35*|Beneficiary Name:35*|Beneficiary Short Name:35|Beneficiary Address:35|" & _
