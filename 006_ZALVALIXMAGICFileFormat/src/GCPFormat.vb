@@ -2575,11 +2575,13 @@ Public Class GCPFormat
                     'Get Total Amount + Append Values
                     For Each rowView As DataRowView In _consolidatedDataView
                         If _isNegativePaymentOption Then
-                            ' With the negative payment option, each source amount in
-                            ' _PreviewTable is negated in place before it is summed.
-                            rowView.Item(_amountFieldName) = Convert.ToDecimal(rowView.Item(_amountFieldName).ToString) * -1
+                            ' With the negative payment option, each source amount is negated
+                            ' as it is summed. The source rows keep their amounts, so that no
+                            ' row moves into the filter of a later group.
+                            totalAmt -= Convert.ToDecimal(rowView.Item(_amountFieldName).ToString)
+                        Else
+                            totalAmt += Convert.ToDecimal(rowView.Item(_amountFieldName).ToString)
                         End If
-                        totalAmt += Convert.ToDecimal(rowView.Item(_amountFieldName).ToString)
                         'Append values
                         For i As Integer = 0 To arrReferenceFields.GetUpperBound(0)
                             If Not arrReferenceFields(i, 1).Trim.Length = 0 Then
@@ -2591,10 +2593,8 @@ Public Class GCPFormat
 
                 'Consolidate Data
                 Dim drNew As DataRow = _consolidatedData.NewRow
-                ' The group total is written back into the first source row. All bank fields are
-                ' then copied from that row, so fields that are neither group-by nor reference
-                ' fields take the first row's value.
-                firstRow.Item(_amountFieldName) = totalAmt.ToString
+                ' All bank fields are copied from the group's first source row, so fields that are
+                ' neither group-by nor reference fields take the first row's value.
                 For Each fieldName As String In TblBankFields.Keys
                     drNew.Item(fieldName) = firstRow.Item(fieldName)
                     drNew(_amountFieldName) = totalAmt.ToString
