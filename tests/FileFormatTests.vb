@@ -480,6 +480,21 @@ Public Class FileFormatTests
         Assert.Equal(New String() {"", "A,1234567890,002,0001,,,200.00" & New String(","c, 16), "C,1234567890,002,0001,,,200.00" & New String(","c, 16)}, Generate(t, False))
     End Sub
 
+    <Fact>
+    Public Sub GCP_ConsolidatedByAmount_TotalsEachAmountOnce()
+        Dim t As Template = Build("GCP", False, GCPFields)
+        Dim rows As New List(Of String)
+        For Each payee As String() In New String()() {({"A", "100"}), ({"B", "100"}), ({"C", "200"})}
+            rows.Add("Value Date=" & NextWeekday().ToString("ddMMyy") & ";Debit Type=0;Confidential=0;Settlement Account No.=1234567890;Currency=USD;Payment System=RTGS;" & _
+                     "Amount=" & payee(1) & ";Beneficiary Account No.=9876543210;Beneficiary Name=" & payee(0) & ";Beneficiary Bank Code=ABCD0001")
+        Next
+        Dim preview As BaseFileFormat = RunPreview(t, rows.ToArray)
+        Convert(t)
+        ' The consolidation screen puts Group Sequence Number first.
+        preview.GenerateConsolidatedData(New List(Of String) From {"Group Sequence Number", "Amount"}, New List(Of String) From {"Beneficiary Name"}, New List(Of String))
+        Assert.Equal(New String() {"A,B=200", "C=200"}, preview.PreviewDataTable.Rows.Cast(Of DataRow).Select(Function(r) r("Beneficiary Name") & "=" & r("Amount")).ToArray)
+    End Sub
+
     Private Const GCPFields As String = "File Record ID:35!HN|File Creation Date:35!HN|Total Instructions:35!HN|Group Record ID:35|Group Sequence Number:35|Group Name:35|Value Date:6*@DDMMYY|Debit Type:35*|" & _
         "Confidential:35*|Settlement Account No.:35*|Currency:35*=USD,INR,MYR|Total Transactions:35|Total Amount:35|Trans Record ID:35|TGroup Sequence Number:35|Transaction Sequence Number:35|" & _
         "Payment System:35*|Amount:35*|Customer Reference:35|Beneficiary Account No.:35*|Beneficiary Name:35*|Beneficiary Short Name:35|Beneficiary Address:35|" & _
