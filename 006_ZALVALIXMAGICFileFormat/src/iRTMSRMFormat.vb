@@ -556,6 +556,7 @@ Public Class iRTMSRMFormat
                     End If
                     If Not IsNothingOrEmptyString(sBeneAdd) Then
                         If sBeneAdd.ToString().Length > 35 Then
+                            dr("Beneficiary Address 3") = ""
                             dr("Beneficiary Address 2") = sBeneAdd.ToString().Substring(35)
                             dr("Beneficiary Address 1") = sBeneAdd.ToString().Substring(0, 35)
                         End If
@@ -569,6 +570,7 @@ Public Class iRTMSRMFormat
 
                     If Not IsNothingOrEmptyString(sBeneBankAdd) Then
                         If sBeneBankAdd.ToString().Length > 35 Then
+                            dr("Beneficiary Bank Address 3") = ""
                             dr("Beneficiary Bank Address 2") = sBeneBankAdd.ToString().Substring(35)
                             dr("Beneficiary Bank Address 1") = sBeneBankAdd.ToString().Substring(0, 35)
 
