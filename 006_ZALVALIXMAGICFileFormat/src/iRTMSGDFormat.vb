@@ -38,7 +38,6 @@ Public Class iRTMSGDFormat
         "Beneficiary Bank Address 2",
         "Beneficiary Bank Address 3",
         "Beneficiary Bank Country",
-        "Beneficiary Bank Country",
         "Beneficiary Bank BIC",
         "Intermediary Bank Name",
         "Intermediary Bank Branch Name",
