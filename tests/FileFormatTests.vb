@@ -721,6 +721,23 @@ Public Class FileFormatTests
     End Sub
 
     <Fact>
+    Public Sub iRTMSRM_AddressThirdLinesFilledInThePreview_AreWrittenOnce()
+        Dim fields As String = String.Join("|", iRTMSRMFormat.EditableFields.Select(Function(f) f & "!t")).Replace("Value Date!t", "Value Date:8!t@DDMMYYYY").Replace("|Currency!t|", "|Currency!t=USD|")
+        Dim t As Template = Build("iRTMSRM", False, fields)
+        Dim preview As BaseFileFormat = RunPreview(t, "Serial No. TR=1;Value Date=" & Today.ToString("ddMMyyyy") & ";Currency=USD;Amount=100;Beneficiary Name 1=JOHN DOE;" & _
+                                                      "Beneficiary Address 1=10 ANSON ROAD INTERNATIONAL PLAZA UNIT 2001;Beneficiary Account No.=9876543210;" & _
+                                                      "Beneficiary Bank Name=BANK A;Beneficiary Bank Address 1=ZALVALIX BANK TOWER 1 RAFFLES PLACE LEVEL 9")
+        Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+        ' The preview splits each address at 35 characters; the user then fills the third lines.
+        preview.PreviewDataTable.Rows(0)("Beneficiary Address 3") = "SINGAPORE 079903"
+        preview.PreviewDataTable.Rows(0)("Beneficiary Bank Address 3") = "SINGAPORE"
+        Dim written As String() = Generate(t)(0).Split(","c)
+        ' Conversion reflows all three lines into the first two, leaving the third empty.
+        Assert.Equal(New String() {"10 ANSON ROAD INTERNATIONAL PLAZA U", "NIT 2001SINGAPORE 079903", ""}, written.Skip(12).Take(3).ToArray)
+        Assert.Equal(New String() {"ZALVALIX BANK TOWER 1 RAFFLES PLACE", " LEVEL 9SINGAPORE", ""}, written.Skip(21).Take(3).ToArray)
+    End Sub
+
+    <Fact>
     Public Sub CreateFileFormat_UnknownName_Fails()
         Assert.Throws(Of MagicException)(Function() BaseFileFormat.CreateFileFormat("NO SUCH FORMAT"))
     End Sub
