@@ -119,7 +119,7 @@ Public Class UnstructuredTests
 
     ''' <summary>
     ''' "_" a blank, "?" any non-blank, "@" a letter, "#" a digit, a space any character; the
-    ''' pattern is a prefix test from the start of the line.
+    ''' pattern is a prefix test from the start of the line, which a shorter line does not pass.
     ''' </summary>
     <Theory>
     <InlineData("@#", "X,Y,W")>
@@ -128,6 +128,8 @@ Public Class UnstructuredTests
     <InlineData(" #", "X,Y,W,V")>
     <InlineData("@", "X,Y,Z,W")>
     <InlineData("B2", "Y")>
+    <InlineData("B2 Y#", "")>
+    <InlineData(" 2 Y#", "")>
     Public Sub FixedWidth_IdentifierPatternRules(ByVal pattern As String, ByVal expected As String)
         Dim source As String = WriteSource("pattern.txt", "A1 X", "B2 Y", "C  Z", "D3 W", "99 V")
         Dim converter As New UnstructuredFileConverter.UnstructuredFileConverter
@@ -163,6 +165,72 @@ Public Class UnstructuredTests
         Assert.Equal(New String() {"1|BATCH01|ACC,001|100.5", "2|BATCH01|ACC002|200"}, Rows(table))
     End Sub
 
+    ''' <summary>
+    ''' A column read from the line below its identifier line: the last identifier line has none
+    ''' below it, and its value is blank.
+    ''' </summary>
+    <Fact>
+    Public Sub Delimited_ColumnFromTheLineBelowTheLastIdentifierLine()
+        Dim source As String = Path.Combine(_dir, "nextline.csv")
+        File.WriteAllText(source, "DTL,ACC001" & vbCrLf & "REF,R001" & vbCrLf & "DTL,ACC002")
+        Dim converter As New UnstructuredFileConverter.UnstructuredFileConverter
+        converter.SourceFileType = "D"
+        converter.Delimiter = "{,}"
+        converter.TextQualifier = "{none}"
+        converter.ImportFirstLine = "Y"
+        converter.IdentifierCollection.Add(NewIdentifier("ID1", "DTL", "D", "1"))
+        converter.ColumnCollection.Add(NewColumn("Account", "ID1", "0", "0", "0", "T", "2"))
+        Dim reference As Column = NewColumn("Reference", "ID1", "0", "0", "0", "T", "2")
+        reference.ColLineNo = "1"
+        converter.ColumnCollection.Add(reference)
+        Dim errlog As String = ""
+
+        Dim table As DataTable = SaveAndPreview(converter, source, errlog)
+
+        Assert.Equal("", errlog)
+        Assert.Equal(New String() {"1|ACC001|R001", "2|ACC002|"}, Rows(table))
+    End Sub
+
+    ''' <summary>
+    ''' Column names repeated over two detail identifiers; the first detail line comes after more
+    ''' lines than the output has columns, and its multi-line memo runs on to the next line.
+    ''' </summary>
+    <Fact>
+    Public Sub FixedWidth_RepeatedColumnNamesWithAMultilineColumn()
+        Dim source As String = WriteSource("repeated.txt", "TRANSFER FILE", "CREATED 20260101", "BANK 001", _
+                                           "DTL ACC001 Pay for", "           goods", "PAY ACC002")
+        Dim converter As New UnstructuredFileConverter.UnstructuredFileConverter
+        converter.SourceFileType = "F"
+        converter.IdentifierCollection.Add(NewIdentifier("ID1", "DTL", "D", "0"))
+        converter.IdentifierCollection.Add(NewIdentifier("ID2", "PAY", "D", "0"))
+        converter.ColumnCollection.Add(NewColumn("Account", "ID1", "4", "6"))
+        Dim memo As Column = NewColumn("Memo", "ID1", "11", "8", "0", "M")
+        memo.DataFormat = "Clip"
+        memo.MultiLineEnd = "Any Identifier"
+        converter.ColumnCollection.Add(memo)
+        converter.ColumnCollection.Add(NewColumn("Account", "ID2", "4", "6"))
+        Dim errlog As String = ""
+
+        Dim table As DataTable = SaveAndPreview(converter, source, errlog)
+
+        Assert.Equal("", errlog)
+        Assert.Equal(New String() {"1|ACC001|Pay for goods ", "2|ACC002|"}, Rows(table))
+    End Sub
+
+    ''' <summary>
+    ''' A definition with header and trailer columns run on a file of detail lines only.
+    ''' </summary>
+    <Fact>
+    Public Sub FixedWidth_DetailLinesWithoutHeaderOrTrailer()
+        Dim source As String = WriteSource("detailonly.txt", "DTL ACC001 00100.50", "DTL ACC002 00200.00")
+        Dim errlog As String = ""
+
+        Dim table As DataTable = SaveAndPreview(FixedWidthBatch("1"), source, errlog)
+
+        Assert.Equal("", errlog)
+        Assert.Equal(New String() {"1||ACC001|100.5|", "2||ACC002|200|"}, Rows(table))
+    End Sub
+
     Friend Shared Function FindDataFile(ByVal ParamArray parts() As String) As String
         Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
         Do Until dir Is Nothing
@@ -196,6 +264,17 @@ Public Class UnstructuredTests
 
         Assert.Equal("", errlog)
         Assert.Equal(New String() {"1|BATCH01|ACC001|100.5", "2|BATCH01|ACC002|200"}, Rows(table))
+    End Sub
+
+    <Fact>
+    Public Sub Excel_WorkbookThatDoesNotOpenIsReported()
+        Dim source As String = WriteSource("broken.xlsx", "not a workbook")
+        Dim errlog As String = ""
+
+        Dim table As DataTable = SaveAndPreview(ExcelDefinition(), source, errlog)
+
+        Assert.Equal(0, table.Rows.Count)
+        Assert.Equal("Invalid source file." & vbNewLine, errlog)
     End Sub
 
     <Fact>
