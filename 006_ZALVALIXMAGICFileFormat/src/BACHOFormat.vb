@@ -96,7 +96,7 @@ Public Class BACHOFormat : Inherits BaseFileFormat
         "Suffix", "Tran Code", "D_Reserve (2)", "Amount", "Input Source", _
         "EDS Centre", "Originating Bank", "Originating Branch", "Batch", "This Party Name", _
         "This Party Reference", "This Party Particulars", "This Party Analysis", "Other Party Name", "Other Party Reserve", _
-        "Other Party Bank", "Other Party Branch", "Other Party Account", "Other Party Suffix", "Other Party Account", _
+        "Other Party Bank", "Other Party Branch", "Other Party Account", "Other Party Suffix", _
         "Cleared Funds Indicator", "Input Date", "Authorisation Code", "D_Reserve (3)"}
 
 
