@@ -36,7 +36,7 @@ Partial Public Class GCPInvoiceFormat
                                               "Purpose of Remittance", "Segment Code", "Identification Type", _
                                               "Identification Number", "Beneficiary ID", "Other Payment Details", _
                                               "Recipient Reference", "Beneficiary Email Address (India, Malaysia)", _
-                                              "Contents (India)", "Beneficiary Email Address (India, Malaysia)", _
+                                              "Contents (India)", _
                                               "Message to Beneficiary", "Information to Remitting Bank", _
                                               "Beneficiary Email Address", "Contents", "Applicant E-mail Address (Malaysia)", _
                                               "Other 2", "Other 3", "Other 4", "Other 5", "Other 6", "Other 7", "Other 8", _
