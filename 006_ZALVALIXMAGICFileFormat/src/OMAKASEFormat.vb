@@ -1463,8 +1463,7 @@ Public Class OMAKASEFormat
             End If
             GenerateFile = True
         Catch fex As FormatException
-            ' i is the zero-based index of the row being written.
-            Throw New MagicException(String.Format("Record: {0} Amount Field has invalid numeric value", i))
+            Throw New MagicException(String.Format("Record: {0} Amount Field has invalid numeric value", i + 1))
         Catch ex As Exception
             Throw New Exception("Error on file generation: " & ex.Message.ToString)
         End Try
