@@ -9,7 +9,7 @@ Imports ZALVALIX.MAGIC.CommonTemplate
 Imports ZALVALIX.Magic.UI
 
 ''' <summary>
-''' Convert menu and Quick Conversion (issue 10): each job runs through the forms the menu opens
+''' Convert menu and Quick Conversion: each job runs through the forms the menu opens
 ''' and the UI's ConversionModule, with a helper that answers the modal boxes the code shows.
 ''' </summary>
 <Collection("WinForms")>

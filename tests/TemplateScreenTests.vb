@@ -8,7 +8,7 @@ Imports ZALVALIX.MAGIC.CommonTemplate
 Imports ZALVALIX.Magic.UI
 
 ''' <summary>
-''' Template menu (issue 9): master templates (non-fixed and fixed width), common transaction
+''' Template menu: master templates (non-fixed and fixed width), common transaction
 ''' templates (Text, Unstructure Text, Excel) and SWIFT templates, each driven through the form
 ''' the menu handler opens. Modal windows (MessageBox, ErrorWindow) are answered by a WinForms
 ''' timer that ticks inside their modal loop.
