@@ -78,7 +78,7 @@ Public Class MasterTemplateFixed
   Private _oriModifiedBy As String
   Private _oriModifiedDate As DateTime
 
-  ' CR #4966 : Adding to enable draft save
+  ' Adding to enable draft save
   Private _isDraft As Boolean
 
 #End Region
@@ -235,7 +235,7 @@ Public Class MasterTemplateFixed
     End Set
   End Property
 
-  ' CR #4966 : Adding to enable draft save
+  ' Adding to enable draft save
   Public Property IsDraft() As Boolean
     Get
       ' Not part of the edit snapshot or the XML elements. SaveToFile2 carries it only in the
@@ -509,7 +509,7 @@ Public Class MasterTemplateFixed
     mstTmplNonFixed.EncryptCustomerOutputFile = Me.EncryptCustomerOutputFile
 
     mstTmplNonFixed.TemplateStatus = Me.TemplateStatus
-    ' CR #4966 : Adding to enable draft save
+    ' Adding to enable draft save
     mstTmplNonFixed.IsDraft = Me.IsDraft
     mstTmplNonFixed.IsFixed = True
 
