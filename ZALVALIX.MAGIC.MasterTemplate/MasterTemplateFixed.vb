@@ -490,7 +490,7 @@ Public Class MasterTemplateFixed
 
     ' The list record holds only summary fields. IsFixed = True marks this as a fixed-format
     ' template when the list is read back.
-    Dim mstTmplNonFixed As New MasterTemplateList
+    Dim mstTmplList As New MasterTemplateList
     Dim magicFileTemplate As New ZALVALIX.MAGIC.Common.MagicFileTemplate
 
     Dim serializer As New XmlSerializer(GetType(MasterTemplateFixed))
@@ -501,17 +501,17 @@ Public Class MasterTemplateFixed
     Dim writer2 As FileStream
 
     '-- Serilize MasterTemplateList object
-    mstTmplNonFixed.TemplateName = Me.TemplateName
-    mstTmplNonFixed.Description = Me.Description
+    mstTmplList.TemplateName = Me.TemplateName
+    mstTmplList.Description = Me.Description
 
-    mstTmplNonFixed.OutputFormat = Me.OutputFormat
+    mstTmplList.OutputFormat = Me.OutputFormat
 
-    mstTmplNonFixed.EncryptCustomerOutputFile = Me.EncryptCustomerOutputFile
+    mstTmplList.EncryptCustomerOutputFile = Me.EncryptCustomerOutputFile
 
-    mstTmplNonFixed.TemplateStatus = Me.TemplateStatus
+    mstTmplList.TemplateStatus = Me.TemplateStatus
     ' Adding to enable draft save
-    mstTmplNonFixed.IsDraft = Me.IsDraft
-    mstTmplNonFixed.IsFixed = True
+    mstTmplList.IsDraft = Me.IsDraft
+    mstTmplList.IsFixed = True
 
     '-- Convert
     serializer.Serialize(writer, Me)
@@ -523,7 +523,7 @@ Public Class MasterTemplateFixed
     ' A new stream is needed because the previous one is closed. The list record gets its own
     ' separately encrypted value.
     writer = New IO.MemoryStream
-    serializerMaster.Serialize(writer, mstTmplNonFixed)
+    serializerMaster.Serialize(writer, mstTmplList)
     magicFileTemplate.ListValue = AESEncrypt(System.Text.Encoding.UTF8.GetString(writer.ToArray))
     writer.Close()
 
@@ -551,7 +551,7 @@ Public Class MasterTemplateFixed
   ''' </summary>
   Public Sub LoadFromFile(ByVal filename As String)
 
-    Dim mstNonFixed As MasterTemplateFixed
+    Dim mstFixed As MasterTemplateFixed
 
     If Me.IsChild Then
       Throw New Exception("Unable to load child object")
@@ -562,12 +562,12 @@ Public Class MasterTemplateFixed
 
     reader = File.Open(filename, FileMode.Open)
     Try
-      mstNonFixed = CType(serializer.Deserialize(reader), MasterTemplateFixed)
+      mstFixed = CType(serializer.Deserialize(reader), MasterTemplateFixed)
     Finally
       reader.Close()
     End Try
 
-    Clone(mstNonFixed)
+    Clone(mstFixed)
 
     Me.Validate()
   End Sub
@@ -580,7 +580,7 @@ Public Class MasterTemplateFixed
     Dim mstNonFixed As New MasterTemplateNonFixedCollection
 
     Dim serializer As New XmlSerializer(GetType(MasterTemplateFixed))
-    Dim strDetailNonFixed As String
+    Dim strDetailFixed As String
 
     'Read MagicFileTemplate.xml
     Dim reader As New XPathDocument(filename)
@@ -594,10 +594,10 @@ Public Class MasterTemplateFixed
     nodeSelected = navigator.Select("/MagicFileTemplate/DetailValue")
     nodeSelected.MoveNext()
 
-    strDetailNonFixed = nodeSelected.Current.Value
+    strDetailFixed = nodeSelected.Current.Value
 
-    'Convert the sDetailNonFixed string to Business object templateFixed object
-    Dim memReader As New MemoryStream(System.Text.Encoding.UTF8.GetBytes(AESDecrypt(strDetailNonFixed)))
+    'Convert the strDetailFixed string to Business object templateFixed object
+    Dim memReader As New MemoryStream(System.Text.Encoding.UTF8.GetBytes(AESDecrypt(strDetailFixed)))
     memReader.Position = 0
 
     Dim p_objSettings As New XmlReaderSettings
