@@ -125,8 +125,8 @@ Public Class MasterTemplateSharedFunction
             Dim MasterTemplateSharedFunction As New MasterTemplateSharedFunction
 
             TemplateName = IO.Path.Combine(MasterTemplateSharedFunction.MasterTemplateViewFolder, TemplateName) & MasterTemplateSharedFunction.MasterTemplateFileExtension
-            Dim templatefixed As New MasterTemplateNonFixed
-            templatefixed = templatefixed.LoadFromFile2(TemplateName)
+            Dim templateNonFixed As New MasterTemplateNonFixed
+            templateNonFixed = templateNonFixed.LoadFromFile2(TemplateName)
 
             Return True
         Catch ex As Exception
@@ -136,12 +136,12 @@ Public Class MasterTemplateSharedFunction
 
     Public Shared Function LoadNonFixedMasterTemplate(TemplateFile As String) As MasterTemplateNonFixedDetailCollection
 
-        Dim masterFixed As New MasterTemplateNonFixedDetailCollection
-        Dim templatefixed As New MasterTemplateNonFixed
-        templatefixed = templatefixed.LoadFromFile2(TemplateFile)
-        masterFixed = templatefixed.MasterTemplateNonFixedDetailCollection
+        Dim masterNonFixed As New MasterTemplateNonFixedDetailCollection
+        Dim templateNonFixed As New MasterTemplateNonFixed
+        templateNonFixed = templateNonFixed.LoadFromFile2(TemplateFile)
+        masterNonFixed = templateNonFixed.MasterTemplateNonFixedDetailCollection
 
-        Return masterFixed
+        Return masterNonFixed
 
     End Function
 
