@@ -577,8 +577,6 @@ Public Class MasterTemplateFixed
   ''' left unchanged, and the ListValue part is not read.
   ''' </summary>
   Public Function LoadFromFile2(ByVal filename As String) As MasterTemplateFixed
-    Dim mstNonFixed As New MasterTemplateNonFixedCollection
-
     Dim serializer As New XmlSerializer(GetType(MasterTemplateFixed))
     Dim strDetailFixed As String
 

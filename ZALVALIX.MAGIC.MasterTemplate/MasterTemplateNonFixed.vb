@@ -471,7 +471,6 @@ Public Class MasterTemplateNonFixed
     Public Function LoadFromFile2(ByVal filename As String) As MasterTemplateNonFixed
         ' Returns a new object and leaves this one untouched. Unlike LoadFromFile, there is no
         ' IsChild check and no Validate call.
-        Dim fl As MasterTemplateNonFixedCollection = New MasterTemplateNonFixedCollection()
 
         Dim xsT As XmlSerializer = New XmlSerializer(GetType(MasterTemplateNonFixed))
 

@@ -653,8 +653,6 @@ Public Class MasterTemplateNonFixedDetail
 
     Protected Overrides Sub Initialize()
 
-        Dim intOrder As Integer = 1
-
         ''Ensure that to add validation rule to prevent racing condition. If your rule is using any collection, please initialize collection before adding any validation rules.
 
         Me.ValidationEngine.AddValidationRule(AddressOf CommonRules.StringRequired, New ValidationArgs("FieldName", "Field Name"))

@@ -53,8 +53,7 @@ Public Class MasterTemplateSharedFunction
             files = Directory.GetFiles(MasterTemplateSharedFunction.MasterTemplateViewFolder, "*" + MasterTemplateSharedFunction.MasterTemplateFileExtension, SearchOption.AllDirectories)
             For Each file In files
               Try
-                Dim dataPath As String = file
-                Dim navigator As XPath.XPathNavigator = New XPath.XPathDocument(dataPath).CreateNavigator
+                Dim navigator As XPath.XPathNavigator = New XPath.XPathDocument(file).CreateNavigator
                 ' Only the first ListValue node is used. Its text is an encrypted, serialized
                 ' MasterTemplateList.
                 Dim iterator As XPath.XPathNodeIterator = navigator.Select("/MagicFileTemplate/ListValue")
