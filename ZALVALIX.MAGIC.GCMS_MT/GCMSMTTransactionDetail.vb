@@ -1901,7 +1901,7 @@ Imports System.Resources
     ''' Validate call follows the copy.
     ''' </summary>
     Public Sub CopyTransactionDetail(ByVal objTransDet As GCMSMTTransactionDetail)
-        Clone(CType(objTransDet, BusinessBase))
+        Clone(objTransDet)
     End Sub
     ''' <summary>
     ''' Clears only the dirty flag. The _ori baseline and the _old snapshot are left as they are.
