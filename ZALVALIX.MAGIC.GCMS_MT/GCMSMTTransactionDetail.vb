@@ -2071,8 +2071,8 @@ Imports System.Resources
                 ' Parsing with the invariant culture keeps the pattern independent of the user's
                 ' regional settings. That culture's calendar decides which century a two-digit
                 ' year falls in.
-                Dim enUS As Globalization.CultureInfo = Globalization.CultureInfo.InvariantCulture
-                Dim chkDate As Date = DateTime.ParseExact(propValue, "yyMMdd", enUS)
+                Dim invariantCulture As Globalization.CultureInfo = Globalization.CultureInfo.InvariantCulture
+                Dim chkDate As Date = DateTime.ParseExact(propValue, "yyMMdd", invariantCulture)
 
                 ' ParseExact yields midnight, the same time of day as DateTime.Now.Date, so the
                 ' comparison is by calendar day.
