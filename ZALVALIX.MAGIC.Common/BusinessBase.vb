@@ -350,7 +350,7 @@ Public MustInherit Class BusinessBase
 #Region " Serialization "
 
     Private Shared Function IsNonSerializedField(ByVal [Field] As Reflection.FieldInfo) As Boolean
-        Return CType(System.Attribute.IsDefined([Field], GetType(NonSerializedAttribute)), Boolean)
+        Return System.Attribute.IsDefined([Field], GetType(NonSerializedAttribute))
     End Function
 
     Private Function GetFieldName(ByVal [Field] As Reflection.FieldInfo) As String
