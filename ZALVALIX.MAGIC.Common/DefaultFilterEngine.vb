@@ -101,17 +101,17 @@ Friend Class DefaultFilterEngine(Of T)
             propertyName = propertyName.Trim(New Char() {"["c, "]"c})
         End If
         ' The name lookup is case-sensitive and covers only properties of T.
-        Dim property1 As PropertyDescriptor = TypeDescriptor.GetProperties(GetType(T)).Item(propertyName)
-        If property1 Is Nothing Then
+        Dim [property] As PropertyDescriptor = TypeDescriptor.GetProperties(GetType(T)).Item(propertyName)
+        If [property] Is Nothing Then
             Throw New ArgumentException("The property '" & propertyName & "' is not a property of the list item type.", "Filter")
         End If
         ' The Regex("...") form is recognised only for String properties. It is checked before
         ' quotes are stripped.
-        If property1.PropertyType Is GetType(String) Then
+        If [property].PropertyType Is GetType(String) Then
             Dim regExExpression As String = GetRegularExpression(value)
             If Not (String.IsNullOrEmpty(regExExpression)) Then
                 value = regExExpression
-                predicate = AddressOf (New StringComparerPredicate(property1, value, True)).Matches
+                predicate = AddressOf (New StringComparerPredicate([property], value, True)).Matches
                 Return predicate
             End If
         End If
@@ -134,37 +134,37 @@ Friend Class DefaultFilterEngine(Of T)
 
         ' Types match exactly, so Nullable numbers, DateTime and every unlisted type fall to Case
         ' Else, which converts the value through the property's TypeConverter.
-        Select Case property1.PropertyType
+        Select Case [property].PropertyType
             Case GetType(SByte)
-                predicate = AddressOf (New SByteComparerPredicate(property1, value)).Matches
+                predicate = AddressOf (New SByteComparerPredicate([property], value)).Matches
             Case GetType(Byte)
-                predicate = AddressOf (New ByteComparerPredicate(property1, value)).Matches
+                predicate = AddressOf (New ByteComparerPredicate([property], value)).Matches
             Case GetType(Int16)
-                predicate = AddressOf (New Int16ComparerPredicate(property1, value)).Matches
+                predicate = AddressOf (New Int16ComparerPredicate([property], value)).Matches
             Case GetType(UInt16)
-                predicate = AddressOf (New UInt16ComparerPredicate(property1, value)).Matches
+                predicate = AddressOf (New UInt16ComparerPredicate([property], value)).Matches
             Case GetType(Int32)
-                predicate = AddressOf (New Int32ComparerPredicate(property1, value)).Matches
+                predicate = AddressOf (New Int32ComparerPredicate([property], value)).Matches
             Case GetType(UInt32)
-                predicate = AddressOf (New UInt32ComparerPredicate(property1, value)).Matches
+                predicate = AddressOf (New UInt32ComparerPredicate([property], value)).Matches
             Case GetType(Int64)
-                predicate = AddressOf (New Int64ComparerPredicate(property1, value)).Matches
+                predicate = AddressOf (New Int64ComparerPredicate([property], value)).Matches
             Case GetType(UInt64)
-                predicate = AddressOf (New UInt64ComparerPredicate(property1, value)).Matches
+                predicate = AddressOf (New UInt64ComparerPredicate([property], value)).Matches
             Case GetType(Char)
-                predicate = AddressOf (New CharComparerPredicate(property1, value)).Matches
+                predicate = AddressOf (New CharComparerPredicate([property], value)).Matches
             Case GetType(Single)
-                predicate = AddressOf (New SingleComparerPredicate(property1, value)).Matches
+                predicate = AddressOf (New SingleComparerPredicate([property], value)).Matches
             Case GetType(Double)
-                predicate = AddressOf (New DoubleComparerPredicate(property1, value)).Matches
+                predicate = AddressOf (New DoubleComparerPredicate([property], value)).Matches
             Case GetType(Boolean)
-                predicate = AddressOf (New BooleanComparerPredicate(property1, value)).Matches
+                predicate = AddressOf (New BooleanComparerPredicate([property], value)).Matches
             Case GetType(Decimal)
-                predicate = AddressOf (New DecimalComparerPredicate(property1, value)).Matches
+                predicate = AddressOf (New DecimalComparerPredicate([property], value)).Matches
             Case GetType(String)
-                predicate = AddressOf (New StringComparerPredicate(property1, value, False)).Matches
+                predicate = AddressOf (New StringComparerPredicate([property], value, False)).Matches
             Case Else
-                predicate = AddressOf (New PropertyComparerPredicate(property1, value)).Matches
+                predicate = AddressOf (New PropertyComparerPredicate([property], value)).Matches
         End Select
         Return predicate
     End Function
