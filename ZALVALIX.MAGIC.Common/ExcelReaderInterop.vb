@@ -99,20 +99,20 @@ Public Class ExcelReaderInterop
 
 
                     Dim iRowCnt, iColCnt As Integer
-                    ' rowFirst holds the column count and colFirst the row count. A 5-row by
+                    ' The upper bounds are the row and column counts. A 5-row by
                     ' 3-column range gives bounds (1..5, 1..3), which become Column0..Column2 and
                     ' five rows.
-                    Dim rowFirst As Integer = wkArr.GetUpperBound(1)
-                    Dim colFirst As Integer = wkArr.GetUpperBound(0)
+                    Dim columnCount As Integer = wkArr.GetUpperBound(1)
+                    Dim rowCount As Integer = wkArr.GetUpperBound(0)
 
-                    For iColCnt = 0 To rowFirst - 1
+                    For iColCnt = 0 To columnCount - 1
                         myTable.Columns.Add("Column" & iColCnt, GetType(String))
                     Next
 
-                    For iRowCnt = 0 To colFirst - 1
+                    For iRowCnt = 0 To rowCount - 1
                         Dim nr As DataRow = myTable.NewRow()
 
-                        For iColCnt = 0 To rowFirst - 1
+                        For iColCnt = 0 To columnCount - 1
                             Dim wkData As Object = wkArr(iRowCnt + 1, iColCnt + 1)
                             If (Not wkData Is Nothing) Then
                                 Dim dttype As Type = wkData.GetType()
@@ -204,17 +204,17 @@ Public Class ExcelReaderInterop
 
 
                     Dim iRowCnt, iColCnt As Integer
-                    Dim rowFirst As Integer = wkArr.GetUpperBound(1)
-                    Dim colFirst As Integer = wkArr.GetUpperBound(0)
+                    Dim columnCount As Integer = wkArr.GetUpperBound(1)
+                    Dim rowCount As Integer = wkArr.GetUpperBound(0)
 
-                    For iColCnt = 0 To rowFirst - 1
+                    For iColCnt = 0 To columnCount - 1
                         myTable.Columns.Add("Column" & iColCnt, GetType(String))
                     Next
 
-                    For iRowCnt = 0 To colFirst - 1
+                    For iRowCnt = 0 To rowCount - 1
                         Dim nr As DataRow = myTable.NewRow()
 
-                        For iColCnt = 0 To rowFirst - 1
+                        For iColCnt = 0 To columnCount - 1
                             Dim wkData As Object = wkArr(iRowCnt + 1, iColCnt + 1)
                             If Not wkData Is Nothing Then
 
