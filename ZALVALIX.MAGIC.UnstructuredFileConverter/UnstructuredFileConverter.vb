@@ -688,7 +688,7 @@ Imports System.Data.OleDb
         Dim colLineNo As String = "0"
         Dim delimstring As String = ""
         Dim textqstring As String = ""
-        Dim multilineEndStr As String = ""
+        Dim idString As String = ""
 
         Dim starterror As Boolean = False
         Dim existingData As Boolean = False
@@ -796,7 +796,7 @@ Imports System.Data.OleDb
                         idLineNostr = idLineNostr + 1
 
                         idnostr = xmlIdDataTable.Rows(j)("IDNo").ToString
-                        multilineEndStr = xmlIdDataTable.Rows(j)("IDString").ToString
+                        idString = xmlIdDataTable.Rows(j)("IDString").ToString
                         idtype = xmlIdDataTable.Rows(j)("IDType").ToString
                         lineOffset = xmlIdDataTable.Rows(j)("LineOffset").ToString 'row
                         ' LineOffset is the 1-based field number that holds the identifier text.
@@ -823,7 +823,7 @@ Imports System.Data.OleDb
                         ' After this loop, idnostr, idtype and idLineNostr describe the last
                         ' identifier tested. That is the matched one whenever starterror is True,
                         ' and the column pass below relies on it.
-                        starterror = CheckSourceFileWithIdentifierType(multilineEndStr, startLinestring)
+                        starterror = CheckSourceFileWithIdentifierType(idString, startLinestring)
 
                         If starterror Then Exit For
 
@@ -986,7 +986,7 @@ Imports System.Data.OleDb
                                 For j As Integer = idLineNostr + 1 To xmlIdDataTable.Rows.Count - 1
 
                                     tmpId = xmlIdDataTable.Rows(j)("IDNo").ToString
-                                    multilineEndStr = xmlIdDataTable.Rows(j)("IDString").ToString
+                                    idString = xmlIdDataTable.Rows(j)("IDString").ToString
                                     tmpIdType = xmlIdDataTable.Rows(j)("IDType").ToString
                                     lineOffset = xmlIdDataTable.Rows(j)("LineOffset").ToString
 
@@ -1009,7 +1009,7 @@ Imports System.Data.OleDb
                                             errlog = errlog & "Source File Line No " & (hdrCount + 1).ToString & ":" & ex.Message.ToString & vbNewLine
                                         End Try
 
-                                        starterror = CheckSourceFileWithIdentifierType(multilineEndStr, tmpstring)
+                                        starterror = CheckSourceFileWithIdentifierType(idString, tmpstring)
                                         If starterror Then Exit For
                                     End If
                                 Next
@@ -1490,13 +1490,13 @@ Imports System.Data.OleDb
         Dim delimstring As String = ""
         Dim textqstring As String = ""
         Dim tmpId As String = ""
-        Dim multilineEndStr As String = ""
+        Dim idString As String = ""
         Dim idType As String = ""
         Dim lineOffset As String = ""
         Dim tmpdatavalue As String = ""
         Dim tmpdatarow As DataRow
         Dim errlogdetail As String = ""
-        Dim tmpdupcolName As String = ""
+        Dim tmpIdString As String = ""
         Dim tmpHeaderData As String = ""
         Dim tmpstring As String = ""
         Dim startidstring As Integer = 0
@@ -1544,7 +1544,7 @@ Imports System.Data.OleDb
             For Each dr1 As DataRow In xmlIdDataTable.Rows
 
                 tmpId = dr1("IDNo")
-                multilineEndStr = dr1("IDString")
+                idString = dr1("IDString")
                 idType = dr1("IDType")
                 lineOffset = dr1("LineOffset")
 
@@ -1562,7 +1562,7 @@ Imports System.Data.OleDb
                         tmpIdFound = False
                         tmpstring = tmptextDataTable.Rows(startidstring).Item(0).ToString
 
-                        tmpIdFound = CheckSourceFileWithIdentifierType(multilineEndStr, tmptextDataTable.Rows(startidstring).Item(0).ToString())
+                        tmpIdFound = CheckSourceFileWithIdentifierType(idString, tmptextDataTable.Rows(startidstring).Item(0).ToString())
 
                         ' The last line closes a final record even when it is not a separator.
                         If startidstring = tmptextDataTable.Rows.Count - 1 And Not tmpIdFound Then
@@ -1606,20 +1606,20 @@ Imports System.Data.OleDb
                                     delimYesNo = IIf(dr("DelimColNo") Is DBNull.Value, "", dr("DelimColNo"))
                                     delimstring = IIf(dr("Delimiter") Is DBNull.Value, "", dr("Delimiter"))
                                     textqstring = IIf(dr("TextQualifier") Is DBNull.Value, "", dr("TextQualifier"))
-                                    tmpdupcolName = ""
+                                    tmpIdString = ""
 
                                     ' When several identifiers share an IDNo, the last one's
                                     ' pattern is used.
                                     For Each dr4 As DataRow In xmlIdDataTable.Rows
                                         If idNo = dr4("IDNo") Then
-                                            tmpdupcolName = dr4("IDString")
+                                            tmpIdString = dr4("IDString")
                                         End If
                                     Next
 
 
                                     tmpstring = textDataArray(arr2).ToString
 
-                                    tmpIdFound = CheckSourceFileWithIdentifierType(tmpdupcolName, tmpstring)
+                                    tmpIdFound = CheckSourceFileWithIdentifierType(tmpIdString, tmpstring)
 
                                     ' A column with ColLineNo > 0 whose identifier matched the
                                     ' previous read is taken from the current line even though
@@ -1693,14 +1693,14 @@ Imports System.Data.OleDb
                                                 End If
 
                                             Case "M"
-                                                tmpdatavalue = CheckMultilineEnd(multilineEndStr, xmlIdDataTable, textDataArray, xmlDataTable, colname, arr2, startcount, startPosition, collength, dataformat, multilineEnd, repeat, tmpdatavalue)
+                                                tmpdatavalue = CheckMultilineEnd(idString, xmlIdDataTable, textDataArray, xmlDataTable, colname, arr2, startcount, startPosition, collength, dataformat, multilineEnd, repeat, tmpdatavalue)
                                         End Select
 
                                         tmpdatarow(colname) = tmpdatavalue
                                         ' GetDuplicateData then fills this identifier's other
                                         ' columns from the same line, so each line is consumed
                                         ' once.
-                                        GetDuplicateData(colcount, idNo, xmlColDataTable, tmpstring, xmlDataTable, multilineEndStr, xmlIdDataTable, arr2, startcount, textDataArray, tmpdatarow, Errlog)
+                                        GetDuplicateData(colcount, idNo, xmlColDataTable, tmpstring, xmlDataTable, idString, xmlIdDataTable, arr2, startcount, textDataArray, tmpdatarow, Errlog)
 
                                         arr2 = arr2 + 1
                                     End If
@@ -1710,10 +1710,10 @@ Imports System.Data.OleDb
                                     ' without columns, or matches no identifier, is skipped.
                                     If Not tmpIdFound Then 'Multi line header
                                         tmpIdFound = False
-                                        tmpdupcolName = ""
+                                        tmpIdString = ""
                                         For Each dr3 As DataRow In xmlIdDataTable.Rows
-                                            tmpdupcolName = dr3("IDString")
-                                            tmpIdFound = CheckSourceFileWithIdentifierType(tmpdupcolName, tmpstring)
+                                            tmpIdString = dr3("IDString")
+                                            tmpIdFound = CheckSourceFileWithIdentifierType(tmpIdString, tmpstring)
 
 
                                             If tmpIdFound Then
@@ -1818,7 +1818,7 @@ Imports System.Data.OleDb
             For Each dr1 As DataRow In xmlIdDataTable.Rows
 
                 tmpId = dr1("IDNo")
-                multilineEndStr = dr1("IDString")
+                idString = dr1("IDString")
                 idType = dr1("IDType")
                 lineOffset = dr1("LineOffset")
 
@@ -1836,7 +1836,7 @@ Imports System.Data.OleDb
                         tmpIdFound = False
                         tmpstring = tmptextDataTable.Rows(startidstring).Item(0).ToString
 
-                        tmpIdFound = CheckSourceFileWithIdentifierType(multilineEndStr, tmptextDataTable.Rows(startidstring).Item(0).ToString())
+                        tmpIdFound = CheckSourceFileWithIdentifierType(idString, tmptextDataTable.Rows(startidstring).Item(0).ToString())
 
                         If tmpIdFound Then
 
@@ -1960,7 +1960,7 @@ Imports System.Data.OleDb
                                         Case "M"
                                             arr2 = startidstring
                                             startcount = tmptextDataTable.Rows.Count - 1
-                                            tmpdatavalue = CheckMultilineEnd(multilineEndStr, xmlIdDataTable, textDataArray, xmlDataTable, colname, arr2, startcount, startPosition, collength, dataformat, multilineEnd, repeat, tmpdatavalue)
+                                            tmpdatavalue = CheckMultilineEnd(idString, xmlIdDataTable, textDataArray, xmlDataTable, colname, arr2, startcount, startPosition, collength, dataformat, multilineEnd, repeat, tmpdatavalue)
                                     End Select
 
                                     If Not tmpdatacheck Then
@@ -2012,7 +2012,7 @@ Imports System.Data.OleDb
             For Each dr1 As DataRow In xmlIdDataTable.Rows
 
                 tmpId = dr1("IDNo")
-                multilineEndStr = dr1("IDString")
+                idString = dr1("IDString")
                 idType = dr1("IDType")
                 lineOffset = dr1("LineOffset")
 
@@ -2023,9 +2023,9 @@ Imports System.Data.OleDb
 
                     For i As Integer = 0 To tmptextDataTable.Rows.Count - 1
 
-                        If Mid(multilineEndStr.Trim, 1, 5) = "<LINE" Then
+                        If Mid(idString.Trim, 1, 5) = "<LINE" Then
 
-                            startidstring1 = multilineEndStr.Trim
+                            startidstring1 = idString.Trim
                             ' Drops the five-character prefix and the final character, so
                             ' "<LINE3,2>" leaves "3,2".
                             startidstring1 = Mid(startidstring1, 6, (startidstring1.Length - 6))
@@ -2062,7 +2062,7 @@ Imports System.Data.OleDb
                         tmpstring = tmptextDataTable.Rows(startidstring)(0).ToString
 
                         If Not tmpIdFound Then
-                            tmpIdFound = CheckSourceFileWithIdentifierType(multilineEndStr, tmptextDataTable.Rows(startidstring)(0).ToString())
+                            tmpIdFound = CheckSourceFileWithIdentifierType(idString, tmptextDataTable.Rows(startidstring)(0).ToString())
                         End If
 
                         If tmpIdFound Then
@@ -2193,7 +2193,7 @@ Imports System.Data.OleDb
                                             ' arr2.
                                             arr2 = startidstring
                                             startcount = tmptextDataTable.Rows.Count - 1
-                                            tmpdatavalue = CheckMultilineEnd(multilineEndStr, xmlIdDataTable, textDataArray, xmlDataTable, colname, arr2, startcount, startPosition, collength, dataformat, multilineEnd, repeat, tmpdatavalue)
+                                            tmpdatavalue = CheckMultilineEnd(idString, xmlIdDataTable, textDataArray, xmlDataTable, colname, arr2, startcount, startPosition, collength, dataformat, multilineEnd, repeat, tmpdatavalue)
                                     End Select
 
                                     tmpdatarow(colname) = tmpdatavalue
@@ -3071,14 +3071,14 @@ Imports System.Data.OleDb
     ''' ASCII letter, and "#" a character IsNumeric accepts. Anything else must match literally. For
     ''' example, "INV#" matches "INV7 ..." but not "INVX".
     ''' </summary>
-    Private Function CheckSourceFileWithIdentifierType(ByVal idTypeStr As String, ByVal txtdata As String) As Boolean
+    Private Function CheckSourceFileWithIdentifierType(ByVal idString As String, ByVal txtdata As String) As Boolean
         Dim chkOK As Boolean = False
         Dim i As Integer = -1
         Dim asciivalue As Integer = 0
         Dim idstr As String = ""
 
         ' "<EMPTY LINE>" matches a line that is empty or contains only whitespace.
-        If idTypeStr.Trim = "<EMPTY LINE>" Then
+        If idString.Trim = "<EMPTY LINE>" Then
             If txtdata.ToString.Trim = "" Then
                 chkOK = True
             Else
@@ -3094,25 +3094,25 @@ Imports System.Data.OleDb
                 chkOK = False
             Else
                 ' check source is same as idstring
-                If idTypeStr.TrimEnd.Length > txtdata.Length Then
-                    Dim strlength = idTypeStr.TrimEnd.Length
+                If idString.TrimEnd.Length > txtdata.Length Then
+                    Dim strlength = idString.TrimEnd.Length
                     txtdata = txtdata.PadRight(strlength, " ")
                 End If
 
-                Dim idLen As Integer = idTypeStr.Length - 1
+                Dim idLen As Integer = idString.Length - 1
                 For j As Integer = 0 To txtdata.Length - 1
                     asciivalue = 0
 
                     ' "<NEW PAGE>" is compared against every character of the line, and each one
                     ' has to be a form feed.
-                    If idTypeStr.Trim = "<NEW PAGE>" Then
-                        idstr = idTypeStr.Trim
+                    If idString.Trim = "<NEW PAGE>" Then
+                        idstr = idString.Trim
                     Else
                         i = i + 1
                         ' Once the pattern is used up, the rest of the line is accepted if
                         ' everything so far matched, so a pattern acts as a prefix test. An empty
                         ' pattern matches nothing.
-                        If i > (idTypeStr.Length - 1) Then
+                        If i > (idString.Length - 1) Then
                             If chkOK Then
                                 idstr = " "
                             Else
@@ -3120,7 +3120,7 @@ Imports System.Data.OleDb
                             End If
 
                         Else
-                            idstr = idTypeStr.Chars(i)
+                            idstr = idString.Chars(i)
                         End If
                     End If
 
