@@ -1486,7 +1486,7 @@ Imports System.Data.OleDb
         Dim colLineNo As String = ""
         Dim startPosition As Integer = 0
         Dim collength As Integer = 0
-        Dim delimYesNo As String = ""
+        Dim delimColNo As String = ""
         Dim delimstring As String = ""
         Dim textqstring As String = ""
         Dim tmpId As String = ""
@@ -1603,7 +1603,7 @@ Imports System.Data.OleDb
                                     colLineNo = dr("ColLineNo")
                                     startPosition = dr("Start").ToString()
                                     collength = dr("ColLength")
-                                    delimYesNo = IIf(dr("DelimColNo") Is DBNull.Value, "", dr("DelimColNo"))
+                                    delimColNo = IIf(dr("DelimColNo") Is DBNull.Value, "", dr("DelimColNo"))
                                     delimstring = IIf(dr("Delimiter") Is DBNull.Value, "", dr("Delimiter"))
                                     textqstring = IIf(dr("TextQualifier") Is DBNull.Value, "", dr("TextQualifier"))
                                     tmpIdString = ""
@@ -1661,7 +1661,7 @@ Imports System.Data.OleDb
                                             qualifierCode = GetTextQualifierCode(textqstring)
                                             delimitstring = SplitString(tmpdatavalue, delimiterCode, qualifierCode, True)
                                             Try
-                                                tmpdatavalue = delimitstring(delimYesNo - 1)
+                                                tmpdatavalue = delimitstring(delimColNo - 1)
                                             Catch ex As Exception
                                                 tmpdatavalue = ""
                                             End Try
@@ -1855,7 +1855,7 @@ Imports System.Data.OleDb
                                 colLineNo = dr("ColLineNo")
                                 startPosition = dr("Start").ToString()
                                 collength = dr("ColLength")
-                                delimYesNo = IIf(dr("DelimColNo") Is DBNull.Value, "", dr("DelimColNo"))
+                                delimColNo = IIf(dr("DelimColNo") Is DBNull.Value, "", dr("DelimColNo"))
                                 delimstring = IIf(dr("Delimiter") Is DBNull.Value, "", dr("Delimiter"))
                                 textqstring = IIf(dr("TextQualifier") Is DBNull.Value, "", dr("TextQualifier"))
 
@@ -1925,7 +1925,7 @@ Imports System.Data.OleDb
                                         qualifierCode = GetTextQualifierCode(textqstring)
                                         delimitstring = SplitString(tmpdatavalue, delimiterCode, qualifierCode, True)
                                         Try
-                                            tmpdatavalue = delimitstring(delimYesNo - 1)
+                                            tmpdatavalue = delimitstring(delimColNo - 1)
                                         Catch ex As Exception
                                             tmpdatavalue = ""
                                         End Try
@@ -2081,7 +2081,7 @@ Imports System.Data.OleDb
                                 colLineNo = dr("ColLineNo")
                                 startPosition = dr("Start").ToString()
                                 collength = dr("ColLength")
-                                delimYesNo = IIf(dr("DelimColNo") Is DBNull.Value, "", dr("DelimColNo"))
+                                delimColNo = IIf(dr("DelimColNo") Is DBNull.Value, "", dr("DelimColNo"))
                                 delimstring = IIf(dr("Delimiter") Is DBNull.Value, "", dr("Delimiter"))
                                 textqstring = IIf(dr("TextQualifier") Is DBNull.Value, "", dr("TextQualifier"))
 
@@ -2156,7 +2156,7 @@ Imports System.Data.OleDb
                                         qualifierCode = GetTextQualifierCode(textqstring)
                                         delimitstring = SplitString(tmpdatavalue, delimiterCode, qualifierCode, True)
                                         Try
-                                            tmpdatavalue = delimitstring(delimYesNo - 1)
+                                            tmpdatavalue = delimitstring(delimColNo - 1)
                                         Catch ex As Exception
                                             tmpdatavalue = ""
                                         End Try
@@ -2209,7 +2209,7 @@ Imports System.Data.OleDb
                                         qualifierCode = GetTextQualifierCode(textqstring)
                                         delimitstring = SplitString(tmpdatavalue, delimiterCode, qualifierCode, True)
                                         Try
-                                            tmpdatavalue = delimitstring(delimYesNo - 1)
+                                            tmpdatavalue = delimitstring(delimColNo - 1)
                                         Catch ex As Exception
                                             tmpdatavalue = ""
                                         End Try
@@ -2868,7 +2868,7 @@ Imports System.Data.OleDb
         Dim colLineNo As String = ""
         Dim startPosition As Integer = 0
         Dim collength As Integer = 0
-        Dim delimYesNo As String
+        Dim delimColNo As String
         Dim delimstring As String = ""
         Dim textqstring As String = ""
         Dim hdrIdNo As String = ""
@@ -2948,7 +2948,7 @@ Imports System.Data.OleDb
                                 colLineNo = dr1("ColLineNo")
                                 startPosition = dr1("Start").ToString()
                                 collength = dr1("ColLength")
-                                delimYesNo = IIf(dr1("DelimColNo") Is DBNull.Value, "", dr1("DelimColNo"))
+                                delimColNo = IIf(dr1("DelimColNo") Is DBNull.Value, "", dr1("DelimColNo"))
                                 delimstring = IIf(dr1("Delimiter") Is DBNull.Value, "", dr1("Delimiter"))
                                 textqstring = IIf(dr1("TextQualifier") Is DBNull.Value, "", dr1("TextQualifier"))
 
