@@ -664,7 +664,7 @@ Imports System.Data.OleDb
     Private Sub DelimitedAndExcelFileConverter(ByVal textdatafile As RichTextBox, ByVal excelDataTable As DataTable, ByVal xmlIdDataTable As DataTable, ByVal xmlColDataTable As DataTable, ByRef xmlDataTable As DataTable, ByRef errlog As String)
 
         Dim delimiterCode As String = ""
-        Dim textqualified As String = ""
+        Dim qualifierCode As String = ""
         Dim eofString As String = ""
         Dim sourceType As String = ""
         Dim dataformat As String = ""
@@ -690,17 +690,17 @@ Imports System.Data.OleDb
         Dim textqstring As String = ""
         Dim idString As String = ""
 
-        Dim starterror As Boolean = False
+        Dim idFound As Boolean = False
         Dim existingData As Boolean = False
         Dim startidrow As Integer = 0
-        Dim hdrCount As Integer = 0
-        Dim hdrcount1 As Integer = 0
+        Dim lineNo As Integer = 0
+        Dim detailIdCount As Integer = 0
         Dim addCheck As Boolean = False
         Dim startLinestring As String = ""
         Dim lineDiff As String = ""
         Dim idString1() As String
         Dim idLineString As String = ""
-        Dim idLineNostr As Integer = 0
+        Dim idIndex As Integer = 0
         Dim headercount As Integer = 0
 
         Dim tmptextDataTable As New DataTable
@@ -736,23 +736,23 @@ Imports System.Data.OleDb
 
         End Select
 
-        hdrCount = -1
+        lineNo = -1
 
         startidrow = 0
 
         If eofString = "N" Then
             startidrow = 1
-            hdrCount = 0
+            lineNo = 0
         End If
 
         '--------HEADER LINE CHECK--------------
         For i As Integer = 0 To xmlIdDataTable.Rows.Count - 1
-            ' hdrcount1 counts D identifiers and headercount counts all others (H and T). Together
+            ' detailIdCount counts D identifiers and headercount counts all others (H and T). Together
             ' they decide whether a lone H row is added and whether the serial and fill passes
             ' run.
             idtype = xmlIdDataTable.Rows(i)("IDType").ToString
             If idtype = "D" Then
-                hdrcount1 = hdrcount1 + 1
+                detailIdCount = detailIdCount + 1
             Else
                 headercount = headercount + 1
             End If
@@ -761,39 +761,39 @@ Imports System.Data.OleDb
         addCheck = False
         For i As Integer = startidrow To tmptextDataTable.Rows.Count - 1
 
-            hdrCount = hdrCount + 1
-            If hdrCount = tmptextDataTable.Rows.Count Then
+            lineNo = lineNo + 1
+            If lineNo = tmptextDataTable.Rows.Count Then
                 Exit For
             End If
 
-            starterror = False
-            startLinestring = tmptextDataTable.Rows(hdrCount)(0).ToString
+            idFound = False
+            startLinestring = tmptextDataTable.Rows(lineNo)(0).ToString
             ' Excel rows were joined with tabs and no qualifier above, so they are always split
             ' that way. For Excel sources Delimiter holds the sheet name, not a delimiter.
             If sourceType = "E" Then
                 delimiterCode = GetDelimiterCode("{tab}")
-                textqualified = GetTextQualifierCode("{none}")
+                qualifierCode = GetTextQualifierCode("{none}")
             Else
                 delimiterCode = GetDelimiterCode(Me.Delimiter)
-                textqualified = GetTextQualifierCode(Me.TextQualifier)
+                qualifierCode = GetTextQualifierCode(Me.TextQualifier)
             End If
 
-            delimitstring = SplitString(startLinestring, delimiterCode, textqualified, True)
+            delimitstring = SplitString(startLinestring, delimiterCode, qualifierCode, True)
             If lineDiff <> "" Then
-                errlog = errlog & "Source File Line No " & (hdrCount + 1).ToString & lineDiff
+                errlog = errlog & "Source File Line No " & (lineNo + 1).ToString & lineDiff
             End If
             If delimitstring.Length = 0 Then 'check startlinestring blank or not
-                starterror = False
+                idFound = False
 
             Else 'checkstart line string have header in source
 
                 If xmlIdDataTable.Rows.Count >= 1 Then 'Check ID strings found in xml
 
-                    idLineNostr = -1
+                    idIndex = -1
 
                     For j As Integer = 0 To xmlIdDataTable.Rows.Count - 1
 
-                        idLineNostr = idLineNostr + 1
+                        idIndex = idIndex + 1
 
                         idnostr = xmlIdDataTable.Rows(j)("IDNo").ToString
                         idString = xmlIdDataTable.Rows(j)("IDString").ToString
@@ -803,7 +803,7 @@ Imports System.Data.OleDb
                         ' LineOffset 0 counts as a match without looking at the line, and the
                         ' search stops at that identifier.
                         If lineOffset = 0 Then
-                            starterror = True
+                            idFound = True
                             Exit For
                         Else
                             Try
@@ -817,21 +817,21 @@ Imports System.Data.OleDb
                                     startLinestring = ""
                                 End If
                             Catch ex As Exception
-                                errlog = errlog & "Source File Line No " & (hdrCount + 1).ToString & ":" & ex.Message.ToString & vbNewLine
+                                errlog = errlog & "Source File Line No " & (lineNo + 1).ToString & ":" & ex.Message.ToString & vbNewLine
                             End Try
                         End If
-                        ' After this loop, idnostr, idtype and idLineNostr describe the last
-                        ' identifier tested. That is the matched one whenever starterror is True,
+                        ' After this loop, idnostr, idtype and idIndex describe the last
+                        ' identifier tested. That is the matched one whenever idFound is True,
                         ' and the column pass below relies on it.
-                        starterror = CheckSourceFileWithIdentifierType(idString, startLinestring)
+                        idFound = CheckSourceFileWithIdentifierType(idString, startLinestring)
 
-                        If starterror Then Exit For
+                        If idFound Then Exit For
 
                     Next
 
                 End If
 
-                If starterror Then 'this is the first header source file
+                If idFound Then 'this is the first header source file
                     ' Only a D or H match opens a new row, and only when no row is pending. A T
                     ' match, or any match while a row is pending, writes into dsrow as it stands:
                     ' either the pending row or the last row already added.
@@ -887,13 +887,13 @@ Imports System.Data.OleDb
 
                             Else  'column have line no so get column data from another line
 
-                                If hdrCount + colLineNo < tmptextDataTable.Rows.Count Then
-                                    idLineString = tmptextDataTable.Rows(hdrCount + colLineNo)(0).ToString
+                                If lineNo + colLineNo < tmptextDataTable.Rows.Count Then
+                                    idLineString = tmptextDataTable.Rows(lineNo + colLineNo)(0).ToString
                                 Else
                                     idLineString = ""
                                 End If
 
-                                idString1 = SplitString(idLineString, delimiterCode, textqualified, True)
+                                idString1 = SplitString(idLineString, delimiterCode, qualifierCode, True)
 
                                 Try
                                     startLinestring = idString1(colNo - 1)
@@ -981,9 +981,9 @@ Imports System.Data.OleDb
                             ' line only when a later H identifier in the definition also matches
                             ' the line. In that case tmpId names that identifier and all of its
                             ' columns are read from this line.
-                            If xmlIdDataTable.Rows.Count >= 1 And idLineNostr < (xmlIdDataTable.Rows.Count - 1) Then 'Check ID strings found in xml
+                            If xmlIdDataTable.Rows.Count >= 1 And idIndex < (xmlIdDataTable.Rows.Count - 1) Then 'Check ID strings found in xml
 
-                                For j As Integer = idLineNostr + 1 To xmlIdDataTable.Rows.Count - 1
+                                For j As Integer = idIndex + 1 To xmlIdDataTable.Rows.Count - 1
 
                                     tmpId = xmlIdDataTable.Rows(j)("IDNo").ToString
                                     idString = xmlIdDataTable.Rows(j)("IDString").ToString
@@ -993,7 +993,7 @@ Imports System.Data.OleDb
                                     ' As in the first loop, an H identifier with LineOffset 0
                                     ' counts as a match without testing the line.
                                     If lineOffset = 0 And tmpId <> idnostr And tmpIdType = "H" Then
-                                        starterror = True
+                                        idFound = True
                                         Exit For
                                     End If
 
@@ -1006,16 +1006,16 @@ Imports System.Data.OleDb
                                                 tmpstring = ""
                                             End If
                                         Catch ex As Exception
-                                            errlog = errlog & "Source File Line No " & (hdrCount + 1).ToString & ":" & ex.Message.ToString & vbNewLine
+                                            errlog = errlog & "Source File Line No " & (lineNo + 1).ToString & ":" & ex.Message.ToString & vbNewLine
                                         End Try
 
-                                        starterror = CheckSourceFileWithIdentifierType(idString, tmpstring)
-                                        If starterror Then Exit For
+                                        idFound = CheckSourceFileWithIdentifierType(idString, tmpstring)
+                                        If idFound Then Exit For
                                     End If
                                 Next
                             End If ' check identifier multi line header
 
-                            If starterror Then
+                            If idFound Then
 
                                 existingData = False
 
@@ -1055,12 +1055,12 @@ Imports System.Data.OleDb
 
                                         Else  'multiple header line -> create new row 
 
-                                            If hdrCount + colLineNo < tmptextDataTable.Rows.Count Then
-                                                idLineString = tmptextDataTable.Rows(hdrCount + colLineNo)(0).ToString
+                                            If lineNo + colLineNo < tmptextDataTable.Rows.Count Then
+                                                idLineString = tmptextDataTable.Rows(lineNo + colLineNo)(0).ToString
                                             Else
                                                 idLineString = ""
                                             End If
-                                            idString1 = SplitString(idLineString, delimiterCode, textqualified, True)
+                                            idString1 = SplitString(idLineString, delimiterCode, qualifierCode, True)
 
                                             Try
                                                 startLinestring = idString1(colNo - 1)
@@ -1139,7 +1139,7 @@ Imports System.Data.OleDb
                             xmlDataTable.Rows.Add(dsrow)
                             addCheck = False
                         ElseIf addCheck And idtype = "H" Then
-                            If hdrcount1 = 0 And headercount > 0 Then
+                            If detailIdCount = 0 And headercount > 0 Then
                                 xmlDataTable.Rows.Add(dsrow)
                                 addCheck = False
                             Else
