@@ -1499,10 +1499,10 @@ Imports System.Data.OleDb
         Dim tmpIdString As String = ""
         Dim tmpHeaderData As String = ""
         Dim tmpstring As String = ""
-        Dim startidstring As Integer = 0
+        Dim idLineNo As Integer = 0
         Dim exsitData As Boolean = False
         Dim tmpIdFound As Boolean = False
-        Dim arr2 As Integer = 0
+        Dim lineNo As Integer = 0
         Dim startcount As Integer = 0
         Dim tmpdatacheck As Boolean = False
         Dim delimiterCode As String = ""
@@ -1519,7 +1519,7 @@ Imports System.Data.OleDb
         Dim dr2 As DataRow
         Dim tmpHdrDataTable As New DataTable
         Dim hdrRepeat As String = ""
-        Dim chkHeader As Boolean = False
+        Dim chkRecordExist As Boolean = False
         Dim dr As DataRow
 
         tmptextDataTable.Columns.Add("TextData")
@@ -1532,13 +1532,13 @@ Imports System.Data.OleDb
 
         textDataArray = textdatafile.Lines
 
-        ' Header and trailer values are collected first. chkHeader is set when any column belongs
+        ' Header and trailer values are collected first. chkRecordExist is set when any column belongs
         ' to a D identifier.
         ReadHeaderDataAll(tmpHdrDataTable, textDataArray,
-            tmptextDataTable, xmlIdDataTable, xmlColDataTable, chkHeader)
+            tmptextDataTable, xmlIdDataTable, xmlColDataTable, chkRecordExist)
         ' loop xml identifier
 
-        If Not chkHeader Then
+        If Not chkRecordExist Then
             ' When no D identifier owns columns, D identifier lines only separate records. Each
             ' record is built from the lines between the previous separator and this one.
             For Each dr1 As DataRow In xmlIdDataTable.Rows
@@ -1550,27 +1550,27 @@ Imports System.Data.OleDb
 
                 If idType = "D" Then
 
-                    startidstring = -1
+                    idLineNo = -1
                     exsitData = False
 
                     For j As Integer = 0 To tmptextDataTable.Rows.Count - 1
 
-                        startidstring = startidstring + 1
+                        idLineNo = idLineNo + 1
 
-                        If startidstring = tmptextDataTable.Rows.Count Then Exit For
+                        If idLineNo = tmptextDataTable.Rows.Count Then Exit For
 
                         tmpIdFound = False
-                        tmpstring = tmptextDataTable.Rows(startidstring).Item(0).ToString
+                        tmpstring = tmptextDataTable.Rows(idLineNo).Item(0).ToString
 
-                        tmpIdFound = CheckSourceFileWithIdentifierType(idString, tmptextDataTable.Rows(startidstring).Item(0).ToString())
+                        tmpIdFound = CheckSourceFileWithIdentifierType(idString, tmptextDataTable.Rows(idLineNo).Item(0).ToString())
 
                         ' The last line closes a final record even when it is not a separator.
-                        If startidstring = tmptextDataTable.Rows.Count - 1 And Not tmpIdFound Then
+                        If idLineNo = tmptextDataTable.Rows.Count - 1 And Not tmpIdFound Then
 
                             tmpIdFound = True
-                            startcount = startidstring
+                            startcount = idLineNo
                         Else
-                            startcount = startidstring - 1
+                            startcount = idLineNo - 1
                         End If
 
                         If tmpIdFound Then
@@ -1578,20 +1578,20 @@ Imports System.Data.OleDb
 
                             tmpdatarow = xmlDataTable.NewRow
 
-                            tmpstring = textDataArray(arr2).ToString
+                            tmpstring = textDataArray(lineNo).ToString
                             tmpHeaderData = ""
 
-                            ' Lines from arr2 up to, but not including, startcount are scanned.
+                            ' Lines from lineNo up to, but not including, startcount are scanned.
                             ' Each column takes its value from the current line when that line
                             ' matches the column's identifier.
-                            While arr2 < startcount
+                            While lineNo < startcount
 
                                 colcount = -1
 
                                 For Each dr In xmlColDataTable.Rows
                                     colcount = colcount + 1
 
-                                    If arr2 > startcount Then Exit For
+                                    If lineNo > startcount Then Exit For
 
                                     colname = dr("ColName")
                                     colNo = IIf(dr("ColNo") Is DBNull.Value, "", dr("ColNo"))
@@ -1617,7 +1617,7 @@ Imports System.Data.OleDb
                                     Next
 
 
-                                    tmpstring = textDataArray(arr2).ToString
+                                    tmpstring = textDataArray(lineNo).ToString
 
                                     tmpIdFound = CheckSourceFileWithIdentifierType(tmpIdString, tmpstring)
 
@@ -1637,7 +1637,7 @@ Imports System.Data.OleDb
                                             If (startPosition + collength) > tmpstring.Length Then
                                                 tmpdatavalue = tmpstring.Substring(startPosition, (tmpstring.Length - startPosition))
                                             Else
-                                                tmpdatavalue = textDataArray(arr2).Substring(startPosition, collength)
+                                                tmpdatavalue = textDataArray(lineNo).Substring(startPosition, collength)
                                             End If
 
                                             If tmpdatavalue.ToString.Trim = "" Then
@@ -1693,16 +1693,16 @@ Imports System.Data.OleDb
                                                 End If
 
                                             Case "M"
-                                                tmpdatavalue = CheckMultilineEnd(idString, xmlIdDataTable, textDataArray, xmlDataTable, colname, arr2, startcount, startPosition, collength, dataformat, multilineEnd, repeat, tmpdatavalue)
+                                                tmpdatavalue = CheckMultilineEnd(idString, xmlIdDataTable, textDataArray, xmlDataTable, colname, lineNo, startcount, startPosition, collength, dataformat, multilineEnd, repeat, tmpdatavalue)
                                         End Select
 
                                         tmpdatarow(colname) = tmpdatavalue
                                         ' GetDuplicateData then fills this identifier's other
                                         ' columns from the same line, so each line is consumed
                                         ' once.
-                                        GetDuplicateData(colcount, idNo, xmlColDataTable, tmpstring, xmlDataTable, idString, xmlIdDataTable, arr2, startcount, textDataArray, tmpdatarow, Errlog)
+                                        GetDuplicateData(colcount, idNo, xmlColDataTable, tmpstring, xmlDataTable, idString, xmlIdDataTable, lineNo, startcount, textDataArray, tmpdatarow, Errlog)
 
-                                        arr2 = arr2 + 1
+                                        lineNo = lineNo + 1
                                     End If
 
                                     ' A line that matches an identifier owning columns is left for
@@ -1734,11 +1734,11 @@ Imports System.Data.OleDb
 
 
                                             If Not headerSupress Then
-                                                arr2 = arr2 + 1
+                                                lineNo = lineNo + 1
                                             End If
 
                                         Else
-                                            arr2 = arr2 + 1
+                                            lineNo = lineNo + 1
                                         End If
 
                                     End If
@@ -1756,7 +1756,7 @@ Imports System.Data.OleDb
 
                             xmlDataTable.Rows.Add(tmpdatarow)
                             ' The next record starts on the line after the separator.
-                            arr2 = startidstring + 1
+                            lineNo = idLineNo + 1
 
                         End If
 
@@ -1824,19 +1824,19 @@ Imports System.Data.OleDb
 
                 If idType = "D" Then
 
-                    startidstring = -1
+                    idLineNo = -1
                     exsitData = False
 
                     For j As Integer = 0 To tmptextDataTable.Rows.Count - 1
 
-                        startidstring = startidstring + 1
+                        idLineNo = idLineNo + 1
 
-                        If startidstring = tmptextDataTable.Rows.Count Then Exit For
+                        If idLineNo = tmptextDataTable.Rows.Count Then Exit For
 
                         tmpIdFound = False
-                        tmpstring = tmptextDataTable.Rows(startidstring).Item(0).ToString
+                        tmpstring = tmptextDataTable.Rows(idLineNo).Item(0).ToString
 
-                        tmpIdFound = CheckSourceFileWithIdentifierType(idString, tmptextDataTable.Rows(startidstring).Item(0).ToString())
+                        tmpIdFound = CheckSourceFileWithIdentifierType(idString, tmptextDataTable.Rows(idLineNo).Item(0).ToString())
 
                         If tmpIdFound Then
 
@@ -1864,12 +1864,12 @@ Imports System.Data.OleDb
 
                                         Try
 
-                                            tmpstring = textDataArray(startidstring).ToString
+                                            tmpstring = textDataArray(idLineNo).ToString
 
                                             If (startPosition + collength) > tmpstring.Length Then
                                                 tmpdatavalue = tmpstring.Substring(startPosition, (tmpstring.Length - startPosition))
                                             Else
-                                                tmpdatavalue = textDataArray(startidstring).Substring(startPosition, collength)
+                                                tmpdatavalue = textDataArray(idLineNo).Substring(startPosition, collength)
                                             End If
 
                                             If tmpdatavalue.ToString.Trim = "" Then
@@ -1891,14 +1891,14 @@ Imports System.Data.OleDb
                                     Else
                                         exsitData = True
                                         Try
-                                            idLineString1 = textDataArray(startidstring + colLineNo).ToString
+                                            idLineString1 = textDataArray(idLineNo + colLineNo).ToString
 
                                             If startPosition > idLineString1.Length Then
                                                 tmpdatavalue = ""
                                             ElseIf (startPosition + collength) > idLineString1.Length Then
-                                                tmpdatavalue = textDataArray(startidstring + colLineNo).Substring(startPosition, (idLineString1.Length - startPosition))
+                                                tmpdatavalue = textDataArray(idLineNo + colLineNo).Substring(startPosition, (idLineString1.Length - startPosition))
                                             Else
-                                                tmpdatavalue = textDataArray(startidstring + colLineNo).Substring(startPosition, collength)
+                                                tmpdatavalue = textDataArray(idLineNo + colLineNo).Substring(startPosition, collength)
                                             End If
 
                                             If tmpdatavalue.ToString.Trim = "" Then
@@ -1958,9 +1958,9 @@ Imports System.Data.OleDb
                                             End If
 
                                         Case "M"
-                                            arr2 = startidstring
+                                            lineNo = idLineNo
                                             startcount = tmptextDataTable.Rows.Count - 1
-                                            tmpdatavalue = CheckMultilineEnd(idString, xmlIdDataTable, textDataArray, xmlDataTable, colname, arr2, startcount, startPosition, collength, dataformat, multilineEnd, repeat, tmpdatavalue)
+                                            tmpdatavalue = CheckMultilineEnd(idString, xmlIdDataTable, textDataArray, xmlDataTable, colname, lineNo, startcount, startPosition, collength, dataformat, multilineEnd, repeat, tmpdatavalue)
                                     End Select
 
                                     If Not tmpdatacheck Then
@@ -1995,19 +1995,19 @@ Imports System.Data.OleDb
 
         Else
 
-            Dim idLineNo As String = ""
+            Dim serialhIDNo As String = ""
 
             ' Only the first H identifier counts. idrow then holds its non-serial columns, which
             ' decide how serial values restart.
             idrow = xmlIdDataTable.Select("IDTYpe = 'H'")
 
             If idrow.Length > 0 Then
-                idLineNo = idrow(0).Item("IDNO")
+                serialhIDNo = idrow(0).Item("IDNO")
             Else
-                idLineNo = "X"
+                serialhIDNo = "X"
             End If
 
-            idrow = xmlColDataTable.Select("IDNo = '" & idLineNo & "' AND ColDataType <> 'S'")
+            idrow = xmlColDataTable.Select("IDNo = '" & serialhIDNo & "' AND ColDataType <> 'S'")
 
             For Each dr1 As DataRow In xmlIdDataTable.Rows
 
@@ -2018,7 +2018,7 @@ Imports System.Data.OleDb
 
                 If idType = "D" Then
 
-                    startidstring = -1
+                    idLineNo = -1
                     exsitData = False
 
                     For i As Integer = 0 To tmptextDataTable.Rows.Count - 1
@@ -2033,16 +2033,16 @@ Imports System.Data.OleDb
 
                             If i = 0 Then
                                 Try
-                                    startidstring = CInt(idLineArr(0).ToString) - 1
+                                    idLineNo = CInt(idLineArr(0).ToString) - 1
                                 Catch ex As Exception
-                                    startidstring = 0
+                                    idLineNo = 0
                                 End Try
                             Else
                                 Try
-                                    startidstring = CInt(idLineArr(0).ToString) + CInt(idLineArr(1).ToString) * i
-                                    startidstring = startidstring - 1
+                                    idLineNo = CInt(idLineArr(0).ToString) + CInt(idLineArr(1).ToString) * i
+                                    idLineNo = idLineNo - 1
                                 Catch ex As Exception
-                                    startidstring = 0
+                                    idLineNo = 0
                                 End Try
                             End If
 
@@ -2051,18 +2051,18 @@ Imports System.Data.OleDb
                         Else
                             ' Without a positional pattern, lines are scanned one at a time and
                             ' tested against IDString.
-                            startidstring = startidstring + 1
+                            idLineNo = idLineNo + 1
                             tmpIdFound = False
                         End If
 
-                        If startidstring >= tmptextDataTable.Rows.Count Then
+                        If idLineNo >= tmptextDataTable.Rows.Count Then
                             Exit For
                         End If
 
-                        tmpstring = tmptextDataTable.Rows(startidstring)(0).ToString
+                        tmpstring = tmptextDataTable.Rows(idLineNo)(0).ToString
 
                         If Not tmpIdFound Then
-                            tmpIdFound = CheckSourceFileWithIdentifierType(idString, tmptextDataTable.Rows(startidstring)(0).ToString())
+                            tmpIdFound = CheckSourceFileWithIdentifierType(idString, tmptextDataTable.Rows(idLineNo)(0).ToString())
                         End If
 
                         If tmpIdFound Then
@@ -2093,12 +2093,12 @@ Imports System.Data.OleDb
 
                                         Try
 
-                                            tmpstring = textDataArray(startidstring).ToString
+                                            tmpstring = textDataArray(idLineNo).ToString
 
                                             If (startPosition + collength) > tmpstring.Length Then
                                                 tmpdatavalue = tmpstring.Substring(startPosition, (tmpstring.Length - startPosition))
                                             Else
-                                                tmpdatavalue = textDataArray(startidstring).Substring(startPosition, collength)
+                                                tmpdatavalue = textDataArray(idLineNo).Substring(startPosition, collength)
                                             End If
 
                                             If tmpdatavalue.ToString.Trim = "" Then
@@ -2120,16 +2120,16 @@ Imports System.Data.OleDb
                                     Else
                                         exsitData = True
                                         Try
-                                            idLineString1 = textDataArray(startidstring + colLineNo).ToString
+                                            idLineString1 = textDataArray(idLineNo + colLineNo).ToString
 
                                             ' A continuation line shorter than Start gives an
                                             ' empty value instead of an exception.
                                             If startPosition > idLineString1.Length Then
                                                 tmpdatavalue = ""
                                             ElseIf (startPosition + collength) > idLineString1.Length Then
-                                                tmpdatavalue = textDataArray(startidstring + colLineNo).Substring(startPosition, (idLineString1.Length - startPosition))
+                                                tmpdatavalue = textDataArray(idLineNo + colLineNo).Substring(startPosition, (idLineString1.Length - startPosition))
                                             Else
-                                                tmpdatavalue = textDataArray(startidstring + colLineNo).Substring(startPosition, collength)
+                                                tmpdatavalue = textDataArray(idLineNo + colLineNo).Substring(startPosition, collength)
                                             End If
 
                                             If tmpdatavalue.ToString.Trim = "" Then
@@ -2190,20 +2190,20 @@ Imports System.Data.OleDb
                                         Case "M"
                                             ' A multi-line value may run from the identifier line
                                             ' to the end of the file, and CheckMultilineEnd moves
-                                            ' arr2.
-                                            arr2 = startidstring
+                                            ' lineNo.
+                                            lineNo = idLineNo
                                             startcount = tmptextDataTable.Rows.Count - 1
-                                            tmpdatavalue = CheckMultilineEnd(idString, xmlIdDataTable, textDataArray, xmlDataTable, colname, arr2, startcount, startPosition, collength, dataformat, multilineEnd, repeat, tmpdatavalue)
+                                            tmpdatavalue = CheckMultilineEnd(idString, xmlIdDataTable, textDataArray, xmlDataTable, colname, lineNo, startcount, startPosition, collength, dataformat, multilineEnd, repeat, tmpdatavalue)
                                     End Select
 
                                     tmpdatarow(colname) = tmpdatavalue
 
-                                ElseIf chkHeader Then  ''----------------Check existing data but they have different identifyfier.
+                                ElseIf chkRecordExist Then  ''----------------Check existing data but they have different identifyfier.
 
                                     ' Columns of other identifiers come from the captured header
                                     ' and trailer values for this line. hdrRepeat receives the
                                     ' Repeat that decides how the value is written below.
-                                    ReadHeaderAndTrialerDataById(xmlIdDataTable, tmpHdrDataTable, idNo, colname, tmpdatavalue, startidstring, hdrRepeat)
+                                    ReadHeaderAndTrialerDataById(xmlIdDataTable, tmpHdrDataTable, idNo, colname, tmpdatavalue, idLineNo, hdrRepeat)
                                     If delimstring <> "" AndAlso tmpdatavalue <> "" Then
                                         delimiterCode = GetDelimiterCode(delimstring)
                                         qualifierCode = GetTextQualifierCode(textqstring)
@@ -2317,7 +2317,7 @@ Imports System.Data.OleDb
                             ' After a row that read a ColLineNo continuation line, one extra line
                             ' is skipped.
                             If exsitData Then
-                                startidstring = startidstring + 1
+                                idLineNo = idLineNo + 1
                             End If
 
                         End If
