@@ -286,12 +286,12 @@ Imports System.Data.OleDb
         Dim xmlCol As New DataTable
         Dim xmlId As New DataTable
 
-        Dim xmlDataTable As New DataTable
+        Dim xmlColDataTable As New DataTable
         Dim dupcolname As Boolean = False
 
         ' This call also reloads the definition into this object. xmlCol receives the distinct
         ' column names.
-        ReadDefinationFile(dfilename, xmlId, xmlCol, xmlDataTable, dupcolname)
+        ReadDefinationFile(dfilename, xmlId, xmlCol, xmlColDataTable, dupcolname)
 
         Select Case fileformat
             Case "D"
@@ -486,7 +486,7 @@ Imports System.Data.OleDb
 
         Dim xmlCol As New DataTable
         Dim xmlId As New DataTable
-        Dim xmlCK As New DataTable
+        Dim xmlColDataTable As New DataTable
         Dim xmlDataTable As New DataTable
 
         Dim sourceType As String = ""
@@ -494,8 +494,8 @@ Imports System.Data.OleDb
         Dim dupcolname As Boolean = False
 
         ' This call loads the definition into this object, so SourceFileType has to be read after
-        ' it. xmlCol gets the distinct column names and xmlCK the full column definitions.
-        ReadDefinationFile(dfilename, xmlId, xmlCol, xmlCK, dupcolname)
+        ' it. xmlCol gets the distinct column names and xmlColDataTable the full column definitions.
+        ReadDefinationFile(dfilename, xmlId, xmlCol, xmlColDataTable, dupcolname)
 
         xmlDataTable = New DataTable
 
@@ -516,11 +516,11 @@ Imports System.Data.OleDb
         Select Case sourceType
             Case "F"
                 ReadSourceFile(sourcefilename, textfile)
-                FixedWidthFileConverter(textfile, xmlId, xmlCK, xmlDataTable, errlog, dupcolname)
+                FixedWidthFileConverter(textfile, xmlId, xmlColDataTable, xmlDataTable, errlog, dupcolname)
             Case "D"
                 ReadSourceFile(sourcefilename, textfile)
                 Dim tmpexcelDataTable As DataTable = Nothing
-                DelimitedAndExcelFileConverter(textfile, tmpexcelDataTable, xmlId, xmlCK, xmlDataTable, errlog)
+                DelimitedAndExcelFileConverter(textfile, tmpexcelDataTable, xmlId, xmlColDataTable, xmlDataTable, errlog)
             Case "E"
                 ' For Excel sources the sheet is read into a table first, and the text box is not
                 ' used.
@@ -528,7 +528,7 @@ Imports System.Data.OleDb
                 errlog = errlog & errlogtxt
                 textfile = Nothing
                 If tmpexcelDataTable IsNot Nothing Then
-                    DelimitedAndExcelFileConverter(textfile, tmpexcelDataTable, xmlId, xmlCK, xmlDataTable, errlog)
+                    DelimitedAndExcelFileConverter(textfile, tmpexcelDataTable, xmlId, xmlColDataTable, xmlDataTable, errlog)
                 End If
         End Select
 
