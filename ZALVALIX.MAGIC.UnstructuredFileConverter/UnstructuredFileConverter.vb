@@ -3237,16 +3237,16 @@ Imports System.Data.OleDb
             hdrDataTable.Columns.Add("ColName")
 
             Dim Row As DataRow
-            For Each id As Column In Me.ColumnCollection
+            For Each col As Column In Me.ColumnCollection
                 Row = hdrDataTable.NewRow
-                Row.Item(0) = id.ColName
+                Row.Item(0) = col.ColName
 
                 If hdrDataTable.Rows.Count = 0 Then
                     hdrDataTable.Rows.Add(Row)
                 Else
                     chkdupName = False
                     For dupcol As Integer = 0 To hdrDataTable.Rows.Count - 1
-                        If hdrDataTable.Rows(dupcol)("ColName") = id.ColName Then
+                        If hdrDataTable.Rows(dupcol)("ColName") = col.ColName Then
                             chkdupName = True
                             If Not duplicateColName Then
                                 duplicateColName = True
@@ -3364,11 +3364,11 @@ Imports System.Data.OleDb
         asStream.Position = 0
 
         Dim XmlSerializer As New System.Xml.Serialization.XmlSerializer(GetType(UnstructuredFileConverter))
-        Dim sr As UnstructuredFileConverter
-        sr = XmlSerializer.Deserialize(asStream)
+        Dim converter As UnstructuredFileConverter
+        converter = XmlSerializer.Deserialize(asStream)
         ' Clone copies the deserialized values into this instance, so any new persisted property
         ' has to be added there too.
-        Clone(sr)
+        Clone(converter)
     End Sub
 
     Protected Sub Clone(ByVal obj As Object)
