@@ -239,10 +239,8 @@ Imports System.Data.OleDb
     ''' non-numeric values.
     ''' </summary>
     Public Function Preview(ByVal dfilename As String, ByVal sourcefilename As String, ByRef errlog As String) As DataTable
-        Dim dtable As New DataTable
         errlog = ""
-        dtable = FileConverter(dfilename, sourcefilename, errlog)
-        Preview = dtable
+        Preview = FileConverter(dfilename, sourcefilename, errlog)
     End Function
 
     ''' <summary>
@@ -279,7 +277,6 @@ Imports System.Data.OleDb
         Dim fs As System.IO.FileStream
         Dim sw As System.IO.StreamWriter
         Dim str As String = ""
-        Dim strhdr As String = ""
 
         Dim output As New StringBuilder()
 
@@ -457,11 +454,10 @@ Imports System.Data.OleDb
                 output.Append("</body>")
                 output.Append("</html>")
 
-                strhdr = output.ToString
                 ' FileMode.Create overwrites an existing file.
                 fs = New IO.FileStream(filepath, System.IO.FileMode.Create, System.IO.FileAccess.Write)
                 sw = New System.IO.StreamWriter(fs)
-                sw.WriteLine(strhdr)
+                sw.WriteLine(output.ToString)
                 sw.Flush()
                 sw.Close()
         End Select
@@ -665,7 +661,6 @@ Imports System.Data.OleDb
 
         Dim delimiterCode As String = ""
         Dim qualifierCode As String = ""
-        Dim eofString As String = ""
         Dim sourceType As String = ""
         Dim dataformat As String = ""
         Dim colName As String = ""
@@ -706,7 +701,6 @@ Imports System.Data.OleDb
         Dim tmptextDataTable As New DataTable
         Dim dr2 As DataRow
 
-        eofString = ImportFirstLine
         sourceType = SourceFileType
         tmptextDataTable.Columns.Add("TextData")
 
@@ -740,7 +734,7 @@ Imports System.Data.OleDb
 
         startidrow = 0
 
-        If eofString = "N" Then
+        If ImportFirstLine = "N" Then
             startidrow = 1
             lineNo = 0
         End If
