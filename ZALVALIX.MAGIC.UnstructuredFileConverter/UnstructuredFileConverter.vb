@@ -2999,13 +2999,12 @@ Imports System.Data.OleDb
                                             End If
 
                                         Case "M"
-                                            startlineno = tmpDataTable.Rows.Count - 1
-                                            endlineno = rowCnt
+                                            endlineno = tmpDataTable.Rows.Count - 1
+                                            startlineno = rowCnt
                                             tmpdatavalue = ""
                                             ' The arguments run from rowCnt (the start) to the
-                                            ' last line (the end); the local variable names are
-                                            ' the other way round.
-                                            tmpdatavalue = CheckMultilineEnd(hdrIdstr, xmlIdDataTable, textdatastring, tmpDataTable, colname, endlineno, startlineno, startPosition, collength, dataformat, multilineEnd, repeat, tmpdatavalue)
+                                            ' last line (the end).
+                                            tmpdatavalue = CheckMultilineEnd(hdrIdstr, xmlIdDataTable, textdatastring, tmpDataTable, colname, startlineno, endlineno, startPosition, collength, dataformat, multilineEnd, repeat, tmpdatavalue)
 
                                         Case "S"
                                             ' Captured serial values count upwards from 1 only
