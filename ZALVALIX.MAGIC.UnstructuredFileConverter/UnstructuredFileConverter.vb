@@ -318,7 +318,7 @@ Imports System.Data.OleDb
                     ' puts each field on its own line.
                     Select Case delimitertext
                         Case "{tab}"
-                            str = str + Chr(9)
+                            str = str + vbTab
                         Case "{space}"
                             str = str + " "
                         Case "{new line}"
@@ -350,7 +350,7 @@ Imports System.Data.OleDb
 
                         Select Case delimitertext
                             Case "{tab}"
-                                str = str + Chr(9)
+                                str = str + vbTab
                             Case "{space}"
                                 str = str + " "
                             Case "{new line}"
@@ -396,7 +396,7 @@ Imports System.Data.OleDb
                     End Select
                     Select Case delimitertext
                         Case "{tab}"
-                            str = str + Chr(9)
+                            str = str + vbTab
                         Case "{space}"
                             str = str + " "
                         Case "{new line}"
@@ -431,7 +431,7 @@ Imports System.Data.OleDb
 
                         Select Case delimitertext
                             Case "{tab}"
-                                str = str + Chr(9)
+                                str = str + vbTab
                             Case "{space}"
                                 str = str + " "
                             Case "{new line}"
