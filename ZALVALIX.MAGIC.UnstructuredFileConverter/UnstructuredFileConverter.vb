@@ -1491,7 +1491,7 @@ Imports System.Data.OleDb
         Dim tmpdatarow As DataRow
         Dim errlogdetail As String = ""
         Dim tmpIdString As String = ""
-        Dim tmpHeaderData As String = ""
+        Dim tmpHeaderIdNo As String = ""
         Dim tmpstring As String = ""
         Dim idLineNo As Integer = 0
         Dim exsitData As Boolean = False
@@ -1573,7 +1573,7 @@ Imports System.Data.OleDb
                             tmpdatarow = xmlDataTable.NewRow
 
                             tmpstring = textDataArray(lineNo).ToString
-                            tmpHeaderData = ""
+                            tmpHeaderIdNo = ""
 
                             ' Lines from lineNo up to, but not including, startcount are scanned.
                             ' Each column takes its value from the current line when that line
@@ -1619,13 +1619,13 @@ Imports System.Data.OleDb
                                     ' previous read is taken from the current line even though
                                     ' that line does not match. This lets a header span several
                                     ' lines.
-                                    If tmpHeaderData = idNo And Not tmpIdFound And colLineNo > 0 Then  'get multi header line no
+                                    If tmpHeaderIdNo = idNo And Not tmpIdFound And colLineNo > 0 Then  'get multi header line no
                                         tmpIdFound = True
                                     End If
 
                                     If tmpIdFound Then
 
-                                        tmpHeaderData = idNo
+                                        tmpHeaderIdNo = idNo
                                         Try
 
                                             If (startPosition + collength) > tmpstring.Length Then
