@@ -8,7 +8,7 @@ Imports ZALVALIX.MAGIC.CommonTemplate
 Partial Public Class GCMSPlusFormat
     Inherits BaseFileFormat
 
-#Region "IBR 0002189: Beneficiary Name/Address- India Local (Transaction file for ZALVALIX CLI Payments)created on 28 Sep 2010"
+#Region "Beneficiary Name/Address- India Local (Transaction file for ZALVALIX CLI Payments)created on 28 Sep 2010"
     Public Sub BeneficiaryBankBranchAddress(ByRef BeneBankBranchAddress As String, ByVal BankName As String, ByVal BankAddress As String, ByVal BankCountry As String, ByVal BeneSWIFTBIC As String, ByVal PaymentType As String, ByVal IsAccepted As Boolean, ByVal IBANFlag As Integer)
 
         Dim strBeneBankBranchAddress As String
@@ -184,7 +184,7 @@ Partial Public Class GCMSPlusFormat
 #End Region
 
 
-#Region "IBR 0002326: Beneficiary Name/Address- India Local &International Payments"
+#Region "Beneficiary Name/Address- India Local &International Payments"
     Public Sub BeneficiaryNameAddress(ByRef BeneNameAddress As String, ByVal BeneName As String, ByVal BeneAddress As String, ByVal BeneCountry As String, ByVal PaymentType As String, ByVal IsAccepted As Boolean)
 
         Dim Count As Integer

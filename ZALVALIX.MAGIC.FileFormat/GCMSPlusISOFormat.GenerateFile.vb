@@ -34,7 +34,7 @@ Partial Public Class GCMSPlusISOFormat
                 If TblBankFields.ContainsKey("Local Country") Then
                     If TblBankFields("Local Country").BankSampleValue IsNot Nothing Then
                         LocalCountryCodeValues = TblBankFields("Local Country").BankSampleValue.Split("|")
-                        'fix bug 27355 - GCMS Plus ISO Production PayType Issues
+                        'fix GCMS Plus ISO Production PayType Issues
                         LocalCountryCode = LocalCountryCodeValues(0).ToUpper
                         ' FormatOutput and GenerateFile read this to choose India's
                         ' away-from-zero rounding. It is set only when Local Country has a
@@ -85,7 +85,7 @@ Partial Public Class GCMSPlusISOFormat
                 ' Only these country names get a derived payment type. For any other local
                 ' country, Payment Type stays as supplied.
                 Select Case LocalCountryCode
-                    Case "INDONESIA", "SINGAPORE", "MALAYSIA", "THAILAND", "AUSTRALIA", "PHILIPPINES", "NEW ZEALAND", "MYANMAR", "VIETNAM", "INDIA", "REPUBLIC OF INDIA" 'Bug 27282
+                    Case "INDONESIA", "SINGAPORE", "MALAYSIA", "THAILAND", "AUSTRALIA", "PHILIPPINES", "NEW ZEALAND", "MYANMAR", "VIETNAM", "INDIA", "REPUBLIC OF INDIA"
                         For Each dr As DataRow In _PreviewTable.Rows
                             ' True when the row's Currency is in the Local Currency list.
                             localCountryCheck = BinarySearchCI(CurrencyValues, dr("Currency").ToString()) >= 0
@@ -164,7 +164,7 @@ Partial Public Class GCMSPlusISOFormat
                     If (dr("Amount").ToString.Trim <> String.Empty) And (IsNumeric(dr("Amount").ToString.Trim)) Then
                         Select Case dr("Currency").ToString().ToUpper
                             Case "TND", "KWD", "BHD", "OMR"
-                                If GCMSPLUSISOCOUNTRY.Equals("INDIA") Or GCMSPLUSISOCOUNTRY.Equals("REPUBLIC OF INDIA") Then 'Bug 27282, 26674
+                                If GCMSPLUSISOCOUNTRY.Equals("INDIA") Or GCMSPLUSISOCOUNTRY.Equals("REPUBLIC OF INDIA") Then
                                     ' India rounds away from zero. The other branch uses the
                                     ' default half-to-even rounding, so 1.0005 gives 1.001
                                     ' here and 1.000 there.
@@ -179,7 +179,7 @@ Partial Public Class GCMSPlusISOFormat
                                 ' country: 2.5 becomes 2 and 3.5 becomes 4.
                                 dr("Amount") = Math.Round(Convert.ToDecimal(dr("Amount").ToString()), 0).ToString("###########0")
                             Case Else
-                                If GCMSPLUSISOCOUNTRY.Equals("INDIA") Or GCMSPLUSISOCOUNTRY.Equals("REPUBLIC OF INDIA") Then 'Bug 27282, 26674
+                                If GCMSPLUSISOCOUNTRY.Equals("INDIA") Or GCMSPLUSISOCOUNTRY.Equals("REPUBLIC OF INDIA") Then
                                     ' 2.345 becomes 2.35 here but 2.34 with the default
                                     ' rounding below.
                                     dr("Amount") = Math.Round(Convert.ToDecimal(dr("Amount").ToString()), 2, MidpointRounding.AwayFromZero).ToString("###########0.00")
@@ -270,7 +270,7 @@ Partial Public Class GCMSPlusISOFormat
             For Each dr As DataRow In _PreviewTable.Rows
                 'added for File Splitting
                 If _counterNo >= (_intSplitValue * 5000) - 5000 Then
-                    'Fix bug 27355 - GCMS Plus ISO Production PayType Issues
+                    'Fix GCMS Plus ISO Production PayType Issues
                     _recordEntry = ""
                     Dim _fieldCount As Integer = 0
                     For Each keyFields As String In TblBankFields.Keys
