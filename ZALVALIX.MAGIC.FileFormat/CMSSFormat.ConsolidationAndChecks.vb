@@ -400,7 +400,7 @@ Partial Public Class CMSSFormat
     Private Function isPurposeRequired(ByVal cur As String, ByVal Amt As Double, ByVal sampleAmt As Double) As Boolean
 
         isPurposeRequired = False
-        If cur.Equals("MYR") AndAlso Convert.ToDouble(Amt) > sampleAmt Then
+        If cur.Equals("MYR") AndAlso Amt > sampleAmt Then
             isPurposeRequired = True
         End If
 

@@ -220,7 +220,7 @@ Partial Public Class GCMSPlusFormat
                 End If
 
                 If IsAccepted Then
-                    If CType((BeneName + BeneAddress).ToString.Length, Integer) > Lengh Then
+                    If (BeneName + BeneAddress).ToString.Length > Lengh Then
                         BeneNameAddress = (BeneName + BeneAddress).ToString.Substring(0, Lengh) + Space + BeneCountry.ToString
                     Else
                         BeneNameAddress = BeneName.ToString + BeneAddress.ToString + Space + BeneCountry.ToString

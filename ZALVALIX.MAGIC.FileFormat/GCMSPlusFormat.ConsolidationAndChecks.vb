@@ -473,7 +473,7 @@ Partial Public Class GCMSPlusFormat
 
         ' Process in chunks of 5 digits, except last chunk.
         Do While Len(strTmp) > 5
-            Dim sTemp As String = System.Convert.ToString(Microsoft.VisualBasic.Left(strTmp, 5))
+            Dim sTemp As String = Microsoft.VisualBasic.Left(strTmp, 5)
             If Len(strTmp) > 5 Then strTmp = Microsoft.VisualBasic.Right(strTmp, Len(strTmp) - 5)
             ' Str puts a leading space before a non-negative remainder. CLng ignores it, but
             ' it takes up one of the next five characters. Example: 123456 gives 12345 Mod 97
@@ -494,7 +494,7 @@ Partial Public Class GCMSPlusFormat
         ' Only exact "MYR" counts, and only for an amount strictly above sampleAmt. An equal
         ' amount returns False.
         If cur.Equals("MYR") Then
-            If Convert.ToDouble(Amt) > sampleAmt Then
+            If Amt > sampleAmt Then
                 Return True
             End If
         End If
@@ -518,7 +518,7 @@ Partial Public Class GCMSPlusFormat
         ' and all digits. Letters are not converted here.
         Dim stemp As String = myaccount
         Do While Len(stemp) > 5
-            Dim sTemp1 As String = System.Convert.ToString(Microsoft.VisualBasic.Left(stemp, 5))
+            Dim sTemp1 As String = Microsoft.VisualBasic.Left(stemp, 5)
             If Len(stemp) > 5 Then stemp = Microsoft.VisualBasic.Right(stemp, Len(stemp) - 5)
             stemp = Str((CLng(Format(sTemp1)) Mod 97)) & stemp
         Loop

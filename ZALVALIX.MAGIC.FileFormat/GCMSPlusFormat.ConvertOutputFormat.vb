@@ -37,7 +37,7 @@ Partial Public Class GCMSPlusFormat
         maxbytelen = 105
         maxbytelen1 = 105
 
-        UnacceptedCharacters = ListOfLatinChar.Split(CType(",", Char))
+        UnacceptedCharacters = ListOfLatinChar.Split(","c)
         For Each row As DataRow In _PreviewTable.Rows 'action to validation
 
             ' Vietnam domestic and book transfer payments allow 104 for the beneficiary bank

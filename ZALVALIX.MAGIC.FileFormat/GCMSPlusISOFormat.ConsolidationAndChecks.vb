@@ -429,7 +429,7 @@ Partial Public Class GCMSPlusISOFormat
         ' purpose.
         If cur.Equals("MYR") = True Then
 
-            If Convert.ToDouble(Amt) > sampleAmt Then
+            If Amt > sampleAmt Then
                 Return True
             End If
 

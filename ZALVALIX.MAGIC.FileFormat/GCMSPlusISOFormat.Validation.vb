@@ -180,7 +180,7 @@ Partial Public Class GCMSPlusISOFormat
                         If (strTempValueDate < Date.Today) Or (strTempValueDate > Date.Today.AddDays(20)) Then
                             Dim objError As New FileFormatError
                             objError.ColumnName = "Value Date"
-                            objError.ColumnOrdinalNo = CType(_PreviewTable.Columns("Value Date"), DataColumn).Ordinal + 1
+                            objError.ColumnOrdinalNo = _PreviewTable.Columns("Value Date").Ordinal + 1
                             objError.Description = String.Format("Record: {0} Field: 'Value Date' must be greater than or equal to today's date and within 20 calendar days from Current Date.", intMappedRowNum + 1)
                             objError.RecordNo = intMappedRowNum + 1
                             _ValidationErrors.Add(objError)
@@ -227,7 +227,7 @@ Partial Public Class GCMSPlusISOFormat
                         If (strTempValueDate < Date.Today) Or (strTempValueDate >= Date.Today.AddDays(20)) Then
                             Dim objError As New FileFormatError
                             objError.ColumnName = "Value Date"
-                            objError.ColumnOrdinalNo = CType(_PreviewTable.Columns("Value Date"), DataColumn).Ordinal + 1
+                            objError.ColumnOrdinalNo = _PreviewTable.Columns("Value Date").Ordinal + 1
                             objError.Description = String.Format("Record: {0} Field: 'Value Date' must be greater than or equal to today's date and within 20 calendar days from Current Date.", intMappedRowNum + 1)
                             objError.RecordNo = intMappedRowNum + 1
                             _ValidationErrors.Add(objError)
@@ -243,7 +243,7 @@ Partial Public Class GCMSPlusISOFormat
                     ' weekday or holiday rules run for this row.
                     Dim objError As New FileFormatError
                     objError.ColumnName = "Value Date"
-                    objError.ColumnOrdinalNo = CType(_PreviewTable.Columns("Value Date"), DataColumn).Ordinal + 1
+                    objError.ColumnOrdinalNo = _PreviewTable.Columns("Value Date").Ordinal + 1
                     objError.Description = String.Format("Record: {0} Field: 'Value Date' should be a valid date.", intMappedRowNum + 1)
                     objError.RecordNo = intMappedRowNum + 1
                     _ValidationErrors.Add(objError)
