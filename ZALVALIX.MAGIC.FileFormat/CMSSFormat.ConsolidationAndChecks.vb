@@ -317,8 +317,8 @@ Partial Public Class CMSSFormat
         Dim gpgHomeDirectory As String = System.IO.Path.GetDirectoryName(GiroGPG)
         ' Paths are wrapped in quotes so spaces survive. The recipient key "mygiro_normal" must
         ' exist in that keyring. --armor writes ASCII-armoured output.
-        Dim arguments As String = " --output " & Chr(34) & argOutputFile & Chr(34) & " -er mygiro_normal  --armor " & Chr(34) & argInputFile & Chr(34)
-        arguments = "--homedir " & Chr(34) & gpgHomeDirectory & Chr(34) & arguments
+        Dim arguments As String = " --output " & ControlChars.Quote & argOutputFile & ControlChars.Quote & " -er mygiro_normal  --armor " & ControlChars.Quote & argInputFile & ControlChars.Quote
+        arguments = "--homedir " & ControlChars.Quote & gpgHomeDirectory & ControlChars.Quote & arguments
         Dim proc As Process = Process.Start(GiroGPG, arguments)
         Try
             proc.WaitForExit()

@@ -490,10 +490,10 @@ NextStep:
                     _PreviewTable.Rows(RowNo)(pair) = _PreviewTable.Rows(RowNo)(pair).ToString.Trim()
 
                     'Replace external line breaks if any
-                    _PreviewTable.Rows(RowNo)(pair) = _PreviewTable.Rows(RowNo)(pair).ToString.Replace(Chr(13) + Chr(10), "")
+                    _PreviewTable.Rows(RowNo)(pair) = _PreviewTable.Rows(RowNo)(pair).ToString.Replace(vbCrLf, "")
                     ' Lone LF and CR characters left after the CRLF pairs are removed here.
-                    _PreviewTable.Rows(RowNo)(pair) = _PreviewTable.Rows(RowNo)(pair).ToString.Replace(Chr(10), "")
-                    _PreviewTable.Rows(RowNo)(pair) = _PreviewTable.Rows(RowNo)(pair).ToString.Replace(Chr(13), "")
+                    _PreviewTable.Rows(RowNo)(pair) = _PreviewTable.Rows(RowNo)(pair).ToString.Replace(vbLf, "")
+                    _PreviewTable.Rows(RowNo)(pair) = _PreviewTable.Rows(RowNo)(pair).ToString.Replace(vbCr, "")
                     _PreviewTable.Rows(RowNo)(pair) = _PreviewTable.Rows(RowNo)(pair).ToString.Replace(vbCrLf, "")
 
                 Next

@@ -148,7 +148,7 @@ Partial Public Class GCPInvoiceFormat
     Protected Overrides Sub GenerateHeader()
         'Transfer from Conversion Form
 
-        Dim sqt As String = Chr(34)
+        Dim sqt As String = ControlChars.Quote
 
         Try
             _Header = String.Empty
