@@ -105,8 +105,8 @@ Partial Public Class CMSSFormat
 
     Protected Overrides Sub GenerateOutputFormat()
         ' Starts at -1 and is increased at the top of each pass, so it holds the zero-based index
-        ' of the current row. Errors report w + 1 as the record number.
-        Dim w As Integer = -1
+        ' of the current row. Errors report rowIndex + 1 as the record number.
+        Dim rowIndex As Integer = -1
 
         isPreview = True
 
@@ -116,7 +116,7 @@ Partial Public Class CMSSFormat
 
         Try
             For Each row As DataRow In _PreviewTable.Rows
-                w = w + 1
+                rowIndex = rowIndex + 1
 
                 If (row("End to End Identification").ToString <> "") Then
                     If (row("End to End Identification").ToString.StartsWith(":") Or row("End to End Identification").ToString.StartsWith("-")) Then
@@ -202,9 +202,9 @@ Partial Public Class CMSSFormat
 
             Next row
         Catch aex As ArithmeticException
-            Throw New MagicException(String.Format(MsgReader.GetString("E09030180"), "Record ", w + 1, "Amount"))
+            Throw New MagicException(String.Format(MsgReader.GetString("E09030180"), "Record ", rowIndex + 1, "Amount"))
         Catch aFormat As FormatException
-            Throw New MagicException(String.Format(MsgReader.GetString("E09030190"), "Record ", w + 1, "Amount"))
+            Throw New MagicException(String.Format(MsgReader.GetString("E09030190"), "Record ", rowIndex + 1, "Amount"))
         Catch ex As Exception
             Throw New Exception("Error on generating records : " & ex.Message.ToString())
         End Try
@@ -214,7 +214,7 @@ Partial Public Class CMSSFormat
     ''' This does the same work as GenerateOutputFormat, except that it also clears Option 8.
     ''' </summary>
     Protected Overrides Sub GenerateOutputFormat1()
-        Dim w As Integer = -1
+        Dim rowIndex As Integer = -1
 
         isPreview = True
 
@@ -222,7 +222,7 @@ Partial Public Class CMSSFormat
 
         Try
             For Each row As DataRow In _PreviewTable.Rows
-                w = w + 1
+                rowIndex = rowIndex + 1
 
                 If (row("End to End Identification").ToString <> "") Then
                     If (row("End to End Identification").ToString.StartsWith(":") Or row("End to End Identification").ToString.StartsWith("-")) Then
@@ -295,9 +295,9 @@ Partial Public Class CMSSFormat
 
             Next row
         Catch aex As ArithmeticException
-            Throw New MagicException(String.Format(MsgReader.GetString("E09030180"), "Record ", w + 1, "Amount"))
+            Throw New MagicException(String.Format(MsgReader.GetString("E09030180"), "Record ", rowIndex + 1, "Amount"))
         Catch aFormat As FormatException
-            Throw New MagicException(String.Format(MsgReader.GetString("E09030190"), "Record ", w + 1, "Amount"))
+            Throw New MagicException(String.Format(MsgReader.GetString("E09030190"), "Record ", rowIndex + 1, "Amount"))
         Catch ex As Exception
             Throw New Exception("Error on generating records : " & ex.Message.ToString())
         End Try

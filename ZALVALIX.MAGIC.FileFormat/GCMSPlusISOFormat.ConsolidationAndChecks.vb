@@ -444,9 +444,9 @@ Partial Public Class GCMSPlusISOFormat
     ''' </summary>
     Private Sub PadTrailingSpaces(ByRef src As String, ByVal max_len As Integer)
 
-        Dim craft As Integer = 0
+        Dim i As Integer = 0
         Dim spaces As Integer = max_len - src.Length
-        For craft = 1 To spaces Step 1
+        For i = 1 To spaces Step 1
             src = src + " "
         Next
 
@@ -564,7 +564,7 @@ Partial Public Class GCMSPlusISOFormat
     End Function
     Public Function CheckAddressFieldLength(ByVal BankName As String, ByVal BankAddress As String, ByVal Field As String, ByVal vBTDT As Boolean) As Integer
         Dim comparestr As String
-        Dim spaceCounter As Int16
+        Dim lastSpaceIndex As Int16
 
         If HelperModule.GCMSPLUSISOCOUNTRY.Equals("VIETNAM") AndAlso vBTDT Then
 
@@ -574,9 +574,9 @@ Partial Public Class GCMSPlusISOFormat
                 If BankName.ToString.Length >= 35 Then
                     comparestr = BankName.ToString.Substring(0, 35)
                     If Not (comparestr(34).Equals(" ")) Then
-                        spaceCounter = CType(comparestr.LastIndexOf(" "), Int16)
-                        comparestr = BankName.ToString().Substring(spaceCounter + 1)
-                        BankName = BankName.ToString().Substring(0, spaceCounter + 1)
+                        lastSpaceIndex = CType(comparestr.LastIndexOf(" "), Int16)
+                        comparestr = BankName.ToString().Substring(lastSpaceIndex + 1)
+                        BankName = BankName.ToString().Substring(0, lastSpaceIndex + 1)
                         ' Padding to 35 happens only when 35 plus the carried-over part fits
                         ' in 70. The carried part is appended after the name, not moved to the
                         ' address.
@@ -606,9 +606,9 @@ Partial Public Class GCMSPlusISOFormat
             If BankName.ToString.Length >= 35 Then
                 comparestr = BankName.ToString.Substring(0, 35)
                 If Not (comparestr(34).Equals(" ")) Then
-                    spaceCounter = CType(comparestr.LastIndexOf(" "), Int16)
-                    comparestr = BankName.ToString().Substring(spaceCounter + 1)
-                    BankName = BankName.ToString().Substring(0, spaceCounter + 1)
+                    lastSpaceIndex = CType(comparestr.LastIndexOf(" "), Int16)
+                    comparestr = BankName.ToString().Substring(lastSpaceIndex + 1)
+                    BankName = BankName.ToString().Substring(0, lastSpaceIndex + 1)
                     PadTrailingSpaces(BankName, 35)
                     BankAddress = comparestr + " " + BankAddress
                 Else
@@ -635,22 +635,22 @@ Partial Public Class GCMSPlusISOFormat
     End Function
     Public Function CheckNameFieldLength(ByVal BankName As String) As Integer
         Dim comparestr As String
-        Dim spaceCounter As Int16
+        Dim lastSpaceIndex As Int16
         If (BankName.ToString().TrimEnd().Length >= 35) Then
             comparestr = BankName.ToString()
             If (Not String.Equals(comparestr(34), " ")) Then
-                spaceCounter = CType(comparestr.Substring(0, 34).LastIndexOf(" "), Int16)
-                comparestr = BankName.ToString().Substring(spaceCounter + 1)
-                BankName = BankName.ToString().Substring(0, spaceCounter + 1)
+                lastSpaceIndex = CType(comparestr.Substring(0, 34).LastIndexOf(" "), Int16)
+                comparestr = BankName.ToString().Substring(lastSpaceIndex + 1)
+                BankName = BankName.ToString().Substring(0, lastSpaceIndex + 1)
                 BankName = BankName + comparestr
             End If
         End If
         If (BankName.ToString().Length >= 70) Then
             comparestr = BankName.ToString()
             If Not (String.Equals(comparestr(69), " ")) Then
-                spaceCounter = CType(comparestr.Substring(0, 69).LastIndexOf(" "), Int16)
-                comparestr = BankName.ToString().Substring(spaceCounter + 1)
-                BankName = BankName.ToString().Substring(0, spaceCounter + 1)
+                lastSpaceIndex = CType(comparestr.Substring(0, 69).LastIndexOf(" "), Int16)
+                comparestr = BankName.ToString().Substring(lastSpaceIndex + 1)
+                BankName = BankName.ToString().Substring(0, lastSpaceIndex + 1)
                 BankName = BankName + comparestr
             End If
         End If
@@ -670,9 +670,9 @@ Partial Public Class GCMSPlusISOFormat
                 If Not sTemp(34).Equals(" ") Then
                     ' If the first 35 characters hold no space, the index is -1 and the whole
                     ' name moves to the start of the address.
-                    Dim spaceCounter As Integer = sTemp.LastIndexOf(" ")
-                    sTemp = BankName.ToString().Substring(spaceCounter + 1)
-                    BankName = BankName.ToString().Substring(0, spaceCounter + 1)
+                    Dim lastSpaceIndex As Integer = sTemp.LastIndexOf(" ")
+                    sTemp = BankName.ToString().Substring(lastSpaceIndex + 1)
+                    BankName = BankName.ToString().Substring(0, lastSpaceIndex + 1)
                     PadTrailingSpaces(BankName, 35)
                     'adding the rest remaining to address 1
                     'and not truncating the bank address 1
