@@ -101,7 +101,7 @@ Partial Public Class GCMSPlusISOFormat
                 ' Holds the trimmed Payment Type text as a String despite the int prefix. The
                 ' flags below compare it upper-cased, so "domestic " and "Domestic" are
                 ' treated alike. Some later checks read the cell again untrimmed.
-                Dim intOwnerType As String = row.Item("Payment Type").ToString.Trim()
+                Dim strPaymentType As String = row.Item("Payment Type").ToString.Trim()
                 Dim blnBookTransfer, blnLocalInternational, blnInternational As Boolean
                 blnBookTransfer = False
                 blnLocalInternational = False
@@ -112,13 +112,13 @@ Partial Public Class GCMSPlusISOFormat
                 ' Domestic and Book Transfer. Keep this pairing when adding a rule. Any other
                 ' Payment Type leaves all three flags False, which turns off every
                 ' payment-type-specific rule for that row.
-                If intOwnerType.ToString.ToUpper = "DOMESTIC" Then
+                If strPaymentType.ToString.ToUpper = "DOMESTIC" Then
                     blnBookTransfer = True
                 End If
-                If intOwnerType.ToString.ToUpper = "BOOK TRANSFER" Then
+                If strPaymentType.ToString.ToUpper = "BOOK TRANSFER" Then
                     blnLocalInternational = True
                 End If
-                If intOwnerType.ToString.ToUpper = "INTERNATIONAL" Then
+                If strPaymentType.ToString.ToUpper = "INTERNATIONAL" Then
                     blnInternational = True
                 End If
 
@@ -672,7 +672,7 @@ Partial Public Class GCMSPlusISOFormat
                 ' (strValue10) comes fourth, before the post code. The result is a string of
                 ' markers tested with Contains, so a new marker must not contain an existing
                 ' marker as a substring.
-                Dim strBeneFields As String = CStr(BeneficiaryNameAddress(strCountry, intOwnerType, strValue1, strValue2, strValue3, strValue10, strValue4, strValue5, strValue6, strValue7, strValue8, strValue9))
+                Dim strBeneFields As String = CStr(BeneficiaryNameAddress(strCountry, strPaymentType, strValue1, strValue2, strValue3, strValue10, strValue4, strValue5, strValue6, strValue7, strValue8, strValue9))
                 ' Each marker found adds one error, so a row can collect several beneficiary
                 ' errors at once.
                 If strBeneFields.Contains("BeneNameExceed") Then
@@ -756,7 +756,7 @@ Partial Public Class GCMSPlusISOFormat
                 ' Argument order is name, address, city, country, post code, sub department,
                 ' department, town location, district and sub division, then BIC, NCC and IBAN
                 ' flag last.
-                Dim strBeneBanks As String = CStr(BeneficiaryBankNameAddress(strCountry, intOwnerType, strValue13, strValue15, strValue16, strValue17, strValue18, strValue19, strValue20, strValue21, strValue22, strValue23, strValue12, strValue14, strValue11))
+                Dim strBeneBanks As String = CStr(BeneficiaryBankNameAddress(strCountry, strPaymentType, strValue13, strValue15, strValue16, strValue17, strValue18, strValue19, strValue20, strValue21, strValue22, strValue23, strValue12, strValue14, strValue11))
 
                 If blnInternational OrElse ((blnIsNewZealand OrElse blnIsAustralia) AndAlso blnBookTransfer) Then
 
