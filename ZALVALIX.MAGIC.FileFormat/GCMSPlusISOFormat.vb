@@ -98,7 +98,7 @@ Partial Public Class GCMSPlusISOFormat
     Protected Overrides Sub GenerateOutputFormat()
         Dim rowIdx As Integer = -1
         isPreview = True
-        UnacceptedCharacters = ListOfLatinChar.Split(CChar(","))
+        UnacceptedCharacters = ListOfLatinChar.Split(","c)
         Try
             For Each poRow As DataRow In _PreviewTable.Rows
 
@@ -218,7 +218,7 @@ Partial Public Class GCMSPlusISOFormat
     Protected Overrides Sub GenerateOutputFormat1()
         Dim rowIdx As Integer = -1
         isPreview = True
-        UnacceptedCharacters = ListOfLatinChar.Split(CChar(","))
+        UnacceptedCharacters = ListOfLatinChar.Split(","c)
         Try
             For Each poRow As DataRow In _PreviewTable.Rows
 

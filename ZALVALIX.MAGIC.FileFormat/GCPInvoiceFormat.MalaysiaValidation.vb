@@ -326,11 +326,11 @@ Partial Public Class GCPInvoiceFormat
         End Select
 
         If _previewRecord("Beneficiary Email Address (India, Malaysia)") <> "" Then
-            If _previewRecord("Beneficiary Email Address (India, Malaysia)").ToString.Split(CChar(";")).Length > 1 Then
+            If _previewRecord("Beneficiary Email Address (India, Malaysia)").ToString.Split(";"c).Length > 1 Then
                 Dim lstEmail() As String
 
                 Dim Counter As Integer
-                lstEmail = _previewRecord("Beneficiary Email Address (India, Malaysia)").ToString.Split(CChar(";"))
+                lstEmail = _previewRecord("Beneficiary Email Address (India, Malaysia)").ToString.Split(";"c)
                 For Counter = 0 To lstEmail.Length - 1
                     If Not _regEmail.IsMatch(lstEmail(Counter)) OrElse lstEmail(Counter).IndexOf("@@") > 0 OrElse lstEmail(Counter).IndexOf("@") < 0 Then
 
@@ -355,11 +355,11 @@ Partial Public Class GCPInvoiceFormat
 
         ' Same rules as the beneficiary e-mail field above.
         If _previewRecord("Applicant E-mail Address (Malaysia)") <> "" Then
-            If _previewRecord("Applicant E-mail Address (Malaysia)").ToString.Split(CChar(";")).Length > 1 Then
+            If _previewRecord("Applicant E-mail Address (Malaysia)").ToString.Split(";"c).Length > 1 Then
                 Dim lstEmail() As String
 
                 Dim Counter As Integer
-                lstEmail = _previewRecord("Applicant E-mail Address (Malaysia)").ToString.Split(CChar(";"))
+                lstEmail = _previewRecord("Applicant E-mail Address (Malaysia)").ToString.Split(";"c)
                 For Counter = 0 To lstEmail.Length - 1
                     If Not _regEmail.IsMatch(lstEmail(Counter)) OrElse lstEmail(Counter).IndexOf("@@") > 0 OrElse lstEmail(Counter).IndexOf("@") < 0 Then
 
