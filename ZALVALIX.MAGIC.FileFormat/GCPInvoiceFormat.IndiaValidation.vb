@@ -19,7 +19,7 @@ Partial Public Class GCPInvoiceFormat
         Dim _Er As FileFormatError
         ' Matches any character outside ASCII letters and digits, so IsMatch returning True
         ' means the value is rejected.
-        Dim rDebitAccNo As New Regex("[^a-zA-Z0-9]", RegexOptions.Compiled)
+        Dim rAlphaNumeric As New Regex("[^a-zA-Z0-9]", RegexOptions.Compiled)
         ' Anchored at both ends. It takes a run of letters, digits, underscore, dot or hyphen,
         ' then one '@', then a domain of the same characters, then a dot and a run of
         ' letters. Spaces, commas and semicolons never match, so list separators must be
@@ -144,7 +144,7 @@ Partial Public Class GCPInvoiceFormat
                               "Amount"), rowNumber + 1, True)
         End If
         ' Beneficiary Account No.
-        If _previewRecord("Beneficiary Account No.").ToString.Length > 0 And rDebitAccNo.IsMatch(_previewRecord("Beneficiary Account No.").ToString) Then
+        If _previewRecord("Beneficiary Account No.").ToString.Length > 0 And rAlphaNumeric.IsMatch(_previewRecord("Beneficiary Account No.").ToString) Then
             ' An empty value is allowed, but any non-alphanumeric character, including a
             ' space, is reported.
             _Er = New FileFormatError
