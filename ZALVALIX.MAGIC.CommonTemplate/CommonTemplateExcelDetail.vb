@@ -2759,7 +2759,7 @@ Public Class CommonTemplateExcelDetail
                     _SourceData.Columns.Add(filter.FilterField, GetType(DateTime))
                     ' Changed from Between to <>, this is fixed to avoid duplication of data from comma delimited
                     reGetDates = New Text.RegularExpressions.Regex("\|\|")
-                    'replace Between to <> and change the separator from "," to "||" fix for issue #401
+                    'replace Between to <> and change the separator from "," to "||"
                     matches = reGetDates.Split(filter.FilterValue)
 
                     ' The filter value may hold two dates separated by "||". Each part is
