@@ -246,9 +246,9 @@ Public Class ExcelWorksheetCollection
             reader.Skip()
         End While
         While reader.LocalName = "ExcelWorksheet"
-            Dim commonDetailDetail As New ExcelWorksheet
-            CType(commonDetailDetail, IXmlSerializable).ReadXml(reader)
-            Me.Add(commonDetailDetail)
+            Dim worksheet As New ExcelWorksheet
+            CType(worksheet, IXmlSerializable).ReadXml(reader)
+            Me.Add(worksheet)
             While reader.NodeType() = Xml.XmlNodeType.Whitespace
                 reader.Skip()
             End While
@@ -262,9 +262,9 @@ Public Class ExcelWorksheetCollection
 
     Friend Sub WriteXml(ByVal writer As System.Xml.XmlWriter) Implements IXmlSerializable.WriteXml
         writer.WriteStartElement("ExcelWorksheetCollection")
-        For Each commonDetailDetail As ExcelWorksheet In Me
+        For Each worksheet As ExcelWorksheet In Me
             writer.WriteStartElement("ExcelWorksheet")
-            CType(commonDetailDetail, IXmlSerializable).WriteXml(writer)
+            CType(worksheet, IXmlSerializable).WriteXml(writer)
             writer.WriteEndElement()
         Next
         writer.WriteEndElement()

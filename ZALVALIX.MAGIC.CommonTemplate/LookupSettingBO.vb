@@ -262,19 +262,19 @@ Public Class LookupSetting
             Throw New Exception("Unable to load child object")
         End If
 
-        Dim tmpSession As LookupSetting
+        Dim loaded As LookupSetting
         Dim serializer As New XmlSerializer(GetType(LookupSetting))
         ' FileMode.Open throws if the file does not exist.
         Dim fs As System.IO.FileStream = System.IO.File.Open(filename, System.IO.FileMode.Open)
         Try
-            tmpSession = DirectCast(serializer.Deserialize(fs), LookupSetting)
+            loaded = DirectCast(serializer.Deserialize(fs), LookupSetting)
         Finally
             fs.Close()
         End Try
         ' Deserializes into a temporary object and copies its fields in, so this instance stays
         ' the one that is bound and held in collections. Validate then reruns the rules on the
         ' loaded values.
-        Clone(tmpSession)
+        Clone(loaded)
         Validate()
     End Sub
 

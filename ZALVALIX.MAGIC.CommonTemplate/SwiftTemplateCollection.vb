@@ -45,9 +45,9 @@ Public Class SwiftTemplateCollection
         ' Each item's ReadXml must consume its element up to and including the end tag, or
         ' this loop stops early or repeats on the same node.
         While reader.LocalName = "SwiftTemplate"
-            Dim CommonDetailDetail As New SwiftTemplate
-            CType(CommonDetailDetail, IXmlSerializable).ReadXml(reader)
-            Me.Add(CommonDetailDetail)
+            Dim template As New SwiftTemplate
+            CType(template, IXmlSerializable).ReadXml(reader)
+            Me.Add(template)
             While reader.NodeType() = Xml.XmlNodeType.Whitespace
                 reader.Skip()
             End While
@@ -65,9 +65,9 @@ Public Class SwiftTemplateCollection
     ''' </summary>
     Friend Sub WriteXml(ByVal writer As System.Xml.XmlWriter) Implements IXmlSerializable.WriteXml
         writer.WriteStartElement("SwiftTemplateCollection")
-        For Each commonDetailDetail As SwiftTemplate In Me
+        For Each template As SwiftTemplate In Me
             writer.WriteStartElement("SwiftTemplate")
-            CType(commonDetailDetail, IXmlSerializable).WriteXml(writer)
+            CType(template, IXmlSerializable).WriteXml(writer)
             writer.WriteEndElement()
         Next
         writer.WriteEndElement()
@@ -343,9 +343,9 @@ Public Class EditableSettingCollection
             reader.Skip()
         End While
         While reader.LocalName = "EditableSetting"
-            Dim commonDetailDetail As New EditableSetting
-            CType(commonDetailDetail, IXmlSerializable).ReadXml(reader)
-            Me.Add(commonDetailDetail)
+            Dim setting As New EditableSetting
+            CType(setting, IXmlSerializable).ReadXml(reader)
+            Me.Add(setting)
             While reader.NodeType() = Xml.XmlNodeType.Whitespace
                 reader.Skip()
             End While
@@ -357,9 +357,9 @@ Public Class EditableSettingCollection
 
     Friend Sub WriteXml(ByVal writer As System.Xml.XmlWriter) Implements IXmlSerializable.WriteXml
         writer.WriteStartElement("EditableSettingCollection")
-        For Each commonDetailDetail As EditableSetting In Me
+        For Each setting As EditableSetting In Me
             writer.WriteStartElement("EditableSetting")
-            CType(commonDetailDetail, IXmlSerializable).WriteXml(writer)
+            CType(setting, IXmlSerializable).WriteXml(writer)
             writer.WriteEndElement()
         Next
         writer.WriteEndElement()
