@@ -1534,7 +1534,7 @@ Imports System.Runtime.InteropServices
                         Throw New Exception(MsgReader.GetString("E10000007"))
                     End If
 
-                    strTagName = CStr(values(0))
+                    strTagName = values(0)
 
                     ' A tag with an empty first line adds no names, but the tag name and
                     ' counter are still set, so its continuation lines are numbered under it.
@@ -1776,7 +1776,7 @@ Imports System.Runtime.InteropServices
                         Throw New Exception(MsgReader.GetString("E10000007"))
                     End If
 
-                    strTagName = CStr(values(0))
+                    strTagName = values(0)
 
                     If HelperModule.IsNothingOrEmptyString(values(1)) Then
                         Continue Do
@@ -1992,7 +1992,7 @@ Imports System.Runtime.InteropServices
                     Throw New Exception(MsgReader.GetString("E10000007"))
                 End If
 
-                strTagName = CStr(values(0))
+                strTagName = values(0)
 
                 If HelperModule.IsNothingOrEmptyString(values(1)) Then
                     Continue Do

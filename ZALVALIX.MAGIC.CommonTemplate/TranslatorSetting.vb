@@ -556,7 +556,7 @@ Public Class TranslatorSettingCollection
         Dim myMappingObj As ICommonTemplate
         ' Taken before removal so its bank field name is still known afterwards. The map fields
         ' are revalidated after the removal, once the collection no longer contains it.
-        Dim myCurrentTranslatorSetting As TranslatorSetting = CType(Me.Item(index), TranslatorSetting)
+        Dim myCurrentTranslatorSetting As TranslatorSetting = Me.Item(index)
 
         MyBase.RemoveItem(index)
         If Not IsNothing(CommonTemplate.CommonTemplateTextDetail.DataContainer) AndAlso CommonTemplate.CommonTemplateTextDetail.DataContainer.TranslatorSettings Is Me Then
