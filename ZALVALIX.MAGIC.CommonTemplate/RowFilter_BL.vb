@@ -525,13 +525,13 @@ Public Class RowFilterCollection
         Dim AndClauses As New Dictionary(Of String, String)
         Dim OrClauses As New Dictionary(Of String, String)
         Dim Clauses As List(Of String) = New List(Of String)
-        Dim OrOperator As String = "<>"
+        Dim NotEqualOperator As String = "<>"
         Dim NotContainOperator As String = "Not Contain"
         For Each rowFilter As RowFilter In Items
             ' "<>" and "Not Contain" on the same field are joined with AND, since every excluded
             ' value must be ruled out. The match is exact, so any other casing falls into the OR
             ' group below.
-            If rowFilter.FilterOperator = OrOperator OrElse rowFilter.FilterOperator = NotContainOperator Then
+            If rowFilter.FilterOperator = NotEqualOperator OrElse rowFilter.FilterOperator = NotContainOperator Then
                 If Not AndClauses.ContainsKey(rowFilter.FilterField) Then
                     AndClauses.Add(rowFilter.FilterField, String.Empty)
                 End If
@@ -547,7 +547,7 @@ Public Class RowFilterCollection
         For Each rowFilter As RowFilter In Items
             ' All other operators on the same field are joined with OR, so a row matching any one
             ' value passes.
-            If rowFilter.FilterOperator <> OrOperator AndAlso rowFilter.FilterOperator <> NotContainOperator Then
+            If rowFilter.FilterOperator <> NotEqualOperator AndAlso rowFilter.FilterOperator <> NotContainOperator Then
                 If Not OrClauses.ContainsKey(rowFilter.FilterField) Then
                     OrClauses.Add(rowFilter.FilterField, String.Empty)
                 End If
