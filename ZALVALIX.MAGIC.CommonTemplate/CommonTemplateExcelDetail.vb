@@ -1889,7 +1889,6 @@ Public Class CommonTemplateExcelDetail
         ' Reads a file written by SaveToFile2. It takes the first
         ' /MagicFileTemplate/DetailValue, decrypts it and deserializes the template. ListValue
         ' is not read.
-        Dim objList As New CommonTemplateExcelDetailCollection
         Dim serializer As Xml.Serialization.XmlSerializer
         Dim objXmlSettings As New Xml.XmlReaderSettings
         Dim objXmlReader As Xml.XmlReader
@@ -2044,7 +2043,6 @@ Public Class CommonTemplateExcelDetail
     ''' </summary>
     Public Function LoadForMigration(ByVal filename As String) As CommonTemplateExcelDetail
 
-        Dim objList As New CommonTemplateExcelDetailCollection
         Dim serializer As Xml.Serialization.XmlSerializer
         Dim objXmlSettings As New Xml.XmlReaderSettings
         Dim objXmlReader As Xml.XmlReader
@@ -2180,10 +2178,8 @@ Public Class CommonTemplateExcelDetail
         Dim headerAtRowNo As Integer
         Dim transactionStartAtRowNo As Integer
         Dim sampleAtRowNo As Integer
-        Dim MaxColCount As Integer = -1
         Dim ErrorColCtr As Integer
         Dim ColCtr As Integer
-        Dim transactionEndsAtRow As Integer
 
         Dim uniqueColumn As List(Of String)
         Dim ctr As Integer
