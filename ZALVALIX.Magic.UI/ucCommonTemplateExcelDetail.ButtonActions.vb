@@ -57,11 +57,11 @@ Partial Public Class ucCommonTemplateExcelDetail
 
     Private Sub btnFilterUp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnFilterUp.Click
         Try
-            ' Up passes 0 with the row above; down passes 1 with the row below. With no current
+            ' Up passes the row above; down passes the row below. With no current
             ' row, CurrentRow is Nothing, and the empty Catch swallows that exception and any
             ' other from the lookup, so the click does nothing. The other up and down handlers
             ' follow the same pattern.
-            SelectGridRow(0, _
+            SelectGridRow(GridRow.Up, _
                     dgvFilter, _
                     _dataModel.Filters(dgvFilter.CurrentRow.Index), _
                     _dataModel.Filters(dgvFilter.CurrentRow.Index - 1))
@@ -72,7 +72,7 @@ Partial Public Class ucCommonTemplateExcelDetail
 
     Private Sub btnFilterDown_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnFilterDown.Click
         Try
-            SelectGridRow(1, _
+            SelectGridRow(GridRow.Down, _
                             dgvFilter, _
                             _dataModel.Filters(dgvFilter.CurrentRow.Index), _
                             _dataModel.Filters(dgvFilter.CurrentRow.Index + 1))
@@ -83,7 +83,7 @@ Partial Public Class ucCommonTemplateExcelDetail
 
     Private Sub btnUpTranslator_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnUpTranslator.Click
         Try
-            SelectGridRow(0, _
+            SelectGridRow(GridRow.Up, _
                     dgvTranslator, _
                     _dataModel.TranslatorSettings(dgvTranslator.CurrentRow.Index), _
                     _dataModel.TranslatorSettings(dgvTranslator.CurrentRow.Index - 1))
@@ -94,7 +94,7 @@ Partial Public Class ucCommonTemplateExcelDetail
 
     Private Sub btnDownTranslator_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDownTranslator.Click
         Try
-            SelectGridRow(1, _
+            SelectGridRow(GridRow.Down, _
                     dgvTranslator, _
                     _dataModel.TranslatorSettings(dgvTranslator.CurrentRow.Index), _
                     _dataModel.TranslatorSettings(dgvTranslator.CurrentRow.Index + 1))
@@ -105,7 +105,7 @@ Partial Public Class ucCommonTemplateExcelDetail
 
     Private Sub btnUpEditable_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnUpEditable.Click
         Try
-            SelectGridRow(0, _
+            SelectGridRow(GridRow.Up, _
                     dgvEditable, _
                     _dataModel.EditableSettings(dgvEditable.CurrentRow.Index), _
                     _dataModel.EditableSettings(dgvEditable.CurrentRow.Index - 1))
@@ -116,7 +116,7 @@ Partial Public Class ucCommonTemplateExcelDetail
 
     Private Sub btnDownEditable_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDownEditable.Click
         Try
-            SelectGridRow(1, _
+            SelectGridRow(GridRow.Down, _
                     dgvEditable, _
                     _dataModel.EditableSettings(dgvEditable.CurrentRow.Index), _
                     _dataModel.EditableSettings(dgvEditable.CurrentRow.Index + 1))
@@ -127,7 +127,7 @@ Partial Public Class ucCommonTemplateExcelDetail
 
     Private Sub btnLookupUp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLookupUp.Click
         Try
-            SelectGridRow(0, _
+            SelectGridRow(GridRow.Up, _
                     dgvLookup, _
                     _dataModel.LookupSettings(dgvLookup.CurrentRow.Index), _
                     _dataModel.LookupSettings(dgvLookup.CurrentRow.Index - 1))
@@ -138,7 +138,7 @@ Partial Public Class ucCommonTemplateExcelDetail
 
     Private Sub btnLookupDown_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLookupDown.Click
         Try
-            SelectGridRow(1, _
+            SelectGridRow(GridRow.Down, _
                     dgvLookup, _
                     _dataModel.LookupSettings(dgvLookup.CurrentRow.Index), _
                     _dataModel.LookupSettings(dgvLookup.CurrentRow.Index + 1))
@@ -149,7 +149,7 @@ Partial Public Class ucCommonTemplateExcelDetail
 
     Private Sub btnUpCalc_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnUpCalc.Click
         Try
-            SelectGridRow(0, _
+            SelectGridRow(GridRow.Up, _
                     dgvCalc, _
                     _dataModel.CalculatedFields(dgvCalc.CurrentRow.Index), _
                     _dataModel.CalculatedFields(dgvCalc.CurrentRow.Index - 1))
@@ -160,7 +160,7 @@ Partial Public Class ucCommonTemplateExcelDetail
 
     Private Sub btnDownCalc_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDownCalc.Click
         Try
-            SelectGridRow(1, _
+            SelectGridRow(GridRow.Down, _
                     dgvCalc, _
                     _dataModel.CalculatedFields(dgvCalc.CurrentRow.Index), _
                     _dataModel.CalculatedFields(dgvCalc.CurrentRow.Index + 1))
@@ -171,7 +171,7 @@ Partial Public Class ucCommonTemplateExcelDetail
     Private Sub btnUpStrManip_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnUpStrManip.Click
         Try
 
-            SelectGridRow(0, _
+            SelectGridRow(GridRow.Up, _
                     dgvStrManip, _
                     _dataModel.StringManipulations(dgvStrManip.CurrentRow.Index), _
                     _dataModel.StringManipulations(dgvStrManip.CurrentRow.Index - 1))
@@ -183,7 +183,7 @@ Partial Public Class ucCommonTemplateExcelDetail
     Private Sub btnDownStrManip_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) _
     Handles btnDownStrManip.Click
         Try
-            SelectGridRow(1, _
+            SelectGridRow(GridRow.Down, _
                     dgvStrManip, _
                     _dataModel.StringManipulations(dgvStrManip.CurrentRow.Index), _
                     _dataModel.StringManipulations(dgvStrManip.CurrentRow.Index + 1))
