@@ -192,7 +192,7 @@ Partial Public Class ucSwiftTemplate
                 Case "> AND <", "> AND <=", ">= AND <", ">= AND <="
 
 
-                    'For filter operator of range, filter value should contains 2 values separated by the delimiter "||" (bug # 2883)
+                    'For filter operator of range, filter value should contains 2 values separated by the delimiter "||"
                     Dim includedValues As String() = Regex.Split(row.FilterValue.Trim(), Regex.Escape("||"))
 
                     If includedValues.Length = 2 Then 'it is required to contain only TWO values
