@@ -21,7 +21,7 @@ Partial Public Class ucGCMSMTTransDetail
             If objTransDet.IsValid Then
                 'Set Sequence 
 
-                If ContainerForm.PRecordState = 0 Then
+                If ContainerForm.PRecordState = frmGCMSMTBase.eRecordState.ENTRY Then
                     ' The sequence is set before ApplyEdit so it is committed with the rest of the
                     ' edit.
                     objTransDet.Sequenc = ContainerForm.UcGCMSMTTransList1.PGetListMasterIndex
@@ -60,7 +60,7 @@ Partial Public Class ucGCMSMTTransDetail
                         ' Choosing Yes with invalid data does not leave the screen; the errors are
                         ' shown instead.
                         If objTransDet.IsValid Then
-                            If ContainerForm.PRecordState = 0 Then
+                            If ContainerForm.PRecordState = frmGCMSMTBase.eRecordState.ENTRY Then
                                 objTransDet.Sequenc = ContainerForm.UcGCMSMTTransList1.PGetListMasterIndex
                             End If
 
@@ -74,7 +74,7 @@ Partial Public Class ucGCMSMTTransDetail
                             DisplayDetailError(objTransDet)
                         End If
                     ElseIf objResponse = DialogResult.No Then
-                        If ContainerForm.PRecordState = 0 Then
+                        If ContainerForm.PRecordState = frmGCMSMTBase.eRecordState.ENTRY Then
                             ' A new row is dropped from the list entirely rather than rolled back.
                             ContainerForm.UcGCMSMTTransList1.GCMSMTTransactionDetailCollectionBindingSource.RemoveCurrent()
                         Else
@@ -92,7 +92,7 @@ Partial Public Class ucGCMSMTTransDetail
 
                     End If
                 Else
-                    If ContainerForm.PRecordState = 0 Then
+                    If ContainerForm.PRecordState = frmGCMSMTBase.eRecordState.ENTRY Then
                         ' An unchanged new row is still removed, so leaving without edits never
                         ' adds an empty entry.
                         ContainerForm.UcGCMSMTTransList1.GCMSMTTransactionDetailCollectionBindingSource.RemoveCurrent()
