@@ -232,19 +232,19 @@ Partial Public Class ucCommonTemplateExcelDetail
 
     Private Sub btnRetrieve_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRetrieve.Click
 
-        Dim isLivewire As Boolean = False
+        Dim isUseRecordTypes As Boolean = False
         Try
             If _dataModel Is Nothing Then Exit Sub
 
             ' UCF condition
-            isLivewire = Me.IsFileFormatUsingRecordTypes()
+            isUseRecordTypes = Me.IsFileFormatUsingRecordTypes()
             ' General validation comes first; the record-type check is added only for formats that
             ' use record types.
             If Not Me.ValidateBeforeRetrieveWorksheetData() Then Exit Sub
 
             ' Checks if Record Types fields have respective Mappings per Worksheet based 
             ' on File Format
-            If isLivewire = True Then
+            If isUseRecordTypes = True Then
                 If Not ValidateRecordTypes() Then Exit Sub
             End If
 
@@ -266,7 +266,7 @@ Partial Public Class ucCommonTemplateExcelDetail
                 End If
             End If
             ' UCF condition
-            If isLivewire = True Then
+            If isUseRecordTypes = True Then
                 ' Formats with record types load a sample transaction set. All other formats load
                 ' a sample grid.
                 SampleRowDataTable = _dataModel.PopulateSampleTransactionSet()

@@ -463,17 +463,17 @@ Partial Public Class ucCommonTemplateExcelDetail
     Private Sub Control_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtTemplateName.Validated, cboOutputTemplate.Validated, txtEndCol.Validated, txtStartCol.Validated, cboWorksheet.Validated, txtAdviceDelimiter.Validated, txtAdviceChar.Validated, cboDateType.Validated, cboDateSep.Validated, cboThousandSep.Validated, cboDecimalSep.Validated, txtSource.Validated, txtHeaderAtRow.Validated, txtTransactionStartRow.Validated, txtSampleRowNo.Validated
         Dim _currentData As ZALVALIX.Magic.CommonTemplate.CommonTemplateExcelDetail
 
-        Dim obTemplate As Control = CType(sender, Control)
+        Dim ctl As Control = CType(sender, Control)
 
         _currentData = CType(bsDetailCollection.Current, CommonTemplate.CommonTemplateExcelDetail)
 
         Dim bndsupport As Binding
-        For Each bndsupport In obTemplate.DataBindings
+        For Each bndsupport In ctl.DataBindings
             If bndsupport.IsBinding Then
                 Dim objValidating As IDataErrorInfo
 
                 objValidating = _currentData
-                ErrorProvider1.SetError(obTemplate, objValidating(bndsupport.BindingMemberInfo.BindingField))
+                ErrorProvider1.SetError(ctl, objValidating(bndsupport.BindingMemberInfo.BindingField))
             End If
         Next
     End Sub

@@ -182,8 +182,8 @@ Partial Public Class ucCommonTemplateExcelDetail
             Return False
         End If
 
-        Dim moo As MasterTemplate.MasterTemplateList = CType(bsOutputTemplate.Current, MasterTemplate.MasterTemplateList)
-        If HelperModule.IsFileFormatUsingRecordTypes(moo.OutputFormat) Then
+        Dim outputTemplate As MasterTemplate.MasterTemplateList = CType(bsOutputTemplate.Current, MasterTemplate.MasterTemplateList)
+        If HelperModule.IsFileFormatUsingRecordTypes(outputTemplate.OutputFormat) Then
             o = True
         End If
 

@@ -236,10 +236,10 @@ Partial Public Class ucCommonTemplateTextDetail
         Dim b As Binding
         For Each b In ctl.DataBindings
             If b.IsBinding = True Then
-                Dim dataModelForListing As IDataErrorInfo = _dataModel
+                Dim errorInfo As IDataErrorInfo = _dataModel
                 ' The model's error text for the bound field becomes the ErrorProvider
                 ' message. An empty message clears the icon.
-                ErrorProvider1.SetError(ctl, dataModelForListing(b.BindingMemberInfo.BindingField))
+                ErrorProvider1.SetError(ctl, errorInfo(b.BindingMemberInfo.BindingField))
             End If
         Next
     End Sub
