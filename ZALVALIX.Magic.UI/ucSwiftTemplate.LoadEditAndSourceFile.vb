@@ -254,10 +254,9 @@ Partial Public Class ucSwiftTemplate
                 rdoFilterSettingOR.Checked = True
             End If
 
-            Dim s As Windows.Forms.BindingSource = bindingSrcSwiftTemplateCollection
             ' The binding source wraps _dataList, which holds only _dataModel, so Current is the
             ' migrated template.
-            Dim so As SwiftTemplate = s.Current
+            Dim so As SwiftTemplate = bindingSrcSwiftTemplateCollection.Current
 
             ' Same as in EditExisting: detach the handlers so setting the radios does not clear
             ' the migrated char-position or delimiter values.
