@@ -176,7 +176,7 @@ Partial Public Class ucCommonTemplateExcelDetail
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Function IsFileFormatUsingRecordTypes() As Boolean
-        Dim o As Boolean = False
+        Dim usesRecordTypes As Boolean = False
         ' With no output template selected, the format is treated as not using record types.
         If (bsOutputTemplate.Current Is Nothing) Then
             Return False
@@ -184,10 +184,10 @@ Partial Public Class ucCommonTemplateExcelDetail
 
         Dim outputTemplate As MasterTemplate.MasterTemplateList = CType(bsOutputTemplate.Current, MasterTemplate.MasterTemplateList)
         If HelperModule.IsFileFormatUsingRecordTypes(outputTemplate.OutputFormat) Then
-            o = True
+            usesRecordTypes = True
         End If
 
-        Return o
+        Return usesRecordTypes
     End Function
 
 

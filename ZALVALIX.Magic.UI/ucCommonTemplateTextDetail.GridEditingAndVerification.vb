@@ -537,7 +537,7 @@ Partial Public Class ucCommonTemplateTextDetail
     End Function
 
     Private Function IsFileFormatUsingRecordTypes() As Boolean
-        Dim IsOutputIFTS2SL As Boolean = False
+        Dim usesRecordTypes As Boolean = False
         ' Returns False when no output template is selected, so the indicator group stays
         ' disabled.
         If bindingSrcOutputTemplate.Current Is Nothing Then Return False
@@ -545,9 +545,9 @@ Partial Public Class ucCommonTemplateTextDetail
         Dim outputFormat As MasterTemplateList
         outputFormat = bindingSrcOutputTemplate.Current
         If ZALVALIX.MAGIC.Common.HelperModule.IsFileFormatUsingRecordTypes(outputFormat.OutputFormat) Then
-            IsOutputIFTS2SL = True
+            usesRecordTypes = True
         End If
-        Return IsOutputIFTS2SL
+        Return usesRecordTypes
     End Function
 
 #End Region
