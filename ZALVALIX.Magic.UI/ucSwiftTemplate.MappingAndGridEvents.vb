@@ -70,10 +70,10 @@ Partial Public Class ucSwiftTemplate
         cboDuplicateTxnRefField1.Items.Clear()
         cboDuplicateTxnRefField2.Items.Clear()
         cboDuplicateTxnRefField3.Items.Clear()
-        For Each bankfields As MapSourceField In _dataModel.MapSourceFields
-            cboDuplicateTxnRefField1.Items.Add(bankfields.SourceFieldName)
-            cboDuplicateTxnRefField2.Items.Add(bankfields.SourceFieldName)
-            cboDuplicateTxnRefField3.Items.Add(bankfields.SourceFieldName)
+        For Each sourceField As MapSourceField In _dataModel.MapSourceFields
+            cboDuplicateTxnRefField1.Items.Add(sourceField.SourceFieldName)
+            cboDuplicateTxnRefField2.Items.Add(sourceField.SourceFieldName)
+            cboDuplicateTxnRefField3.Items.Add(sourceField.SourceFieldName)
         Next
         ' Inserted after the loop so the blank choice is always at index 0 and a reference field
         ' can be left unset.
