@@ -1,4 +1,0 @@
-Partial Class ucCommonTemplateExcelDetail
-    Inherits ucCommonTemplateExcelBase
-
-End Class
