@@ -302,15 +302,13 @@ Public Class G3RealtimeFormat
 
 
             ''contact field descriptive check
-            ''Bug #713: Remove blank Contact e-mail address check as its an optional field
+            ''Remove blank Contact e-mail address check as its an optional field
             If Not _PreviewRow("Contact").ToString.Trim = "" Then
-                ''end Bug
                 If (CStr(_PreviewRow("Contact").ToString).Split(",").Length > 1) Then
 
                     ' Only commas separate addresses here. The first bad address stops the
                     ' loop, so each row gets at most one Contact error.
                     For Each contact As String In _PreviewRow("Contact").ToString.Split(",")
-                        '' bug 745 changed 05 Dec 18
                         If contact.Split("@").Length > 2 Or contact.IndexOf("@@") > 0 Then
                             AddValidationError("Contact", _PreviewTable.Columns("Contact").Ordinal + 1, _
                                                String.Format(BaseFileFormat.MsgReader.GetString("E09030022"), "Record", (i + 1), "Contact"), i + 1, True) '' 8779
@@ -326,7 +324,6 @@ Public Class G3RealtimeFormat
                         End If
                     Next
                 Else
-                    '' bug 745 changed 05 Dec 18
                     If CStr(_PreviewRow("Contact").ToString).Split("@").Length > 2 Or _PreviewRow("Contact").ToString.IndexOf("@@") > 0 Then
                         AddValidationError("Contact", _PreviewTable.Columns("Contact").Ordinal + 1, _
                                            String.Format(BaseFileFormat.MsgReader.GetString("E09030022"), "Record", (i + 1), "Contact"), i + 1, True) '' 8779
@@ -367,7 +364,6 @@ Public Class G3RealtimeFormat
                                            String.Format(BaseFileFormat.MsgReader.GetString("E09060020"), "Record", (i + 1), "Beneficiary Bank BIC"), i + 1, True) '' 6070 (1-0006-0020)
 
             End If
-            ' bug 1-0005-0010
             If _PreviewRow("Beneficiary Bank BIC").ToString.Trim.Length <> 8 AndAlso _PreviewRow("Beneficiary Bank BIC").ToString.Trim.Length <> 11 Then
                 AddValidationError("Beneficiary Bank BIC", _PreviewTable.Columns("Beneficiary Bank BIC").Ordinal + 1, _
                          String.Format(BaseFileFormat.MsgReader.GetString("E09050041"), "Record", i + 1, "Beneficiary Bank BIC", "8 or 11"), i + 1, True)
@@ -900,12 +896,10 @@ Public Class G3RealtimeFormat
         Dim rowNum As Integer = 0
         For Each dr As DataRow In _PreviewTable.Rows
             If Decimal.TryParse(dr(_amountFieldName), amount) Then
-                ''5003 Bug 331
                 If IsConsolidated Then
                     If amount <= 0.0 Then '' Consolidated Fields Convert Validation
                         AddValidationError(_amountFieldName, _PreviewTable.Columns(_amountFieldName).Ordinal + 1, _
                                            String.Format(BaseFileFormat.MsgReader.GetString("E09050082"), "Record", (rowNum + 1), _amountFieldName), rowNum + 1, True)
-                        ''5003 Bug 331
 
                     End If
                     ''non mandatory field error only in this batch

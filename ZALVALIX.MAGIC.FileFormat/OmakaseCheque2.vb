@@ -1586,7 +1586,7 @@ Public Class OmakaseCheque2
                 ' Values are trimmed and line breaks become spaces so that no field can break
                 ' a line of the output file.
                 drCur(field) = drCur(field).ToString.Trim
-                'Bug 31545 - Preview - Convert Crashes on Netting File
+                'Preview - Convert Crashes on Netting File
                 drCur(field) = drCur(field).ToString.Replace(vbCrLf, " ")
                 ' vbCrLf is replaced before the single characters so that "a" CR LF "b"
                 ' becomes "a b" and not "a  b".
