@@ -81,7 +81,7 @@ Public Class CarrotCustomerDataFormat
             For Each dr As DataRow In _PreviewTable.Rows
                 ' Account No may be empty only when both Reconciliation Pattern ID and Alias are
                 ' empty too.
-                If dr("Account No").ToString.ToString = String.Empty Then
+                If dr("Account No").ToString = String.Empty Then
                     If (dr("Reconciliation Pattern ID").ToString <> String.Empty) OrElse (dr("Alias").ToString <> String.Empty) Then
                         ' Record numbers and column ordinals are 1-based in error messages.
                         AddValidationError("Account No", _PreviewTable.Columns("Account No").Ordinal + 1, String.Format(MsgReader.GetString("E09050010"), "Record", RowCount + 1, "Account No", "'Reconciliation Pattern ID' or 'Alias' is provided"), RowCount + 1, True)

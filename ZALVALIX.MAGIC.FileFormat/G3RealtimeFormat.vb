@@ -304,7 +304,7 @@ Public Class G3RealtimeFormat
             ''contact field descriptive check
             ''Remove blank Contact e-mail address check as its an optional field
             If Not _PreviewRow("Contact").ToString.Trim = "" Then
-                If (CStr(_PreviewRow("Contact").ToString).Split(",").Length > 1) Then
+                If (_PreviewRow("Contact").ToString.Split(",").Length > 1) Then
 
                     ' Only commas separate addresses here. The first bad address stops the
                     ' loop, so each row gets at most one Contact error.
@@ -324,7 +324,7 @@ Public Class G3RealtimeFormat
                         End If
                     Next
                 Else
-                    If CStr(_PreviewRow("Contact").ToString).Split("@").Length > 2 Or _PreviewRow("Contact").ToString.IndexOf("@@") > 0 Then
+                    If _PreviewRow("Contact").ToString.Split("@").Length > 2 Or _PreviewRow("Contact").ToString.IndexOf("@@") > 0 Then
                         AddValidationError("Contact", _PreviewTable.Columns("Contact").Ordinal + 1, _
                                            String.Format(BaseFileFormat.MsgReader.GetString("E09030022"), "Record", (i + 1), "Contact"), i + 1, True) '' 8779
                     End If

@@ -428,7 +428,7 @@ Public Class GCPFormat
 
                         dv(ImportTemplateFields.TotalTransactions) = (totaltransaction).ToString("0000#")
                         dv(ImportTemplateFields.TotalAmount) = Convert.ToDouble(dv(ImportTemplateFields.TotalAmount).ToString) - groupamount
-                        dv(ImportTemplateFields.TotalInstructions) = CType(_PreviewTable.Rows(4999)(ImportTemplateFields.GroupSequenceNumber).ToString, String)
+                        dv(ImportTemplateFields.TotalInstructions) = _PreviewTable.Rows(4999)(ImportTemplateFields.GroupSequenceNumber).ToString
 
 
                     Next
@@ -450,7 +450,7 @@ Public Class GCPFormat
                             dv(ImportTemplateFields.TGroupSequenceNumber) = dv(ImportTemplateFields.GroupSequenceNumber)
                             dv(ImportTemplateFields.TotalTransactions) = (totaltransaction).ToString("0000#")
                             dv(ImportTemplateFields.TotalAmount) = rowView(rowView.Count - 1)(ImportTemplateFields.TotalAmount)
-                            dv(ImportTemplateFields.TotalInstructions) = CType(_PreviewTable.Rows(9999)(ImportTemplateFields.GroupSequenceNumber).ToString, String)
+                            dv(ImportTemplateFields.TotalInstructions) = _PreviewTable.Rows(9999)(ImportTemplateFields.GroupSequenceNumber).ToString
                         Next
 
 
@@ -507,7 +507,7 @@ Public Class GCPFormat
 
                     dv(ImportTemplateFields.TotalTransactions) = (totaltransaction).ToString("0000#")
                     dv(ImportTemplateFields.TotalAmount) = Convert.ToDouble(dv(ImportTemplateFields.TotalAmount).ToString) - groupamount
-                    dv(ImportTemplateFields.TotalInstructions) = CType(UniqueGroupValue, String)
+                    dv(ImportTemplateFields.TotalInstructions) = UniqueGroupValue
                 Next
 
             End If

@@ -366,72 +366,72 @@ Public Class MYGIROEmail
         End If
 
 
-        _PreviewTable.Rows(0).Item("Record Type (H)") = CStr(_PreviewTable.Rows(0).Item("Record Type (H)").ToString.Trim).PadLeft(TblBankFields("Record Type (H)").DataLength, "0")
+        _PreviewTable.Rows(0).Item("Record Type (H)") = _PreviewTable.Rows(0).Item("Record Type (H)").ToString.Trim.PadLeft(TblBankFields("Record Type (H)").DataLength, "0")
 
         If _PreviewTable.Rows(0).Item("AccNo").ToString.Trim.Length > 0 Then
-            _PreviewTable.Rows(0).Item("AccNo") = CStr(_PreviewTable.Rows(0).Item("AccNo").ToString.Trim).PadLeft(TblBankFields("AccNo").DataLength, "0")
+            _PreviewTable.Rows(0).Item("AccNo") = _PreviewTable.Rows(0).Item("AccNo").ToString.Trim.PadLeft(TblBankFields("AccNo").DataLength, "0")
         End If
 
-        _PreviewTable.Rows(0).Item("Name") = CStr(_PreviewTable.Rows(0).Item("Name").ToString.Trim).PadRight(TblBankFields("Name").DataLength, " ")
+        _PreviewTable.Rows(0).Item("Name") = _PreviewTable.Rows(0).Item("Name").ToString.Trim.PadRight(TblBankFields("Name").DataLength, " ")
         ' GrandNo is the row count at this point.
-        _PreviewTable.Rows(0).Item("GrandNo") = CStr(_PreviewTable.Rows.Count.ToString.Trim).PadLeft(TblBankFields("GrandNo").DataLength, "0")
+        _PreviewTable.Rows(0).Item("GrandNo") = _PreviewTable.Rows.Count.ToString.Trim.PadLeft(TblBankFields("GrandNo").DataLength, "0")
         If GrandNetAmt >= 0 Then
             ' A negative total gets a leading minus and one digit less of padding, so with a
             ' width of 13, -1500 becomes -000000001500.
-            _PreviewTable.Rows(0).Item("GrandAmt") = CStr(GrandNetAmt.ToString).Trim.PadLeft(TblBankFields("GrandAmt").DataLength, "0")
+            _PreviewTable.Rows(0).Item("GrandAmt") = GrandNetAmt.ToString.Trim.PadLeft(TblBankFields("GrandAmt").DataLength, "0")
         Else
             GrandNetAmt = GrandNetAmt * -1
-            _PreviewTable.Rows(0).Item("GrandAmt") = CStr(GrandNetAmt.ToString).Trim.PadLeft(TblBankFields("GrandAmt").DataLength - 1, "0")
+            _PreviewTable.Rows(0).Item("GrandAmt") = GrandNetAmt.ToString.Trim.PadLeft(TblBankFields("GrandAmt").DataLength - 1, "0")
             _PreviewTable.Rows(0).Item("GrandAmt") = "-" & _PreviewTable.Rows(0).Item("GrandAmt")
         End If
 
-        _compareDate = CStr(_PreviewTable.Rows(0).Item("Value Date").ToString.Trim).PadLeft(TblBankFields("Value Date").DataLength, " ")
-        _compareAccNo = CStr(_PreviewTable.Rows(0).Item("AccNo").ToString.Trim).PadLeft(TblBankFields("AccNo").DataLength, "0")
+        _compareDate = _PreviewTable.Rows(0).Item("Value Date").ToString.Trim.PadLeft(TblBankFields("Value Date").DataLength, " ")
+        _compareAccNo = _PreviewTable.Rows(0).Item("AccNo").ToString.Trim.PadLeft(TblBankFields("AccNo").DataLength, "0")
 
         ' These calls load _seglist and _BeneficiaryBankList, which Validate reads.
         Call ReadPaymentDescription()
         Call ReadBeneficiaryBank()
 
         For Each dr As DataRow In _PreviewTable.Rows
-            dr("Record Type (D)") = CStr(Record_Type_D.ToString.Trim).PadRight(TblBankFields("Record Type (D)").DataLength, " ")
+            dr("Record Type (D)") = Record_Type_D.ToString.Trim.PadRight(TblBankFields("Record Type (D)").DataLength, " ")
 
             ' A blank Paymode defaults to CR.
             If dr("Paymode").ToString.Trim = String.Empty Then
                 dr("Paymode") = PAY_MODE
             End If
-            dr("Paymode") = CStr(dr("Paymode").ToString.Trim).PadRight(TblBankFields("Paymode").DataLength, " ")
-            dr("Segment Code") = CStr(dr("Segment Code").ToString.Trim).PadRight(TblBankFields("Segment Code").DataLength, " ")
+            dr("Paymode") = dr("Paymode").ToString.Trim.PadRight(TblBankFields("Paymode").DataLength, " ")
+            dr("Segment Code") = dr("Segment Code").ToString.Trim.PadRight(TblBankFields("Segment Code").DataLength, " ")
             If dr("Beneficiary Bank").ToString.Trim.Length > 0 Then
-                dr("Beneficiary Bank") = CStr(dr("Beneficiary Bank").ToString.Trim).PadLeft(TblBankFields("Beneficiary Bank").DataLength, "0")
+                dr("Beneficiary Bank") = dr("Beneficiary Bank").ToString.Trim.PadLeft(TblBankFields("Beneficiary Bank").DataLength, "0")
             End If
             If dr("Beneficiary Account Number").ToString.Trim.Length > 0 Then
-                dr("Beneficiary Account Number") = CStr(dr("Beneficiary Account Number").ToString.Trim).PadRight(TblBankFields("Beneficiary Account Number").DataLength, " ")
+                dr("Beneficiary Account Number") = dr("Beneficiary Account Number").ToString.Trim.PadRight(TblBankFields("Beneficiary Account Number").DataLength, " ")
             End If
 
             If dr("Beneficiary Name").ToString.Trim.Length > 0 Then
-                dr("Beneficiary Name") = CStr(dr("Beneficiary Name").ToString.Trim).PadRight(TblBankFields("Beneficiary Name").DataLength, " ")
+                dr("Beneficiary Name") = dr("Beneficiary Name").ToString.Trim.PadRight(TblBankFields("Beneficiary Name").DataLength, " ")
             End If
 
-            dr("Beneficiary ID") = CStr(dr("Beneficiary ID").ToString.Trim).PadRight(TblBankFields("Beneficiary ID").DataLength, " ")
-            dr("Other Payment Details") = CStr(dr("Other Payment Details").ToString.Trim).PadRight(TblBankFields("Other Payment Details").DataLength, " ")
+            dr("Beneficiary ID") = dr("Beneficiary ID").ToString.Trim.PadRight(TblBankFields("Beneficiary ID").DataLength, " ")
+            dr("Other Payment Details") = dr("Other Payment Details").ToString.Trim.PadRight(TblBankFields("Other Payment Details").DataLength, " ")
 
-            dr("Recipient Reference") = CStr(dr("Recipient Reference").ToString.Trim).PadRight(TblBankFields("Recipient Reference").DataLength, " ")
-            dr("Consolidate Field") = CStr(dr("Consolidate Field").ToString.Trim).PadRight(TblBankFields("Consolidate Field").DataLength, " ")
-            dr("Record Type (A)") = CStr(Record_Type_A.ToString.Trim).PadRight(TblBankFields("Record Type (A)").DataLength, " ")
-            dr("Batch Date") = CStr(dr("Batch Date").ToString.Trim).PadRight(TblBankFields("Batch Date").DataLength, " ")
-            dr("Old IC No") = CStr(dr("Old IC No").ToString.Trim).PadRight(TblBankFields("Old IC No").DataLength, " ")
-            dr("EPF Member ID") = CStr(dr("EPF Member ID").ToString.Trim).PadRight(TblBankFields("EPF Member ID").DataLength, " ")
-            dr("Business Number") = CStr(dr("Business Number").ToString.Trim).PadRight(TblBankFields("Business Number").DataLength, " ")
-            dr("Police/Army ID/Passport") = CStr(dr("Police/Army ID/Passport").ToString.Trim).PadRight(TblBankFields("Police/Army ID/Passport").DataLength, " ")
-            dr("Four Spaces") = CStr("").PadRight(TblBankFields("Four Spaces").DataLength, " ")
+            dr("Recipient Reference") = dr("Recipient Reference").ToString.Trim.PadRight(TblBankFields("Recipient Reference").DataLength, " ")
+            dr("Consolidate Field") = dr("Consolidate Field").ToString.Trim.PadRight(TblBankFields("Consolidate Field").DataLength, " ")
+            dr("Record Type (A)") = Record_Type_A.ToString.Trim.PadRight(TblBankFields("Record Type (A)").DataLength, " ")
+            dr("Batch Date") = dr("Batch Date").ToString.Trim.PadRight(TblBankFields("Batch Date").DataLength, " ")
+            dr("Old IC No") = dr("Old IC No").ToString.Trim.PadRight(TblBankFields("Old IC No").DataLength, " ")
+            dr("EPF Member ID") = dr("EPF Member ID").ToString.Trim.PadRight(TblBankFields("EPF Member ID").DataLength, " ")
+            dr("Business Number") = dr("Business Number").ToString.Trim.PadRight(TblBankFields("Business Number").DataLength, " ")
+            dr("Police/Army ID/Passport") = dr("Police/Army ID/Passport").ToString.Trim.PadRight(TblBankFields("Police/Army ID/Passport").DataLength, " ")
+            dr("Four Spaces") = "".PadRight(TblBankFields("Four Spaces").DataLength, " ")
 
             dr("Payment Amount") = dr("Payment Amount").ToString.Replace("+", "")
             If Decimal.TryParse(dr("Payment Amount").ToString, subNetAmount) Then
                 If subNetAmount >= 0 Then
-                    dr("Payment Amount") = CStr(subNetAmount.ToString).Trim.PadLeft(TblBankFields("Payment Amount").DataLength, "0")
+                    dr("Payment Amount") = subNetAmount.ToString.Trim.PadLeft(TblBankFields("Payment Amount").DataLength, "0")
                 Else
                     subNetAmount = subNetAmount * -1
-                    dr("Payment Amount") = "-" & CStr(subNetAmount.ToString).Trim.PadLeft(TblBankFields("Payment Amount").DataLength - 1, "0")
+                    dr("Payment Amount") = "-" & subNetAmount.ToString.Trim.PadLeft(TblBankFields("Payment Amount").DataLength - 1, "0")
                 End If
             End If
 
@@ -446,7 +446,7 @@ Public Class MYGIROEmail
                 Next
             End If
 
-            dr("Recipient Reference") = CStr(dr("Recipient Reference").ToString.Trim).PadRight(TblBankFields("Recipient Reference").DataLength, " ")
+            dr("Recipient Reference") = dr("Recipient Reference").ToString.Trim.PadRight(TblBankFields("Recipient Reference").DataLength, " ")
 
             '' clear the Business Number for segcode = N
             If dr("Segment Code").ToString.ToUpper.Equals("N") Then
@@ -474,11 +474,11 @@ Public Class MYGIROEmail
             ' The E record is kept only when at least one e-mail is present; otherwise all its
             ' fields are blanked. Commas between addresses become ";".
             If dr("Customer Email ID").ToString.Trim <> "" OrElse dr("Payee Email ID").ToString.Trim <> "" Then
-                dr("Record Type (E)") = CStr(Record_Type_E.ToString.Trim).PadRight(TblBankFields("Record Type (E)").DataLength, " ")
-                dr("Customer Email ID") = dr("Customer Email ID").ToString.ToString.Replace(",", ";")
-                dr("Payee Email ID") = dr("Payee Email ID").ToString.ToString.Replace(",", ";")
-                dr("Customer Email ID") = CStr(dr("Customer Email ID").ToString.Trim).PadRight(TblBankFields("Customer Email ID").DataLength, " ")
-                dr("Payee Email ID") = CStr(dr("Payee Email ID").ToString.Trim).PadRight(TblBankFields("Payee Email ID").DataLength, " ")
+                dr("Record Type (E)") = Record_Type_E.ToString.Trim.PadRight(TblBankFields("Record Type (E)").DataLength, " ")
+                dr("Customer Email ID") = dr("Customer Email ID").ToString.Replace(",", ";")
+                dr("Payee Email ID") = dr("Payee Email ID").ToString.Replace(",", ";")
+                dr("Customer Email ID") = dr("Customer Email ID").ToString.Trim.PadRight(TblBankFields("Customer Email ID").DataLength, " ")
+                dr("Payee Email ID") = dr("Payee Email ID").ToString.Trim.PadRight(TblBankFields("Payee Email ID").DataLength, " ")
             Else
                 dr("Record Type (E)") = ""
                 dr("Customer Email ID") = ""
@@ -487,22 +487,22 @@ Public Class MYGIROEmail
             End If
 
             If dr("Invoice Reference").ToString.Trim <> "" OrElse dr("Invoice Description").ToString.Trim <> "" OrElse dr("Invoice Date").ToString.Trim <> "" OrElse dr("Invoice Amount").ToString.Trim <> "" OrElse dr("Reference 1").ToString.Trim <> "" OrElse dr("Reference 2").ToString.Trim <> "" Then
-                dr("Record Type (I)") = CStr(Record_Type_I.ToString.Trim).PadRight(TblBankFields("Record Type (I)").DataLength, " ")
-                dr("Invoice Reference") = CStr(dr("Invoice Reference").ToString.Trim).PadRight(TblBankFields("Invoice Reference").DataLength, " ")
-                dr("Invoice Description") = CStr(dr("Invoice Description").ToString.Trim).PadRight(TblBankFields("Invoice Description").DataLength, " ")
+                dr("Record Type (I)") = Record_Type_I.ToString.Trim.PadRight(TblBankFields("Record Type (I)").DataLength, " ")
+                dr("Invoice Reference") = dr("Invoice Reference").ToString.Trim.PadRight(TblBankFields("Invoice Reference").DataLength, " ")
+                dr("Invoice Description") = dr("Invoice Description").ToString.Trim.PadRight(TblBankFields("Invoice Description").DataLength, " ")
 
                 dr("Invoice Amount") = dr("Invoice Amount").ToString.Replace("+", "")
                 If Decimal.TryParse(dr("Invoice Amount").ToString, subNetAmount) Then
                     If subNetAmount >= 0 Then
-                        dr("Invoice Amount") = CStr(subNetAmount.ToString).Trim.PadLeft(TblBankFields("Invoice Amount").DataLength, "0")
+                        dr("Invoice Amount") = subNetAmount.ToString.Trim.PadLeft(TblBankFields("Invoice Amount").DataLength, "0")
                     Else
                         subNetAmount = subNetAmount * -1
-                        dr("Invoice Amount") = "-" & CStr(subNetAmount.ToString).Trim.PadLeft(TblBankFields("Invoice Amount").DataLength - 1, "0")
+                        dr("Invoice Amount") = "-" & subNetAmount.ToString.Trim.PadLeft(TblBankFields("Invoice Amount").DataLength - 1, "0")
                     End If
                 End If
 
-                dr("Reference 1") = CStr(dr("Reference 1").ToString.Trim).PadRight(TblBankFields("Reference 1").DataLength, " ")
-                dr("Reference 2") = CStr(dr("Reference 2").ToString.Trim).PadRight(TblBankFields("Reference 2").DataLength, " ")
+                dr("Reference 1") = dr("Reference 1").ToString.Trim.PadRight(TblBankFields("Reference 1").DataLength, " ")
+                dr("Reference 2") = dr("Reference 2").ToString.Trim.PadRight(TblBankFields("Reference 2").DataLength, " ")
             Else
                 dr("Record Type (I)") = ""
                 dr("Invoice Reference") = ""
@@ -515,7 +515,7 @@ Public Class MYGIROEmail
         Next
 
 
-        _PreviewTable.Rows(0).Item("Record Type (T)") = CStr(Record_Type_T.ToString.Trim).PadRight(TblBankFields("Record Type (T)").DataLength, " ")
+        _PreviewTable.Rows(0).Item("Record Type (T)") = Record_Type_T.ToString.Trim.PadRight(TblBankFields("Record Type (T)").DataLength, " ")
 
         ' A non-zero limit from HelperModule replaces the shared split limit for every later
         ' run.
@@ -2786,7 +2786,7 @@ Public Class MYGIROEmail
                 ' ROW_INDEX is the source row number and the piece number, each zero-padded to
                 ' 10 so the later string sort keeps numeric order. Piece 0 marks an unsplit
                 ' row, so row 7 unsplit gives 0000000007-0000000000.
-                Temp_PreviewTable.Rows(iTxnNo)("ROW_INDEX") = CStr(iSrcRowNumber).PadLeft(10, "0") & "-" & CStr("0").PadLeft(10, "0")
+                Temp_PreviewTable.Rows(iTxnNo)("ROW_INDEX") = CStr(iSrcRowNumber).PadLeft(10, "0") & "-" & "0".PadLeft(10, "0")
 
                 invoiceAmount = IsNullDec(drSrc("Invoice Amount"), 0D)
                 brokenInvAmount = 0D
@@ -3080,7 +3080,7 @@ Public Class MYGIROEmail
                                 Temp_PreviewTable.AcceptChanges()
                                 iTxnNo = Temp_PreviewTable.Rows.Count - 1
 
-                                Temp_PreviewTable.Rows(iTxnNo)("GROUP_INDEX") = CStr(iGroupNum).PadLeft(10, "0") & "-" & CStr("0").PadLeft(10, "0")
+                                Temp_PreviewTable.Rows(iTxnNo)("GROUP_INDEX") = CStr(iGroupNum).PadLeft(10, "0") & "-" & "0".PadLeft(10, "0")
                                 diffAmount = 0
                                 iGroupNum = iGroupNum + 1
 
@@ -3255,7 +3255,7 @@ Public Class MYGIROEmail
             Temp_PreviewTable.ImportRow(drSrc)
             Temp_PreviewTable.AcceptChanges()
             ItemNo = Temp_PreviewTable.Rows.Count - 1
-            Temp_PreviewTable.Rows(ItemNo)("ROW_INDEX") = CStr(x).PadLeft(10, "0") & "-" & CStr("0").PadLeft(10, "0")
+            Temp_PreviewTable.Rows(ItemNo)("ROW_INDEX") = CStr(x).PadLeft(10, "0") & "-" & "0".PadLeft(10, "0")
 
             vInvAmount = IsNullDec(drSrc("Invoice Amount"), 0D)
             brokenInvAmount = 0D
@@ -3382,8 +3382,8 @@ Public Class MYGIROEmail
                                 Temp_PreviewTable.AcceptChanges()
                                 ItemNo = Temp_PreviewTable.Rows.Count - 1
 
-                                Temp_PreviewTable.Rows(ItemNo)("GROUP_INDEX") = CStr(groupItem).PadLeft(10, "0") & "-" & CStr("0").PadLeft(10, "0")
-                                drx(x)("GROUP_INDEX") = CStr(groupItem).PadLeft(10, "0") & "-" & CStr("0").PadLeft(10, "0")
+                                Temp_PreviewTable.Rows(ItemNo)("GROUP_INDEX") = CStr(groupItem).PadLeft(10, "0") & "-" & "0".PadLeft(10, "0")
+                                drx(x)("GROUP_INDEX") = CStr(groupItem).PadLeft(10, "0") & "-" & "0".PadLeft(10, "0")
                                 paidDiffAmount = paidDiffAmount - vInvAmount
                                 noMoreTransaction = True
 

@@ -664,7 +664,7 @@ Public Class OMAKASEFormatII
                     End If
                     '########## File Type Ends Here ##########
 
-                    If CType(_dr("Account No"), Object) <> "" Then
+                    If _dr("Account No") <> "" Then
                         ' The header account number must be exactly 19 letters or digits ending in
                         ' "INR", for example 16 digits followed by "INR".
                         If _dr("Account No").ToString.Length <> 19 Then
@@ -680,7 +680,7 @@ Public Class OMAKASEFormatII
                     End If
 
                     '########## Value Date Starts Here ##########
-                    If CType(_dr("Value Date"), Object) <> "" Then
+                    If _dr("Value Date") <> "" Then
                         If IsDateDataType(_dr("Value Date").ToString, TblBankFields("Value Date").DateFormat, True) = True Then
                             transactiondate = Date.ParseExact(_dr("Value Date").ToString, TblBankFields("Value Date").DateFormat.Replace("YY", "yy").Replace("DD", "dd"), Nothing)
                             ' The value date must parse in the template format and fall between
@@ -703,7 +703,7 @@ Public Class OMAKASEFormatII
                     End Select
 
                     '########## Fax Area Code Starts Here ########## 
-                    If CType(_dr("Fax Area Code"), Object) <> "" Then
+                    If _dr("Fax Area Code") <> "" Then
                         If regexnonNumber.IsMatch(_dr("Fax Area Code").ToString) Then
                             AddValidationError("Fax Area Code", _PreviewTable.Columns("Fax Area Code").Ordinal + 1, String.Format(MsgReader.GetString("E09030020"), "Header", "", "Fax Area Code"), 0, True)
                         End If
@@ -711,7 +711,7 @@ Public Class OMAKASEFormatII
                     '########## Fax Area Code Ends Here ##########
 
                     '########## Fax No. Starts Here ##########
-                    If CType(_dr("Fax No."), Object) <> "" Then
+                    If _dr("Fax No.") <> "" Then
                         If regexnonNumber.IsMatch(_dr("Fax No.").ToString) Then
                             AddValidationError("Fax No.", _PreviewTable.Columns("Fax No.").Ordinal + 1, String.Format(MsgReader.GetString("E09030020"), "Header", "", "Fax No."), 0, True)
                         End If
@@ -720,7 +720,7 @@ Public Class OMAKASEFormatII
 
 
                     '########## E-mail Address Starts Here ##########
-                    If CType(_dr("E-mail Address"), Object) <> "" Then
+                    If _dr("E-mail Address") <> "" Then
 
                         If regexEmailFormatChecking.IsMatch(_dr("E-mail Address").ToString) = False Then
                             AddValidationError("E-mail Address", _PreviewTable.Columns("E-mail Address").Ordinal + 1, String.Format(MsgReader.GetString("E09030022"), "Header", "", "E-mail Address"), 0, True)
@@ -732,7 +732,7 @@ Public Class OMAKASEFormatII
                     '########## E-mail Address Ends Here ########## 
 
                     '########## Contact Person Starts Here ########## 
-                    If CType(_dr("Contact Person"), Object) <> "" Then
+                    If _dr("Contact Person") <> "" Then
                         If regex.IsMatch(_dr("Contact Person").ToString.Replace(" ", "")) Then
                             AddValidationError("Contact Person", _PreviewTable.Columns("Contact Person").Ordinal + 1, String.Format(MsgReader.GetString("E09060020"), "Header", "", "Contact Person"), 0, True)
                         End If
@@ -740,7 +740,7 @@ Public Class OMAKASEFormatII
                     '########## Contact Person Ends Here ######## 
 
                     '########## Customer ID Starts Here ########## 
-                    If CType(_dr("Customer ID"), Object) <> "" Then
+                    If _dr("Customer ID") <> "" Then
                         If regexnonNumber.IsMatch(_dr("Customer ID").ToString) Then
                             AddValidationError("Customer ID", _PreviewTable.Columns("Customer ID").Ordinal + 1, String.Format(MsgReader.GetString("E09030020"), "Header", "", "Customer ID"), 0, True)
                         End If
@@ -748,7 +748,7 @@ Public Class OMAKASEFormatII
                     '########## Customer ID Ends Here ######### 
 
                     '########## Total Amount Starts Here ##########
-                    If CType(_dr("Total Amount"), Object) <> "" Then
+                    If _dr("Total Amount") <> "" Then
                         If Decimal.TryParse(_dr("Total Amount"), _headerAmountValue) = False Then
                             AddValidationError("Total Amount", _PreviewTable.Columns("Total Amount").Ordinal + 1, String.Format(MsgReader.GetString("E09030020"), "Header", "", "Total Amount"), 0, True)
                         Else
@@ -782,18 +782,18 @@ Public Class OMAKASEFormatII
 
 
                 '########## Transaction Code Type Starts Here ########## 
-                If CType(_dr("Transaction Type"), Object) <> "" Then
-                    Select Case CType(_dr("Transaction Type"), Object)
+                If _dr("Transaction Type") <> "" Then
+                    Select Case _dr("Transaction Type")
                         Case "1", "2", "3", "4", "5", "6", "7", "A"
                         Case Else
                             AddValidationError("Transaction Type", _PreviewTable.Columns("Transaction Type").Ordinal + 1, String.Format(MsgReader.GetString("E09030100"), "Record", recordNo + 1, "Transaction Type"), recordNo + 1, True)
                     End Select
                 End If
 
-                If CType(_dr("Transaction Type"), Object) <> "" AndAlso (CType(_dr("Transaction Type"), Object) = "3" Or CType(_dr("Transaction Type"), Object) = "4") Then
+                If _dr("Transaction Type") <> "" AndAlso (_dr("Transaction Type") = "3" Or _dr("Transaction Type") = "4") Then
                     ' Types 3 and 4 require an IFSC code beginning with "BOTM". An empty code
                     ' fails this check as well.
-                    If (CType(_dr("Beneficiary Bank Branch IFSC Code"), Object) = "") OrElse _dr("Beneficiary Bank Branch IFSC Code").ToString.StartsWith("BOTM") = False Then
+                    If (_dr("Beneficiary Bank Branch IFSC Code") = "") OrElse _dr("Beneficiary Bank Branch IFSC Code").ToString.StartsWith("BOTM") = False Then
                         AddValidationError("Beneficiary Bank Branch IFSC Code", _PreviewTable.Columns("Beneficiary Bank Branch IFSC Code").Ordinal + 1, String.Format(MsgReader.GetString("E09050061"), "Record", recordNo + 1, "Beneficiary Bank Branch IFSC Code", "Transaction Type is '3' or '4'"), recordNo + 1, True)
                     End If
                 End If
@@ -804,8 +804,8 @@ Public Class OMAKASEFormatII
                     AddValidationError("Beneficiary Bank Branch IFSC Code", _PreviewTable.Columns("Beneficiary Bank Branch IFSC Code").Ordinal + 1, String.Format(MsgReader.GetString("E09060020"), "Record", recordNo + 1, "Beneficiary Bank Branch IFSC Code"), recordNo + 1, True)
                 End If
 
-                If CType(_dr("Beneficiary A/C No."), Object) <> "" Then
-                    If CType(_dr("Transaction Type"), Object) = "3" Then
+                If _dr("Beneficiary A/C No.") <> "" Then
+                    If _dr("Transaction Type") = "3" Then
                         ' For type 3 the beneficiary account number may be at most 6 characters
                         ' long.
                         If _dr("Beneficiary A/C No.").ToString.Length > 6 Then
@@ -816,7 +816,7 @@ Public Class OMAKASEFormatII
                 '########## Transaction Code Type Ends Here ##########
 
                 '########## Transaction Amount Starts Here ########## 
-                If CType(_dr("Transaction Amount"), Object) <> "" Then
+                If _dr("Transaction Amount") <> "" Then
                     If Decimal.TryParse(_dr("Transaction Amount").ToString, _headerAmountValue) = False Then
                         AddValidationError("Transaction Amount", _PreviewTable.Columns("Transaction Amount").Ordinal + 1, String.Format(MsgReader.GetString("E09030020"), "Record", recordNo + 1, "Transaction Amount"), recordNo + 1, True)
                     Else
@@ -839,7 +839,7 @@ Public Class OMAKASEFormatII
                 End If
                 '########## Transaction Amount Ends Here ######### 
 
-                If CType(_dr("Notice By"), Object) <> "" Then
+                If _dr("Notice By") <> "" Then
                     Dim noticeBy As String = _dr("Notice By").ToString
                     Select Case noticeBy
                         ' The values are compared as two-character strings, so "1" is rejected and
@@ -871,7 +871,7 @@ Public Class OMAKASEFormatII
                 '########## Applicant Mobile No. Ends Here ########## 
 
                 '########## Applicant E-mail Address Start Here ##########
-                If CType(_dr("Applicant E-mail Address"), Object) <> "" Then
+                If _dr("Applicant E-mail Address") <> "" Then
                     If regexEmailFormatChecking.IsMatch(_dr("Applicant E-mail Address").ToString) = False Then
                         AddValidationError("Applicant E-mail Address", _PreviewTable.Columns("Applicant E-mail Address").Ordinal + 1, String.Format(MsgReader.GetString("E09030022"), "Record", recordNo + 1, "Applicant E-mail Address"), recordNo + 1, True)
                     End If
@@ -888,7 +888,7 @@ Public Class OMAKASEFormatII
 
 
                 '########## VAT Amount-P Starts Here ########## 
-                If CType(_dr("VAT Amount-P"), Object) <> "" Then
+                If _dr("VAT Amount-P") <> "" Then
                     If Decimal.TryParse(_dr("VAT Amount-P").ToString, _headerAmountValue) = False Then
                         AddValidationError("VAT Amount-P", _PreviewTable.Columns("VAT Amount-P").Ordinal + 1, String.Format(MsgReader.GetString("E09030020"), "Record", recordNo + 1, "VAT Amount-P"), recordNo + 1, True)
                     Else
@@ -906,7 +906,7 @@ Public Class OMAKASEFormatII
                 '########## VAT Amount-P Ends Here ########## 
 
                 '########## Discount Amount Starts Here ########## 
-                If CType(_dr("Discount Amount"), Object) <> "" Then
+                If _dr("Discount Amount") <> "" Then
                     If Decimal.TryParse(_dr("Discount Amount").ToString, _headerAmountValue) = False Then
                         AddValidationError("Discount Amount", _PreviewTable.Columns("Discount Amount").Ordinal + 1, String.Format(MsgReader.GetString("E09030020"), "Record", recordNo + 1, "Discount Amount"), recordNo + 1, True)
                     Else
@@ -923,7 +923,7 @@ Public Class OMAKASEFormatII
                 '########## Discount Amount Ends Here ########## 
 
                 '########## Invoice Amount-P Starts Here ########## 
-                If CType(_dr("Invoice Amount-P"), Object) <> "" Then
+                If _dr("Invoice Amount-P") <> "" Then
                     If Decimal.TryParse(_dr("Invoice Amount-P").ToString, _headerAmountValue) = False Then
                         AddValidationError("Invoice Amount-P", _PreviewTable.Columns("Invoice Amount-P").Ordinal + 1, String.Format(MsgReader.GetString("E09030020"), "Record", recordNo + 1, "Invoice Amount-P"), recordNo + 1, True)
                     Else
@@ -939,8 +939,8 @@ Public Class OMAKASEFormatII
                 End If
                 '########## Invoice Amount-P Ends Here ########## 
 
-                If CType(_dr("Commission Charge To"), Object) <> "" Then
-                    Select Case CType(_dr("Commission Charge To"), Object)
+                If _dr("Commission Charge To") <> "" Then
+                    Select Case _dr("Commission Charge To")
                         Case "A", "B"
                         Case Else
                             AddValidationError("Commission Charge To", _PreviewTable.Columns("Commission Charge To").Ordinal + 1, String.Format(MsgReader.GetString("E09030100"), "Record", recordNo + 1, "Commission Charge To"), recordNo + 1, True)
