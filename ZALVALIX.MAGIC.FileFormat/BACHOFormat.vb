@@ -1776,7 +1776,7 @@ Public Class BACHOFormat : Inherits BaseFileFormat
             'Generate Header
 
             If Not Header = String.Empty Then
-                _strContent &= Header & Chr(13) & Chr(10)
+                _strContent &= Header & vbCrLf
             End If
 
             'Generate Dataline
@@ -1802,7 +1802,7 @@ Public Class BACHOFormat : Inherits BaseFileFormat
                 ' their own leading CRLF.
                 If fixedTemplate.NewLine Then
                     If Row < _PreviewTable.Rows.Count - 1 Then
-                        _strContent &= _StrDetail & Chr(13) & Chr(10)
+                        _strContent &= _StrDetail & vbCrLf
                     Else
                         _strContent &= _StrDetail
                     End If
@@ -1837,14 +1837,14 @@ Public Class BACHOFormat : Inherits BaseFileFormat
                 Next
 
                 ' Always CRLF here, even when the template uses a delimiter between detail lines.
-                _strContent &= Chr(13) & Chr(10) & _StrDetail
+                _strContent &= vbCrLf & _StrDetail
                 Row += 1
             Next
 
 
             'Generate Trailer
             If Not Trailer = String.Empty Then
-                _strContent &= Chr(13) & Chr(10) & Trailer
+                _strContent &= vbCrLf & Trailer
             End If
 
             'Encryption
