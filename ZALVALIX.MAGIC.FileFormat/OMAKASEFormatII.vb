@@ -1010,14 +1010,12 @@ Public Class OMAKASEFormatII
 
             '########## Transaction Amount Starts Here ########## 
             If Decimal.TryParse(_dr("Transaction Amount"), transactionTotalAmount) = True Then
-                Dim TransactionAmountRefValueConv As Decimal
-                TransactionAmountRefValueConv = transactionTotalAmount
                 ' Amounts in cents are divided by 100, so 12345 becomes "123.45". Each call
                 ' divides again, so this must run only once on a given table.
                 If _DataModel.IsAmountInCents Then
-                    _dr("Transaction Amount") = (TransactionAmountRefValueConv / 100).ToString
+                    _dr("Transaction Amount") = (transactionTotalAmount / 100).ToString
                 Else
-                    _dr("Transaction Amount") = TransactionAmountRefValueConv.ToString
+                    _dr("Transaction Amount") = transactionTotalAmount.ToString
                 End If
             End If
             '########## Transaction Amount Ends Here ########## 
@@ -1025,12 +1023,10 @@ Public Class OMAKASEFormatII
             '########## Discount Amount Starts Here ########## 
             If IsNothingOrEmptyString(_dr("Discount Amount")) = False Then
                 If Decimal.TryParse(_dr("Discount Amount"), transactionTotalAmount) = True Then
-                    Dim TransactionAmountRefValueConv As Decimal
-                    TransactionAmountRefValueConv = transactionTotalAmount
                     If _DataModel.IsAmountInCents Then
-                        _dr("Discount Amount") = (TransactionAmountRefValueConv / 100).ToString
+                        _dr("Discount Amount") = (transactionTotalAmount / 100).ToString
                     Else
-                        _dr("Discount Amount") = TransactionAmountRefValueConv.ToString
+                        _dr("Discount Amount") = transactionTotalAmount.ToString
                     End If
                 End If
             Else
@@ -1043,12 +1039,10 @@ Public Class OMAKASEFormatII
             '########## VAT Amount-P Starts Here ########## 
             If IsNothingOrEmptyString(_dr("VAT Amount-P")) = False Then
                 If Decimal.TryParse(_dr("VAT Amount-P"), transactionTotalAmount) = True Then
-                    Dim TransactionAmountRefValueConv As Decimal
-                    TransactionAmountRefValueConv = transactionTotalAmount
                     If _DataModel.IsAmountInCents Then
-                        _dr("VAT Amount-P") = (TransactionAmountRefValueConv / 100).ToString
+                        _dr("VAT Amount-P") = (transactionTotalAmount / 100).ToString
                     Else
-                        _dr("VAT Amount-P") = TransactionAmountRefValueConv.ToString
+                        _dr("VAT Amount-P") = transactionTotalAmount.ToString
                     End If
                 End If
             Else
@@ -1059,12 +1053,10 @@ Public Class OMAKASEFormatII
             '########## Invoice Amount-P Starts Here ########## 
             If IsNothingOrEmptyString(_dr("Invoice Amount-P")) = False Then
                 If Decimal.TryParse(_dr("Invoice Amount-P"), transactionTotalAmount) = True Then
-                    Dim TransactionAmountRefValueConv As Decimal
-                    TransactionAmountRefValueConv = transactionTotalAmount
                     If _DataModel.IsAmountInCents Then
-                        _dr("Invoice Amount-P") = (TransactionAmountRefValueConv / 100).ToString
+                        _dr("Invoice Amount-P") = (transactionTotalAmount / 100).ToString
                     Else
-                        _dr("Invoice Amount-P") = TransactionAmountRefValueConv.ToString
+                        _dr("Invoice Amount-P") = transactionTotalAmount.ToString
                     End If
                 End If
             Else
