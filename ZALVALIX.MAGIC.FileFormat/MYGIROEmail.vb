@@ -393,7 +393,7 @@ Public Class MYGIROEmail
         Call ReadBeneficiaryBank()
 
         For Each dr As DataRow In _PreviewTable.Rows
-            dr("Record Type (D)") = Record_Type_D.ToString.Trim.PadRight(TblBankFields("Record Type (D)").DataLength, " ")
+            dr("Record Type (D)") = Record_Type_D.Trim.PadRight(TblBankFields("Record Type (D)").DataLength, " ")
 
             ' A blank Paymode defaults to CR.
             If dr("Paymode").ToString.Trim = String.Empty Then
@@ -417,7 +417,7 @@ Public Class MYGIROEmail
 
             dr("Recipient Reference") = dr("Recipient Reference").ToString.Trim.PadRight(TblBankFields("Recipient Reference").DataLength, " ")
             dr("Consolidate Field") = dr("Consolidate Field").ToString.Trim.PadRight(TblBankFields("Consolidate Field").DataLength, " ")
-            dr("Record Type (A)") = Record_Type_A.ToString.Trim.PadRight(TblBankFields("Record Type (A)").DataLength, " ")
+            dr("Record Type (A)") = Record_Type_A.Trim.PadRight(TblBankFields("Record Type (A)").DataLength, " ")
             dr("Batch Date") = dr("Batch Date").ToString.Trim.PadRight(TblBankFields("Batch Date").DataLength, " ")
             dr("Old IC No") = dr("Old IC No").ToString.Trim.PadRight(TblBankFields("Old IC No").DataLength, " ")
             dr("EPF Member ID") = dr("EPF Member ID").ToString.Trim.PadRight(TblBankFields("EPF Member ID").DataLength, " ")
@@ -474,7 +474,7 @@ Public Class MYGIROEmail
             ' The E record is kept only when at least one e-mail is present; otherwise all its
             ' fields are blanked. Commas between addresses become ";".
             If dr("Customer Email ID").ToString.Trim <> "" OrElse dr("Payee Email ID").ToString.Trim <> "" Then
-                dr("Record Type (E)") = Record_Type_E.ToString.Trim.PadRight(TblBankFields("Record Type (E)").DataLength, " ")
+                dr("Record Type (E)") = Record_Type_E.Trim.PadRight(TblBankFields("Record Type (E)").DataLength, " ")
                 dr("Customer Email ID") = dr("Customer Email ID").ToString.Replace(",", ";")
                 dr("Payee Email ID") = dr("Payee Email ID").ToString.Replace(",", ";")
                 dr("Customer Email ID") = dr("Customer Email ID").ToString.Trim.PadRight(TblBankFields("Customer Email ID").DataLength, " ")
@@ -487,7 +487,7 @@ Public Class MYGIROEmail
             End If
 
             If dr("Invoice Reference").ToString.Trim <> "" OrElse dr("Invoice Description").ToString.Trim <> "" OrElse dr("Invoice Date").ToString.Trim <> "" OrElse dr("Invoice Amount").ToString.Trim <> "" OrElse dr("Reference 1").ToString.Trim <> "" OrElse dr("Reference 2").ToString.Trim <> "" Then
-                dr("Record Type (I)") = Record_Type_I.ToString.Trim.PadRight(TblBankFields("Record Type (I)").DataLength, " ")
+                dr("Record Type (I)") = Record_Type_I.Trim.PadRight(TblBankFields("Record Type (I)").DataLength, " ")
                 dr("Invoice Reference") = dr("Invoice Reference").ToString.Trim.PadRight(TblBankFields("Invoice Reference").DataLength, " ")
                 dr("Invoice Description") = dr("Invoice Description").ToString.Trim.PadRight(TblBankFields("Invoice Description").DataLength, " ")
 
@@ -515,7 +515,7 @@ Public Class MYGIROEmail
         Next
 
 
-        _PreviewTable.Rows(0).Item("Record Type (T)") = Record_Type_T.ToString.Trim.PadRight(TblBankFields("Record Type (T)").DataLength, " ")
+        _PreviewTable.Rows(0).Item("Record Type (T)") = Record_Type_T.Trim.PadRight(TblBankFields("Record Type (T)").DataLength, " ")
 
         ' A non-zero limit from HelperModule replaces the shared split limit for every later
         ' run.
@@ -983,7 +983,7 @@ Public Class MYGIROEmail
                         ' is blocking only when it falls short or when that total is not
                         ' positive.
                         If IsNullDec(sInvoiceAmount, 0D) <> 0 AndAlso drInv.Length > 0 Then
-                            If Val(sInvoiceAmount.ToString.Trim) <> Val(drInv(0)("Invoice Amount").ToString.Trim) Then
+                            If Val(sInvoiceAmount.Trim) <> Val(drInv(0)("Invoice Amount").ToString.Trim) Then
                                 drValidateErr = New FileFormatError
                                 drValidateErr.ColumnName = "Invoice Amount"
                                 drValidateErr.ColumnOrdinalNo = _PreviewTable.Columns("Invoice Amount").Ordinal + 1
@@ -1299,7 +1299,7 @@ Public Class MYGIROEmail
 
 
                 'Validate Invoice
-                If dr("Invoice Reference").ToString.Trim <> "" OrElse dr("Invoice Description").ToString.Trim <> "" OrElse dr("Invoice Date").ToString.Trim <> "" OrElse sInvoiceAmount.ToString.Trim <> "" Then
+                If dr("Invoice Reference").ToString.Trim <> "" OrElse dr("Invoice Description").ToString.Trim <> "" OrElse dr("Invoice Date").ToString.Trim <> "" OrElse sInvoiceAmount.Trim <> "" Then
                     ' Any invoice field makes Invoice Amount mandatory. Invoice Date is parsed
                     ' with the Value Date format.
                     If dr("Invoice Date").ToString.Trim <> "" AndAlso Not HelperModule.IsDateDataType(dr("Invoice Date").ToString, TblBankFields("Value Date").DateFormat, False) Then
@@ -1316,7 +1316,7 @@ Public Class MYGIROEmail
 
                     End If
 
-                    If sInvoiceAmount.ToString.Trim = String.Empty Then
+                    If sInvoiceAmount.Trim = String.Empty Then
                         drValidateErr = New FileFormatError
                         With drValidateErr
                             .ColumnName = "Invoice Amount"
@@ -1328,7 +1328,7 @@ Public Class MYGIROEmail
 
                         _ValidationErrors.Add(drValidateErr)
                         _ErrorAtMandatoryField = True
-                    ElseIf Decimal.TryParse(sInvoiceAmount.ToString.Trim, dAmount) Then
+                    ElseIf Decimal.TryParse(sInvoiceAmount.Trim, dAmount) Then
 
                         If dAmount.ToString.IndexOf(".") > 0 Then
                             AddValidationError("Invoice Amount", _PreviewTable.Columns("Invoice Amount").Ordinal + 1, String.Format("Record: {0} Field: '{1}' should not include decimal values.", iSrcRowNum + 1, "Invoice Amount"), iSrcRowNum + 1, True)
@@ -1338,7 +1338,7 @@ Public Class MYGIROEmail
                             ' Unconsolidated, invoice and payment amounts must be equal. A
                             ' difference is reported, but only an invoice above the payment is
                             ' blocking.
-                            If Val(sInvoiceAmount.ToString.Trim) <> Val(dr("Payment Amount").ToString.Trim) Then
+                            If Val(sInvoiceAmount.Trim) <> Val(dr("Payment Amount").ToString.Trim) Then
                                 drValidateErr = New FileFormatError
                                 drValidateErr.ColumnName = "Invoice Amount"
                                 drValidateErr.ColumnOrdinalNo = _PreviewTable.Columns("Invoice Amount").Ordinal + 1
@@ -1348,7 +1348,7 @@ Public Class MYGIROEmail
                                 _ValidationErrors.Add(drValidateErr)
                             End If
 
-                            If Val(sInvoiceAmount.ToString.Trim) > Val(dr("Payment Amount").ToString.Trim) Then
+                            If Val(sInvoiceAmount.Trim) > Val(dr("Payment Amount").ToString.Trim) Then
                                 drValidateErr = New FileFormatError
                                 drValidateErr.ColumnName = "Invoice Amount"
                                 drValidateErr.ColumnOrdinalNo = _PreviewTable.Columns("Invoice Amount").Ordinal + 1
@@ -1372,7 +1372,7 @@ Public Class MYGIROEmail
 
 
                         ' Zero is rejected as an invoice amount.
-                        If Val(sInvoiceAmount.ToString.Trim) = 0D Then
+                        If Val(sInvoiceAmount.Trim) = 0D Then
                             drValidateErr = New FileFormatError
                             With drValidateErr
                                 .ColumnName = "Invoice Amount"

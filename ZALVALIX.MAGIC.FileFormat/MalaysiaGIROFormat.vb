@@ -1534,17 +1534,17 @@ Public Class MalaysiaGIROFormat
             For rnum As Integer = 0 To UBound(arraystring, 1)
                 Dim recstring As String = arraystring(rnum).ToString
                 If recstring <> String.Empty Then
-                    If recstring.Substring(1, 2).ToString.Trim = "03" Then
+                    If recstring.Substring(1, 2).Trim = "03" Then
                         ' An "03" line is kept only when its length is exactly 63, counting the
                         ' leading line feed. Any other length is replaced by an empty string,
                         ' which drops that addenda line.
-                        If recstring.ToString.Length <> "63" Then
+                        If recstring.Length <> "63" Then
                             mtext &= recstring.Replace(recstring, "").Trim
                         Else
                             mtext = mtext & vbCrLf & recstring
                         End If
 
-                    ElseIf recstring.Substring(1, 2).ToString.Trim = "01" Then
+                    ElseIf recstring.Substring(1, 2).Trim = "01" Then
                         mtext &= recstring
                     Else
                         mtext = mtext & vbCrLf & recstring

@@ -208,7 +208,7 @@ Public Class iRTMSRMFormat
                 ' Matches the limit in CheckAddressFieldLength for the message text. A name
                 ' over 35 characters leaves 70 for the address, otherwise 105. Example: a
                 ' 40-character name gives 70.
-                If sBeneficiaryName.ToString.Length > 35 Then
+                If sBeneficiaryName.Length > 35 Then
                     iMaxBytes = 70
                 Else
                     iMaxBytes = 105
@@ -549,16 +549,16 @@ Public Class iRTMSRMFormat
                     sBeneBankAdd = dr("Beneficiary Bank Address 1") + dr("Beneficiary Bank Address 2") + dr("Beneficiary Bank Address 3")
 
                     If Not IsNothingOrEmptyString(sBeneName) Then
-                        If sBeneName.ToString().Length > 35 Then
-                            dr("Beneficiary Name 2") = sBeneName.ToString().Substring(35)
-                            dr("Beneficiary Name 1") = sBeneName.ToString().Substring(0, 35)
+                        If sBeneName.Length > 35 Then
+                            dr("Beneficiary Name 2") = sBeneName.Substring(35)
+                            dr("Beneficiary Name 1") = sBeneName.Substring(0, 35)
                         End If
                     End If
                     If Not IsNothingOrEmptyString(sBeneAdd) Then
-                        If sBeneAdd.ToString().Length > 35 Then
+                        If sBeneAdd.Length > 35 Then
                             dr("Beneficiary Address 3") = ""
-                            dr("Beneficiary Address 2") = sBeneAdd.ToString().Substring(35)
-                            dr("Beneficiary Address 1") = sBeneAdd.ToString().Substring(0, 35)
+                            dr("Beneficiary Address 2") = sBeneAdd.Substring(35)
+                            dr("Beneficiary Address 1") = sBeneAdd.Substring(0, 35)
                         End If
 
                         If dr("Beneficiary Address 2").ToString().Length > 35 Then
@@ -569,10 +569,10 @@ Public Class iRTMSRMFormat
                     End If
 
                     If Not IsNothingOrEmptyString(sBeneBankAdd) Then
-                        If sBeneBankAdd.ToString().Length > 35 Then
+                        If sBeneBankAdd.Length > 35 Then
                             dr("Beneficiary Bank Address 3") = ""
-                            dr("Beneficiary Bank Address 2") = sBeneBankAdd.ToString().Substring(35)
-                            dr("Beneficiary Bank Address 1") = sBeneBankAdd.ToString().Substring(0, 35)
+                            dr("Beneficiary Bank Address 2") = sBeneBankAdd.Substring(35)
+                            dr("Beneficiary Bank Address 1") = sBeneBankAdd.Substring(0, 35)
 
                         End If
                     End If
