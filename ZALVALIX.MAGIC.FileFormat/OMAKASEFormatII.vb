@@ -245,7 +245,7 @@ Public Class OMAKASEFormatII
                             drow("Total Amount") = FormatAmount(Convert.ToDecimal(drow("Total Amount").ToString))
                         Else
                             amount = Math.Abs(Val(drow("Total Amount")))
-                            drow("Total Amount") = FormatAmount(Convert.ToDecimal(amount))
+                            drow("Total Amount") = FormatAmount(amount)
                         End If
 
                     End If

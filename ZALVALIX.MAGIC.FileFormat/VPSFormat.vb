@@ -306,8 +306,6 @@ NextField:
                     dr("InvAmt") = 0
                 End If
 
-                totalInvAmt = CDec(totalInvAmt)
-
                 ' TotInvAmt is the row's own amount. A zero total formats as an empty string,
                 ' which FormatOutput pads to zeros.
                 dr("TotInvAmt") = Math.Abs(totalInvAmt).ToString("#############")
