@@ -708,7 +708,7 @@ Public Class MYGIROEmail
                             drValidateErr = New FileFormatError
                             drValidateErr.ColumnName = "AccNo"
                             drValidateErr.ColumnOrdinalNo = _PreviewTable.Columns("AccNo").Ordinal + 1
-                            drValidateErr.Description = String.Format(MsgReader.GetString("E09030020").ToString, "Header", "", "AccNo")
+                            drValidateErr.Description = String.Format(MsgReader.GetString("E09030020"), "Header", "", "AccNo")
                             drValidateErr.RecordNo = iSrcRowNum
                             _ValidationErrors.Add(drValidateErr)
                             _ErrorAtMandatoryField = True
@@ -716,7 +716,7 @@ Public Class MYGIROEmail
                             drValidateErr = New FileFormatError
                             drValidateErr.ColumnName = "AccNo"
                             drValidateErr.ColumnOrdinalNo = _PreviewTable.Columns("AccNo").Ordinal + 1
-                            drValidateErr.Description = String.Format(MsgReader.GetString("E09030160").ToString, "Header", "", "AccNo")
+                            drValidateErr.Description = String.Format(MsgReader.GetString("E09030160"), "Header", "", "AccNo")
                             drValidateErr.RecordNo = iSrcRowNum
                             _ValidationErrors.Add(drValidateErr)
                             _ErrorAtMandatoryField = True
@@ -725,7 +725,7 @@ Public Class MYGIROEmail
                         drValidateErr = New FileFormatError
                         drValidateErr.ColumnName = "AccNo"
                         drValidateErr.ColumnOrdinalNo = _PreviewTable.Columns("AccNo").Ordinal + 1
-                        drValidateErr.Description = String.Format(MsgReader.GetString("E09030160").ToString, "Header", "", "AccNo")
+                        drValidateErr.Description = String.Format(MsgReader.GetString("E09030160"), "Header", "", "AccNo")
                         drValidateErr.RecordNo = iSrcRowNum
                         _ValidationErrors.Add(drValidateErr)
                         _ErrorAtMandatoryField = True
@@ -738,7 +738,7 @@ Public Class MYGIROEmail
                         With drValidateErr
                             .ColumnName = "Value Date"
                             .ColumnOrdinalNo = _PreviewTable.Columns("Value Date").Ordinal + 1
-                            .Description = String.Format(MsgReader.GetString("E09030060").ToString, "Header", "", "Value Date", TblBankFields("Value Date").DateFormat)
+                            .Description = String.Format(MsgReader.GetString("E09030060"), "Header", "", "Value Date", TblBankFields("Value Date").DateFormat)
                             .RecordNo = iSrcRowNum
                         End With
                         _ValidationErrors.Add(drValidateErr)
@@ -757,7 +757,7 @@ Public Class MYGIROEmail
                                 drValidateErr = New FileFormatError
                                 drValidateErr.ColumnName = "Value Date"
                                 drValidateErr.ColumnOrdinalNo = _PreviewTable.Columns("Value Date").Ordinal + 1
-                                drValidateErr.Description = String.Format(MsgReader.GetString("E09030071").ToString, "Header", "", "Value Date")
+                                drValidateErr.Description = String.Format(MsgReader.GetString("E09030071"), "Header", "", "Value Date")
                                 drValidateErr.RecordNo = iSrcRowNum
                                 _ValidationErrors.Add(drValidateErr)
                                 _ErrorAtMandatoryField = True
@@ -767,7 +767,7 @@ Public Class MYGIROEmail
                                 drValidateErr = New FileFormatError
                                 drValidateErr.ColumnName = "Value Date"
                                 drValidateErr.ColumnOrdinalNo = _PreviewTable.Columns("Value Date").Ordinal + 1
-                                drValidateErr.Description = String.Format(MsgReader.GetString("E09020030").ToString, "Header", "", "Value Date")
+                                drValidateErr.Description = String.Format(MsgReader.GetString("E09020030"), "Header", "", "Value Date")
                                 drValidateErr.RecordNo = iSrcRowNum
                                 _ValidationErrors.Add(drValidateErr)
                                 _ErrorAtMandatoryField = True
@@ -786,7 +786,7 @@ Public Class MYGIROEmail
                         With drValidateErr
                             .ColumnName = "GrandAmt"
                             .ColumnOrdinalNo = _PreviewTable.Columns("GrandAmt").Ordinal + 1
-                            .Description = String.Format(MsgReader.GetString("E09030110").ToString, "Header", "", "GrandAmt", "0")
+                            .Description = String.Format(MsgReader.GetString("E09030110"), "Header", "", "GrandAmt", "0")
                             .RecordNo = iSrcRowNum
                         End With
                         _ValidationErrors.Add(drValidateErr)
@@ -808,7 +808,7 @@ Public Class MYGIROEmail
                         With drValidateErr
                             .ColumnName = "Record Type (D)"
                             .ColumnOrdinalNo = _PreviewTable.Columns("Record Type (D)").Ordinal + 1
-                            .Description = String.Format(MsgReader.GetString("E09030140").ToString, "Record", "", "Record Type (D)", Record_Type_D)
+                            .Description = String.Format(MsgReader.GetString("E09030140"), "Record", "", "Record Type (D)", Record_Type_D)
                             .RecordNo = iSrcRowNum + 1
                         End With
                         _ValidationErrors.Add(drValidateErr)
@@ -834,7 +834,7 @@ Public Class MYGIROEmail
                         drValidateErr = New FileFormatError
                         drValidateErr.ColumnName = "Paymode"
                         drValidateErr.ColumnOrdinalNo = _PreviewTable.Columns("Paymode").Ordinal + 1
-                        drValidateErr.Description = String.Format(MsgReader.GetString("E09030100").ToString, "Record", iSrcRowNum + 1, "Paymode")
+                        drValidateErr.Description = String.Format(MsgReader.GetString("E09030100"), "Record", iSrcRowNum + 1, "Paymode")
                         drValidateErr.RecordNo = iSrcRowNum + 1
                         _ValidationErrors.Add(drValidateErr)
                         _ErrorAtMandatoryField = True
@@ -864,7 +864,7 @@ Public Class MYGIROEmail
                         drValidateErr = New FileFormatError
                         drValidateErr.ColumnName = "Segment Code"
                         drValidateErr.ColumnOrdinalNo = _PreviewTable.Columns("Segment Code").Ordinal + 1
-                        drValidateErr.Description = String.Format(MsgReader.GetString("E09030100").ToString, "Record", iSrcRowNum + 1, "Segment Code")
+                        drValidateErr.Description = String.Format(MsgReader.GetString("E09030100"), "Record", iSrcRowNum + 1, "Segment Code")
                         drValidateErr.RecordNo = iSrcRowNum + 1
                         _ValidationErrors.Add(drValidateErr)
                         _ErrorAtMandatoryField = True
@@ -879,7 +879,7 @@ Public Class MYGIROEmail
                         drValidateErr = New FileFormatError
                         drValidateErr.ColumnName = "Beneficiary Bank"
                         drValidateErr.ColumnOrdinalNo = _PreviewTable.Columns("Beneficiary Bank").Ordinal + 1
-                        drValidateErr.Description = String.Format(MsgReader.GetString("E09030020").ToString, "Record", iSrcRowNum + 1, "Beneficiary Bank")
+                        drValidateErr.Description = String.Format(MsgReader.GetString("E09030020"), "Record", iSrcRowNum + 1, "Beneficiary Bank")
                         drValidateErr.RecordNo = iSrcRowNum + 1
                         _ValidationErrors.Add(drValidateErr)
                         _ErrorAtMandatoryField = True
@@ -891,7 +891,7 @@ Public Class MYGIROEmail
                         drValidateErr = New FileFormatError
                         drValidateErr.ColumnName = "Beneficiary Bank"
                         drValidateErr.ColumnOrdinalNo = _PreviewTable.Columns("Beneficiary Bank").Ordinal + 1
-                        drValidateErr.Description = String.Format(MsgReader.GetString("E09030160").ToString, "Record", iSrcRowNum + 1, "Beneficiary Bank")
+                        drValidateErr.Description = String.Format(MsgReader.GetString("E09030160"), "Record", iSrcRowNum + 1, "Beneficiary Bank")
                         drValidateErr.RecordNo = iSrcRowNum + 1
                         _ValidationErrors.Add(drValidateErr)
                         _ErrorAtMandatoryField = True
@@ -919,7 +919,7 @@ Public Class MYGIROEmail
                         drValidateErr = New FileFormatError
                         drValidateErr.ColumnName = "Beneficiary Bank"
                         drValidateErr.ColumnOrdinalNo = _PreviewTable.Columns("Beneficiary Bank").Ordinal + 1
-                        drValidateErr.Description = String.Format(MsgReader.GetString("E09050030").ToString & " Please contact the bank.", "Record", iSrcRowNum + 1, "Beneficiary Bank")
+                        drValidateErr.Description = String.Format(MsgReader.GetString("E09050030") & " Please contact the bank.", "Record", iSrcRowNum + 1, "Beneficiary Bank")
                         drValidateErr.RecordNo = iSrcRowNum + 1
                         _ValidationErrors.Add(drValidateErr)
                         _ErrorAtMandatoryField = True
@@ -935,7 +935,7 @@ Public Class MYGIROEmail
                     drValidateErr = New FileFormatError
                     drValidateErr.ColumnName = "Beneficiary Account Number"
                     drValidateErr.ColumnOrdinalNo = _PreviewTable.Columns("Beneficiary Account Number").Ordinal + 1
-                    drValidateErr.Description = String.Format(MsgReader.GetString("E09020100").ToString, "Record", iSrcRowNum + 1, "Beneficiary Account Number")
+                    drValidateErr.Description = String.Format(MsgReader.GetString("E09020100"), "Record", iSrcRowNum + 1, "Beneficiary Account Number")
                     drValidateErr.RecordNo = iSrcRowNum + 1
                     _ValidationErrors.Add(drValidateErr)
                     _ErrorAtMandatoryField = True
@@ -957,7 +957,7 @@ Public Class MYGIROEmail
                         With drValidateErr
                             .ColumnName = "Payment Amount"
                             .ColumnOrdinalNo = _PreviewTable.Columns("Payment Amount").Ordinal + 1
-                            .Description = String.Format(MsgReader.GetString("E09030110").ToString, "Record", iSrcRowNum + 1, "Payment Amount", "0")
+                            .Description = String.Format(MsgReader.GetString("E09030110"), "Record", iSrcRowNum + 1, "Payment Amount", "0")
                             .RecordNo = iSrcRowNum + 1
                         End With
                         _ValidationErrors.Add(drValidateErr)
@@ -1070,7 +1070,7 @@ Public Class MYGIROEmail
                         With drValidateErr
                             .ColumnName = "Record Type (A)"
                             .ColumnOrdinalNo = _PreviewTable.Columns("Record Type (A)").Ordinal + 1
-                            .Description = String.Format(MsgReader.GetString("E09030140").ToString, "Record", "", "Record Type (A)", Record_Type_A)
+                            .Description = String.Format(MsgReader.GetString("E09030140"), "Record", "", "Record Type (A)", Record_Type_A)
                             .RecordNo = iSrcRowNum + 1
                         End With
                         _ValidationErrors.Add(drValidateErr)
@@ -1083,7 +1083,7 @@ Public Class MYGIROEmail
                     drValidateErr = New FileFormatError
                     drValidateErr.ColumnName = "New IC No"
                     drValidateErr.ColumnOrdinalNo = _PreviewTable.Columns("New IC No").Ordinal + 1
-                    drValidateErr.Description = String.Format(MsgReader.GetString("E09030020").ToString, "Record", iSrcRowNum + 1, "New IC No")
+                    drValidateErr.Description = String.Format(MsgReader.GetString("E09030020"), "Record", iSrcRowNum + 1, "New IC No")
                     drValidateErr.RecordNo = iSrcRowNum + 1
                     _ValidationErrors.Add(drValidateErr)
                     _ErrorAtMandatoryField = True
@@ -1097,7 +1097,7 @@ Public Class MYGIROEmail
                     With drValidateErr
                         .ColumnName = "New IC No"
                         .ColumnOrdinalNo = _PreviewTable.Columns("New IC No").Ordinal + 1
-                        .Description = String.Format(MsgReader.GetString("E10000078").ToString, "Record", iSrcRowNum + 1, "New IC No", "12")
+                        .Description = String.Format(MsgReader.GetString("E10000078"), "Record", iSrcRowNum + 1, "New IC No", "12")
                         .RecordNo = iSrcRowNum + 1
                     End With
                     _ValidationErrors.Add(drValidateErr)
@@ -1110,7 +1110,7 @@ Public Class MYGIROEmail
                     drValidateErr = New FileFormatError
                     drValidateErr.ColumnName = "Old IC No"
                     drValidateErr.ColumnOrdinalNo = _PreviewTable.Columns("Old IC No").Ordinal + 1
-                    drValidateErr.Description = String.Format(MsgReader.GetString("E09060020").ToString, "Record", iSrcRowNum + 1, "Old IC No")
+                    drValidateErr.Description = String.Format(MsgReader.GetString("E09060020"), "Record", iSrcRowNum + 1, "Old IC No")
                     drValidateErr.RecordNo = iSrcRowNum + 1
                     _ValidationErrors.Add(drValidateErr)
                     _ErrorAtMandatoryField = True
@@ -1120,7 +1120,7 @@ Public Class MYGIROEmail
                     drValidateErr = New FileFormatError
                     drValidateErr.ColumnName = "Business Number"
                     drValidateErr.ColumnOrdinalNo = _PreviewTable.Columns("Business Number").Ordinal + 1
-                    drValidateErr.Description = String.Format(MsgReader.GetString("E09060020").ToString, "Record", iSrcRowNum + 1, "Business Number")
+                    drValidateErr.Description = String.Format(MsgReader.GetString("E09060020"), "Record", iSrcRowNum + 1, "Business Number")
                     drValidateErr.RecordNo = iSrcRowNum + 1
                     _ValidationErrors.Add(drValidateErr)
                     _ErrorAtMandatoryField = True
@@ -1136,7 +1136,7 @@ Public Class MYGIROEmail
                         drValidateErr = New FileFormatError
                         drValidateErr.ColumnName = "Batch Date"
                         drValidateErr.ColumnOrdinalNo = _PreviewTable.Columns("Batch Date").Ordinal + 1
-                        drValidateErr.Description = String.Format(MsgReader.GetString("E09030200").ToString, "Record", iSrcRowNum + 1, "Batch Date")
+                        drValidateErr.Description = String.Format(MsgReader.GetString("E09030200"), "Record", iSrcRowNum + 1, "Batch Date")
                         drValidateErr.RecordNo = iSrcRowNum + 1
 
                         _ValidationErrors.Add(drValidateErr)
@@ -1150,7 +1150,7 @@ Public Class MYGIROEmail
                             With drValidateErr
                                 .ColumnName = "Batch Date"
                                 .ColumnOrdinalNo = _PreviewTable.Columns("Batch Date").Ordinal + 1
-                                .Description = String.Format(MsgReader.GetString("E09030060").ToString, "Record", "", "Batch Date", batchDateFormat)
+                                .Description = String.Format(MsgReader.GetString("E09030060"), "Record", "", "Batch Date", batchDateFormat)
                                 .RecordNo = iSrcRowNum + 1
                             End With
                             _ValidationErrors.Add(drValidateErr)
@@ -1162,7 +1162,7 @@ Public Class MYGIROEmail
                         drValidateErr = New FileFormatError
                         drValidateErr.ColumnName = "EPF Member ID"
                         drValidateErr.ColumnOrdinalNo = _PreviewTable.Columns("EPF Member ID").Ordinal + 1
-                        drValidateErr.Description = String.Format(MsgReader.GetString("E09030200").ToString, "Record", iSrcRowNum + 1, "EPF Member ID")
+                        drValidateErr.Description = String.Format(MsgReader.GetString("E09030200"), "Record", iSrcRowNum + 1, "EPF Member ID")
                         drValidateErr.RecordNo = iSrcRowNum + 1
                         _ValidationErrors.Add(drValidateErr)
                         _ErrorAtMandatoryField = True
@@ -1207,7 +1207,7 @@ Public Class MYGIROEmail
                     With drValidateErr
                         .ColumnName = "Police/Army ID/Passport"
                         .ColumnOrdinalNo = _PreviewTable.Columns("Police/Army ID/Passport").Ordinal + 1
-                        .Description = String.Format(MsgReader.GetString("E09060020").ToString, "Record", iSrcRowNum + 1, "Police/Army ID/Passport")
+                        .Description = String.Format(MsgReader.GetString("E09060020"), "Record", iSrcRowNum + 1, "Police/Army ID/Passport")
                         .RecordNo = iSrcRowNum + 1
                     End With
 
@@ -1235,7 +1235,7 @@ Public Class MYGIROEmail
                             ' Besides the pattern, an address with "@@" after its first
                             ' character is rejected.
                             If Not rxEmail.IsMatch(eaddress(iCustomerEmailIdx)) OrElse eaddress(iCustomerEmailIdx).IndexOf("@@") > 0 Then
-                                AddValidationError("Customer Email ID", _PreviewTable.Columns("Customer Email ID").Ordinal + 1, String.Format(MsgReader.GetString("E09030022").ToString, "Record", iSrcRowNum + 1, "Customer Email ID"), iSrcRowNum + 1, True)
+                                AddValidationError("Customer Email ID", _PreviewTable.Columns("Customer Email ID").Ordinal + 1, String.Format(MsgReader.GetString("E09030022"), "Record", iSrcRowNum + 1, "Customer Email ID"), iSrcRowNum + 1, True)
                                 Exit For
 
                             End If
@@ -1252,7 +1252,7 @@ Public Class MYGIROEmail
                     Else
                         dr("Customer Email ID") = LTrim(RTrim(dr("Customer Email ID").ToString))
                         If Not rxEmail.IsMatch(dr("Customer Email ID").ToString) OrElse dr("Customer Email ID").ToString.IndexOf("@@") > 0 Then
-                            AddValidationError("Customer Email ID", _PreviewTable.Columns("Customer Email ID").Ordinal + 1, String.Format(MsgReader.GetString("E09030022").ToString, "Record", iSrcRowNum + 1, "Customer Email ID"), iSrcRowNum + 1, True)
+                            AddValidationError("Customer Email ID", _PreviewTable.Columns("Customer Email ID").Ordinal + 1, String.Format(MsgReader.GetString("E09030022"), "Record", iSrcRowNum + 1, "Customer Email ID"), iSrcRowNum + 1, True)
                         End If
 
                     End If
@@ -1272,7 +1272,7 @@ Public Class MYGIROEmail
                             eaddress(iPayeeEmailIdx) = LTrim(RTrim(eaddress(iPayeeEmailIdx)))
 
                             If Not rxEmail.IsMatch(eaddress(iPayeeEmailIdx)) OrElse eaddress(iPayeeEmailIdx).IndexOf("@@") > 0 Then
-                                AddValidationError("Payee Email ID", _PreviewTable.Columns("Payee Email ID").Ordinal + 1, String.Format(MsgReader.GetString("E09030022").ToString, "Record", iSrcRowNum + 1, "Payee Email ID"), iSrcRowNum + 1, True)
+                                AddValidationError("Payee Email ID", _PreviewTable.Columns("Payee Email ID").Ordinal + 1, String.Format(MsgReader.GetString("E09030022"), "Record", iSrcRowNum + 1, "Payee Email ID"), iSrcRowNum + 1, True)
                                 Exit For
 
                             End If
@@ -1290,7 +1290,7 @@ Public Class MYGIROEmail
                         dr("Payee Email ID") = LTrim(RTrim(dr("Payee Email ID").ToString))
                         If Not rxEmail.IsMatch(dr("Payee Email ID").ToString) OrElse dr("Payee Email ID").ToString.IndexOf("@@") > 0 Then
 
-                            AddValidationError("Payee Email ID", _PreviewTable.Columns("Payee Email ID").Ordinal + 1, String.Format(MsgReader.GetString("E09030022").ToString, "Record", iSrcRowNum + 1, "Payee Email ID"), iSrcRowNum + 1, True)
+                            AddValidationError("Payee Email ID", _PreviewTable.Columns("Payee Email ID").Ordinal + 1, String.Format(MsgReader.GetString("E09030022"), "Record", iSrcRowNum + 1, "Payee Email ID"), iSrcRowNum + 1, True)
 
                         End If
 
@@ -1308,7 +1308,7 @@ Public Class MYGIROEmail
                         With drValidateErr
                             .ColumnName = "Invoice Date"
                             .ColumnOrdinalNo = _PreviewTable.Columns("Invoice Date").Ordinal + 1
-                            .Description = String.Format(MsgReader.GetString("E09030060").ToString, "Record", "", "Invoice Date", TblBankFields("Invoice Date").DateFormat)
+                            .Description = String.Format(MsgReader.GetString("E09030060"), "Record", "", "Invoice Date", TblBankFields("Invoice Date").DateFormat)
                             .RecordNo = iSrcRowNum + 1
                         End With
                         _ValidationErrors.Add(drValidateErr)
@@ -1321,7 +1321,7 @@ Public Class MYGIROEmail
                         With drValidateErr
                             .ColumnName = "Invoice Amount"
                             .ColumnOrdinalNo = _PreviewTable.Columns("Invoice Amount").Ordinal + 1
-                            .Description = String.Format(MsgReader.GetString("E09030200").ToString, "Record", iSrcRowNum + 1, "Invoice Amount", "0")
+                            .Description = String.Format(MsgReader.GetString("E09030200"), "Record", iSrcRowNum + 1, "Invoice Amount", "0")
                             .RecordNo = iSrcRowNum + 1
 
                         End With
@@ -1377,7 +1377,7 @@ Public Class MYGIROEmail
                             With drValidateErr
                                 .ColumnName = "Invoice Amount"
                                 .ColumnOrdinalNo = _PreviewTable.Columns("Invoice Amount").Ordinal + 1
-                                .Description = String.Format(MsgReader.GetString("E09030190").ToString, "Record", iSrcRowNum + 1, "Invoice Amount")
+                                .Description = String.Format(MsgReader.GetString("E09030190"), "Record", iSrcRowNum + 1, "Invoice Amount")
                                 .RecordNo = iSrcRowNum + 1
 
                             End With
@@ -2155,9 +2155,9 @@ Public Class MYGIROEmail
 
 
                 If dr("Payment Amount") Is Nothing Then
-                    Throw New MagicException(String.Format(MsgReader.GetString("E09030200").ToString, "Record ", iSrcRowNum + 1, "Payment Amount"))
+                    Throw New MagicException(String.Format(MsgReader.GetString("E09030200"), "Record ", iSrcRowNum + 1, "Payment Amount"))
                 ElseIf Not Decimal.TryParse(dr("Payment Amount").ToString, dotNumber) Then
-                    Throw New MagicException(String.Format(MsgReader.GetString("E09030190").ToString, "Record ", iSrcRowNum + 1, "Payment Amount"))
+                    Throw New MagicException(String.Format(MsgReader.GetString("E09030190"), "Record ", iSrcRowNum + 1, "Payment Amount"))
                 ElseIf dotNumber.ToString.IndexOf(".") > 0 Then
                     Throw New MagicException(String.Format("Record: {0} Field: '{1}' should not include decimal values.", iSrcRowNum + 1, "Payment Amount"))
                 End If
@@ -2165,7 +2165,7 @@ Public Class MYGIROEmail
 
                 If Not dr("Invoice Amount").ToString.Trim = "" Then
                     If Not Decimal.TryParse(dr("Invoice Amount").ToString, dotNumber) Then
-                        Throw New MagicException(String.Format(MsgReader.GetString("E09030190").ToString, "Record ", iSrcRowNum + 1, "Invoice Amount"))
+                        Throw New MagicException(String.Format(MsgReader.GetString("E09030190"), "Record ", iSrcRowNum + 1, "Invoice Amount"))
                     ElseIf dotNumber.ToString.IndexOf(".") > 0 Then
                         Throw New MagicException(String.Format("Record: {0} Field: '{1}' should not include decimal values.", iSrcRowNum + 1, "Invoice Amount"))
                     Else
