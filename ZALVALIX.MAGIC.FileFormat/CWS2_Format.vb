@@ -903,7 +903,7 @@ Public Class CWS2_Format
         Dim iRowcount As Integer = 0
         '--start setting file split
         Dim TotalFlag As Boolean = False
-        Dim iFileNo As Integer, iChkperFile As Integer, iStartFileNo As Integer, iEndFileNo As Integer, iCntRowSkip As Integer
+        Dim iFileNo As Integer, iChkperFile As Integer, iEndFileNo As Integer, iCntRowSkip As Integer
         Dim iFileStartRow As Integer = 0
 
         iFileNo = 1

@@ -1328,7 +1328,6 @@ Public Class MTSFormat
 
             Try
                 Dim dvPreview As Data.DataView
-                Dim dtPreView As DataTable
                 Dim sqlFilter As String
                 Dim counter As Integer
 

@@ -1382,7 +1382,6 @@ Public Class OMAKASEFormat
         Dim headerstring As String = String.Empty
         Dim currentrecord As String = String.Empty
         Dim seperator As String = String.Empty
-        Dim fieldvalue As String
         Dim i As Integer = 0
         Dim lastrecord As Integer = _PreviewTable.Rows.Count - 1
         Dim currentHeader As String = String.Empty
