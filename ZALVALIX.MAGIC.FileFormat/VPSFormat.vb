@@ -239,10 +239,10 @@ NextField:
     Protected Overrides Sub GenerateOutputFormat()
         ' These hold the whole trimmed default until Validate narrows each to its first
         ' comma-separated entry.
-        RECP_H = TblBankFields("RECP (H)").DefaultValue.ToString.Trim
-        PAY_TYPE = TblBankFields("PayType").DefaultValue.ToString.Trim
-        PAY_MODE = TblBankFields("PayMode").DefaultValue.ToString.Trim
-        RECP_T = TblBankFields("RECP (T)").DefaultValue.ToString.Trim
+        RECP_H = TblBankFields("RECP (H)").DefaultValue.Trim
+        PAY_TYPE = TblBankFields("PayType").DefaultValue.Trim
+        PAY_MODE = TblBankFields("PayMode").DefaultValue.Trim
+        RECP_T = TblBankFields("RECP (T)").DefaultValue.Trim
 
         Try
             Dim index As Integer = 0
