@@ -1477,12 +1477,12 @@ Public Class ucCommonTemplatePreview
     ''' </summary>
     Private Sub dgvPreview_EditingControlShowing(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewEditingControlShowingEventArgs) Handles dgvPreview.EditingControlShowing
         If Not e.Control.GetType Is GetType(DataGridViewComboEditingControl) Then Exit Sub
-        Dim err As DataGridViewComboEditingControl = CType(e.Control, DataGridViewComboEditingControl)
-        err.AddItems(getBankFieldDefaultValues(dgvPreview.Columns(dgvPreview.CurrentCell.ColumnIndex).Name), True)
-        If Not err.SelectedItemPersistent Is Nothing Then
-            For Each val As String In err.Items
-                If val.ToString.Equals(err.SelectedItemPersistent.ToString, StringComparison.InvariantCultureIgnoreCase) Then
-                    err.SelectedItem = val
+        Dim comboEditingControl As DataGridViewComboEditingControl = CType(e.Control, DataGridViewComboEditingControl)
+        comboEditingControl.AddItems(getBankFieldDefaultValues(dgvPreview.Columns(dgvPreview.CurrentCell.ColumnIndex).Name), True)
+        If Not comboEditingControl.SelectedItemPersistent Is Nothing Then
+            For Each val As String In comboEditingControl.Items
+                If val.ToString.Equals(comboEditingControl.SelectedItemPersistent.ToString, StringComparison.InvariantCultureIgnoreCase) Then
+                    comboEditingControl.SelectedItem = val
                     Exit For
                 End If
             Next
