@@ -981,13 +981,13 @@ Public Class frmExcel2DB
                     ' removes the trailing "$". For example, "'Bob''s Sheet$'" becomes "Bob's
                     ' Sheet".
                     If row("TABLE_NAME").ToString().StartsWith("'") Then
-                        row("TABLE_NAME") = CType(row("TABLE_NAME").ToString().Remove(0, 1), String)
+                        row("TABLE_NAME") = row("TABLE_NAME").ToString().Remove(0, 1)
                     End If
                     If row("TABLE_NAME").ToString().EndsWith("'") Then
-                        row("TABLE_NAME") = CType(row("TABLE_NAME").ToString().Remove(row("TABLE_NAME").ToString().Length - 1, 1), String)
+                        row("TABLE_NAME") = row("TABLE_NAME").ToString().Remove(row("TABLE_NAME").ToString().Length - 1, 1)
                     End If
-                    row("TABLE_NAME") = CType(row("TABLE_NAME").ToString().Replace("''", "'"), String)
-                    row("TABLE_NAME") = CType(row("TABLE_NAME").ToString().Remove(row("TABLE_NAME").ToString().Length - 1, 1), String)
+                    row("TABLE_NAME") = row("TABLE_NAME").ToString().Replace("''", "'")
+                    row("TABLE_NAME") = row("TABLE_NAME").ToString().Remove(row("TABLE_NAME").ToString().Length - 1, 1)
                     WorksheetComboBox.Items.Add(row("TABLE_NAME"))
                 End If
             Next

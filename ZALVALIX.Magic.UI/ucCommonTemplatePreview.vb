@@ -1435,16 +1435,16 @@ Public Class ucCommonTemplatePreview
                 IDIndicator = mCDE.IIndicator
             End Try
             If "P".Equals(dgvPreview(1, e.RowIndex).Value.ToString, StringComparison.InvariantCultureIgnoreCase) Then
-                e.Graphics.DrawString("P", dgvPreview.Font, Brushes.Black, CInt(e.RowBounds.X + 20), CInt(e.RowBounds.Location.Y + 4))
-                e.Graphics.DrawString((e.RowIndex + 1).ToString, dgvPreview.Font, Brushes.Black, CInt(e.RowBounds.X + 40), CInt(e.RowBounds.Location.Y + 4))
+                e.Graphics.DrawString("P", dgvPreview.Font, Brushes.Black, e.RowBounds.X + 20, e.RowBounds.Location.Y + 4)
+                e.Graphics.DrawString((e.RowIndex + 1).ToString, dgvPreview.Font, Brushes.Black, e.RowBounds.X + 40, e.RowBounds.Location.Y + 4)
             ElseIf "W".Equals(dgvPreview(14, e.RowIndex).Value.ToString, StringComparison.InvariantCultureIgnoreCase) Then
-                e.Graphics.DrawString("W", dgvPreview.Font, Brushes.Black, CInt(e.RowBounds.X + 20), CInt(e.RowBounds.Location.Y + 4))
-                e.Graphics.DrawString((e.RowIndex + 1).ToString, dgvPreview.Font, Brushes.Black, CInt(e.RowBounds.X + 40), CInt(e.RowBounds.Location.Y + 4))
+                e.Graphics.DrawString("W", dgvPreview.Font, Brushes.Black, e.RowBounds.X + 20, e.RowBounds.Location.Y + 4)
+                e.Graphics.DrawString((e.RowIndex + 1).ToString, dgvPreview.Font, Brushes.Black, e.RowBounds.X + 40, e.RowBounds.Location.Y + 4)
             ElseIf "I".Equals(dgvPreview(41, e.RowIndex).Value.ToString, StringComparison.InvariantCultureIgnoreCase) Then
-                e.Graphics.DrawString("I", dgvPreview.Font, Brushes.Black, CInt(e.RowBounds.X + 20), CInt(e.RowBounds.Location.Y + 4))
-                e.Graphics.DrawString((e.RowIndex + 1).ToString, dgvPreview.Font, Brushes.Black, CInt(e.RowBounds.X + 40), CInt(e.RowBounds.Location.Y + 4))
+                e.Graphics.DrawString("I", dgvPreview.Font, Brushes.Black, e.RowBounds.X + 20, e.RowBounds.Location.Y + 4)
+                e.Graphics.DrawString((e.RowIndex + 1).ToString, dgvPreview.Font, Brushes.Black, e.RowBounds.X + 40, e.RowBounds.Location.Y + 4)
             Else
-                e.Graphics.DrawString((e.RowIndex + 1).ToString, dgvPreview.Font, Brushes.Black, CInt(e.RowBounds.X + 20), CInt(e.RowBounds.Location.Y + 4))
+                e.Graphics.DrawString((e.RowIndex + 1).ToString, dgvPreview.Font, Brushes.Black, e.RowBounds.X + 20, e.RowBounds.Location.Y + 4)
             End If
         ElseIf _objMasterTemplateList.OutputFormat = OMAKASEFormat.OutputFormatString Then
             Try
@@ -1457,17 +1457,17 @@ Public Class ucCommonTemplatePreview
                 IDIndicator = mCDE.IIndicator
             End Try
             If "P".Equals(dgvPreview(13, e.RowIndex).Value.ToString, StringComparison.InvariantCultureIgnoreCase) Then
-                e.Graphics.DrawString("P", dgvPreview.Font, Brushes.Black, CInt(e.RowBounds.X + 20), CInt(e.RowBounds.Location.Y + 4))
-                e.Graphics.DrawString((e.RowIndex + 1).ToString, dgvPreview.Font, Brushes.Black, CInt(e.RowBounds.X + 40), CInt(e.RowBounds.Location.Y + 4))
+                e.Graphics.DrawString("P", dgvPreview.Font, Brushes.Black, e.RowBounds.X + 20, e.RowBounds.Location.Y + 4)
+                e.Graphics.DrawString((e.RowIndex + 1).ToString, dgvPreview.Font, Brushes.Black, e.RowBounds.X + 40, e.RowBounds.Location.Y + 4)
             ElseIf "I".Equals(dgvPreview(43, e.RowIndex).Value.ToString, StringComparison.InvariantCultureIgnoreCase) Then
-                e.Graphics.DrawString("I", dgvPreview.Font, Brushes.Black, CInt(e.RowBounds.X + 20), CInt(e.RowBounds.Location.Y + 4))
-                e.Graphics.DrawString((e.RowIndex + 1).ToString, dgvPreview.Font, Brushes.Black, CInt(e.RowBounds.X + 40), CInt(e.RowBounds.Location.Y + 4))
+                e.Graphics.DrawString("I", dgvPreview.Font, Brushes.Black, e.RowBounds.X + 20, e.RowBounds.Location.Y + 4)
+                e.Graphics.DrawString((e.RowIndex + 1).ToString, dgvPreview.Font, Brushes.Black, e.RowBounds.X + 40, e.RowBounds.Location.Y + 4)
             Else
-                e.Graphics.DrawString((e.RowIndex + 1).ToString, dgvPreview.Font, Brushes.Black, CInt(e.RowBounds.X + 20), CInt(e.RowBounds.Location.Y + 4))
+                e.Graphics.DrawString((e.RowIndex + 1).ToString, dgvPreview.Font, Brushes.Black, e.RowBounds.X + 20, e.RowBounds.Location.Y + 4)
 
             End If
         Else
-            e.Graphics.DrawString((e.RowIndex + 1).ToString, dgvPreview.Font, Brushes.Black, CInt(e.RowBounds.X + 20), CInt(e.RowBounds.Location.Y + 4))
+            e.Graphics.DrawString((e.RowIndex + 1).ToString, dgvPreview.Font, Brushes.Black, e.RowBounds.X + 20, e.RowBounds.Location.Y + 4)
         End If
     End Sub
 

@@ -297,7 +297,7 @@ Public Class ucMasterTemplateFixedDetail
                 swapRows(MasterTemplateFixedDetailCollectionDataGridView, mode.down)
                 ' Rows.Count - 1 excludes the new-row placeholder. With 5 data rows plus the
                 ' placeholder (6 rows), index 3 moves to 4, while index 4 stays because 5 = 5.
-                If CInt(.CurrentRow.Index + 1) <> (.Rows.Count - 1) Then
+                If .CurrentRow.Index + 1 <> (.Rows.Count - 1) Then
                     .CurrentCell = .Item(0, .CurrentRow.Index + 1)
                 End If
             End With
