@@ -211,8 +211,7 @@ Public Class frmMain
     End Sub
 
     Private Sub ExitToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExitToolStripMenuItem.Click
-        ' 32 is the question icon style, added to the OK/Cancel button set.
-        If MsgBox("Are you sure you want to exit?", 32 + vbOKCancel, "Exit") = vbOK Then
+        If MsgBox("Are you sure you want to exit?", vbQuestion + vbOKCancel, "Exit") = vbOK Then
             Log_Logout(frmLogin.GsUserName)
             If Application.OpenForms.Count > 2 Then
                 ' Indices 0 and 1 are taken to be the login form and this form, so only higher

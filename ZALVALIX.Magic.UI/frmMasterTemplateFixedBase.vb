@@ -12,7 +12,7 @@ Public Class frmMasterTemplateFixedBase
     Private Sub frmMasterTemplateFixedBase_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         ' Prompts only while the editor is open and not viewing. Yes or No lets the form close;
         ' any other answer cancels closing.
-        If ucMTFixedDetail1.Visible And ucMTFixedDetail1.RecordState <> "VIEW" Then
+        If ucMTFixedDetail1.Visible And ucMTFixedDetail1.RecordState <> MasterTemplateModule.RecordState.View Then
             Dim _response As DialogResult
             _response = ucMTFixedDetail1.ProcessDataDirtyConfirmation()
 

@@ -24,7 +24,7 @@ Public Class frmMasterTemplateNonFixedBase
     Private Sub frmMasterTemplateNonFixedBase_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         ' Prompts only while the editor is open and not viewing. Yes or No lets the form close;
         ' any other answer cancels closing.
-        If ucMTNonFixedDetail1.Visible And ucMTNonFixedDetail1.RecordState <> "VIEW" Then
+        If ucMTNonFixedDetail1.Visible And ucMTNonFixedDetail1.RecordState <> MasterTemplateModule.RecordState.View Then
             Dim _response As DialogResult
             _response = ucMTNonFixedDetail1.ProcessDataDirtyConfirmation()
 
