@@ -143,7 +143,6 @@ Module MasterTemplateModule
         Dim ser As New XmlSerializer(GetType(MasterTemplateList))
         Dim mtlc As New MasterTemplateListCollection
 
-        Dim mtsf As New MasterTemplateSharedFunction
         Try
             For Each s As String In Directory.GetFiles(MasterTemplateViewFolder, "*" & MasterTemplateFileExtension, SearchOption.AllDirectories)
               Try
@@ -177,18 +176,14 @@ Module MasterTemplateModule
 
     End Function
     Public Function LoadFixedMasterTemplate(ByVal TemplateFile As String) As MasterTemplateFixedDetailCollection
-        Dim mtfdc As New MasterTemplateFixedDetailCollection
         Dim mtf As New MasterTemplateFixed
         mtf = mtf.LoadFromFile2(TemplateFile)
-        mtfdc = mtf.MasterTemplateFixedDetailCollection
-        Return mtfdc
+        Return mtf.MasterTemplateFixedDetailCollection
     End Function
     Public Function LoadNonFixedMasterTemplate(ByVal TemplateFile As String) As MasterTemplateNonFixedDetailCollection
-        Dim mtndc As New MasterTemplateNonFixedDetailCollection
         Dim mtnf As New MasterTemplateNonFixed
         mtnf = mtnf.LoadFromFile2(TemplateFile)
-        mtndc = mtnf.MasterTemplateNonFixedDetailCollection
-        Return mtndc
+        Return mtnf.MasterTemplateNonFixedDetailCollection
     End Function
     ''' <summary>
     ''' Checks only the top folder, while the listing also searches subfolders. The extension is
