@@ -40,7 +40,6 @@ Public Class LookupReportItemList
     ''' </summary>
     Public Sub New(ByVal lookupData As LookupReportItem)
 
-        Dim strSQL As String = String.Empty
         Dim sqlConn As SqlCeConnection = Nothing
         Dim sqlCmdd As SqlCeCommand = Nothing
 
@@ -57,11 +56,9 @@ Public Class LookupReportItemList
                 Throw New MagicException(MsgReader.GetString("E00041002"))
             End If
 
-            strSQL = strConnectionString
-
 
             'Retrieve excel detail
-            sqlConn = New SqlCeConnection(strSQL)
+            sqlConn = New SqlCeConnection(strConnectionString)
             sqlConn.Open()
             Dim lookupItem As LookupReportItem
             ' The name is bracket-quoted with "]" doubled, so it stays one identifier. For
