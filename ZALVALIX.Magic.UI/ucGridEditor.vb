@@ -125,7 +125,6 @@ Public Class ucGridEditor
     ''' the names and puts it back only if it was removed earlier.
     ''' </summary>
     Private Sub FirstLineChange()
-        Dim editWorkShopDataTable1 As DataTable = editDataTable
         Dim editWorkShopDataTable As DataTable
         Dim IsFirstLine As New Boolean
         IsFirstLine = True
@@ -133,7 +132,7 @@ Public Class ucGridEditor
         ' after the check box is set.
         If notNeedToCheck = True Then Exit Sub
 
-        editWorkShopDataTable = editWorkShopDataTable1
+        editWorkShopDataTable = editDataTable
 
         Select Case IncludeFirstLineCheckBox.Checked
             Case True
