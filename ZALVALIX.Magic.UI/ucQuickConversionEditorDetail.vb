@@ -739,7 +739,7 @@ Public Class ucQuickConversionEditorDetail
     ''' </summary>
     Private Function IsSavable() As Boolean
         ' check empty values
-        Dim errMsg As String = ""
+        Dim fileName As String = ""
         Dim retVal As Boolean = True
 
         If txtQCLable.Text.Trim = String.Empty Then
@@ -755,8 +755,8 @@ Public Class ucQuickConversionEditorDetail
         End If
 
         If txtCommonTemplate.Text.Trim <> String.Empty Then        'check only when something inputed
-            errMsg = txtCommonTemplate.Text.Trim
-            If Not (errMsg.Substring(errMsg.Length - 4)).Equals(".mct") Then
+            fileName = txtCommonTemplate.Text.Trim
+            If Not (fileName.Substring(fileName.Length - 4)).Equals(".mct") Then
                 _validateErr = "Common template is not a valid file format."
                 txtCommonTemplate.Focus()
                 Return False
@@ -764,8 +764,8 @@ Public Class ucQuickConversionEditorDetail
         End If
 
         If txtDefinitionFile.Text.Trim <> String.Empty Then        'check only when something inputed
-            errMsg = txtDefinitionFile.Text.Trim
-            If Not (errMsg.Substring(errMsg.Length - 4)).Equals(".mdt") Then
+            fileName = txtDefinitionFile.Text.Trim
+            If Not (fileName.Substring(fileName.Length - 4)).Equals(".mdt") Then
                 _validateErr = "Definition file is not a valid file format."
                 txtDefinitionFile.Focus()
                 Return False
