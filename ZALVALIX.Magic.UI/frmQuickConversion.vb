@@ -200,8 +200,8 @@ Public Class frmQuickConversion
     ''' </summary>
     Private Function AssignValues() As Boolean
 
-        Dim outputFileSplitCharacter As String = String.Empty
-        Dim _GSMaster As String = String.Empty
+        Dim intermediateFile As String = String.Empty
+        Dim valueDate As String = String.Empty
 
         _objPreview.SourceFormat = HelperModule.TrimmedString(setup.SourceFormat)
         _objPreview.CommonTemplateName = HelperModule.TrimmedString(setup.CommonTemplateName)
@@ -210,11 +210,11 @@ Public Class frmQuickConversion
         _objPreview.UseValueDate = setup.ValueDateCheck
         '-----------------------------------------------
         If setup.ValueDateCheck Then
-            _GSMaster = ConversionModule.GetValueDate(setup.ValueDate, _objPreview.MasterTemplateName, _masterTemplateList.OutputFormat)
-            If _GSMaster = "RESET" Then
+            valueDate = ConversionModule.GetValueDate(setup.ValueDate, _objPreview.MasterTemplateName, _masterTemplateList.OutputFormat)
+            If valueDate = "RESET" Then
                 Return False
             Else
-                _objPreview.ValueDate = _GSMaster
+                _objPreview.ValueDate = valueDate
             End If
         End If
 
@@ -236,13 +236,13 @@ Public Class frmQuickConversion
             End If
             Dim _objUnstructured As New UnstructuredFileConverter.UnstructuredFileConverter
             _objUnstructured.DefinitionFile = _objPreview.DefinitionFile
-            outputFileSplitCharacter = My.Settings.IntermediateFile
+            intermediateFile = My.Settings.IntermediateFile
             If _objUnstructured.UnstructuredFileConverter(frmLogin.GsUserName, _objPreview.DefinitionFile, _
-                                                              _objPreview.SourceFileName, outputFileSplitCharacter, "D", _
+                                                              _objPreview.SourceFileName, intermediateFile, "D", _
                                                               ";", "{""}") = True Then
                 ' IntermediaryFileName is set only when the converter reports success. A failure
                 ' leaves it unset and shows nothing here.
-                _objPreview.IntermediaryFileName = outputFileSplitCharacter
+                _objPreview.IntermediaryFileName = intermediateFile
             End If
 
         End If
