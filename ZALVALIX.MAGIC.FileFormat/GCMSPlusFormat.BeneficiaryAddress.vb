@@ -172,7 +172,6 @@ Partial Public Class GCMSPlusFormat
             ' International payments with a BIC fall back to "A:" and the BIC when an IBAN flag is
             ' set or a part is blank, replacing whatever the branches above built.
             If BeneSWIFTBIC.ToString <> "" Then
-                'INC0117196
                 If IBANFlag <> 0 Then
                     BeneBankBranchAddress = "A:" + BeneSWIFTBIC.ToString
                 ElseIf IsCombine = True Then

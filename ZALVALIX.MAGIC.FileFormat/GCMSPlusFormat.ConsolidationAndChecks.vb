@@ -172,7 +172,7 @@ Partial Public Class GCMSPlusFormat
                             Case "TND", "KWD", "BHD", "OMR"
                                 drtmp("Remittance Amount") = Convert.ToDecimal(drtmp("Remittance Amount").ToString).ToString("###########0.000")
                             Case "TWD", "JPY", "KRW", "VND", "CLP"
-                                'OneFeeder Release 1.2 : CR_126 : Adding Currency Code CLP
+                                'OneFeeder Release 1.2 : Adding Currency Code CLP
                                 drtmp("Remittance Amount") = Convert.ToDecimal(drtmp("Remittance Amount").ToString).ToString("###########0")
                             Case Else
                                 drtmp("Remittance Amount") = Convert.ToDecimal(drtmp("Remittance Amount").ToString).ToString("###########0.00")
@@ -310,7 +310,7 @@ Partial Public Class GCMSPlusFormat
                                 SearchCurrency = "KRW" OrElse
                                 SearchCurrency = "VND" OrElse
                                 SearchCurrency = "CLP" Then
-                                'OneFeeder Release 1.2 : CR_126 : Adding Currency Code CLP
+                                'OneFeeder Release 1.2 : Adding Currency Code CLP
                                 If dr(field).ToString().Length > 14 Then
                                     errorMessage = New FileFormatError
 
@@ -646,7 +646,7 @@ Partial Public Class GCMSPlusFormat
                 BankAddress = ReplaceUnacceptedChar(BankAddress.ToString)
 
                 If BankName.ToString.Length >= 35 Then
-                    'Risk ID: 20537 - 122 – SWIFT | gCMS | GPP MEA | function | blank lines in the “Beneficiary Bank Name” of the output payment file
+                    'SWIFT | gCMS | GPP MEA | function | blank lines in the “Beneficiary Bank Name” of the output payment file
                     nearestSpace = BankName.ToString.Substring(0, 35)
                     If Not nearestSpace(34).Equals(" ") Then
                         index = nearestSpace.LastIndexOf(" ")
@@ -672,7 +672,7 @@ Partial Public Class GCMSPlusFormat
         Else
 
             If BankName.ToString.Length >= 35 Then
-                'Risk ID: 20537 - 122 – SWIFT | gCMS | GPP MEA | function | blank lines in the “Beneficiary Bank Name” of the output payment file
+                'SWIFT | gCMS | GPP MEA | function | blank lines in the “Beneficiary Bank Name” of the output payment file
                 nearestSpace = BankName.ToString.Substring(0, 35)
                 If Not nearestSpace(34).Equals(" ") Then
                     index = nearestSpace.LastIndexOf(" ")

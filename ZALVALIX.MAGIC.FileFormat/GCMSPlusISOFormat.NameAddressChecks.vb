@@ -81,7 +81,7 @@ Partial Public Class GCMSPlusISOFormat
         End If
 
         ''Scenaro1: Mandatories
-        ''Bene bank BIC/Bene bank name/bene bank country only for CB2, SG2B, and TH2B 'international transfer' (CR102003; CR186180)
+        ''Bene bank BIC/Bene bank name/bene bank country only for CB2, SG2B, and TH2B 'international transfer'
         If INTERNATIONAL OrElse (THAILAND AndAlso DOMESTIC) Then
 
             '' UD free format: 'CB2B-T010/CB2B-T013/CB2B-T027/TH2B-T010/TH2B-T014/TH2B-T028'
@@ -104,7 +104,7 @@ Partial Public Class GCMSPlusISOFormat
         End If
 
         ''Scenario2: Mandatories
-        ''Bene bank BIC/NCC/Bene bank name/bene bank country only for AU2B/NZ2B 'domestic transfer' (CR96792)
+        ''Bene bank BIC/NCC/Bene bank name/bene bank country only for AU2B/NZ2B 'domestic transfer'
         If NEW_ZEALAND OrElse AUSTRALIA Then
 
             '' UD free format: 'AU2B-T010/AU2B-T013/AU2B-T027/NZ2B-T010/NZ2B-T014/NZ2B-T028'
@@ -155,7 +155,7 @@ Partial Public Class GCMSPlusISOFormat
         End If
 
         ''Scenario4: Mandatories
-        ''Bene bank BIC/Bene bank name/bene bank country only for VN2B Domestic AND Book Transfer (CR96758)
+        ''Bene bank BIC/Bene bank name/bene bank country only for VN2B Domestic AND Book Transfer
 
         If VIETNAM Then
 
