@@ -82,7 +82,9 @@ End Module
 ''' thread while it is in use, from a WinForms timer that ticks inside their modal loop. It keeps
 ''' each one's message, its whole text and its form's name, and presses the button that the answer
 ''' function names for that text (or the next of the given answers, the last one repeating), else
-''' OK; an error window, or one without such a button, is closed.
+''' OK; an error window, or one without such a button, is closed. An exception inside a window's
+''' message is written out: Mono, with no handler, would end the open windows (Application.Exit),
+''' so that a late paint of a preview that the conversion closed would cancel the next dialog.
 ''' </summary>
 Friend Class ModalAnswerer
     Implements IDisposable
@@ -98,11 +100,17 @@ Friend Class ModalAnswerer
     Public Sub New(ByVal answer As Func(Of String, String))
         _answer = answer
         _timer.Start()
+        AddHandler Application.ThreadException, AddressOf WriteOut
     End Sub
 
     Public Sub New(ParamArray answers As String())
         _answers = answers
         _timer.Start()
+        AddHandler Application.ThreadException, AddressOf WriteOut
+    End Sub
+
+    Private Sub WriteOut(ByVal sender As Object, ByVal e As Threading.ThreadExceptionEventArgs)
+        Console.Error.WriteLine(e.Exception)
     End Sub
 
     Public Function SawText(ByVal part As String) As Boolean
@@ -144,6 +152,7 @@ Friend Class ModalAnswerer
     Public Sub Dispose() Implements IDisposable.Dispose
         _timer.Stop()
         _timer.Dispose()
+        RemoveHandler Application.ThreadException, AddressOf WriteOut
     End Sub
 
 End Class
