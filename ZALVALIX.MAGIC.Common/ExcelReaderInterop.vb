@@ -193,9 +193,9 @@ Public Class ExcelReaderInterop
                 If currSheet.UsedRange.Rows.Count > 1 Then
                     ' Widens the range to start at A1, which keeps rows above the used area.
                     ' Example: a used range A3:C10 has Row 3 and 8 rows, so the last row is 8+3-1
-                    ' = 10 and the range is A1:C10. The end letter comes from the used column
-                    ' count.
-                    xlRange = currSheet.Range("A1", GetColumnString(currSheet.UsedRange.Rows.Columns.Count) & (currSheet.UsedRange.Rows.Count + currSheet.UsedRange.Row - 1).ToString())
+                    ' = 10 and the range is A1:C10. The end column is found the same way from
+                    ' Column and the used column count.
+                    xlRange = currSheet.Range("A1", GetColumnString(currSheet.UsedRange.Rows.Columns.Count + currSheet.UsedRange.Column - 1) & (currSheet.UsedRange.Rows.Count + currSheet.UsedRange.Row - 1).ToString())
                 End If
 
                 Dim wkArr(,) As Object = CType(xlRange.Value(Excel.XlRangeValueDataType.xlRangeValueDefault), Object(,))

@@ -94,4 +94,14 @@ Public Class CommonTests
         Assert.True(payee.IsValid)
     End Sub
 
+    <Fact>
+    Public Sub CommonTemplateSheet_StartingRightOfColumnA_KeepsItsLastColumns()
+        Dim book As String = UnstructuredTests.FindDataFile("data", "common", "right-columns.xlsx")
+        Dim table As DataTable = ExcelReaderInterop.ExcelOpenSpreadsheets(book, "Payments", True)
+        ' The used area is B2:D3; the table runs from A1, so it has columns A to D.
+        Assert.Equal(4, table.Columns.Count)
+        Assert.Equal("Reference", table.Rows(1)(3))
+        Assert.Equal("R1", table.Rows(2)(3))
+    End Sub
+
 End Class
