@@ -307,8 +307,8 @@ Public Class ExcelReaderInterop
     End Function
 
     ''' <summary>
-    ''' Returns False when the file opens for read/write, and the stream is closed at once. Any
-    ''' failure, including a lock held by another process, is rethrown, so it never returns True.
+    ''' Returns False when the file opens for read/write, and the stream is closed at once. An I/O
+    ''' failure, such as a lock held by another process, returns True; others are rethrown.
     ''' </summary>
     Public Shared Function IsFileOpen(ByVal FileName As String)
         Dim fs As System.IO.FileStream = Nothing
@@ -316,8 +316,8 @@ Public Class ExcelReaderInterop
             ' Try to open the FileStream.
             fs = System.IO.File.Open(FileName, System.IO.FileMode.Open, System.IO.FileAccess.ReadWrite)
             Return False
-        Catch ex As Exception
-            Throw ex
+        Catch ex As System.IO.IOException
+            Return True
         Finally
             ' fs is Nothing if File.Open generated an exception.
             If Not fs Is Nothing Then

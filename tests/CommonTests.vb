@@ -104,4 +104,14 @@ Public Class CommonTests
         Assert.Equal("R1", table.Rows(2)(3))
     End Sub
 
+    <Fact>
+    Public Sub IsFileOpen_TellsWhetherAnotherHolderKeepsTheFileOpen()
+        Dim file As String = IO.Path.GetTempFileName()
+        Assert.False(ExcelReaderInterop.IsFileOpen(file))
+        Using held As New IO.FileStream(file, IO.FileMode.Open, IO.FileAccess.ReadWrite, IO.FileShare.None)
+            Assert.True(ExcelReaderInterop.IsFileOpen(file))
+        End Using
+        IO.File.Delete(file)
+    End Sub
+
 End Class
