@@ -317,6 +317,7 @@ End Sub
 
 Private Sub IEditableObject_CancelEdit() Implements System.ComponentModel.IEditableObject.CancelEdit
  If _bindingEdit Then
+_bindingEdit = False
 CancelEdit()
 ' Cancelling the edit of a new child removes it from its parent, which drops a row that
 ' was added through binding and then abandoned.
@@ -330,6 +331,7 @@ End Sub
 Private Sub IEditableObject_EndEdit() Implements System.ComponentModel.IEditableObject.EndEdit
  ' EndEdit without a matching BeginEdit is ignored.
  If _bindingEdit Then
+_bindingEdit = False
 ApplyEdit()
  End If
 End Sub
