@@ -389,7 +389,7 @@ Partial Public Class ucSwiftTemplate
     End Sub
 
     Private Sub dgvLookup_EditingControlShowing(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewEditingControlShowingEventArgs) Handles dgvLookup.EditingControlShowing
-        Dim bs As BindingSource = CType(dgvTranslator.DataSource, BindingSource)
+        Dim bs As BindingSource = CType(dgvLookup.DataSource, BindingSource)
         If bs.Position < 0 Then Return
 
         ' Only the lookup key and lookup value columns get a filled combo.

@@ -537,6 +537,45 @@ Public Class TemplateScreenTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub SwiftTemplate_LookupKeyListsTheTableColumnsWithNoTranslation()
+        Dim master As String = MakeMasterTemplate("CWS", "Transaction Reference", "Amount")
+        Dim mt As String = Path.Combine(Root, Unique("sample") & ".txt")
+        File.WriteAllLines(mt, {":20:REF0001", ":32A:091231USD1000,00", "-"})
+        ' The lookup database the Utility menu's import makes.
+        frmExcel2DB.GetSampleRow("Table1")
+        Using answers As New ModalAnswerer(Function(t) "Yes")
+            Dim frm = OpenForm(Of frmSwiftTemplate)()
+            Try
+                Dim detail As Control = Find(Of Control)(frm, "UcSwiftTemplate1")
+                Click(Find(Of Control)(frm, "UcSwiftView1"), "btnNew")
+                ChooseMaster(detail, "cboOutputTemplate", master)
+                DropFile(detail, "txtSourceFileName_DragDrop", Find(Of TextBox)(detail, "txtSourceFileName"), mt)
+                Click(detail, "btnSeparate")
+                Assert.Equal(0, Find(Of DataGridView)(detail, "dgvTranslator").Rows.Cast(Of DataGridViewRow).Count(Function(r) Not r.IsNewRow))
+
+                ' Lookup tab: bank field and table picked in the new row, then the lookup key opened.
+                Find(Of TabControl)(detail, "tabDetail").SelectedIndex = 3
+                Application.DoEvents()
+                Dim grid As DataGridView = Find(Of DataGridView)(detail, "dgvLookup")
+                grid.Focus()
+                For Each picked As Tuple(Of Integer, String) In {Tuple.Create(1, "Amount"), Tuple.Create(3, "Table1")}
+                    grid.CurrentCell = grid(picked.Item1, 0)
+                    grid.BeginEdit(True)
+                    Dim combo As ComboBox = CType(grid.EditingControl, ComboBox)
+                    combo.SelectedIndex = combo.FindStringExact(picked.Item2)
+                    grid.EndEdit()
+                Next
+                grid.CurrentCell = grid(4, 0)
+                grid.BeginEdit(True)
+                Assert.Contains("C01-", CType(grid.EditingControl, ComboBox).Items.Cast(Of Object).Select(Function(o) CStr(o).Substring(0, 4)))
+                grid.CancelEdit()
+            Finally
+                frm.Dispose()
+            End Try
+        End Using
+    End Sub
+
 #End Region
 
 #Region "Text common templates"
