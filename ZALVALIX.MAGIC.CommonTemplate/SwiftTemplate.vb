@@ -2186,13 +2186,13 @@ Imports System.Runtime.InteropServices
                     ' Each set field adds an equality clause after "1=1". The helpers escape
                     ' the column name and the single quotes in the value, so odd names and
                     ' apostrophes still give a valid filter.
-                    strQueryString = String.Format(" {0} AND {1}='{2}'", strQueryString, HelperModule.EscapeSpecialCharsForColumnName(DuplicateTxnRef1), HelperModule.EscapeSingleQuote(CStr(_SourceData.Rows(j)(DuplicateTxnRef1))))
+                    strQueryString = String.Format(" {0} AND {1}='{2}'", strQueryString, HelperModule.EscapeSpecialCharsForColumnName(DuplicateTxnRef1), HelperModule.EscapeSingleQuote(_SourceData.Rows(j)(DuplicateTxnRef1).ToString))
                 End If
                 If DuplicateTxnRef2 <> "" Then
-                    strQueryString = String.Format(" {0} AND {1}='{2}'", strQueryString, HelperModule.EscapeSpecialCharsForColumnName(DuplicateTxnRef2), HelperModule.EscapeSingleQuote(CStr(_SourceData.Rows(j)(DuplicateTxnRef2))))
+                    strQueryString = String.Format(" {0} AND {1}='{2}'", strQueryString, HelperModule.EscapeSpecialCharsForColumnName(DuplicateTxnRef2), HelperModule.EscapeSingleQuote(_SourceData.Rows(j)(DuplicateTxnRef2).ToString))
                 End If
                 If DuplicateTxnRef3 <> "" Then
-                    strQueryString = String.Format(" {0} AND {1}='{2}'", strQueryString, HelperModule.EscapeSpecialCharsForColumnName(DuplicateTxnRef3), HelperModule.EscapeSingleQuote(CStr(_SourceData.Rows(j)(DuplicateTxnRef3))))
+                    strQueryString = String.Format(" {0} AND {1}='{2}'", strQueryString, HelperModule.EscapeSpecialCharsForColumnName(DuplicateTxnRef3), HelperModule.EscapeSingleQuote(_SourceData.Rows(j)(DuplicateTxnRef3).ToString))
                 End If
 
                 ' DefaultView is shared, and its filter is cleared after each row so the next

@@ -181,6 +181,23 @@ Public Class TemplateTests
     End Sub
 
     <Fact>
+    Public Sub SwiftTemplate_PreviewChecksDuplicatesWhenAMessageLacksTheReferenceTag()
+        Dim source As String = Path.Combine(_folder, "mt.txt")
+        Dim template As New SwiftTemplate
+        template.MapSourceFields.Add(NewSourceField("20-1", ""))
+        template.MapSourceFields.Add(NewSourceField("21-1", ""))
+        template.DuplicateTxnRef1 = "21-1"
+        ' The second message has no :21:, so its reference is empty.
+        File.WriteAllText(source, String.Join(vbCrLf, {":20:A", ":21:R1", "-", ":20:B", "-", ":20:C", ":21:R2", "-"}) & vbCrLf)
+        template.PrepareForPreview("", source)
+        Assert.Equal(3, template.SourceData.Rows.Count)
+
+        File.WriteAllText(source, String.Join(vbCrLf, {":20:A", ":21:R1", "-", ":20:B", "-", ":20:C", ":21:R1", "-"}) & vbCrLf)
+        Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Sub() template.PrepareForPreview("", source))
+        Assert.Contains("Reference Field", ex.Message)
+    End Sub
+
+    <Fact>
     Public Sub CommonTemplate_BankFieldsAreRefreshedFromItsMasterOnLoad()
         SaveFixedMaster("Fixed Two", "Amount", "Consolidate Field")
         Dim template As New CommonTemplateTextDetail
