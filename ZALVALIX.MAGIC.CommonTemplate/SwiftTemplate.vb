@@ -2374,7 +2374,7 @@ Imports System.Runtime.InteropServices
                     Select Case rowFilterRow.FilterType
                         Case "Numeric"
                             Dim strValue As String
-                            strValue = dt_Row(rowFilterRow.FilterField & "_0")
+                            strValue = dt_Row(rowFilterRow.FilterField & "_0").ToString
                             Dim dValue As Decimal = 0
                             ' Values that do not parse under the swapped culture become DBNull
                             ' in the typed column.
@@ -2385,7 +2385,7 @@ Imports System.Runtime.InteropServices
                             End If
                         Case "Date"
                             Dim strValue As String
-                            strValue = dt_Row(rowFilterRow.FilterField & "_0")
+                            strValue = dt_Row(rowFilterRow.FilterField & "_0").ToString
                             Dim dValue As DateTime = DateTime.MinValue
                             If DateTime.TryParse(strValue, dValue) = True Then
                                 dt_Row(rowFilterRow.FilterField) = Convert.ToDateTime(dt_Row(rowFilterRow.FilterField & "_0"))

@@ -181,18 +181,28 @@ Public Class TemplateTests
     End Sub
 
     <Fact>
-    Public Sub SwiftTemplate_PreviewChecksDuplicatesWhenAMessageLacksTheReferenceTag()
+    Public Sub SwiftTemplate_PreviewFiltersAndChecksDuplicatesWhenAMessageLacksTheTag()
         Dim source As String = Path.Combine(_folder, "mt.txt")
         Dim template As New SwiftTemplate
         template.MapSourceFields.Add(NewSourceField("20-1", ""))
         template.MapSourceFields.Add(NewSourceField("21-1", ""))
         template.DuplicateTxnRef1 = "21-1"
+        template.DecimalSeparator = "."
+        template.DateType = "YYMMDD"
         ' The second message has no :21:, so its reference is empty.
-        File.WriteAllText(source, String.Join(vbCrLf, {":20:A", ":21:R1", "-", ":20:B", "-", ":20:C", ":21:R2", "-"}) & vbCrLf)
+        File.WriteAllText(source, String.Join(vbCrLf, {":20:A", ":21:11", "-", ":20:B", "-", ":20:C", ":21:12", "-"}) & vbCrLf)
         template.PrepareForPreview("", source)
         Assert.Equal(3, template.SourceData.Rows.Count)
 
-        File.WriteAllText(source, String.Join(vbCrLf, {":20:A", ":21:R1", "-", ":20:B", "-", ":20:C", ":21:R1", "-"}) & vbCrLf)
+        ' A numeric filter on that tag leaves the message out.
+        Dim filter As New RowFilter
+        filter.FilterField = "21-1" : filter.FilterType = "Numeric" : filter.FilterOperator = ">" : filter.FilterValue = "11"
+        template.Filters.Add(filter)
+        template.PrepareForPreview("", source)
+        Assert.Equal("C", template.SourceData.Rows.Cast(Of DataRow).Single()("20-1"))
+        template.Filters.Clear()
+
+        File.WriteAllText(source, String.Join(vbCrLf, {":20:A", ":21:11", "-", ":20:B", "-", ":20:C", ":21:11", "-"}) & vbCrLf)
         Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Sub() template.PrepareForPreview("", source))
         Assert.Contains("Reference Field", ex.Message)
     End Sub
