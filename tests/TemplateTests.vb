@@ -200,6 +200,11 @@ Public Class TemplateTests
         template.Filters.Add(filter)
         template.PrepareForPreview("", source)
         Assert.Equal("C", template.SourceData.Rows.Cast(Of DataRow).Single()("20-1"))
+        ' Without its value the filter is refused, and the thread's culture is left as it was.
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        filter.FilterValue = ""
+        Assert.ThrowsAny(Of Exception)(Sub() template.PrepareForPreview("", source))
+        Assert.Same(culture, Threading.Thread.CurrentThread.CurrentCulture)
         template.Filters.Clear()
 
         File.WriteAllText(source, String.Join(vbCrLf, {":20:A", ":21:11", "-", ":20:B", "-", ":20:C", ":21:11", "-"}) & vbCrLf)
