@@ -96,8 +96,8 @@ Partial Public Class ucCommonTemplateExcelDetail
                         Next
                     End If
 
-                    'Check translator sttings if it is not blank/null
-                    If _dataModel.TranslatorSettings.Count > 0 Then
+                    'Check lookup settings if it is not blank/null
+                    If _dataModel.LookupSettings.Count > 0 Then
                         For Each objLookupSetting As CommonTemplate.LookupSetting In _dataModel.LookupSettings
                             If objLookupSetting.SourceFieldName.Trim.ToUpper = sourceField.SourceFieldName.Trim.ToUpper Then
                                 isNotInRowOrder = True
