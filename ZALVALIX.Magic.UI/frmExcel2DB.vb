@@ -548,8 +548,6 @@ Public Class frmExcel2DB
                 Return
             Else
                 ' Delete data records in the database table (if any)
-                Call DeleteTableData()
-
                 sqlceCmd.Transaction = sqlceTrans
 
                 sqlceCmd.CommandText = "DELETE from " & strTableName

@@ -38,6 +38,10 @@ Public Class UtilityTests
     ''' form, the sheet, columns and table chosen, and Transfer pressed.
     ''' </summary>
     Private Shared Function Import(ByVal sheet As String, ByVal endColumn As String, ByVal table As String, ParamArray answers As String()) As List(Of String)
+        Return ImportFromRow("2", sheet, endColumn, table, answers)
+    End Function
+
+    Private Shared Function ImportFromRow(ByVal startRow As String, ByVal sheet As String, ByVal endColumn As String, ByVal table As String, ParamArray answers As String()) As List(Of String)
         Using form As New frmExcel2DB, box As New ModalAnswerer(answers)
             form.Show()
             Dim drop As New DataObject(DataFormats.FileDrop, New String() {Workbook})
@@ -45,7 +49,7 @@ Public Class UtilityTests
             UiStart.Find(Of ComboBox)(form, "WorksheetComboBox").SelectedItem = sheet
             UiStart.Find(Of TextBox)(form, "StartColTextBox").Text = "A"
             UiStart.Find(Of TextBox)(form, "EndColTextBox").Text = endColumn
-            UiStart.Find(Of TextBox)(form, "TransStartRowTextBox").Text = "2"
+            UiStart.Find(Of TextBox)(form, "TransStartRowTextBox").Text = startRow
             UiStart.Find(Of ComboBox)(form, "ToTableComboBox").SelectedItem = table
             UiStart.Run(form, "btnTransfer_Click", Nothing, EventArgs.Empty)
             form.Close()
@@ -74,6 +78,27 @@ Public Class UtilityTests
         ' A table that holds rows is overwritten only when the user agrees.
         Assert.Equal({"The selected table: 'Table2' has some data existed. Do you want to overwrite them?"}, Import("Banks", "C", "Table2", "No"))
         Assert.Equal("Two", Query(" SELECT [C02] FROM [Table2] WHERE [C01] = 'K2' "))
+    End Sub
+
+    ''' <summary>
+    ''' C02 of the table takes at most 10 characters from now on, as a narrower column would.
+    ''' </summary>
+    Private Shared Sub NarrowC02(ByVal table As String)
+        Query(String.Format("CREATE TRIGGER {0}NarrowC02 BEFORE INSERT ON {0} WHEN length(NEW.C02) > 10 BEGIN SELECT RAISE(ABORT, 'C02 takes at most 10 characters'); END", table))
+    End Sub
+
+    <Fact>
+    Public Sub AnOverwriteWhoseInsertFailsKeepsTheRowsThatWereThere()
+        Assert.Equal("Import has been completed successfully!", Import("Codes", "B", "Singapore", "Yes", "OK").Last())
+        NarrowC02("Singapore")
+        Try
+            ' "Second Bank", on the second row, is one character too long.
+            Assert.Contains("at most 10 characters", Import("Banks", "C", "Singapore", "Yes", "OK").Last())
+        Finally
+            Query("DROP TRIGGER SingaporeNarrowC02")
+        End Try
+        Assert.Equal("2", Query("SELECT COUNT(*) FROM Singapore"))
+        Assert.Equal("Two", Query(" SELECT [C02] FROM [Singapore] WHERE [C01] = 'K2' "))
     End Sub
 
     <Fact>
