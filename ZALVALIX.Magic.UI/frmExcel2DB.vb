@@ -526,11 +526,12 @@ Public Class frmExcel2DB
             ' Answering No returns with the table untouched. The truncation itself is applied to
             ' every row at insert time, further down.
             For varColumn = 0 To _workSheetDataTable.Columns.Count - 1
-                If _workSheetDataTable.Rows(varRow)(varColumn).ToString().Length > 255 Then
+                If _workSheetDataTable.Rows.Cast(Of DataRow)().Any(Function(row) row(varColumn).ToString().Length > 255) Then
                     If System.Windows.Forms.DialogResult.No = System.Windows.Forms.MessageBox.Show("Some of the data in Excel file exceeded the maximum length of table fields. System will truncate those data up to 255 characters, during Importing process. Do you want to proceed?", "Magic Confirmation", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question) Then
                         MessageBox.Show("Abort the import process!", "Magic Warning", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                         Return
                     End If
+                    Exit For
                 End If
             Next
 

@@ -195,6 +195,12 @@ Public Class UtilityTests
         Assert.Contains("exceeded the maximum length", answered(0))
         Assert.Equal("Abort the import process!", answered(1))
         Assert.Equal("0", Query("SELECT COUNT(*) FROM Table3"))
+
+        ' From row 1 on, the long value is on the second row read: it is asked about too.
+        answered = ImportFromRow("1", "Long", "B", "Table3", "No", "OK")
+        Assert.Equal(2, answered.Count)
+        Assert.Contains("exceeded the maximum length", answered(0))
+        Assert.Equal("0", Query("SELECT COUNT(*) FROM Table3"))
     End Sub
 
     <Fact>
