@@ -174,13 +174,15 @@ Public Class ucModifyDBTable
             dbCEConnection.Open()
             transaction = dbCEConnection.BeginTransaction
             dbCECommand = dbCEConnection.CreateCommand
+            dbCECommand.Transaction = transaction
             'delete the original records if any, then insert the updated data
             dbCECommand.CommandText = "DELETE from " & lblTableName.Text
             dbCECommand.ExecuteNonQuery()
             table = CType(MAGICDBTableGridView.DataSource, DataTable)
-            dbCECommand.Transaction = transaction
 
+            dbCECommand.Dispose()
             dbCECommand = dbCEConnection.CreateCommand
+            dbCECommand.Transaction = transaction
             dbCECommand.CommandText = "INSERT into " & lblTableName.Text & "(C01,C02,C03,C04,C05,C06,C07,C08,C09,C10,C11,C12,C13,C14,C15,C16,C17,C18,C19,C20,C21,C22,C23,C24,C25,C26,C27,C28,C29,C30)VALUES(@C01,@C02,@C03,@C04,@C05,@C06,@C07,@C08,@C09,@C10,@C11,@C12,@C13,@C14,@C15,@C16,@C17,@C18,@C19,@C20,@C21,@C22,@C23,@C24,@C25,@C26,@C27,@C28,@C29,@C30);"
             Dim strFieldName As String
             ' Adds one string parameter per DataTable column, in column order. Index 0 gives
