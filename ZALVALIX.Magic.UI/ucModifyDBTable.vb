@@ -221,8 +221,9 @@ Public Class ucModifyDBTable
         Catch excpetion As SqlCeException
             ' Undoes the DELETE and any inserts already run, so a failed save leaves the table as
             ' it was.
-            transaction.Rollback()
-            Throw New MagicException(excpetion.Message.ToString)
+            If transaction IsNot Nothing Then transaction.Rollback()
+            MessageBox.Show(excpetion.Message, "COMSUITE Conversion Tool - Error", MessageBoxButtons.OK, _
+                          MessageBoxIcon.Error)
         Catch ex As Exception
             MessageBox.Show(ex.Message, "COMSUITE Conversion Tool - Error", MessageBoxButtons.OK, _
                           MessageBoxIcon.Error)

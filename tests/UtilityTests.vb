@@ -135,6 +135,31 @@ Public Class UtilityTests
     End Sub
 
     <Fact>
+    Public Sub ASaveWhoseInsertFailsIsReportedAndKeepsTheRows()
+        Assert.Equal("Import has been completed successfully!", Import("Codes", "B", "Thailand", "Yes", "OK").Last())
+        NarrowC02("Thailand")
+        Try
+            Using view As New frmViewFromDB, box As New ModalAnswerer("OK")
+                view.Show()
+                Dim viewTable As Control = UiStart.Find(Of Control)(view, "UcViewDBTable1")
+                UiStart.Find(Of ComboBox)(viewTable, "TableComboBox").SelectedItem = "Thailand"
+                UiStart.Run(viewTable, "RetrieveButton_Click", Nothing, EventArgs.Empty)
+                UiStart.Run(viewTable, "EditButton_Click", Nothing, EventArgs.Empty)
+                Dim modify As Control = UiStart.Find(Of Control)(view, "UcModifyDBTable1")
+                CType(UiStart.Find(Of DataGridView)(modify, "MAGICDBTableGridView").DataSource, DataTable).Rows(1)("C02") = "Two hundred"
+                UiStart.Run(modify, "SaveButton_Click", Nothing, EventArgs.Empty)
+                Assert.Contains("at most 10 characters", box.Messages.Single())
+                Assert.True(modify.Visible)
+                view.Close()
+            End Using
+        Finally
+            Query("DROP TRIGGER ThailandNarrowC02")
+        End Try
+        Assert.Equal("2", Query("SELECT COUNT(*) FROM Thailand"))
+        Assert.Equal("Two", Query(" SELECT [C02] FROM [Thailand] WHERE [C01] = 'K2' "))
+    End Sub
+
+    <Fact>
     Public Sub PrintReportReceivesTheRowsAndParametersOfTheChosenColumns()
         ImportTwoWorksheets()
         ' Named as the form names it (under xunit the base directory has no closing separator).
