@@ -182,10 +182,9 @@ Public Class frmMA5000
         Dim definationSetup As New frmMA5002
         definationSetup.UserID = UserID
         definationSetup.lblConvertMessage = lblConvertMessage
-        ' Preview uses the paths held by the converter, set by LoadFromTextBox or Edit, not the
-        ' text boxes validated above.
-        definationSetup.DefinitionFile = unstructuredFileConverter.DefinitionFile
-        definationSetup.SourceFile = unstructuredFileConverter.SourceFile
+        ' Preview uses the paths of the text boxes validated above.
+        definationSetup.DefinitionFile = DefinationFileTextBox.Text
+        definationSetup.SourceFile = SourceFileTextBox.Text
         definationSetup.ShowDialog()
         definationSetup.Dispose()
     End Sub

@@ -579,4 +579,27 @@ Public Class UnstructuredScreenTests
         Assert.Empty(_modalTexts)
     End Sub
 
+    ''' <summary>
+    ''' frmMA5000's Preview runs on the source file the user chose after loading the definition.
+    ''' </summary>
+    <Fact>
+    Public Sub Preview_UsesTheSourceChosenAfterTheDefinition()
+        Dim source As String = WriteSource("monday.txt", "HDR BATCH01 20260101", "DTL ACC001 00100.50", "TRL 001")
+        Dim definition As String = Path.Combine(_dir, "daily.mdt")
+        Dim converter As UnstructuredFileConverter.UnstructuredFileConverter = UnstructuredTests.FixedWidthBatch("1")
+        converter.SourceFile = source
+        converter.DefinitionDesc = "Daily batch"
+        converter.SaveToFile(definition)
+
+        Dim screen As New frmMA5000
+        _forms.Add(screen)
+        screen.Show()
+        Part(Of TextBox)(screen, "DefinationFileTextBox").Text = definition
+        Assert.Equal(source, Part(Of TextBox)(screen, "SourceFileTextBox").Text)
+        Part(Of TextBox)(screen, "SourceFileTextBox").Text = WriteSource("tuesday.txt", "HDR BATCH02 20260102", "DTL ACC001 00100.50", "DTL ACC002 00200.00", "DTL ACC003 00300.00", "TRL 003")
+        Click(screen, "btnPreview_Click")
+
+        Assert.Contains("| 3 | Total Records:", _modalTexts.Single())
+    End Sub
+
 End Class
