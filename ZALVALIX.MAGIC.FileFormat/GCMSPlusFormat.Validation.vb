@@ -437,7 +437,7 @@ Partial Public Class GCMSPlusFormat
                                     _ErrorAtMandatoryField = True
                                 End If
                             End If
-                            If dtRow.Item("Settlement Account No").ToString.ToUpper.EndsWith(dtRow.Item("Currency").ToString.ToUpper) = False And dtRow.Item("Settlement Account No").ToString.Substring(4, 3).ToUpper.Equals(dtRow.Item("Currency")) = False Then
+                            If dtRow.Item("Settlement Account No").ToString.ToUpper.EndsWith(dtRow.Item("Currency").ToString.ToUpper) = False And dtRow.Item("Settlement Account No").ToString.Substring(4, 3).ToUpper.Equals(dtRow.Item("Currency").ToString.ToUpper) = False Then
                                 If dtRow.Item("Forward Contract Number").ToString <> "" And Not dtRow.Item("Exchange Method").ToString.Equals("Cont", StringComparison.CurrentCultureIgnoreCase) Then
                                     Dim error1 As New FileFormatError
                                     error1.ColumnName = "Exchange Method"

@@ -457,7 +457,7 @@ Partial Public Class GCMSPlusISOFormat
 
                         ' Runs when the account carries a different currency from the
                         ' transaction, that is, when neither test above matched.
-                        If Not row.Item("Settlement Account No. Other Identification").ToString().ToUpper.EndsWith(row.Item("Currency").ToString().ToUpper()) And Not row.Item("Settlement Account No. Other Identification").ToString().Substring(4, 3).ToUpper.Equals(row.Item("Currency")) Then
+                        If Not row.Item("Settlement Account No. Other Identification").ToString().ToUpper.EndsWith(row.Item("Currency").ToString().ToUpper()) And Not row.Item("Settlement Account No. Other Identification").ToString().Substring(4, 3).ToUpper.Equals(row.Item("Currency").ToString().ToUpper()) Then
                             ' Different currencies together with a filled Forward Contract No.
                             ' require AGRD as the method.
                             If row.Item("Forward Contract No.").ToString() <> "" And Not row.Item("Exchange Method").ToString().Equals("AGRD", StringComparison.CurrentCultureIgnoreCase) Then

@@ -288,6 +288,21 @@ Public Class FileFormatTests
                      "JOHN DOE".PadRight(35) & "1 MAIN STREET".PadRight(70) & "SINGAPORE,,,,OUR,,,,,,,,,,,,", lines(0))
     End Sub
 
+    <Fact>
+    Public Sub GCMSPlus_LowerCaseCurrencyOfTheSettlementAccount_NeedsNoExchangeMethod()
+        ' "usd" is the currency at characters 5-7 of the account, so Exchange Method stays blank,
+        ' in GCMS Plus and in its ISO format alike.
+        Dim t As Template = Build("GCMSPlus", False, GCMSPlusFields)
+        Dim preview As BaseFileFormat = RunPreview(t, "Settlement Account No=1234USD890;Value Date=" & Today.ToString("ddMMyyyy") & ";Payment Type/Sector Selection=International;Currency=usd;" & _
+                                                      "Remittance Amount=150.5;Beneficiary Account No=9876543210;Bene Name=John Doe;Bene Country=Singapore;Bene SWIFT BIC=ABCDSGSGXXX;Bank Charges=OUR")
+        Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+        t = Build("GCMSPlusISO", False, CMSSFields.Replace("|Option 8:35!N|Option 9:35!N|", "|Option 1:35!N|Option 2:35!N|Option 3:35!N|Option 4 (LEI):35!N|Option 5:35!N|Option 6:35!N|Option 7:35!N|Option 8:35!N|Option 9:35!N|Option 10:35!N|Holidays URL:35!N|"))
+        preview = RunPreview(t, "Settlement Account No. Other Identification=1234USD890;Value Date=" & NextWeekday().ToString("ddMMyyyy") & ";Payment Type=International;Currency=usd;Amount=150.5;" & _
+                                "Beneficiary Account No.=9876543210;Beneficiary Name=John Doe;Beneficiary City / Town Name=Singapore;Beneficiary Country=SG;Beneficiary Bank BIC=ABCDSGSGXXX;" & _
+                                "Beneficiary Bank Name=Bank A;Beneficiary Bank City / Town Name=Singapore;Beneficiary Bank Country=SG;Bank Charges=OUR")
+        Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+    End Sub
+
     Private Const CMSSFields As String = "Settlement Account No. Other Identification:35*!t|Value Date:8*!t@DDMMYYYY|End to End Identification:35!t|Payment Type:35*!t|Currency:35*!t=USD,SGD|Amount:35*!t|" & _
         "Beneficiary Account No.:35*!t|Beneficiary Name:35*!t|Beneficiary Country:35*!t|Beneficiary Bank BIC:35!t|Beneficiary Bank Country:35*!t|Bank Charges:35*!t=OUR,BEN,SHA|" & _
         "Advice Contents:35!N|Advice Record:35!N|Beneficiary Address / Street Name:35!N|Beneficiary Bank Address / Street Name:35!N|Beneficiary Bank City / Town Name:35!N|" & _
