@@ -215,9 +215,10 @@ Partial Public Class GCPInvoiceFormat
                         dtFiltered(index)("Invoice Sequence Number") = "00001"
                         ' Val reads the leading number of the text and gives 0 for non-numeric
                         ' text. The group total is taken here, before the division by 100 further
-                        ' down; moving that conversion above this loop changes Total Amount.
+                        ' down, so it is divided by 100 below as well.
                         totalAmount = totalAmount + Val(dtFiltered(index)("Amount"))
                     Next
+                    If _DataModel.IsAmountInDollars = False Then totalAmount = totalAmount / 100
 
                     'Transfer from ApplyToAll
 

@@ -531,6 +531,26 @@ Public Class FileFormatTests
                                    "0100,00001,00001,RTGS,150.5,,9876543210,John Doe,,,ABCD0001" & New String(","c, 33)}, lines)
     End Sub
 
+    Private Shared ReadOnly GCPInvoiceFields As String = "File Record ID!HN|File Creation Date!HN|Total Instructions!HN|" & _
+        String.Join("|", GCPInvoiceFormat.EditableFields).Replace("|Value Date|", "|Value Date:6@DDMMYY|").Replace("|Amount|", "|Amount=1000|").Replace("|Currency|", "|Currency=USD,INR,MYR|") & "|Grouping Field!N|Consolidate Field!N"
+
+    ''' <summary>A GCP with Invoices source row of group G1: beneficiary, amount and its invoice.</summary>
+    Private Shared Function GCPInvoiceRow(ByVal name As String, ByVal amount As String, ByVal invoice As String) As String
+        Return "Group Name=G1;Value Date=" & NextWeekday().ToString("ddMMyy") & ";Debit Type=0;Confidential=0;Settlement Account No.=1234567890;Currency=USD;Payment System=RTGS;" & _
+               "Amount=" & amount & ";Beneficiary Account No.=9876543210;Beneficiary Name=" & name & ";Beneficiary Bank Code=ABCD0001;Invoice Number=INV" & invoice & ";Invoice Amount=" & amount
+    End Function
+
+    <Fact>
+    Public Sub GCPInvoice_AmountsInCents_PreviewAndFileTotalTheGroupInDollars()
+        Dim t As Template = Build("GCP_INV", False, GCPInvoiceFields)
+        Prepare(t, {GCPInvoiceRow("A", "12345", "1"), GCPInvoiceRow("B", "100", "2")})
+        t.DataModel.IsAmountInCents = True
+        Dim preview As BaseFileFormat = DoPreview(t)
+        Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
+        Assert.Equal(New String() {"123.45 of 124.45", "1 of 124.45"}, preview.PreviewDataTable.Rows.Cast(Of DataRow).Select(Function(r) r("Amount") & " of " & r("Total Amount")).ToArray)
+        Assert.EndsWith(",USD,00002,124.45", Generate(t)(1))
+    End Sub
+
     Private Const IndiaNACHFields As String = "File Type-H:4!HN|Customer ID:8*!HN|Settlement A/C No.:19*!HN|Value Date:8*!HN@DDMMYYYY|No. of Record:5!HN|Currency-H:3!HN|Total Amount:18!HN|" & _
         "Credit Type:1!HN|Utility Code:18!HN|Utility Name:40!HN|Confidential Flag:1!HN|Confidential Password:20!HN|File Type-D:4|Entry Number:5|Transaction Type:4|IFSC/MICR:11*|" & _
         "Destination Bank:35|Destination Branch:35|Currency-D:3=INR|Transaction Amount:18*|Debtor A/C No:35*|Debtor Name:40*|Debtor Address:35*|Debtor Email ID:150|Customer Reference:35|" & _
