@@ -568,10 +568,10 @@ Partial Public Class GCMSPlusFormat
 
                     ' The IFSC check needs IFSSelection 2 and at least 11 characters after
                     ' trimming. The 11 characters are taken after an "A:" prefix when there is
-                    ' one. International payments skip it.
+                    ' one, and fewer after it are no IFSC. International payments skip it.
                     If (HelperModule.GCMSPLUSCOUNTRY.Equals("INDIA") Or HelperModule.GCMSPLUSCOUNTRY.Equals("REPUBLIC OF INDIA")) AndAlso strCRefer.Trim.Length >= 11 AndAlso HelperModule.IFSSelection = 2 Then
                         Dim intIFSCStart As Integer = CInt(IIf(strCRefer.StartsWith("A:"), 2, 0))
-                        If dtRow.Item("Payment Type/Sector Selection").ToString.ToUpper <> "INTERNATIONAL" AndAlso Not HelperModule.IsValidIFSC(strCRefer.Trim.Substring(intIFSCStart, 11)) Then
+                        If dtRow.Item("Payment Type/Sector Selection").ToString.ToUpper <> "INTERNATIONAL" AndAlso Not HelperModule.IsValidIFSC(Mid(strCRefer.Trim, intIFSCStart + 1, 11)) Then
                             AddValidationError("Beneficiary Bank/Branch/Address", _PreviewTable.Columns("Beneficiary Bank/Branch/Address").Ordinal + 1, String.Format("{0}: {1} Field: '{2}' Invalid IFSC Code is mapped.", "Record", intRecordNo + 1, "Beneficiary Bank/Branch/Address"), intRecordNo + 1, True)
                         End If
                     End If

@@ -303,6 +303,24 @@ Public Class FileFormatTests
         Assert.True(preview.ValidationErrors.Count = 0, Errors(preview))
     End Sub
 
+    <Fact>
+    Public Sub GCMSPlus_IndiaDomesticBankCodeShorterThanAnIFSC_IsReportedInvalid()
+        ' With IFSC checking on, an India domestic beneficiary bank holds a listed IFSC of 11
+        ' characters, after an "A:" prefix if it has one; 9 or 10 after the prefix are no IFSC.
+        Dim t As Template = Build("GCMSPlus", False, GCMSPlusFields.Replace("|Local Country:35!N|", "|Local Country:35!N=India|").Replace("|Remittance Amount:15*|", "|Remittance Amount:15*=200000|"))
+        Dim selection As Integer = HelperModule.IFSSelection
+        HelperModule.IFSSelection = 2
+        Try
+            For Each bank As String In New String() {"A:ABCD0000001", "A:ABCD00001", "A:ABCD000001"}
+                Dim preview As BaseFileFormat = RunPreview(t, "Settlement Account No=1234USD890;Value Date=" & NextWeekday().ToString("ddMMyyyy") & ";Payment Type/Sector Selection=Domestic;Currency=USD;" & _
+                                                              "Remittance Amount=150.5;Beneficiary Bank/Branch/Address=" & bank & ";Beneficiary Account No=9876543210;Bene Name=John Doe;Bene Country=India;Bank Charges=OUR")
+                Assert.Equal(bank <> "A:ABCD0000001", Errors(preview).Contains("Invalid IFSC Code is mapped"))
+            Next
+        Finally
+            HelperModule.IFSSelection = selection
+        End Try
+    End Sub
+
     Private Const CMSSFields As String = "Settlement Account No. Other Identification:35*!t|Value Date:8*!t@DDMMYYYY|End to End Identification:35!t|Payment Type:35*!t|Currency:35*!t=USD,SGD|Amount:35*!t|" & _
         "Beneficiary Account No.:35*!t|Beneficiary Name:35*!t|Beneficiary Country:35*!t|Beneficiary Bank BIC:35!t|Beneficiary Bank Country:35*!t|Bank Charges:35*!t=OUR,BEN,SHA|" & _
         "Advice Contents:35!N|Advice Record:35!N|Beneficiary Address / Street Name:35!N|Beneficiary Bank Address / Street Name:35!N|Beneficiary Bank City / Town Name:35!N|" & _
