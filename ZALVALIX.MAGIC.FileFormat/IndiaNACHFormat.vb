@@ -1958,7 +1958,7 @@ Public Class IndiaNACHFormat
                         lsHdrArray = _Header.Split("|")
                         lsHdrArray(4) = liTotRecCnt.ToString("0000#") 'total line
                         lsHdrArray(6) = FormatAmount(lldSumTransAmt.ToString, _PreviewTable.Rows(0)("Currency-H").ToString) ' Total amount
-                        lsHdrArray(10) = _PreviewTable.Rows(0)("Confidential Password").ToString
+                        lsHdrArray(10) = _PreviewTable.Rows(0)("Confidential Flag").ToString
                         _Header = ""
                         For strCnt As Integer = 0 To lsHdrArray.Length - 1
                             _Header += lsHdrArray(strCnt)
