@@ -308,7 +308,7 @@ Public Class FileFormatTests
         ' With IFSC checking on, an India domestic beneficiary bank holds a listed IFSC of 11
         ' characters, after an "A:" prefix if it has one; 9 or 10 after the prefix are no IFSC.
         Dim t As Template = Build("GCMSPlus", False, GCMSPlusFields.Replace("|Local Country:35!N|", "|Local Country:35!N=India|").Replace("|Remittance Amount:15*|", "|Remittance Amount:15*=200000|"))
-        Dim selection As Integer = HelperModule.IFSSelection
+        Dim selection As Integer = HelperModule.IFSSelection, country As String = HelperModule.GCMSPLUSCOUNTRY
         HelperModule.IFSSelection = 2
         Try
             For Each bank As String In New String() {"A:ABCD0000001", "A:ABCD00001", "A:ABCD000001"}
@@ -318,6 +318,7 @@ Public Class FileFormatTests
             Next
         Finally
             HelperModule.IFSSelection = selection
+            HelperModule.GCMSPLUSCOUNTRY = country
         End Try
     End Sub
 
