@@ -1173,11 +1173,11 @@ Imports System.Data.OleDb
         End If
 
         ' S columns with any other Repeat get only row 0 set here. The value is the next number
-        ' after the per-row sequence, or 1 if there was none. This step expects at least one
-        ' output row.
+        ' after the per-row sequence, or 1 if there was none. Without output rows it sets
+        ' nothing.
         serialcolrow = xmlColDataTable.Select("ColDataType = 'S' AND Repeat <> 0")
 
-        If serialcolrow.Length > 0 Then
+        If serialcolrow.Length > 0 And xmlDataTable.Rows.Count > 0 Then
 
             For j As Integer = 0 To serialcolrow.Length - 1
                 colName = serialcolrow(j).Item("ColName")
