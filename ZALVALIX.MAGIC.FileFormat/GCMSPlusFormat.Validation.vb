@@ -1199,7 +1199,7 @@ Partial Public Class GCMSPlusFormat
                     End If
 
                     rtgsFlag = dtRow.Item("Option 1").ToString
-                    If rtgsFlag = "1" AndAlso (Convert.ToDouble(dtRow.Item("Remittance Amount").ToString) < HelperModule.GCMSPLUS_IN_AMT Or _
+                    If rtgsFlag = "1" AndAlso ((IsNumeric(dtRow.Item("Remittance Amount").ToString) AndAlso Convert.ToDouble(dtRow.Item("Remittance Amount").ToString) < HelperModule.GCMSPLUS_IN_AMT) Or _
                         dtRow.Item("Payment Type/Sector Selection").ToString.ToUpper <> "DOMESTIC") Then
                         Dim error1 As New FileFormatError
                         error1.ColumnName = "Option 1"

@@ -316,6 +316,9 @@ Public Class FileFormatTests
                                                               "Remittance Amount=150.5;Beneficiary Bank/Branch/Address=" & bank & ";Beneficiary Account No=9876543210;Bene Name=John Doe;Bene Country=India;Bank Charges=OUR")
                 Assert.Equal(bank <> "A:ABCD0000001", Errors(preview).Contains("Invalid IFSC Code is mapped"))
             Next
+            ' An RTGS row (Option 1 = 1) without an amount is reported as such, and validation goes on.
+            Assert.Contains("'Remittance Amount' must be numeric", Errors(RunPreview(t, "Settlement Account No=1234USD890;Value Date=" & NextWeekday().ToString("ddMMyyyy") & _
+                ";Payment Type/Sector Selection=Domestic;Currency=USD;Remittance Amount=;Option 1=1;Beneficiary Account No=9876543210;Bene Name=John Doe;Bene Country=India;Bank Charges=OUR")))
         Finally
             HelperModule.IFSSelection = selection
             HelperModule.GCMSPLUSCOUNTRY = country
