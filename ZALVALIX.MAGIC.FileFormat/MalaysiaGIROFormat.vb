@@ -1524,27 +1524,23 @@ Public Class MalaysiaGIROFormat
 #Region "Remove Addenda"
 
     Public Function RemoveAddenda(ByVal mtext As String) As String
-        ' Split receives a String where a Char is expected, so only the carriage return is used as
-        ' the separator. Every line after the first keeps its leading line feed, and the record
-        ' type is read at offset 1 of that line.
-        Dim arraystring As Array = mtext.Split(vbCrLf)
+        Dim arraystring As Array = mtext.Split(New String() {vbCrLf}, StringSplitOptions.None)
 
         If IsArray(arraystring) Then
             mtext = ""
             For rnum As Integer = 0 To UBound(arraystring, 1)
                 Dim recstring As String = arraystring(rnum).ToString
                 If recstring <> String.Empty Then
-                    If recstring.Substring(1, 2).Trim = "03" Then
-                        ' An "03" line is kept only when its length is exactly 63, counting the
-                        ' leading line feed. Any other length is replaced by an empty string,
-                        ' which drops that addenda line.
-                        If recstring.Length <> "63" Then
+                    If recstring.Substring(0, 2).Trim = "03" Then
+                        ' An "03" line is kept only when its length is exactly 62. Any other
+                        ' length is replaced by an empty string, which drops that addenda line.
+                        If recstring.Length <> "62" Then
                             mtext &= recstring.Replace(recstring, "").Trim
                         Else
                             mtext = mtext & vbCrLf & recstring
                         End If
 
-                    ElseIf recstring.Substring(1, 2).Trim = "01" Then
+                    ElseIf recstring.Substring(0, 2).Trim = "01" Then
                         mtext &= recstring
                     Else
                         mtext = mtext & vbCrLf & recstring

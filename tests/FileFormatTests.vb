@@ -382,6 +382,8 @@ Public Class FileFormatTests
                                     "03800101015555" & Space(8) & "12345678".PadRight(19) & valueDate & Space(24), _
                                     "9999999"}
         Assert.Equal(expected, Generate(t))
+        ' RemoveAddenda keeps the lines as they are but for an addenda record of other than 62 characters.
+        Assert.Equal(String.Join(vbCrLf, expected(0), expected(1), expected(3)), CType(preview, MalaysiaGIROFormat).RemoveAddenda(String.Join(vbCrLf, expected)))
         ' A master template named as the format has no key to encrypt for: its output stays as written.
         Dim masterName As String = HelperModule.GIROMSTName
         CType(t.Master, MasterTemplateFixed).EncryptCustomerOutputFile = True
