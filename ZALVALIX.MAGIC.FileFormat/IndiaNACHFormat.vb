@@ -1636,7 +1636,7 @@ Public Class IndiaNACHFormat
     ''' text goes to "&lt;base&gt;_tmp.txt", gpg writes OutputFileName, and the temporary file
     ''' is then deleted.
     ''' </summary>
-    Public Sub WriteFile(ByVal liFileCount As Integer, ByVal liRowIndex As Integer, ByVal sWriteText As String, ByVal _outputFile As String, ByVal lsIndiaNACHFTOutputFile As String, ByVal objMasterTemplate As ZALVALIX.MAGIC.MasterTemplate.MasterTemplateNonFixed, ByVal _Header As String)
+    Public Sub WriteFile(ByVal liFileCount As Integer, ByVal liRowIndex As Integer, ByVal sWriteText As String, ByVal _outputFile As String, ByRef lsIndiaNACHFTOutputFile As String, ByVal objMasterTemplate As ZALVALIX.MAGIC.MasterTemplate.MasterTemplateNonFixed, ByVal _Header As String)
         Dim lsTempFile As String = ""
 
         ' Line breaks are removed so the header is a single line ahead of the body.
