@@ -1944,6 +1944,7 @@ Public Class IndiaNACHFormat
                             Next
                         End If
                         WriteFile(liWriteCnt, liRowCount, lsInvRecord, _outputFile, lsIndiaNACHFTOutputFile, objMasterTemplate, _Header)
+                        liWriteCnt = liWriteCnt + 1
                     End If
                 Next  ' For Bkt Conslod lines
 

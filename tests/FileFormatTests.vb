@@ -606,6 +606,7 @@ Public Class FileFormatTests
             t.Preview.OutputFileName = output
             Assert.True(t.Preview.GenerateFile("tester", "source.xls", output, t.Master))
             Assert.Equal(New String() {"output_1.txt", "output_2.txt", "output_3.txt"}, Directory.GetFiles(_folder, "output*").Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray)
+            Assert.Equal(3, IndiaNACHFormat.NumFiles)
             Assert.Equal(String.Join(",", {1, 2, 3}.Select(Function(n) Path.Combine(_folder, "output_" & n & ".txt"))), IndiaNACHFormat.IndiaNACHOutputFile)
             ' Each part's header carries its own record count and total.
             Dim header As String = "CLCT|12345678|12345678|" & valueDate & "|{0}|INR|{1}|1|NACH00000000012345|ACME|0|"
