@@ -1882,10 +1882,10 @@ Public Class IndiaNACHFormat
                                 lldSumTransAmt = lldSumTransAmt + lldTotalTransAmt
                             Else
                                 ' In later parts the record's "|" plus entry number is
-                                ' replaced by "|000" followed by the new count.
+                                ' replaced by the new count in five digits, "|00001" first.
                                 liEntryNo = liEntryNo + 1
                                 lsPersistHdrIndex = lsDtlRecord.Substring(lsDtlRecord.IndexOf("|"), 6).ToString
-                                lsInvRecord = lsInvRecord & lsDtlRecord.Replace(lsDtlRecord.Substring(lsDtlRecord.IndexOf("|"), 6).ToString, "|000" & liEntryNo)
+                                lsInvRecord = lsInvRecord & lsDtlRecord.Replace(lsDtlRecord.Substring(lsDtlRecord.IndexOf("|"), 6).ToString, "|" & liEntryNo.ToString("0000#"))
                                 lsInvRecord = lsInvRecord & vbNewLine
                                 liPersistHdrTransAmt = liPersistHdrTransAmt + 1
                                 lldTotalTransAmt = CDec(drdtl(liCnt)("Transaction Amount"))

@@ -581,10 +581,10 @@ Public Class FileFormatTests
         "UMRN:20*|Message to Debtor:35|Commission Charge To:3|File Type-I:4|Invoice Sequence No:5|Invoice No:20|Invoice Date:8@DDMMYYYY|Invoice Description:35|Invoice Amount:18|" & _
         "TDS Amount:18|Discount Amount:18|Net Amount:18|Reserve 1:35|Reserve 2:35|Branch Code:3!N|Consolidate Field:35!N|File Splitting Record Limit:5!N=2"
 
-    ''' <summary>The header line and the Debtor A/C No of each detail line of an output part.</summary>
+    ''' <summary>The header line and the Entry Number and Debtor A/C No of each detail line of an output part.</summary>
     Private Function NACHPart(ByVal name As String) As String()
         Dim lines As String() = File.ReadAllLines(Path.Combine(_folder, name))
-        Return New String() {lines(0)}.Concat(lines.Where(Function(l) l.StartsWith("DBT1|")).Select(Function(l) l.Split("|"c)(8))).ToArray
+        Return New String() {lines(0)}.Concat(lines.Where(Function(l) l.StartsWith("DBT1|")).Select(Function(l) l.Split("|"c)(1) & " " & l.Split("|"c)(8))).ToArray
     End Function
 
     <Fact>
@@ -608,11 +608,11 @@ Public Class FileFormatTests
             Assert.Equal(New String() {"output_1.txt", "output_2.txt", "output_3.txt"}, Directory.GetFiles(_folder, "output*").Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray)
             Assert.Equal(3, IndiaNACHFormat.NumFiles)
             Assert.Equal(String.Join(",", {1, 2, 3}.Select(Function(n) Path.Combine(_folder, "output_" & n & ".txt"))), IndiaNACHFormat.IndiaNACHOutputFile)
-            ' Each part's header carries its own record count and total.
+            ' Each part's header carries its own record count and total, its entries are numbered from 00001.
             Dim header As String = "CLCT|12345678|12345678|" & valueDate & "|{0}|INR|{1}|1|NACH00000000012345|ACME|0|"
-            Assert.Equal(New String() {String.Format(header, "00002", "300.00"), "10001", "10002"}, NACHPart("output_1.txt"))
-            Assert.Equal(New String() {String.Format(header, "00002", "700.00"), "10003", "10004"}, NACHPart("output_2.txt"))
-            Assert.Equal(New String() {String.Format(header, "00001", "500.00"), "10005"}, NACHPart("output_3.txt"))
+            Assert.Equal(New String() {String.Format(header, "00002", "300.00"), "00001 10001", "00002 10002"}, NACHPart("output_1.txt"))
+            Assert.Equal(New String() {String.Format(header, "00002", "700.00"), "00001 10003", "00002 10004"}, NACHPart("output_2.txt"))
+            Assert.Equal(New String() {String.Format(header, "00001", "500.00"), "00001 10005"}, NACHPart("output_3.txt"))
         Finally
             IndiaNACHFormat.FileSplittingLimit = limit
         End Try
