@@ -1885,7 +1885,7 @@ Public Class IndiaNACHFormat
                                 ' replaced by the new count in five digits, "|00001" first.
                                 liEntryNo = liEntryNo + 1
                                 lsPersistHdrIndex = lsDtlRecord.Substring(lsDtlRecord.IndexOf("|"), 6).ToString
-                                lsInvRecord = lsInvRecord & lsDtlRecord.Replace(lsDtlRecord.Substring(lsDtlRecord.IndexOf("|"), 6).ToString, "|" & liEntryNo.ToString("0000#"))
+                                lsInvRecord = lsInvRecord & lsDtlRecord.Remove(lsDtlRecord.IndexOf("|"), 6).Insert(lsDtlRecord.IndexOf("|"), "|" & liEntryNo.ToString("0000#"))
                                 lsInvRecord = lsInvRecord & vbNewLine
                                 liPersistHdrTransAmt = liPersistHdrTransAmt + 1
                                 lldTotalTransAmt = CDec(drdtl(liCnt)("Transaction Amount"))

@@ -595,7 +595,7 @@ Public Class FileFormatTests
         Dim rows As New List(Of String)
         For i As Integer = 1 To 5
             rows.Add(IIf(i = 1, "Customer ID=12345678;Settlement A/C No.=12345678;Value Date=" & valueDate & ";Credit Type=1;Utility Code=NACH00000000012345;Utility Name=ACME;Confidential Flag=0;", "") & _
-                     "IFSC/MICR=ABCD0123456;Currency-D=INR;Transaction Amount=" & (i * 100).ToString & ";Debtor A/C No=1000" & i & ";Debtor Name=DEBTOR " & i & ";Debtor Address=MUMBAI;UMRN=UMRN000000000000000" & i)
+                     "IFSC/MICR=ABCD0123456;Currency-D=INR;Transaction Amount=" & (i * 100).ToString & ";Debtor A/C No=0000" & i & ";Debtor Name=DEBTOR " & i & ";Debtor Address=MUMBAI;UMRN=UMRN000000000000000" & i)
         Next
         Dim limit As Integer = IndiaNACHFormat.FileSplittingLimit
         Try
@@ -610,9 +610,9 @@ Public Class FileFormatTests
             Assert.Equal(String.Join(",", {1, 2, 3}.Select(Function(n) Path.Combine(_folder, "output_" & n & ".txt"))), IndiaNACHFormat.IndiaNACHOutputFile)
             ' Each part's header carries its own record count and total, its entries are numbered from 00001.
             Dim header As String = "CLCT|12345678|12345678|" & valueDate & "|{0}|INR|{1}|1|NACH00000000012345|ACME|0|"
-            Assert.Equal(New String() {String.Format(header, "00002", "300.00"), "00001 10001", "00002 10002"}, NACHPart("output_1.txt"))
-            Assert.Equal(New String() {String.Format(header, "00002", "700.00"), "00001 10003", "00002 10004"}, NACHPart("output_2.txt"))
-            Assert.Equal(New String() {String.Format(header, "00001", "500.00"), "00001 10005"}, NACHPart("output_3.txt"))
+            Assert.Equal(New String() {String.Format(header, "00002", "300.00"), "00001 00001", "00002 00002"}, NACHPart("output_1.txt"))
+            Assert.Equal(New String() {String.Format(header, "00002", "700.00"), "00001 00003", "00002 00004"}, NACHPart("output_2.txt"))
+            Assert.Equal(New String() {String.Format(header, "00001", "500.00"), "00001 00005"}, NACHPart("output_3.txt"))
         Finally
             IndiaNACHFormat.FileSplittingLimit = limit
         End Try
