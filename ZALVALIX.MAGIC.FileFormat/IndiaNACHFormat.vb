@@ -897,14 +897,13 @@ Public Class IndiaNACHFormat
                             End If
                         Next
                     Else
-                        ' A single address gets the same checks without splitting.
+                        ' A single address gets the same checks without splitting. As in a
+                        ' list, the first failure ends them.
                         Dim li As String = dr("Debtor Email ID").ToString
 
                         If Not objEmaiAddressPattern.IsMatch(li.Trim) OrElse li.IndexOf("@@") > 0 OrElse li.IndexOf("..") > 0 Then
                             AddValidationError("Debtor Email ID", _PreviewTable.Columns("Debtor Email ID").Ordinal + 2, String.Format(MsgReader.GetString("E09030022"), "Record", liRecCount + 1, "Debtor Email ID"), liRecCount + 1, True)
-                        End If
-
-                        If li.Split("@").Length > 2 OrElse Not Char.IsLetter(li(0)) OrElse
+                        ElseIf li.Split("@").Length > 2 OrElse Not Char.IsLetter(li(0)) OrElse
                             li(li.IndexOf("@") + 1) = "." OrElse li(li.IndexOf("@") + 1) = "_" OrElse li(li.IndexOf("@") + 1) = "-" Then
                             AddValidationError("Debtor Email ID", _PreviewTable.Columns("Debtor Email ID").Ordinal + 2, String.Format(MsgReader.GetString("E09030022"), "Record", liRecCount + 1, "Debtor Email ID"), liRecCount + 1, True)
                         End If

@@ -613,6 +613,10 @@ Public Class FileFormatTests
             Assert.Equal(New String() {String.Format(header, "00002", "300.00"), "00001 00001", "00002 00002"}, NACHPart("output_1.txt"))
             Assert.Equal(New String() {String.Format(header, "00002", "700.00"), "00001 00003", "00002 00004"}, NACHPart("output_2.txt"))
             Assert.Equal(New String() {String.Format(header, "00001", "500.00"), "00001 00005"}, NACHPart("output_3.txt"))
+            ' A debtor email address ending in "@" is reported.
+            preview.PreviewDataTable.Rows(0)("Debtor Email ID") = "ann@"
+            Convert(t)
+            Assert.Equal(New String() {"Debtor Email ID"}, ErrorColumns(preview))
         Finally
             IndiaNACHFormat.FileSplittingLimit = limit
         End Try
