@@ -975,6 +975,7 @@ Imports System.Data.OleDb
                             ' line only when a later H identifier in the definition also matches
                             ' the line. In that case tmpId names that identifier and all of its
                             ' columns are read from this line.
+                            idFound = False
                             If xmlIdDataTable.Rows.Count >= 1 And idIndex < (xmlIdDataTable.Rows.Count - 1) Then 'Check ID strings found in xml
 
                                 For j As Integer = idIndex + 1 To xmlIdDataTable.Rows.Count - 1

@@ -164,6 +164,11 @@ Public Class UnstructuredTests
         Assert.Equal("", errlog)
         Assert.Equal(New String() {"1|BATCH01|ACC,001|100.5", "2|BATCH01|ACC002|200"}, Rows(table))
 
+        ' A header line with one field fewer: the detail's Amount is not read from it.
+        table = SaveAndPreview(converter, WriteSource("shorthdr.csv", "HDR,BATCH01", "DTL,ACC001,100.50"), errlog)
+        Assert.Equal("", errlog)
+        Assert.Equal(New String() {"1|BATCH01|ACC001|100.5"}, Rows(table))
+
         ' No line matches an identifier: a serial column with Repeat 1 leaves the table empty.
         converter.ColumnCollection.Add(NewColumn("Serial", "ID1", "0", "0", "1", "S"))
         table = SaveAndPreview(converter, WriteSource("nomatch.csv", "REF,R001"), errlog)
